@@ -1,0 +1,24 @@
+Option Strict Off
+Option Explicit On
+Imports VB = Microsoft.VisualBasic
+Partial Public Class Frm_ExcelUtility
+    Inherits System.Windows.Forms.Form
+
+    Private Function CountMatchingRows(ByVal CDR As Double) As Double
+        Dim DV As DataView = New DataView(_sourceTable)
+        ' CDR becomes text in the current culture's number format, which the filter expression
+        ' must still parse.
+        DV.RowFilter = "Challan" & " = " & CDR & Activation.StringDecoder.ReadString(50406)
+        Dim ErrorCount As Integer = DV.Count
+        Dim TempcountError As Double = Val(ErrorCount)
+        Return TempcountError
+    End Function
+    Private Function FormatDateKey(ByVal sDate As Date) As String
+        Dim l As String = CStr(sDate)
+        Dim n As String
+        ' Only colons and slashes are removed; spaces and other culture-dependent separators
+        ' remain in the key.
+        n = Replace(Replace(CStr(sDate), ":", ""), "/", "")
+        Return n
+    End Function
+End Class

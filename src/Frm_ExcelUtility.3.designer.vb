@@ -1,0 +1,49 @@
+Partial Class Frm_ExcelUtility
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents btn_GenerateText As System.Windows.Forms.Button
+    Friend WithEvents btnReValidate As System.Windows.Forms.Button
+    Friend WithEvents btn_Save As System.Windows.Forms.Button
+    Friend WithEvents btn_close As System.Windows.Forms.Button
+    Private WithEvents groupBox1 As System.Windows.Forms.GroupBox
+    Friend WithEvents Label6 As System.Windows.Forms.Label
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents Label5 As System.Windows.Forms.Label
+    Friend WithEvents lblQTR As System.Windows.Forms.Label
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents lblFinYear As System.Windows.Forms.Label
+    Friend WithEvents lblAssessName As System.Windows.Forms.Label
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents cboChallan As System.Windows.Forms.ComboBox
+    Friend WithEvents SearchDeducteeToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents GroupBox3 As System.Windows.Forms.GroupBox
+    Friend WithEvents cboDeductee As System.Windows.Forms.ComboBox
+    Friend WithEvents rdoNameofParty As System.Windows.Forms.RadioButton
+    Friend WithEvents rdoPAN As System.Windows.Forms.RadioButton
+    Friend WithEvents cboChallanNo As System.Windows.Forms.ComboBox
+    Friend WithEvents rbochallanno As System.Windows.Forms.RadioButton
+    Friend WithEvents BtnSearch As System.Windows.Forms.Button
+    Friend WithEvents BtnClearSearch As System.Windows.Forms.Button
+    Friend WithEvents BtnImport As System.Windows.Forms.Button
+    Friend WithEvents btnADP As System.Windows.Forms.Button
+    Friend WithEvents UnFreezePanesToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents Label7 As System.Windows.Forms.Label
+    Friend WithEvents GroupBox4 As System.Windows.Forms.GroupBox
+    Friend WithEvents BtnClearSearchEmp As System.Windows.Forms.Button
+    Friend WithEvents BtnSearchEmp As System.Windows.Forms.Button
+    Friend WithEvents rdoemppan As System.Windows.Forms.RadioButton
+    Friend WithEvents cboEmployee As System.Windows.Forms.ComboBox
+    Friend WithEvents rdoNameofEmployee As System.Windows.Forms.RadioButton
+    Friend WithEvents btnImportTemplate As System.Windows.Forms.Button
+    Friend WithEvents btnExportTemplate As System.Windows.Forms.Button
+    Friend WithEvents cmsSalarynew As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents AddMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents DeleteMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents DeleteAdd_MenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ModifyAddedrecord As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents TextBox1 As System.Windows.Forms.TextBox
+    Friend WithEvents Button1 As System.Windows.Forms.Button
+    Friend WithEvents cmsDeductee As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents Timer2 As System.Windows.Forms.Timer
+    Friend WithEvents AddDeducteeMenu As System.Windows.Forms.ToolStripMenuItem
+End Class

@@ -1,0 +1,144 @@
+Imports DevExpress.Spreadsheet
+Imports System.Text
+Imports Activation
+
+Partial Public Class Frm_ExcelUtility
+    Inherits Form
+
+    ''' <summary>
+    ''' Fills RecordTable from ControlSheet, one row per sheet row from index 2 onward, and stops at
+    ''' the first row whose first three cells are blank. Errors are logged and shown here, not
+    ''' rethrown.
+    ''' </summary>
+    Private Sub ImportWorksheetRows4()
+
+        ' The schema is rebuilt first, and every column name set below must exist in it.
+        BuildDataTable()
+        Dim strMsg As New StringBuilder
+        ' Reset here so the AcceptChanges check below counts only rows from this run.
+        _addedRowCount = 0
+        Try
+            RecordIndex = 0
+            ' With fewer than eight sheets the method returns without a log entry or a message.
+            If Not AppStartup.SourceWorkbook.Sheets.Count >= 8 Then
+                Return
+            End If
+            ' Substring(0, 4) needs the cell text to have at least four characters. Shorter text
+            ' throws and is handled by the Catch.
+            AppStartup.VersionText = AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString.Substring(0, 4)
+            AppStartup.SourceWorkbook = SpreadsheetControl1.Document
+            AppStartup.ControlSheet = AppStartup.SourceWorkbook.Worksheets(StringDecoder.ReadString(67152))
+            ' The bottom row of the data range caps the loop, so the loop still ends if no blank
+            ' row is found.
+            Dim Last_RowIndex As Integer = AppStartup.ControlSheet.GetDataRange.BottomRowIndex
+            AppStartup.SourceWorkbook.BeginUpdate()
+            ' Indexes are zero-based, so rows 0 and 1 are skipped and reading starts at the third
+            ' sheet row.
+            For r As Double = 2 To Last_RowIndex
+                ' The loop stops only when columns 0, 1 and 2 are all blank. A row with any one of
+                ' them filled is imported, even if its figures are empty.
+                If Trim(AppStartup.ControlSheet.Cells(r, 0).DisplayText.ToString) = "" And Trim(AppStartup.ControlSheet.Cells(r, 1).DisplayText.ToString) = "" And Trim(AppStartup.ControlSheet.Cells(r, 2).DisplayText.ToString) = "" Then
+                    Exit For
+                End If
+                Dim nr As DataRow = RecordTable.NewRow() 'create a new datarow with the schema of dt
+                Dim sType As String = AppStartup.ControlSheet.Cells(r, 4).DisplayText.Trim.ToUpper
+                ' Val returns 0 for empty or non-numeric text, so blank figure cells become 0. It
+                ' reads only the leading number, so display text such as "1,250" gives 1.
+                nr("ID") = Val(AppStartup.ControlSheet.Cells(r, 0).DisplayText)
+                ' Text columns keep the display text exactly as shown, untrimmed.
+                nr("drcr") = AppStartup.ControlSheet.Cells(r, 1).DisplayText.ToString
+                nr("openCrDr") = AppStartup.ControlSheet.Cells(r, 2).DisplayText.ToString
+                nr("areaname") = AppStartup.ControlSheet.Cells(r, 3).DisplayText.ToString
+                nr("PartyName") = AppStartup.ControlSheet.Cells(r, 4).DisplayText.ToString
+                nr("SaleBasic") = Val(AppStartup.ControlSheet.Cells(r, 5).DisplayText.ToString)
+                nr("STCG111ANonChepter") = Val(AppStartup.ControlSheet.Cells(r, 6).DisplayText.ToString)
+                nr("STCG111ALongChepter") = Val(AppStartup.ControlSheet.Cells(r, 7).DisplayText.ToString)
+                nr("LTCG112A") = Val(AppStartup.ControlSheet.Cells(r, 8).DisplayText.ToString)
+                nr("ChptVIATotal") = Val(AppStartup.ControlSheet.Cells(r, 7).DisplayText.ToString) + Val(AppStartup.ControlSheet.Cells(r, 8).DisplayText.ToString)
+                nr("LTCG112ANonHold") = Val(AppStartup.ControlSheet.Cells(r, 10).DisplayText.ToString)
+                nr("VOLTCG112ANotAMT") = Val(AppStartup.ControlSheet.Cells(r, 11).DisplayText.ToString)
+                nr("VOLTCG112AIntNotAmt") = Val(AppStartup.ControlSheet.Cells(r, 12).DisplayText.ToString)
+                nr("STCG40A") = Val(AppStartup.ControlSheet.Cells(r, 13).DisplayText.ToString)
+                nr("LTCG40B") = Val(AppStartup.ControlSheet.Cells(r, 14).DisplayText.ToString)
+                nr("AdjSTCGAgLTCL40A") = Val(AppStartup.ControlSheet.Cells(r, 15).DisplayText.ToString)
+                nr("AdjLTCGAgSTCL40B") = Val(AppStartup.ControlSheet.Cells(r, 16).DisplayText.ToString)
+                nr("OthLTCL40A") = Val(AppStartup.ControlSheet.Cells(r, 17).DisplayText.ToString)
+                nr("OthSTCL40B") = Val(AppStartup.ControlSheet.Cells(r, 18).DisplayText.ToString)
+                nr("DIV115BBDA") = Val(AppStartup.ControlSheet.Cells(r, 19).DisplayText.ToString)
+                nr("DIV115BBDB") = Val(AppStartup.ControlSheet.Cells(r, 20).DisplayText.ToString)
+                nr("DIV115BBDC") = Val(AppStartup.ControlSheet.Cells(r, 21).DisplayText.ToString)
+                nr("DIV111ABA") = Val(AppStartup.ControlSheet.Cells(r, 22).DisplayText.ToString)
+                nr("DIV111ABB") = Val(AppStartup.ControlSheet.Cells(r, 23).DisplayText.ToString)
+                nr("DIV115BBDAILN") = Val(AppStartup.ControlSheet.Cells(r, 24).DisplayText.ToString)
+                nr("ChptVIADetails") = Val(AppStartup.ControlSheet.Cells(r, 25).DisplayText.ToString)
+                nr("Sect80GA") = Val(AppStartup.ControlSheet.Cells(r, 23).DisplayText.ToString)
+                nr("Sect80GQualOneA") = Val(AppStartup.ControlSheet.Cells(r, 24).DisplayText.ToString)
+                nr("Sect80GA2") = Val(AppStartup.ControlSheet.Cells(r, 25).DisplayText.ToString)
+                nr("Sect80GB") = Val(AppStartup.ControlSheet.Cells(r, 26).DisplayText.ToString)
+                nr("Sect80GQualOneB") = Val(AppStartup.ControlSheet.Cells(r, 27).DisplayText.ToString)
+                nr("Sect80GB2") = Val(AppStartup.ControlSheet.Cells(r, 28).DisplayText.ToString)
+                nr("Sect80GGA") = Val(AppStartup.ControlSheet.Cells(r, 29).DisplayText.ToString)
+                nr("Sect80QQBQualOneGA") = Val(AppStartup.ControlSheet.Cells(r, 30).DisplayText.ToString)
+                nr("Sect80QQBGA2") = Val(AppStartup.ControlSheet.Cells(r, 31).DisplayText.ToString)
+                nr("Sect80QQBGB") = Val(AppStartup.ControlSheet.Cells(r, 32).DisplayText.ToString)
+                nr("Sect80QQBGACRCL") = Val(AppStartup.ControlSheet.Cells(r, 33).DisplayText.ToString)
+                nr("Sect80QQBDP80") = Val(AppStartup.ControlSheet.Cells(r, 34).DisplayText.ToString)
+                nr("Sect80QQBELCPBP") = Val(AppStartup.ControlSheet.Cells(r, 35).DisplayText.ToString)
+                nr("Sect80QQBGUARA") = Val(AppStartup.ControlSheet.Cells(r, 36).DisplayText.ToString)
+                nr("Sect80DD") = Val(AppStartup.ControlSheet.Cells(r, 37).DisplayText.ToString)
+                nr("ChptVIADTotalTDCH80PTHP") = Val(AppStartup.ControlSheet.Cells(r, 38).DisplayText.ToString)
+                nr("ChptVIADTotalTDCH80PTHP2") = Val(AppStartup.ControlSheet.Cells(r, 39).DisplayText.ToString)
+                nr("Sect80TTA") = Val(AppStartup.ControlSheet.Cells(r, 40).DisplayText.ToString)
+                nr("Sect80U") = Val(AppStartup.ControlSheet.Cells(r, 41).DisplayText.ToString)
+                nr("Sect80U2") = Val(AppStartup.ControlSheet.Cells(r, 42).DisplayText.ToString)
+                nr("Sect80CDDB") = Val(AppStartup.ControlSheet.Cells(r, 43).DisplayText.ToString)
+                nr("Sect80CDDB2") = Val(AppStartup.ControlSheet.Cells(r, 44).DisplayText.ToString)
+                nr("Sect80EE") = Val(AppStartup.ControlSheet.Cells(r, 45).DisplayText.ToString)
+                nr("Sect80EEA") = Val(AppStartup.ControlSheet.Cells(r, 46).DisplayText.ToString)
+                nr("Sect80DDB") = Val(AppStartup.ControlSheet.Cells(r, 47).DisplayText.ToString)
+                nr("Sect80DDBA") = Val(AppStartup.ControlSheet.Cells(r, 48).DisplayText.ToString)
+                nr("Sect80E") = Val(AppStartup.ControlSheet.Cells(r, 49).DisplayText.ToString)
+                nr("Sect80GG") = Val(AppStartup.ControlSheet.Cells(r, 50).DisplayText.ToString)
+                nr("ChptVIADTotal") = Val(AppStartup.ControlSheet.Cells(r, 51).DisplayText.ToString)
+                nr("CYLA") = Val(AppStartup.ControlSheet.Cells(r, 52).DisplayText.ToString)
+                nr("BFLA") = Val(AppStartup.ControlSheet.Cells(r, 53).DisplayText.ToString)
+                nr("CYL") = Val(AppStartup.ControlSheet.Cells(r, 54).DisplayText.ToString)
+                nr("BFL") = Val(AppStartup.ControlSheet.Cells(r, 55).DisplayText.ToString)
+
+                nr("DRAttachmessages") = Val(AppStartup.ControlSheet.Cells(r, 56).DisplayText.ToString)
+
+                nr("Sect80DMed") = Val(AppStartup.ControlSheet.Cells(r, 57).DisplayText.ToString)
+                nr("Sect80DMedA") = Val(AppStartup.ControlSheet.Cells(r, 58).DisplayText.ToString)
+                nr("Sect80G80GGC") = Val(AppStartup.ControlSheet.Cells(r, 59).DisplayText.ToString)
+                nr("STCG111ANot") = Val(AppStartup.ControlSheet.Cells(r, 60).DisplayText.ToString)
+                nr("TDSDeduction") = Val(AppStartup.ControlSheet.Cells(r, 61).DisplayText.ToString)
+                nr("TDSNotDeducted") = Val(AppStartup.ControlSheet.Cells(r, 62).DisplayText.ToString)
+                nr("TDSTotalTaxDeducted") = Val(AppStartup.ControlSheet.Cells(r, 63).DisplayText.ToString)
+                nr("DeductionofSTCGamt") = Val(AppStartup.ControlSheet.Cells(r, 64).DisplayText.ToString)
+                nr("DeductionofLTCGamt") = Val(AppStartup.ControlSheet.Cells(r, 65).DisplayText.ToString)
+                nr("RebateonAgriInc") = Val(AppStartup.ControlSheet.Cells(r, 66).DisplayText.ToString)
+                nr("MATCreditutilizedinthisyear") = Val(AppStartup.ControlSheet.Cells(r, 67).DisplayText.ToString)
+
+                RecordTable.Rows.Add(nr) 'and add this new datarow to the schemed dt
+                _addedRowCount = _addedRowCount + 1
+            Next
+            AppStartup.SourceWorkbook.EndUpdate()
+            ' AcceptChanges marks the imported rows as unchanged, so later change tracking does
+            ' not report them as added.
+            If _addedRowCount > 0 Then
+                RecordTable.AcceptChanges()
+            End If
+            ' Written only on success, after EndUpdate.
+            AppStartup.WriteLog(StringDecoder.ReadString(67062), StringDecoder.ReadString(51845), StringDecoder.ReadString(68065))
+        Catch ex As Exception
+            ' On failure this method closes the wait message itself before logging.
+            AppStartup.CloseWaitMessage()
+            AppStartup.WriteLog(ex, Me.Name, StringDecoder.ReadString(68065))
+            MsgBox(ex.Message.ToString)
+            ' The caller gets no exception. Rows added before the failure stay in RecordTable, and
+            ' AcceptChanges is not called for them.
+            Exit Sub
+        End Try
+    End Sub
+
+End Class

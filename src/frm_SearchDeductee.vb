@@ -1,0 +1,29 @@
+Imports Activation
+
+Public Class frm_SearchDeductee
+    Private Sub ClearDeductees()
+        cboDeductee.Items.Clear()
+    End Sub
+
+    Private Sub frm_SearchDeductee_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        Try
+            cboDeductee.Items.Clear()
+            AppStartup.ShowWaitMessage("")
+            cboDeductee.Items.AddRange(SearchDeductee.FillCombo("DeducteeName").Items.Cast(Of String).ToArray)
+            cboDeductee.SelectedIndex = 0
+            AppStartup.CloseWaitMessage()
+        Catch ex As Exception
+            ' Closes the wait message if loading fails, including an empty list at SelectedIndex =
+            ' 0.
+            AppStartup.CloseWaitMessage()
+        End Try
+
+    End Sub
+
+
+    Private Sub cmdSearch_Click(sender As Object, e As EventArgs) Handles cmdSearch.Click
+        ' Math.Min keeps Substring in range: "Smith" passes "Smit", "Al" passes "Al", empty text
+        ' passes "".
+        Call SearchDeductee.SearchDeducteebyFilter(cboDeductee.Text.Substring(0, Math.Min(4, cboDeductee.Text.Length)), "DeducteeName")
+    End Sub
+End Class
