@@ -63,10 +63,10 @@ Partial Public Class Frm_ExcelUtility
                 ' Keeps the first 4 and last 2 characters. A 10-character text "abcdefghij"
                 ' becomes "abcdij". Text of 6 characters or fewer is repeated in part, not
                 ' shortened.
-                AppStartup.ActiveWorkItem.Stamp = Left(.Cells(29, 2).DisplayText, 4) & Right(.Cells(29, 2).DisplayText, 2)
+                AppStartup.ActiveWorkItem.Stamp = Strings.Left(.Cells(29, 2).DisplayText, 4) & Strings.Right(.Cells(29, 2).DisplayText, 2)
                 ' Date and DateStamp are both shortened from the same row 32 cell, while DateText
                 ' keeps that cell's full text.
-                AppStartup.ActiveWorkItem.Date = Left(.Cells(31, 2).DisplayText, 4) & Right(.Cells(31, 2).DisplayText, 2)
+                AppStartup.ActiveWorkItem.Date = Strings.Left(.Cells(31, 2).DisplayText, 4) & Strings.Right(.Cells(31, 2).DisplayText, 2)
                 AppStartup.ActiveWorkItem.DateText = .Cells(31, 2).DisplayText
                 AppStartup.ActiveWorkItem.Quantity = .Cells(32, 2).DisplayText
                 ' CDbl raises an error on blank or non-numeric text, so these four amount cells
@@ -83,7 +83,7 @@ Partial Public Class Frm_ExcelUtility
                 AppStartup.ActiveWorkItem.Weight = Val(.Cells(41, 2).DisplayText)
                 AppStartup.ActiveWorkItem.Destination = .Cells(44, 2).DisplayText
                 AppStartup.ActiveWorkItem.Route = .Cells(45, 2).DisplayText
-                AppStartup.ActiveWorkItem.DateStamp = Left(.Cells(31, 2).DisplayText, 4) & Right(.Cells(31, 2).DisplayText, 2)
+                AppStartup.ActiveWorkItem.DateStamp = Strings.Left(.Cells(31, 2).DisplayText, 4) & Strings.Right(.Cells(31, 2).DisplayText, 2)
                 AppStartup.ActiveWorkItem.Reason = .Cells(47, 2).DisplayText
                 AppStartup.ActiveWorkItem.Mode = .Cells(48, 2).DisplayText
                 AppStartup.ActiveWorkItem.Channel = .Cells(49, 2).DisplayText
@@ -167,7 +167,7 @@ Partial Public Class Frm_ExcelUtility
                 AppStartup.ActiveWorkItem.Remark = .Cells(25, 1).DisplayText
                 AppStartup.ActiveWorkItem.Extra = .Cells(26, 1).DisplayText
                 AppStartup.ActiveWorkItem.Period = .Cells(27, 1).DisplayText
-                AppStartup.ActiveWorkItem.Stamp = Left(.Cells(28, 1).DisplayText, 4) & Right(.Cells(28, 1).DisplayText, 2)
+                AppStartup.ActiveWorkItem.Stamp = Strings.Left(.Cells(28, 1).DisplayText, 4) & Strings.Right(.Cells(28, 1).DisplayText, 2)
                 ' Unlike the first layout, Date is taken unshortened here. Only DateStamp gets the
                 ' 4-plus-2 character form.
                 AppStartup.ActiveWorkItem.Date = .Cells(29, 1).DisplayText
@@ -183,7 +183,7 @@ Partial Public Class Frm_ExcelUtility
                 AppStartup.ActiveWorkItem.Weight = Val(.Cells(40, 1).DisplayText)
                 AppStartup.ActiveWorkItem.Destination = .Cells(43, 1).DisplayText
                 AppStartup.ActiveWorkItem.Route = .Cells(44, 1).DisplayText
-                AppStartup.ActiveWorkItem.DateStamp = Left(.Cells(29, 1).DisplayText, 4) & Right(.Cells(29, 1).DisplayText, 2)
+                AppStartup.ActiveWorkItem.DateStamp = Strings.Left(.Cells(29, 1).DisplayText, 4) & Strings.Right(.Cells(29, 1).DisplayText, 2)
                 AppStartup.ActiveWorkItem.Reason = .Cells(46, 1).DisplayText
                 AppStartup.ActiveWorkItem.Mode = .Cells(47, 1).DisplayText
                 AppStartup.ActiveWorkItem.Channel = .Cells(48, 1).DisplayText

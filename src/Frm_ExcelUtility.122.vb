@@ -41,7 +41,7 @@ Partial Public Class Frm_ExcelUtility
 
                     ' J goes up before any field is built, so a caller passing J = 0 gets 1 in the
                     ' first field of the first line. After the detail lines J is reloaded from
-                    ' RowCounter, and the next matched row continues from that value plus one.
+                    ' LastSerial, and the next matched row continues from that value plus one.
                     J = J + 1
                     ' Every field text ends with the separator, so each field keeps a fixed
                     ' position in the line even when its value is empty. These values are not
@@ -542,14 +542,14 @@ Partial Public Class Frm_ExcelUtility
 
                         If rRow(Activation.StringDecoder.ReadString(53621)).ToString().ToUpper() = Activation.StringDecoder.ReadString(34644) Then
                             ' The detail lines go straight after the row's main line and start
-                            ' from the current J. J is then taken from RowCounter, so that member
+                            ' from the current J. J is then taken from LastSerial, so that member
                             ' must hold the last line number used, or the next row's numbering is
-                            ' off. If RowCounter is 9 after both calls, the next matched row gets
+                            ' off. If LastSerial is 9 after both calls, the next matched row gets
                             ' 10.
                             T.Append(BuildReportLine(J, FNAME, ReportTag, Activation.AppStartup.StatusText, rRow))
-                            J = RowCounter
+                            J = LastSerial
                             T.Append(BuildDataRowText(J, FNAME, ReportTag, Activation.AppStartup.StatusText, rRow))
-                            J = RowCounter
+                            J = LastSerial
                         End If
 
                     Else
@@ -643,9 +643,9 @@ Partial Public Class Frm_ExcelUtility
 
                         If rRow(Activation.StringDecoder.ReadString(53621)).ToString().ToUpper() = Activation.StringDecoder.ReadString(34644) Then
                             T.Append(BuildReportLine(J, FNAME, ReportTag, Activation.AppStartup.StatusText, rRow))
-                            J = RowCounter
+                            J = LastSerial
                             T.Append(BuildDataRowText(J, FNAME, ReportTag, Activation.AppStartup.StatusText, rRow))
-                            J = RowCounter
+                            J = LastSerial
                         End If
 
                     End If

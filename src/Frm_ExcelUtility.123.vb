@@ -423,14 +423,14 @@ Partial Public Class Frm_ExcelUtility
                             _salaryNoteHundredFortyOneText & _salaryNoteHundredFortyTwoText & _salaryNoteHundredFortyThreeText & _salaryNoteHundredFortyFourText & _salaryNoteHundredFortyFiveText &
                             _salaryNoteHundredFortySixText, StringDecoder.ReadString(83859), ""), StringDecoder.ReadString(83862), "") & Environment.NewLine)
                         ' The report text and detail lines go directly after their parent 34644
-                        ' line. lngCnt is refreshed from RowCounter after each call, so
+                        ' line. lngCnt is refreshed from LastSerial after each call, so
                         ' BuildDetailLines starts from where BuildReportText left it, and the next
-                        ' record starts from the value RowCounter holds after the detail lines.
+                        ' record starts from the value LastSerial holds after the detail lines.
                         If _rows(i).Type1 = StringDecoder.ReadString(34644) Then
                             sbuilder.Append(BuildReportText(lngCnt, Header, ReportTag, AppStartup.StatusText, i))
-                            lngCnt = RowCounter
+                            lngCnt = LastSerial
                             sbuilder.Append(BuildDetailLines(lngCnt, Header, ReportTag, AppStartup.StatusText, i))
-                            lngCnt = RowCounter
+                            lngCnt = LastSerial
                         End If
                     Else
                         _salaryNoteNinetyEightText = "" & TextHelper.Delimiter()
@@ -504,9 +504,9 @@ Partial Public Class Frm_ExcelUtility
                         ' records get report and detail text in every year.
                         If _rows(i).Type1 = StringDecoder.ReadString(34644) Then
                             sbuilder.Append(BuildReportText(lngCnt, Header, ReportTag, AppStartup.StatusText, i))
-                            lngCnt = RowCounter
+                            lngCnt = LastSerial
                             sbuilder.Append(BuildDetailLines(lngCnt, Header, ReportTag, AppStartup.StatusText, i))
-                            lngCnt = RowCounter
+                            lngCnt = LastSerial
                         End If
                     End If
                     ' Once boolCreated is True this method never sets it back, so it stays True

@@ -56,7 +56,7 @@ Partial Public Class Frm_ExcelUtility
     ''' Writes one DTL line for each non-zero amount, chrDirtyChq as code 20 and then chrDirectorChq
     ''' as code 21. recordCount is the last record number used, and each line takes the next one.
     ''' For example, recordCount 5 with both amounts set writes records 6 and 7 and leaves
-    ''' RowCounter at 7.
+    ''' LastSerial at 7.
     ''' </summary>
     Private Function BuildReportText2(ByVal recordCount As Double, ByVal headerText As String, ByVal tagText As String, ByVal statusText As String, ByRef drRow As DataRow) As String
 
@@ -122,7 +122,7 @@ Partial Public Class Frm_ExcelUtility
 
             ' This hands the last record number used back to the caller. On an exception it is not
             ' updated and the function returns Nothing.
-            RowCounter = recordCount
+            LastSerial = recordCount
 
             BuildReportText2 = sb.ToString
 

@@ -131,12 +131,12 @@ Partial Public Class Frm_ExcelUtility
                 )
 
                 sb.Append(BuildReportText2(count, MonthName, ReportTag, strMon, mydataRowlocal))
-                ' count is reloaded from RowCounter after each detail builder. The next row's
-                ' serial therefore continues from RowCounter plus one, not from the count passed
+                ' count is reloaded from LastSerial after each detail builder. The next row's
+                ' serial therefore continues from LastSerial plus one, not from the count passed
                 ' in.
-                count = RowCounter
-                sb.Append(BuildReportDetailText(count, MonthName, ReportTag, strMon, mydataRowlocal))
-                count = RowCounter
+                count = LastSerial
+                sb.Append(getSalaryData(count, MonthName, ReportTag, strMon, mydataRowlocal))
+                count = LastSerial
                 count += 1
             Next mydataRowlocal
             LicenseValidator.LogWriter.Write(sb)

@@ -6,9 +6,9 @@ Partial Public Class Frm_ExcelUtility
     ''' <summary>
     ''' Builds one tab-separated line for each income category whose amount is above zero, and
     ''' returns the lines joined by newlines. cnt is passed by value, so the caller's copy never
-    ''' moves. The last serial used is published through RowCounter instead. For example, cnt = 4
+    ''' moves. The last serial used is published through LastSerial instead. For example, cnt = 4
     ''' with two positive categories gives lines numbered 5 and 6, with sub-numbers 1 and 2, and
-    ''' RowCounter ends at 6.
+    ''' LastSerial ends at 6.
     ''' </summary>
     Private Function getSalaryData(cnt As Double, id As String, section As String, desc As String, ByRef rowa As DataRow) As String
         Dim dict As New Scripting.FileSystemObject
@@ -21,7 +21,7 @@ Partial Public Class Frm_ExcelUtility
         ' contrast, continues the caller's running serial.
         c = 1
         ' Any exception raised in here leaves the function returning Nothing, and the lines
-        ' already built are discarded. RowCounter then keeps whatever value it had before this
+        ' already built are discarded. LastSerial then keeps whatever value it had before this
         ' call.
         Try
             ' From 2018 on, rows use one header code and up to fifteen categories with three
@@ -382,7 +382,7 @@ Partial Public Class Frm_ExcelUtility
                     c = c + 1
                 End If
 
-                RowCounter = cnt
+                LastSerial = cnt
 
             Else
 
@@ -437,9 +437,9 @@ Partial Public Class Frm_ExcelUtility
 
             End If
 
-            ' RowCounter holds the last serial written. It equals the incoming cnt when no
+            ' LastSerial holds the last serial written. It equals the incoming cnt when no
             ' category was positive. It is set here for both year branches.
-            RowCounter = cnt
+            LastSerial = cnt
             ' When no category qualifies, the result is an empty string, not Nothing.
             getSalaryData = sb.ToString
 

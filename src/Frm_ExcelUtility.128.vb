@@ -542,14 +542,14 @@ Partial Public Class Frm_ExcelUtility
                         End If
 
                         ' In this branch only E rows get detail lines. After each builder, intSrNo
-                        ' is reloaded from RowCounter, so the next line and the next row are
-                        ' numbered from RowCounter rather than from the value passed in. ReportTag
+                        ' is reloaded from LastSerial, so the next line and the next row are
+                        ' numbered from LastSerial rather than from the value passed in. ReportTag
                         ' is passed with its trailing separator still attached.
                         If oRow("codeOf").ToString.ToUpper = "E" Then
                             sb.Append(BuildReportLine(intSrNo, Header, ReportTag, AppStartup.StatusText, oRow))
-                            intSrNo = RowCounter
+                            intSrNo = LastSerial
                             sb.Append(BuildReportText(intSrNo, Header, ReportTag, AppStartup.StatusText, oRow))
-                            intSrNo = RowCounter
+                            intSrNo = LastSerial
                         End If
                     Else
                         ' This replaces the sum built earlier, so for 2012 and earlier this field
@@ -613,9 +613,9 @@ Partial Public Class Frm_ExcelUtility
                         ' In this branch both C and E rows get detail lines, unlike the branch
                         ' above.
                         sb.Append(BuildReportLine(intSrNo, Header, ReportTag, AppStartup.StatusText, oRow))
-                        intSrNo = RowCounter
+                        intSrNo = LastSerial
                         sb.Append(BuildReportText(intSrNo, Header, ReportTag, AppStartup.StatusText, oRow))
-                        intSrNo = RowCounter
+                        intSrNo = LastSerial
                     End If
 
                     ' This flag is set on the first row that reaches this point and is never
@@ -632,7 +632,7 @@ Partial Public Class Frm_ExcelUtility
             Next
             BuildReport = sb.ToString
         Catch ex As Exception
-            ' Shows the serial of the record being built, or the last one taken from RowCounter,
+            ' Shows the serial of the record being built, or the last one taken from LastSerial,
             ' before the error text. The function then returns Nothing.
             MsgBox(intSrNo)
             MsgBox(ex.Message.ToString)

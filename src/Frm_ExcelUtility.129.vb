@@ -336,7 +336,7 @@ Partial Public Class Frm_ExcelUtility
                             ' character is the separator. These fields are class-level, so moving
                             ' this block above the 126 assignment would test the previous row's
                             ' value.
-                            If UCase(Left(_salaryNoteHundredTwentySixText, 1)) = StringDecoder.ReadString(958) Then
+                            If UCase(Microsoft.VisualBasic.Left(_salaryNoteHundredTwentySixText, 1)) = StringDecoder.ReadString(958) Then
                                 If _rows(i).strTDSHead = StringDecoder.ReadString(34644) Then
                                     _salaryNoteHundredTwentySevenText = _rows(i).strNote127Text & TextHelper.Separator()
                                     ' When field 126 starts with ReadString(958), the dates for
@@ -455,12 +455,12 @@ Partial Public Class Frm_ExcelUtility
                         If _rows(i).strTDSHead = StringDecoder.ReadString(34644) Then
                             ' The extra detail records go right after the main line,
                             ' BuildReportText first and then BuildReportText3. iSrNo is not kept
-                            ' after each call. It is reloaded from RowCounter, so numbering
-                            ' continues from whatever RowCounter holds when the call returns.
+                            ' after each call. It is reloaded from LastSerial, so numbering
+                            ' continues from whatever LastSerial holds when the call returns.
                             strSQL.Append(BuildReportText(iSrNo, strRAR, ReportTag, AppStartup.StatusText, i))
-                            iSrNo = RowCounter
+                            iSrNo = LastSerial
                             strSQL.Append(BuildReportText3(iSrNo, strRAR, ReportTag, AppStartup.StatusText, i))
-                            iSrNo = RowCounter
+                            iSrNo = LastSerial
                         End If
                     Else
                         ' The older layout blanks field 98 and everything after it, overwriting
@@ -522,9 +522,9 @@ Partial Public Class Frm_ExcelUtility
                         ' Up to 2012 both heads get the extra detail records. From 2013 only head
                         ' 34644 gets them.
                         strSQL.Append(BuildReportText(iSrNo, strRAR, ReportTag, AppStartup.StatusText, i))
-                        iSrNo = RowCounter
+                        iSrNo = LastSerial
                         strSQL.Append(BuildReportText3(iSrNo, strRAR, ReportTag, AppStartup.StatusText, i))
-                        iSrNo = RowCounter
+                        iSrNo = LastSerial
                     End If
 
                     ' boolCreated is latched. Once True, the check is skipped for the rest of the

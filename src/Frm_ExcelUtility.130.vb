@@ -255,13 +255,13 @@ Partial Public Class Frm_ExcelUtility
                                 _salaryNoteHundredFortyThreeText & _salaryNoteHundredFortyFourText & _salaryNoteHundredFortyFiveText,
                                 StringDecoder.ReadString(83859), ""), StringDecoder.ReadString(83862), "") & Environment.NewLine)
 
-                ' Each helper call gets ack as reloaded from RowCounter after the previous
+                ' Each helper call gets ack as reloaded from LastSerial after the previous
                 ' call. Swapping or dropping a call changes the numbers every later call
                 ' receives.
                 mBuilder.Append(BuildReportText(ack, tanNo, ReportTag, fvu, intRow))
-                ack = RowCounter
+                ack = LastSerial
                 mBuilder.Append(BuildSummaryText(ack, tanNo, ReportTag, fvu, intRow))
-                ack = RowCounter
+                ack = LastSerial
 
             Else
                 ' For years up to 2012, the fields from 98 to 133 are written empty. Only
@@ -333,13 +333,13 @@ Partial Public Class Frm_ExcelUtility
                                 StringDecoder.ReadString(83859), ""), StringDecoder.ReadString(83862), ""))
 
                 mBuilder.Append(BuildReportText(ack, tanNo, ReportTag, fvu, intRow))
-                ack = RowCounter
+                ack = LastSerial
                 ' Only the return value of BuildDetailLines is used here. It becomes the
                 ' record number handed to BuildSummaryText, so this call must stay between the
                 ' other two.
                 ack = CDbl(BuildDetailLines(ack, tanNo, ReportTag, fvu, intRow))
                 mBuilder.Append(BuildSummaryText(ack, tanNo, ReportTag, fvu, intRow))
-                ack = RowCounter
+                ack = LastSerial
             End If
 
             ' boolCreated latches. The first row with a non-empty RecordKey sets it True, and
@@ -352,8 +352,8 @@ Partial Public Class Frm_ExcelUtility
                 End If
             End If
 
-            ' After the reload from RowCounter, the next employee line takes the following
-            ' number. For example, if RowCounter ends at 7, the next row's line starts at 8.
+            ' After the reload from LastSerial, the next employee line takes the following
+            ' number. For example, if LastSerial ends at 7, the next row's line starts at 8.
             ack += 1
         Next
 

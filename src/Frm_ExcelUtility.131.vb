@@ -241,9 +241,9 @@ Partial Public Class Frm_ExcelUtility
                 i = i + 1
             End If
             ' iidno is passed ByVal, so the last number written is handed back only through
-            ' RowCounter. With iidno passed as 5 and three columns above zero, RowCounter becomes
+            ' LastSerial. With iidno passed as 5 and three columns above zero, LastSerial becomes
             ' 8.
-            RowCounter = iidno
+            LastSerial = iidno
         Else
             ' Before 2018 only three columns are read. Each record carries a single amount, and
             ' the second and third amount fields stay empty.
@@ -294,7 +294,7 @@ Partial Public Class Frm_ExcelUtility
         End If
         ' On both paths this holds the last record number, or the value passed in when no column
         ' is above zero.
-        RowCounter = iidno
+        LastSerial = iidno
         BuildReportText = sb.ToString
     End Function
 

@@ -10,7 +10,7 @@ Partial Public Class Frm_ExcelUtility
     ''' returned text holds only the lines appended to SBDetails, each ending in
     ''' Environment.NewLine. An empty string comes back when no section qualifies.
     ''' </summary>
-    Private Function CreateImportDataRecon24Q(ByVal counters As Double, ByVal currentYear As String, ByVal cdeductorBranch As String,
+    Private Function BuildSummaryText(ByVal counters As Double, ByVal currentYear As String, ByVal cdeductorBranch As String,
                                               ByVal cformNo As String, Optional ByVal ldthreshhould As Double = 0) As String
         ' With Resume Next, any runtime error skips its statement and the method carries on,
         ' returning whatever text was built so far. An error while evaluating an If condition,
@@ -281,10 +281,10 @@ Partial Public Class Frm_ExcelUtility
             End If
 
             ' counters is passed ByVal, so the caller's variable never sees the increments.
-            ' The last serial number used reaches the caller only through RowCounter. For
+            ' The last serial number used reaches the caller only through LastSerial. For
             ' example, counters = 5 with sections 1 and 3 non-zero writes serials 6 and 7 and
-            ' leaves RowCounter at 7.
-            RowCounter = counters
+            ' leaves LastSerial at 7.
+            LastSerial = counters
         Else
             ' Before 2018, only one amount column is filled per line. The base-amount and tax
             ' columns stay empty but keep their separators.
@@ -339,9 +339,9 @@ Partial Public Class Frm_ExcelUtility
             End If
         End If
 
-        ' Both branches finish here, so RowCounter is set even when no line was written. In
+        ' Both branches finish here, so LastSerial is set even when no line was written. In
         ' that case it simply equals the incoming counters.
-        RowCounter = counters
+        LastSerial = counters
 
         Return SBDetails.ToString()
     End Function

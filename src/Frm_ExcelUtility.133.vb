@@ -112,7 +112,7 @@ Partial Public Class Frm_ExcelUtility
             str_commision.Append(ret_str & ret_str2 & ret_str3 & mycode & ret_str4 & ret_str5 & status_array & ret_str6 & Environment.NewLine)
         End If
 
-        RowCounter = sno_ForCommision
+        LastSerial = sno_ForCommision
         BuildReportLine = str_commision.ToString
     End Function
 End Class

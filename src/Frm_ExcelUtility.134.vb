@@ -3,7 +3,7 @@ Partial Public Class Frm_ExcelUtility
 
     ''' <summary>
     ''' Writes one line per positive amount, always in the order 192A, 192J, 194C. serialNo is
-    ''' passed ByVal, so the advanced count comes back only through RowCounter.
+    ''' passed ByVal, so the advanced count comes back only through LastSerial.
     ''' </summary>
     Private Function BuildReportText(ByVal serialNo As Double, ByVal panNo As String, ByVal deducteeName As String,
                                     ByVal narration As String,
@@ -106,7 +106,7 @@ Partial Public Class Frm_ExcelUtility
 
 
         ' Left equal to the incoming serialNo when no amount was positive.
-        RowCounter = serialNo
+        LastSerial = serialNo
         Return sb.ToString
     End Function
     ''' <summary>
@@ -175,7 +175,7 @@ Partial Public Class Frm_ExcelUtility
         End If
 
 
-        RowCounter = serialNo
+        LastSerial = serialNo
         Return sb.ToString
     End Function
 End Class

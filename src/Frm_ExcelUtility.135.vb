@@ -9,8 +9,8 @@ Partial Public Class Frm_ExcelUtility
 
     ''' <summary>
     ''' Sr_no is passed by value. Each emitted line takes the next number, and the final value is
-    ''' stored in RowCounter so the caller can continue the sequence. If no line is emitted,
-    ''' RowCounter gets Sr_no unchanged and the result is an empty string.
+    ''' stored in LastSerial so the caller can continue the sequence. If no line is emitted,
+    ''' LastSerial gets Sr_no unchanged and the result is an empty string.
     ''' </summary>
     Private Function BuildDetailLines(ByVal Sr_no As Double, ByVal Deductee_Code As String,
      ByVal CD_Deductee_Description As String, ByVal BSR_Branch_Code As String, Optional ByVal Deductee_Index As Double = 0) As String
@@ -87,7 +87,7 @@ Partial Public Class Frm_ExcelUtility
                             Environment.NewLine)
             Employer2012 += 1
         End If
-        RowCounter = Sr_no
+        LastSerial = Sr_no
 
         BuildDetailLines = Book_205.ToString
 

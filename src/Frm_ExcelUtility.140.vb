@@ -512,9 +512,9 @@ Partial Public Class Frm_ExcelUtility
             End If
 
             If strType = StringDecoder.ReadString(84702) And _exportFilePath = StringDecoder.ReadString(15050) Then
-                ' For this type and export path the shared counter is replaced by RowCounter, so
+                ' For this type and export path the shared counter is replaced by LastSerial, so
                 ' the increment made at the start does not carry on to later lines.
-                Activation.RowCounter.GrossIncome = RowCounter
+                Activation.RowCounter.GrossIncome = LastSerial
             End If
 
             strBatchHead = sb.ToString()

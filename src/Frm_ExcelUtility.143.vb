@@ -225,7 +225,7 @@ Partial Public Class Frm_ExcelUtility
                     ' The deductee lines for this challan follow its record directly. If
                     ' tblCreated is True after the call, the message is shown and the function
                     ' returns Nothing, and everything built so far is dropped.
-                    b.Append(BuildExcelReport(CInt(AppStartup.ReportSheet.Cells(x, 0).DisplayText), StringDecoder.ReadString(45674), RowCounter.GrossIncome, countpageN & TextHelper.LineEnd(), tblCreated, _isConsolidated, dateasstring))
+                    b.Append(BuildExcelReport(CInt(AppStartup.ReportSheet.Cells(x, 0).DisplayText), StringDecoder.ReadString(45674), CInt(RowCounter.GrossIncome), countpageN & TextHelper.LineEnd(), tblCreated, _isConsolidated, dateasstring))
                     RowCounter.GrossIncome = RowCounter.GrossIncome
                     If tblCreated = True Then
                         MsgBox(StringDecoder.ReadString(84987))
@@ -376,7 +376,7 @@ Partial Public Class Frm_ExcelUtility
                     ElseIf AppStartup.DownloadUrl = StringDecoder.ReadString(29157) Then
                         b.Append(BuildReport2(CInt(AppStartup.ReportSheet.Cells(x, 0).DisplayText), StringDecoder.ReadString(45674), RowCounter.GrossIncome, countpageN & TextHelper.LineEnd(), tblCreated, _isConsolidated))
                     ElseIf AppStartup.DownloadUrl = StringDecoder.ReadString(29148) Then
-                        b.Append(BuildReport(CInt(AppStartup.ReportSheet.Cells(x, 0).DisplayText), StringDecoder.ReadString(45674), RowCounter.GrossIncome, countpageN & TextHelper.LineEnd(), tblCreated, _isConsolidated))
+                        b.Append(BuildReport(CInt(AppStartup.ReportSheet.Cells(x, 0).DisplayText), StringDecoder.ReadString(45674), CInt(RowCounter.GrossIncome), countpageN & TextHelper.LineEnd(), tblCreated, _isConsolidated))
                     End If
                     RowCounter.GrossIncome = RowCounter.GrossIncome
                     If tblCreated = True Then

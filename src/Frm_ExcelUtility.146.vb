@@ -499,10 +499,10 @@ Partial Public Class Frm_ExcelUtility
                         ' full row count, including rows skipped by the filter above, so 10 rows
                         ' with 3 skipped still pass 10. If DownloadUrl matches none of these
                         ' codes, the record gets no detail lines.
-                        sb1.Append(BuildReport2(AppStartup.HistoryRows(i).Rate, _currentDeductee.Rate, CStr(fYear), UBound(AppStartup.HistoryRows) + 1, Dt))
+                        sb1.Append(BuildReport2(CDbl(AppStartup.HistoryRows(i).Rate), CDbl(_currentDeductee.Rate), CStr(fYear), UBound(AppStartup.HistoryRows) + 1, Dt))
 
                     ElseIf AppStartup.DownloadUrl = StringDecoder.ReadString(29164) Then
-                        sb1.Append(BuildReportText(AppStartup.HistoryRows(i).Rate, _currentDeductee.Rate, CStr(fYear), UBound(AppStartup.HistoryRows) + 1))
+                        sb1.Append(BuildReportText(CDbl(AppStartup.HistoryRows(i).Rate), CDbl(_currentDeductee.Rate), CStr(fYear), UBound(AppStartup.HistoryRows) + 1))
 
                     ElseIf AppStartup.DownloadUrl = StringDecoder.ReadString(29157) Then
                         sb1.Append(ExportRowsToText(AppStartup.HistoryRows(i).Rate, _currentDeductee.Rate, CStr(fYear), UBound(AppStartup.HistoryRows) + 1))

@@ -18,6 +18,11 @@ Partial Public Class Frm_ExcelUtility
     ''' </summary>
     Private Function BuildReport2(ByVal pFinancialYear20 As String) As String
         Dim strString20 As String
+        Dim sRow20, strdeductorsecCode20, strdeductorscBasis20, strdeductorscount20, besectionamt20, strdeductorsechigher20, strsellerpannum20, strobranch20,
+            strDeducteename20, strDeducteebirthinno20, strStateName20, strGstinnum20, strobranch01_20, strobranchcode20, strDeducteedob20, strobranchname20,
+            strResidentialstatus20, strDatededuct20, strAckno20, strRemark20, strdeclflag20, strTDSPaid20, strTDSDeposit20, strDebitfeeamt20, strInterestamt20,
+            strDebitfeeOinstratio20, strOinstdutyamt20, strOthers20, strGrandtotal20, strtotaltds20, strFilteredTotal3_20, strFilteredTotal4_20, strFilteredTotal5_20,
+            strinterestrate20, stramountpayment20, strOtherremarks20, strPANStat20, strSPECRATEindi20, strBalanceAmount20, strdateremitnv20 As String
         Try
             Dim objFSO20 As New Scripting.FileSystemObject
             Dim strContents As New System.Text.StringBuilder

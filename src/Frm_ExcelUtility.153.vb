@@ -84,50 +84,50 @@ Partial Public Class Frm_ExcelUtility
                     ' written earlier, this line gets 3.
                     RowCounter.GrossIncome += 1
 
-                    ReportLine.RowNumber = CStr(RowCounter.GrossIncome)
+                    _currentChallan.RowNumber = CStr(RowCounter.GrossIncome)
 
                     ' The order of these appends fixes the column positions in the output.
                     ' Inserting or dropping a field shifts every field after it.
-                    StrVal = StrVal & ReportLine.RowNumber & TextHelper.FieldSeparator()
+                    StrVal = StrVal & _currentChallan.RowNumber & TextHelper.FieldSeparator()
 
-                    ReportLine.Header = "Inserted Line No"
+                    _currentChallan.Header = "Inserted Line No"
 
-                    StrVal = StrVal & ReportLine.Header & TextHelper.FieldSeparator()
+                    StrVal = StrVal & _currentChallan.Header & TextHelper.FieldSeparator()
 
-                    ReportLine.Code = CStr(_totalAmount)
+                    _currentChallan.Code = CStr(_totalAmount)
 
-                    StrVal = StrVal & ReportLine.Code & TextHelper.FieldSeparator()
+                    StrVal = StrVal & _currentChallan.Code & TextHelper.FieldSeparator()
 
-                    ReportLine.Ordinal = CStr(Yr)
+                    _currentChallan.Ordinal = CStr(Yr)
 
-                    StrVal = StrVal & ReportLine.Ordinal & TextHelper.FieldSeparator()
+                    StrVal = StrVal & _currentChallan.Ordinal & TextHelper.FieldSeparator()
 
                     If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28087) Then
                         ' For this mode the line number comes from IncrementRowCounter, keyed by
                         ' the serial number, instead of the entry's stored RecordNo.
-                        ReportLine.Quantity = CStr(IncrementRowCounter(CDbl(AppStartup.HistorySections(i).SerialNo)))
+                        _currentChallan.Quantity = CStr(IncrementRowCounter(CDbl(AppStartup.HistorySections(i).SerialNo)))
                     Else
-                        ReportLine.Quantity = CStr(Val(AppStartup.HistorySections(i).RecordNo))
+                        _currentChallan.Quantity = CStr(Val(AppStartup.HistorySections(i).RecordNo))
                     End If
                     ' CInt throws if Quantity is not numeric.
-                    RecNo = CInt(ReportLine.Quantity)
-                    StrVal = StrVal & ReportLine.Quantity & TextHelper.FieldSeparator()
+                    RecNo = CInt(_currentChallan.Quantity)
+                    StrVal = StrVal & _currentChallan.Quantity & TextHelper.FieldSeparator()
 
                     ' Only these three modes write a status field. A mode matching none of them
                     ' adds no field at this position.
                     If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28448) Then
 
-                        ReportLine.StatusText = StringDecoder.ReadString(29815)
-                        StrVal = StrVal & ReportLine.StatusText & TextHelper.FieldSeparator()
+                        _currentChallan.StatusText = StringDecoder.ReadString(29815)
+                        StrVal = StrVal & _currentChallan.StatusText & TextHelper.FieldSeparator()
 
                     ElseIf AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28199) Then
 
-                        ReportLine.StatusText = StringDecoder.ReadString(34671)
-                        StrVal = StrVal & ReportLine.StatusText & TextHelper.FieldSeparator()
+                        _currentChallan.StatusText = StringDecoder.ReadString(34671)
+                        StrVal = StrVal & _currentChallan.StatusText & TextHelper.FieldSeparator()
                     ElseIf AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28087) Then
 
-                        ReportLine.StatusText = StringDecoder.ReadString(34644)
-                        StrVal = StrVal & ReportLine.StatusText & TextHelper.FieldSeparator()
+                        _currentChallan.StatusText = StringDecoder.ReadString(34644)
+                        StrVal = StrVal & _currentChallan.StatusText & TextHelper.FieldSeparator()
                     End If
 
                     ' From 2010 on, the short code is written only for the three listed PAN
@@ -135,284 +135,284 @@ Partial Public Class Frm_ExcelUtility
                     ' number. The value is padded to width 9.
                     If CDbl(Rev) > 2009 Then
                         If Trim(UCase(AppStartup.HistorySections(i).PAN)) = StringDecoder.ReadString(34445) Or Trim(UCase(AppStartup.HistorySections(i).PAN)) = StringDecoder.ReadString(34466) Or Trim(UCase(AppStartup.HistorySections(i).PAN)) = StringDecoder.ReadString(34487) Then
-                            ReportLine.ShortCode = AppStartup.FormatAmountToWidth(AppStartup.HistorySections(i).PanRefNo, 9)
+                            _currentChallan.ShortCode = AppStartup.FormatAmountToWidth(AppStartup.HistorySections(i).PanRefNo, 9)
                         Else
-                            ReportLine.ShortCode = ""
+                            _currentChallan.ShortCode = ""
                         End If
                     ElseIf AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28087) Or AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28448) Then
                         If Trim(UCase(AppStartup.HistorySections(i).PAN)) = StringDecoder.ReadString(34445) Or Trim(UCase(AppStartup.HistorySections(i).PAN)) = StringDecoder.ReadString(34466) Or Trim(UCase(AppStartup.HistorySections(i).PAN)) = StringDecoder.ReadString(34487) Then
-                            ReportLine.ShortCode = AppStartup.FormatAmountToWidth(AppStartup.HistorySections(i).PanRefNo, 9)
+                            _currentChallan.ShortCode = AppStartup.FormatAmountToWidth(AppStartup.HistorySections(i).PanRefNo, 9)
                         ElseIf Len(Trim(AppStartup.HistorySections(i).PanRefNo)) > 0 Then
                             If Val(Trim(AppStartup.HistorySections(i).PanRefNo)) > 0 Then
-                                ReportLine.ShortCode = AppStartup.FormatAmountToWidth(AppStartup.HistorySections(i).PanRefNo, 9)
+                                _currentChallan.ShortCode = AppStartup.FormatAmountToWidth(AppStartup.HistorySections(i).PanRefNo, 9)
                             Else
-                                ReportLine.ShortCode = ""
+                                _currentChallan.ShortCode = ""
                             End If
                         Else
-                            ReportLine.ShortCode = ""
+                            _currentChallan.ShortCode = ""
                         End If
                     End If
-                    StrVal = StrVal & ReportLine.ShortCode & TextHelper.FieldSeparator()
+                    StrVal = StrVal & _currentChallan.ShortCode & TextHelper.FieldSeparator()
 
                     If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28199) Then
-                        ReportLine.Description = ""
-                        StrVal = StrVal & ReportLine.Description & TextHelper.FieldSeparator()
+                        _currentChallan.Description = ""
+                        StrVal = StrVal & _currentChallan.Description & TextHelper.FieldSeparator()
                     Else
-                        ReportLine.Description = AppStartup.HistorySections(i).DeducteeCode
-                        StrVal = StrVal & ReportLine.Description & TextHelper.FieldSeparator()
+                        _currentChallan.Description = AppStartup.HistorySections(i).DeducteeCode
+                        StrVal = StrVal & _currentChallan.Description & TextHelper.FieldSeparator()
                     End If
 
                     If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28087) Then
-                        ReportLine.Name2 = ""
-                        StrVal = StrVal & ReportLine.Name2 & TextHelper.FieldSeparator()
+                        _currentChallan.Name2 = ""
+                        StrVal = StrVal & _currentChallan.Name2 & TextHelper.FieldSeparator()
                     Else
                         ' The current PAN is used when RowExists accepts it; otherwise the
                         ' previous PAN is written.
                         If RowExists(AppStartup.HistorySections(i).PAN) Then
-                            ReportLine.Name2 = AppStartup.HistorySections(i).PAN
+                            _currentChallan.Name2 = AppStartup.HistorySections(i).PAN
                         Else
-                            ReportLine.Name2 = AppStartup.HistorySections(i).LastPAN
+                            _currentChallan.Name2 = AppStartup.HistorySections(i).LastPAN
                         End If
-                        StrVal = StrVal & ReportLine.Name2 & TextHelper.FieldSeparator()
+                        StrVal = StrVal & _currentChallan.Name2 & TextHelper.FieldSeparator()
                     End If
 
                     If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28087) Then
-                        ReportLine.Owner = AppStartup.HistorySections(i).PAN
+                        _currentChallan.Owner = AppStartup.HistorySections(i).PAN
                     Else
-                        ReportLine.Owner = AppStartup.HistorySections(i).PAN
+                        _currentChallan.Owner = AppStartup.HistorySections(i).PAN
                     End If
-                    StrVal = StrVal & ReportLine.Owner & TextHelper.FieldSeparator()
+                    StrVal = StrVal & _currentChallan.Owner & TextHelper.FieldSeparator()
 
                     If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28087) Then
-                        ReportLine.Notes = ""
+                        _currentChallan.Notes = ""
                     Else
-                        ReportLine.Notes = ""
+                        _currentChallan.Notes = ""
                     End If
-                    StrVal = StrVal & ReportLine.Notes & TextHelper.FieldSeparator()
+                    StrVal = StrVal & _currentChallan.Notes & TextHelper.FieldSeparator()
 
                     ' The reference field is padded to width 10. For the 28199 mode the previous
                     ' reference is used instead, and only when one is present.
                     If CDbl(Rev) > 2009 Then
                         If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28087) Or AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28448) Then
-                            ReportLine.Tag = AppStartup.FormatAmountToWidth(AppStartup.HistorySections(i).PanRefNo, 10)
+                            _currentChallan.Tag = AppStartup.FormatAmountToWidth(AppStartup.HistorySections(i).PanRefNo, 10)
                         ElseIf AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28199) Then
                             If Len(AppStartup.HistorySections(i).LastPanRefNo) > 0 Then
-                                ReportLine.Tag = AppStartup.FormatAmountToWidth(AppStartup.HistorySections(i).LastPanRefNo, 10)
+                                _currentChallan.Tag = AppStartup.FormatAmountToWidth(AppStartup.HistorySections(i).LastPanRefNo, 10)
                             Else
-                                ReportLine.Tag = ""
+                                _currentChallan.Tag = ""
                             End If
                         ElseIf Len(Trim(AppStartup.HistorySections(i).LastPanRefNo)) > 0 Then
-                            ReportLine.Tag = AppStartup.FormatAmountToWidth(AppStartup.HistorySections(i).PanRefNo, 10)
+                            _currentChallan.Tag = AppStartup.FormatAmountToWidth(AppStartup.HistorySections(i).PanRefNo, 10)
                         Else
-                            ReportLine.Tag = ""
+                            _currentChallan.Tag = ""
                         End If
                     ElseIf AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28199) Then
                         If Len(AppStartup.HistorySections(i).LastPanRefNo) > 0 Then
-                            ReportLine.Tag = AppStartup.FormatAmountToWidth(AppStartup.HistorySections(i).LastPanRefNo, 10)
+                            _currentChallan.Tag = AppStartup.FormatAmountToWidth(AppStartup.HistorySections(i).LastPanRefNo, 10)
                         Else
-                            ReportLine.Tag = ""
+                            _currentChallan.Tag = ""
                         End If
                     Else
-                        ReportLine.Tag = ""
+                        _currentChallan.Tag = ""
                     End If
-                    StrVal = StrVal & ReportLine.Tag & TextHelper.FieldSeparator()
+                    StrVal = StrVal & _currentChallan.Tag & TextHelper.FieldSeparator()
 
                     If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28199) Then
-                        ReportLine.Reference = ""
-                        StrVal = StrVal & ReportLine.Reference & TextHelper.FieldSeparator()
+                        _currentChallan.Reference = ""
+                        StrVal = StrVal & _currentChallan.Reference & TextHelper.FieldSeparator()
                     Else
-                        ReportLine.Reference = StripDisallowedChars(AppStartup.HistorySections(i).DeducteeName)
-                        StrVal = StrVal & ReportLine.Reference & TextHelper.FieldSeparator()
+                        _currentChallan.Reference = StripDisallowedChars(AppStartup.HistorySections(i).DeducteeName)
+                        StrVal = StrVal & _currentChallan.Reference & TextHelper.FieldSeparator()
                     End If
 
                     ' Two decimals, a leading zero, no parentheses and no digit grouping. For
                     ' example, 1234.5 becomes "1234.50", and a blank value becomes "0.00" through
                     ' Val.
-                    ReportLine.Weight = FormatNumber(Val(AppStartup.HistorySections(i).TDSAmount), 2, TriState.True, TriState.False, TriState.False)
-                    StrVal = StrVal & ReportLine.Weight & TextHelper.FieldSeparator()
-                    ReportLine.Width2 = FormatNumber(Val(AppStartup.HistorySections(i).Surcharge), 2, TriState.True, TriState.False, TriState.False)
-                    StrVal = StrVal & ReportLine.Width2 & TextHelper.FieldSeparator()
-                    ReportLine.Height = FormatNumber(Val(AppStartup.HistorySections(i).EduCess), 2, TriState.True, TriState.False, TriState.False)
-                    StrVal = StrVal & ReportLine.Height & TextHelper.FieldSeparator()
-                    ReportLine.Total = FormatNumber(Val(AppStartup.HistorySections(i).TotalDeducted), 2, TriState.True, TriState.False, TriState.False)
-                    StrVal = StrVal & ReportLine.Total & TextHelper.FieldSeparator()
+                    _currentChallan.Weight = FormatNumber(Val(AppStartup.HistorySections(i).TDSAmount), 2, TriState.True, TriState.False, TriState.False)
+                    StrVal = StrVal & _currentChallan.Weight & TextHelper.FieldSeparator()
+                    _currentChallan.Width2 = FormatNumber(Val(AppStartup.HistorySections(i).Surcharge), 2, TriState.True, TriState.False, TriState.False)
+                    StrVal = StrVal & _currentChallan.Width2 & TextHelper.FieldSeparator()
+                    _currentChallan.Height = FormatNumber(Val(AppStartup.HistorySections(i).EduCess), 2, TriState.True, TriState.False, TriState.False)
+                    StrVal = StrVal & _currentChallan.Height & TextHelper.FieldSeparator()
+                    _currentChallan.Total = FormatNumber(Val(AppStartup.HistorySections(i).TotalDeducted), 2, TriState.True, TriState.False, TriState.False)
+                    StrVal = StrVal & _currentChallan.Total & TextHelper.FieldSeparator()
 
                     If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28087) Then
-                        ReportLine.Discount = ""
-                        StrVal = StrVal & ReportLine.Discount & TextHelper.FieldSeparator()
+                        _currentChallan.Discount = ""
+                        StrVal = StrVal & _currentChallan.Discount & TextHelper.FieldSeparator()
                     Else
-                        ReportLine.Discount = FormatNumber(Val(AppStartup.HistorySections(i).LastTotalDeducted), 2, TriState.True, TriState.False, TriState.False)
-                        StrVal = StrVal & ReportLine.Discount & TextHelper.FieldSeparator()
+                        _currentChallan.Discount = FormatNumber(Val(AppStartup.HistorySections(i).LastTotalDeducted), 2, TriState.True, TriState.False, TriState.False)
+                        StrVal = StrVal & _currentChallan.Discount & TextHelper.FieldSeparator()
                     End If
 
                     If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28087) Then
-                        ReportLine.Tax = FormatNumber(Val(AppStartup.HistorySections(i).TotalDeposited), 2, TriState.True, TriState.False, TriState.False)
-                        StrVal = StrVal & ReportLine.Tax & TextHelper.FieldSeparator()
+                        _currentChallan.Tax = FormatNumber(Val(AppStartup.HistorySections(i).TotalDeposited), 2, TriState.True, TriState.False, TriState.False)
+                        StrVal = StrVal & _currentChallan.Tax & TextHelper.FieldSeparator()
                     Else
                         ' This branch formats the raw value without Val, so a blank or non-numeric
                         ' TotalDeposited throws here rather than printing 0.00.
-                        ReportLine.Tax = FormatNumber(AppStartup.HistorySections(i).TotalDeposited, 2, TriState.True, TriState.False, TriState.False)
-                        StrVal = StrVal & ReportLine.Tax & TextHelper.FieldSeparator()
+                        _currentChallan.Tax = FormatNumber(AppStartup.HistorySections(i).TotalDeposited, 2, TriState.True, TriState.False, TriState.False)
+                        StrVal = StrVal & _currentChallan.Tax & TextHelper.FieldSeparator()
                     End If
 
                     If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28087) Then
-                        ReportLine.Subtotal = ""
-                        StrVal = StrVal & ReportLine.Subtotal & TextHelper.FieldSeparator()
+                        _currentChallan.Subtotal = ""
+                        StrVal = StrVal & _currentChallan.Subtotal & TextHelper.FieldSeparator()
                     Else
-                        ReportLine.Subtotal = FormatNumber(AppStartup.HistorySections(i).LastTotalDeposited, 2, TriState.True, TriState.False, TriState.False)
-                        StrVal = StrVal & ReportLine.Subtotal & TextHelper.FieldSeparator()
+                        _currentChallan.Subtotal = FormatNumber(AppStartup.HistorySections(i).LastTotalDeposited, 2, TriState.True, TriState.False, TriState.False)
+                        StrVal = StrVal & _currentChallan.Subtotal & TextHelper.FieldSeparator()
                     End If
 
-                    ReportLine.Remarks = ""
-                    StrVal = StrVal & ReportLine.Remarks & TextHelper.FieldSeparator()
+                    _currentChallan.Remarks = ""
+                    StrVal = StrVal & _currentChallan.Remarks & TextHelper.FieldSeparator()
 
                     If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28199) Then
-                        ReportLine.Rate = ""
-                        StrVal = StrVal & ReportLine.Rate & TextHelper.FieldSeparator()
+                        _currentChallan.Rate = ""
+                        StrVal = StrVal & _currentChallan.Rate & TextHelper.FieldSeparator()
                     Else
-                        ReportLine.Rate = FormatNumber(AppStartup.HistorySections(i).AmountPaid, 2, TriState.True, TriState.False, TriState.False)
-                        StrVal = StrVal & ReportLine.Rate & TextHelper.FieldSeparator()
+                        _currentChallan.Rate = FormatNumber(AppStartup.HistorySections(i).AmountPaid, 2, TriState.True, TriState.False, TriState.False)
+                        StrVal = StrVal & _currentChallan.Rate & TextHelper.FieldSeparator()
                     End If
 
                     If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28199) Then
-                        ReportLine.DueDate = ""
-                        StrVal = StrVal & ReportLine.DueDate & TextHelper.FieldSeparator()
+                        _currentChallan.DueDate = ""
+                        StrVal = StrVal & _currentChallan.DueDate & TextHelper.FieldSeparator()
                     Else
                         ' CDate throws on a blank or unparsable PaymentDate, so every entry not in
                         ' the 28199 mode needs a payment date.
-                        ReportLine.DueDate = FormatDateKey(CDate(AppStartup.HistorySections(i).PaymentDate))
-                        StrVal = StrVal & ReportLine.DueDate & TextHelper.FieldSeparator()
+                        _currentChallan.DueDate = FormatDateKey(CDate(AppStartup.HistorySections(i).PaymentDate))
+                        StrVal = StrVal & _currentChallan.DueDate & TextHelper.FieldSeparator()
                     End If
 
                     If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28199) Then
-                        ReportLine.StartDate = ""
-                        StrVal = StrVal & ReportLine.StartDate & TextHelper.FieldSeparator()
+                        _currentChallan.StartDate = ""
+                        StrVal = StrVal & _currentChallan.StartDate & TextHelper.FieldSeparator()
                     Else
                         ' The deduction date is written only when the total deducted, read back
                         ' from its formatted text, is above zero. "0.00" gives 0 and leaves the
                         ' date blank.
-                        If Val(ReportLine.Total) > 0 Then
+                        If Val(_currentChallan.Total) > 0 Then
                             If AppStartup.HistorySections(i).DeductionDate <> "" Then
-                                ReportLine.StartDate = FormatDateKey(CDate(AppStartup.HistorySections(i).DeductionDate))
+                                _currentChallan.StartDate = FormatDateKey(CDate(AppStartup.HistorySections(i).DeductionDate))
                             Else
-                                ReportLine.StartDate = ""
+                                _currentChallan.StartDate = ""
                             End If
                         Else
-                            ReportLine.StartDate = ""
+                            _currentChallan.StartDate = ""
                         End If
-                        StrVal = StrVal & ReportLine.StartDate & TextHelper.FieldSeparator()
+                        StrVal = StrVal & _currentChallan.StartDate & TextHelper.FieldSeparator()
                     End If
 
                     If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28199) Then
-                        ReportLine.EndDate = ""
-                        StrVal = StrVal & ReportLine.EndDate & TextHelper.FieldSeparator()
+                        _currentChallan.EndDate = ""
+                        StrVal = StrVal & _currentChallan.EndDate & TextHelper.FieldSeparator()
                     Else
                         ' A blank deposit date falls back to StrBy. Only real deposit dates are
                         ' remembered, and the last one is passed to BuildRecordText. It stays
                         ' Nothing if no entry had one.
                         If AppStartup.HistorySections(i).DepositDate <> "" Then
-                            ReportLine.EndDate = FormatDateKey(CDate(AppStartup.HistorySections(i).DepositDate))
+                            _currentChallan.EndDate = FormatDateKey(CDate(AppStartup.HistorySections(i).DepositDate))
                             LastDepositDate = AppStartup.HistorySections(i).DepositDate
                         Else
-                            ReportLine.EndDate = FormatDateKey(CDate(StrBy))
+                            _currentChallan.EndDate = FormatDateKey(CDate(StrBy))
                         End If
-                        StrVal = StrVal & ReportLine.EndDate & TextHelper.FieldSeparator()
+                        StrVal = StrVal & _currentChallan.EndDate & TextHelper.FieldSeparator()
                     End If
 
                     If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28199) Then
-                        ReportLine.Category = ""
-                        StrVal = StrVal & ReportLine.Category & TextHelper.FieldSeparator()
+                        _currentChallan.Category = ""
+                        StrVal = StrVal & _currentChallan.Category & TextHelper.FieldSeparator()
                     Else
-                        ReportLine.Category = ""
-                        StrVal = StrVal & ReportLine.Category & TextHelper.FieldSeparator()
+                        _currentChallan.Category = ""
+                        StrVal = StrVal & _currentChallan.Category & TextHelper.FieldSeparator()
                     End If
 
-                    ReportLine.Channel = ""
-                    StrVal = StrVal & ReportLine.Channel & TextHelper.FieldSeparator()
+                    _currentChallan.Channel = ""
+                    StrVal = StrVal & _currentChallan.Channel & TextHelper.FieldSeparator()
 
                     If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28199) Then
-                        ReportLine.Region = ""
-                        StrVal = StrVal & ReportLine.Region & TextHelper.FieldSeparator()
+                        _currentChallan.Region = ""
+                        StrVal = StrVal & _currentChallan.Region & TextHelper.FieldSeparator()
                     Else
                         ' After 2012 BookEntry is not written in this field, but it still selects
                         ' the value written in the later field.
                         If CDbl(Rev) > 2012 Then
-                            ReportLine.Region = ""
+                            _currentChallan.Region = ""
                         Else
-                            ReportLine.Region = AppStartup.HistorySections(i).BookEntry
+                            _currentChallan.Region = AppStartup.HistorySections(i).BookEntry
                         End If
-                        StrVal = StrVal & ReportLine.Region & TextHelper.FieldSeparator()
+                        StrVal = StrVal & _currentChallan.Region & TextHelper.FieldSeparator()
                     End If
 
-                    ReportLine.Prefix = ""
-                    StrVal = StrVal & ReportLine.Prefix & TextHelper.FieldSeparator()
+                    _currentChallan.Prefix = ""
+                    StrVal = StrVal & _currentChallan.Prefix & TextHelper.FieldSeparator()
 
                     ' From 2010 on, RemarkCode is written unchanged. Up to 2009, one specific code
                     ' is blanked out.
                     If CDbl(Rev) > 2009 Then
-                        ReportLine.Unit = AppStartup.HistorySections(i).RemarkCode
+                        _currentChallan.Unit = AppStartup.HistorySections(i).RemarkCode
                     ElseIf Trim(UCase(AppStartup.HistorySections(i).RemarkCode)) = StringDecoder.ReadString(34647) Then
-                        ReportLine.Unit = ""
+                        _currentChallan.Unit = ""
                     Else
-                        ReportLine.Unit = AppStartup.HistorySections(i).RemarkCode
+                        _currentChallan.Unit = AppStartup.HistorySections(i).RemarkCode
                     End If
-                    StrVal = StrVal & ReportLine.Unit & TextHelper.FieldSeparator()
+                    StrVal = StrVal & _currentChallan.Unit & TextHelper.FieldSeparator()
 
-                    ReportLine.Suffix = ""
-                    StrVal = StrVal & ReportLine.Suffix & TextHelper.FieldSeparator()
-                    ReportLine.Comment = ""
-                    StrVal = StrVal & ReportLine.Comment & TextHelper.FieldSeparator()
+                    _currentChallan.Suffix = ""
+                    StrVal = StrVal & _currentChallan.Suffix & TextHelper.FieldSeparator()
+                    _currentChallan.Comment = ""
+                    StrVal = StrVal & _currentChallan.Comment & TextHelper.FieldSeparator()
 
                     ' These two fields are filled only after 2012 and never for the 28199 mode.
                     ' Before that they stay empty but still occupy their columns.
                     If CDbl(Rev) > 2012 Then
                         If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28199) Then
-                            ReportLine.Phone = ""
-                            ReportLine.Email = ""
+                            _currentChallan.Phone = ""
+                            _currentChallan.Email = ""
                         Else
                             If Trim(AppStartup.HistorySections(i).BookEntry) = StringDecoder.ReadString(958) Then
-                                ReportLine.Phone = Trim(StringDecoder.ReadString(59297))
+                                _currentChallan.Phone = Trim(StringDecoder.ReadString(59297))
                             Else
-                                ReportLine.Phone = Trim(StringDecoder.ReadString(59304))
+                                _currentChallan.Phone = Trim(StringDecoder.ReadString(59304))
                             End If
-                            ReportLine.Email = AppStartup.HistorySections(i).SectionInfo
+                            _currentChallan.Email = AppStartup.HistorySections(i).SectionInfo
                         End If
                     Else
-                        ReportLine.Phone = ""
-                        ReportLine.Email = ""
+                        _currentChallan.Phone = ""
+                        _currentChallan.Email = ""
                     End If
-                    StrVal = StrVal & ReportLine.Phone & TextHelper.FieldSeparator()
-                    StrVal = StrVal & ReportLine.Email & TextHelper.FieldSeparator()
+                    StrVal = StrVal & _currentChallan.Phone & TextHelper.FieldSeparator()
+                    StrVal = StrVal & _currentChallan.Email & TextHelper.FieldSeparator()
 
-                    ReportLine.Street = ""
-                    ReportLine.City = ""
-                    ReportLine.Zip = ""
-                    ReportLine.Country = ""
-                    StrVal = StrVal & ReportLine.Street & TextHelper.FieldSeparator()
-                    StrVal = StrVal & ReportLine.City & TextHelper.FieldSeparator()
-                    StrVal = StrVal & ReportLine.Zip & TextHelper.FieldSeparator()
-                    ReportLine.Note = ""
-                    ReportLine.Fax = ""
-                    ReportLine.Website = ""
-                    ReportLine.Mobile = ""
-                    ReportLine.Landline = ""
-                    ReportLine.Department = ""
-                    ReportLine.Title = ""
-                    ReportLine.Salutation = ""
-                    ReportLine.Nickname = ""
-                    StrVal = StrVal & ReportLine.Country & TextHelper.FieldSeparator()
-                    StrVal = StrVal & ReportLine.Note & TextHelper.FieldSeparator()
-                    StrVal = StrVal & ReportLine.Fax & TextHelper.FieldSeparator()
-                    StrVal = StrVal & ReportLine.Website & TextHelper.FieldSeparator()
-                    StrVal = StrVal & ReportLine.Mobile & TextHelper.FieldSeparator()
-                    StrVal = StrVal & ReportLine.Landline & TextHelper.FieldSeparator()
-                    StrVal = StrVal & ReportLine.Department & TextHelper.FieldSeparator()
-                    StrVal = StrVal & ReportLine.Title & TextHelper.FieldSeparator()
-                    StrVal = StrVal & ReportLine.Salutation & TextHelper.FieldSeparator()
+                    _currentChallan.Street = ""
+                    _currentChallan.City = ""
+                    _currentChallan.Zip = ""
+                    _currentChallan.Country = ""
+                    StrVal = StrVal & _currentChallan.Street & TextHelper.FieldSeparator()
+                    StrVal = StrVal & _currentChallan.City & TextHelper.FieldSeparator()
+                    StrVal = StrVal & _currentChallan.Zip & TextHelper.FieldSeparator()
+                    _currentChallan.Note = ""
+                    _currentChallan.Fax = ""
+                    _currentChallan.Website = ""
+                    _currentChallan.Mobile = ""
+                    _currentChallan.Landline = ""
+                    _currentChallan.Department = ""
+                    _currentChallan.Title = ""
+                    _currentChallan.Salutation = ""
+                    _currentChallan.Nickname = ""
+                    StrVal = StrVal & _currentChallan.Country & TextHelper.FieldSeparator()
+                    StrVal = StrVal & _currentChallan.Note & TextHelper.FieldSeparator()
+                    StrVal = StrVal & _currentChallan.Fax & TextHelper.FieldSeparator()
+                    StrVal = StrVal & _currentChallan.Website & TextHelper.FieldSeparator()
+                    StrVal = StrVal & _currentChallan.Mobile & TextHelper.FieldSeparator()
+                    StrVal = StrVal & _currentChallan.Landline & TextHelper.FieldSeparator()
+                    StrVal = StrVal & _currentChallan.Department & TextHelper.FieldSeparator()
+                    StrVal = StrVal & _currentChallan.Title & TextHelper.FieldSeparator()
+                    StrVal = StrVal & _currentChallan.Salutation & TextHelper.FieldSeparator()
                     ' xplaceHidetxt is applied to the whole line, including its trailing
                     ' separator, before the newline is added. Every line therefore ends with a
                     ' separator.
-                    StrVal = xplaceHidetxt(StrVal & ReportLine.Nickname & TextHelper.FieldSeparator()) & System.Environment.NewLine
+                    StrVal = xplaceHidetxt(StrVal & _currentChallan.Nickname & TextHelper.FieldSeparator()) & System.Environment.NewLine
 
                     SBField.Append(StrVal)
 

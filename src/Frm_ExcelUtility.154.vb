@@ -52,7 +52,7 @@ Partial Public Class Frm_ExcelUtility
             OE1 = _sourceTable.AsEnumerable().Where(New Func(Of DataRow, Boolean)(AddressOf DelegateCache.Instance.IsKindOneOrTwoZeroAmount)).Select(New Func(Of DataRow, DataRow)(AddressOf DelegateCache.Instance.LeadRow))
 
             ' One row with both columns zero is enough, and the loop stops there.
-            For Each r In OE1
+            For Each r As DataRow In OE1
                 If r(StringDecoder.ReadString(15639)) = 0 And r(StringDecoder.ReadString(58298)) = 0 Then
                     _isTemplateLoaded = True
                     Exit For

@@ -382,7 +382,7 @@ Partial Public Class Frm_ExcelUtility
                 If RowCounter.ErrorFlag = 0 Then
                     _excessAmount = 1
                 End If
-                dbsqltext.Append(BuildChallanFooter(ibdrID, CardNumber, FinancialYear, rno))
+                dbsqltext.Append(BuildReportText2(ibdrID, CardNumber, FinancialYear, rno))
             End If
             result = dbsqltext.ToString()
         Catch ex As Exception

@@ -372,7 +372,7 @@ Partial Public Class Frm_ExcelUtility
                                     AppStartup.WriteLog(StringDecoder.ReadString(88598), StringDecoder.ReadString(88692), StringDecoder.ReadString(88557))
                                 ElseIf AppStartup.DownloadUrl = StringDecoder.ReadString(29148) Then
                                     AppStartup.WriteLog(StringDecoder.ReadString(88459), StringDecoder.ReadString(88723), StringDecoder.ReadString(88557))
-                                    LoadSpreadsheetRows()
+                                    New1DataPinFy()
                                     ImportSheetRows2()
                                     AppStartup.WriteLog(StringDecoder.ReadString(88598), StringDecoder.ReadString(88723), StringDecoder.ReadString(88557))
                                 End If

@@ -105,11 +105,11 @@ Partial Class Frm_ExcelUtility
 
                 If _exportFilePath = StringDecoder.ReadString(15050) Then
                     ' VersionText is a string, so each comparison converts it to a number. "2018"
-                    ' and later use verifySalaryNew_2018, 2013 to 2017 use verifySalaryNew, and
+                    ' and later use verifySalaryNew_2018_Old, 2013 to 2017 use verifySalaryNew, and
                     ' 2012 or earlier use verifySalary. Text that is not a number throws and lands
                     ' in the Catch below.
                     If AppStartup.VersionText >= 2018 Then
-                        verifySalaryNew_2018()
+                        verifySalaryNew_2018_Old()
                         Call AppStartup.WriteLog(StringDecoder.ReadString(34006), StringDecoder.ReadString(34006), StringDecoder.ReadString(89482))
                     ElseIf AppStartup.VersionText > 2012 And AppStartup.VersionText < 2018 Then
                         verifySalaryNew()
@@ -152,7 +152,7 @@ Partial Class Frm_ExcelUtility
                 Call AppStartup.WriteLog(StringDecoder.ReadString(48771), StringDecoder.ReadString(48771), StringDecoder.ReadString(48771))
                 Call ProcessChallanSheet()
                 Call AppStartup.WriteLog(StringDecoder.ReadString(89414), StringDecoder.ReadString(89414), StringDecoder.ReadString(89414))
-                Call UpdateErr_Bck(AppStartup.VersionText)
+                Call FormattingNoteMK(AppStartup.VersionText)
                 Call AppStartup.CloseWaitMessage()
                 Call AppStartup.WriteLog(StringDecoder.ReadString(34006), StringDecoder.ReadString(34006), StringDecoder.ReadString(34006))
                 SpreadsheetControl1.EndUpdate()
@@ -172,7 +172,7 @@ Partial Class Frm_ExcelUtility
                 Call AppStartup.WriteLog(StringDecoder.ReadString(48771), StringDecoder.ReadString(48771), StringDecoder.ReadString(48771))
                 Call ProcessSheet()
                 Call AppStartup.WriteLog(StringDecoder.ReadString(89414), StringDecoder.ReadString(89414), StringDecoder.ReadString(89414))
-                Call UpdateErr_Bck(AppStartup.VersionText)
+                Call FormattingNoteMK(AppStartup.VersionText)
                 SpreadsheetControl1.EndUpdate()
                 Call AppStartup.WriteLog(StringDecoder.ReadString(34006), StringDecoder.ReadString(34006), StringDecoder.ReadString(34006))
                 MyHost.Forms.ActiveSession.Close()

@@ -7,9 +7,6 @@ Imports Activation
 Partial Public Class Frm_ExcelUtility
     Inherits System.Windows.Forms.Form
 
-    Public Declare Unicode Function FindWindow Lib "USER32.DLL" Alias "FindWindow" (ByVal lpClassName As String, ByVal lpWindowName As String) As IntPtr
-    Public Declare Function SetForegroundWindow Lib "USER32.DLL" (ByVal hWnd As IntPtr) As Boolean
-
     Private Sub RunVerificationWorkflow()
         Dim hwnd As IntPtr
         Dim filename As String

@@ -98,10 +98,11 @@ Partial Public Class Frm_ExcelUtility
     End Sub
 
     ''' <summary>
-    ''' Left empty, so this menu item has no effect.
+    ''' Opens the search deductee window, which searches through this form.
     ''' </summary>
     Private Sub OnNoOpChanged(ByVal sender As Object, ByVal e As EventArgs) Handles SearchDeducteeToolStripMenuItem.Click
-
+        Dim searchWindow As New frm_SearchDeductee
+        searchWindow.Show(Me)
     End Sub
 
     ''' <summary>

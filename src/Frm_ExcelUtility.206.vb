@@ -8,11 +8,6 @@ Imports WatiN.Core
 Partial Public Class Frm_ExcelUtility
     Inherits System.Windows.Forms.Form
 
-    Friend WithEvents cmsSalarynew As System.Windows.Forms.ContextMenuStrip
-    Friend WithEvents cmsDeductee As System.Windows.Forms.ContextMenuStrip
-    Friend WithEvents CmsChallanDetails As System.Windows.Forms.ContextMenuStrip
-    Friend WithEvents txtNewPAN As System.Windows.Forms.TextBox
-
     Private Sub OnSheetMouseUp(sender As Object, e As MouseEventArgs) Handles SpreadsheetControl1.MouseUp
         ' Logged on every mouse-button release over the control, not only on right clicks.
         Activation.AppStartup.WriteLog(Activation.StringDecoder.ReadString(30385), Activation.StringDecoder.ReadString(92655), Activation.StringDecoder.ReadString(30708))

@@ -208,10 +208,10 @@ Partial Public Class Frm_ExcelUtility
     End Sub
 
     ''' <summary>
-    ''' On the salary sheets this menu item loads the deductee list. On the deductee sheets it
-    ''' deletes the marked row of the sheet chosen by year.
+    ''' On the salary sheets these menu items load the deductee list. On the deductee sheets they
+    ''' delete the marked row of the sheet chosen by year.
     ''' </summary>
-    Private Sub RouteSheetDelete(ByVal sender As Object, ByVal e As EventArgs) Handles PANModifyDeducteeMenuItem.Click
+    Private Sub RouteSheetDelete(ByVal sender As Object, ByVal e As EventArgs) Handles PANModifyDeducteeMenuItem.Click, PanModifyDeducteeMenuItem1.Click
 
         If AppStartup.SourceWorkbook.Worksheets.ActiveWorksheet.Name = "Salary List" Or AppStartup.SourceWorkbook.Worksheets.ActiveWorksheet.Name = "Form 3BA" Then
             LoadDeducteeList(sender, e)

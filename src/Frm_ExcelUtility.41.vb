@@ -55,7 +55,7 @@ Partial Public Class Frm_ExcelUtility
         Timer1.Enabled = False
         _isExcelLoaded = False
         _isBusy = False
-        If ErrorText <> "" Then
+        If AppStartup.ErrorText <> "" Then
             ShowWaitMessage("")
             RunStartupSequence()
         End If

@@ -70,7 +70,7 @@ Partial Public Class Frm_ExcelUtility
         On Error Resume Next
         Dim RroundoffData As Boolean
 
-        RroundoffData = ifValueIsZeroChallan(r, c)
+        ifValueIsZeroChallan(r, c)
 
         ' The shared field is overwritten on every call, so it only holds the last checked cell.
         _cellText = Trim(AppHelper.ExcelWorkbook.ReportSheet.Cells(r, c).DisplayText.ToString)

@@ -53,7 +53,6 @@ Partial Public Class Frm_ExcelUtility
     Public IsChallanInterestBlank As Boolean
     Public ExcelRowLmt35 As Double
     Private LastRow As Double
-    Private RowCounter As Double
     Private _currentIndex As Integer
     Private _deducteeCount As Integer
     ''' <summary>

@@ -442,10 +442,10 @@ DefaultCurVal:
         Else
             strNumber = strNumber & Month(Date_To_Number)
         End If
-        If Val(Day(Date_To_Number)) < 10 Then
-            strNumber = strNumber & "0" & Day(Date_To_Number)
+        If Val(DateAndTime.Day(Date_To_Number)) < 10 Then
+            strNumber = strNumber & "0" & DateAndTime.Day(Date_To_Number)
         Else
-            strNumber = strNumber & Day(Date_To_Number)
+            strNumber = strNumber & DateAndTime.Day(Date_To_Number)
         End If
         GetDateNumber = Val(strNumber)
     End Function

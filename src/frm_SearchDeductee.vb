@@ -1,6 +1,13 @@
 Imports Activation
 
 Public Class frm_SearchDeductee
+    ' The open main window, whose deductee list and filter this window uses.
+    Private ReadOnly Property SearchDeductee As Frm_ExcelUtility
+        Get
+            Return Application.OpenForms.OfType(Of Frm_ExcelUtility)().FirstOrDefault()
+        End Get
+    End Property
+
     Private Sub ClearDeductees()
         cboDeductee.Items.Clear()
     End Sub

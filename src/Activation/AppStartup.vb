@@ -15,7 +15,7 @@ Module AppStartup
     Public ReceiptSections As RowCounter.SheetRow()
     Public IsReady As Boolean
     Public ExchangeRate As Double
-    Public ActiveWorkItem As RowCounter.HeaderRecord
+    Public ActiveWorkItem, ActiveSheet3 As RowCounter.HeaderRecord
     Public VideoForm As ExcelTestVB.FrmVideo
     Public DownloadVideoForm As ExcelTestVB.Frm_DownloadVideo
     Public FileMergerForm As ExcelTestVB.FrmFileMerger
@@ -115,7 +115,7 @@ Module AppStartup
     Public CurrentVersion As Double = 0.0
     Public UpdateMessage As String = ""
     Public DownloadedVersion As Double = 0.0
-    Public ActiveWorkbook As IWorkbook = My.Forms.Frm_ExcelUtility.SpreadsheetControl1.Document
+    Public ActiveWorkbook As IWorkbook = MyHost.Forms.Frm_ExcelUtility.SpreadsheetControl1.Document
     Private updateServerUrl As String = String.Empty
     Public ElapsedSeconds As Double = 0.0
 
@@ -940,7 +940,7 @@ L0:
     Public Sub WriteLog(ByVal message As String, ByVal moduleName As String, ByVal methodName As String)
         Dim writer As StreamWriter = Nothing
         Try
-            writer = New StreamWriter(My.Application.Info.DirectoryPath + StringDecoder.ReadString(97678), True)
+            writer = New StreamWriter(MyHost.Application.Info.DirectoryPath + StringDecoder.ReadString(97678), True)
             writer.WriteLine(CStr(DateTime.Now) + StringDecoder.ReadString(97713) + moduleName + StringDecoder.ReadString(97713) + methodName + StringDecoder.ReadString(97713) + message + StringDecoder.ReadString(97713))
             writer.Close()
         Catch ex As Exception
@@ -954,7 +954,7 @@ L0:
     Public Sub WriteLog(ByRef exception As Exception, ByVal moduleName As String, ByVal methodName As String)
         Dim writer As StreamWriter = Nothing
         Try
-            writer = New StreamWriter(My.Application.Info.DirectoryPath + StringDecoder.ReadString(97718), True)
+            writer = New StreamWriter(MyHost.Application.Info.DirectoryPath + StringDecoder.ReadString(97718), True)
             writer.WriteLine(CStr(DateTime.Now) + StringDecoder.ReadString(97713) + moduleName + StringDecoder.ReadString(97713) + methodName + StringDecoder.ReadString(97713) + exception.Message + StringDecoder.ReadString(97713))
             writer.Close()
         Catch ex As Exception

@@ -289,10 +289,10 @@ lineNo:
         Else
             CM = CM & Month(dateofActivity)
         End If
-        If Val(Day(dateofActivity)) < 10 Then
-            CM = CM + "0" & Day(dateofActivity)
+        If Val(DateAndTime.Day(dateofActivity)) < 10 Then
+            CM = CM + "0" & DateAndTime.Day(dateofActivity)
         Else
-            CM = CM & Day(dateofActivity)
+            CM = CM & DateAndTime.Day(dateofActivity)
         End If
         DateToKey = Val(CM)
 
@@ -322,7 +322,7 @@ lineNo:
 
             ' The machine name and address are upper-cased before matching, so rows in
             ' reverse_accessip_tab must be stored in upper case to match.
-            If Val(QueryFirstValue("SELECT COUNT(*) FROM reverse_accessip_tab WHERE Machine_name='" & UCase(My.Computer.Name) & "' AND ipaddress='" & UCase(strFlagAddress) & "'")) <= 0 Then
+            If Val(QueryFirstValue("SELECT COUNT(*) FROM reverse_accessip_tab WHERE Machine_name='" & UCase(MyHost.Computer.Name) & "' AND ipaddress='" & UCase(strFlagAddress) & "'")) <= 0 Then
                 IsHostAllowed = False
             Else
                 IsHostAllowed = True

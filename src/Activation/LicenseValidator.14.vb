@@ -33,7 +33,7 @@ Partial Module LicenseValidator
         ' The marker file next to the application decides where the licence folder is. If the
         ' marker is absent, the folder sits on the system drive, where Left(..., 2) gives e.g.
         ' "C:".
-        If fso.FileExists(Replace(appPath, StringDecoder.ReadString(19507), "", 1, -1, CompareMethod.Binary) + StringDecoder.ReadString(77162)) = True Then
+        If fso.FileExists(Strings.Replace(appPath, StringDecoder.ReadString(19507), "", 1, -1, CompareMethod.Binary) + StringDecoder.ReadString(77162)) = True Then
             licensePath = ReadXmlTagFromFile(appPath) + StringDecoder.ReadString(77215)
         Else
             licensePath = Left(fso.GetSpecialFolder(SpecialFolderConst.WindowsFolder), 2) + StringDecoder.ReadString(77860)
@@ -103,7 +103,7 @@ ErrorHandler:
         Dim checkCode1 As String
         Dim checkCode2 As String
         Dim checkCode3 As String
-        If fso.FileExists(Replace(appPath, StringDecoder.ReadString(19507), "", 1, -1, CompareMethod.Binary) + StringDecoder.ReadString(77162)) = True Then
+        If fso.FileExists(Strings.Replace(appPath, StringDecoder.ReadString(19507), "", 1, -1, CompareMethod.Binary) + StringDecoder.ReadString(77162)) = True Then
             licensePath = ReadXmlTagFromFile(appPath) + StringDecoder.ReadString(77215)
         Else
             licensePath = Left(fso.GetSpecialFolder(SpecialFolderConst.WindowsFolder), 2) + StringDecoder.ReadString(77860)
@@ -159,7 +159,7 @@ ErrorHandler:
         Dim checkCode1 As String
         Dim checkCode2 As String
         Dim checkCode3 As String
-        If fso.FileExists(Replace(appPath, StringDecoder.ReadString(19507), "", 1, -1, CompareMethod.Binary) + StringDecoder.ReadString(77162)) = True Then
+        If fso.FileExists(Strings.Replace(appPath, StringDecoder.ReadString(19507), "", 1, -1, CompareMethod.Binary) + StringDecoder.ReadString(77162)) = True Then
             licensePath = ReadXmlTagFromFile(appPath) + StringDecoder.ReadString(77215)
         Else
             licensePath = Left(fso.GetSpecialFolder(SpecialFolderConst.WindowsFolder), 2) + StringDecoder.ReadString(77860)

@@ -1,0 +1,277 @@
+' Jobs 1-3 and 26 of shared/JOBS.md: start, open a workbook, import a text return, About.
+Public Class StartJobsTests
+
+    Private Shared Sub WithChild(body As Action(Of Process), ParamArray args() As String)
+        Using p = ChildProgram.Start(args)
+            Try
+                body(p)
+            Finally
+                If Not p.HasExited Then p.Kill()
+            End Try
+        End Using
+    End Sub
+
+    ' Job 1: no arguments: AppStartup.Main shows the About form; closing it ends the program.
+    <Fact>
+    Public Sub NoArguments_ShowsAboutForm()
+        Dim before = ChildProgram.Windows().Keys.ToList()
+        WithChild(Sub(p)
+                      Dim w = ChildProgram.WaitWindow(Function(n) n = "About", before)
+                      Assert.NotNull(w)
+                      ChildProgram.CloseWindow(w)
+                      Assert.True(p.WaitForExit(30000))
+                      Assert.Equal(0, p.ExitCode)
+                  End Sub)
+    End Sub
+
+    ' Job 2 as a user starts it: the main window opens on the workbook, titled from its deductor sheet.
+    <Fact>
+    Public Sub WorkbookArgument_OpensMainWindow()
+        Dim wb = TestWorkbook.Create(Path.Combine(TestFiles.NewDir(), "return.xlsm"))
+        Dim before = ChildProgram.Windows().Keys.ToList()
+        WithChild(Sub(p)
+                      Dim w = ChildProgram.WaitWindow(Function(n) n.Contains(Deductor) AndAlso n.Contains(TypeExcel), before, 90000)
+                      Assert.NotNull(w)
+                      ChildProgram.CloseWindow(w)
+                      Assert.True(p.WaitForExit(30000))
+                      Assert.Equal(0, p.ExitCode)
+                  End Sub, wb, "", TypeExcel)
+    End Sub
+
+    ' Job 2: a missing argument gives the index-error message box (Main's Catch, MsgBox titled with the
+    ' program's name: "Index was outside the bounds of the array."); after it the program ends.
+    <Fact>
+    Public Sub MissingArgument_ShowsIndexError()
+        Dim wb = TestWorkbook.Create(Path.Combine(TestFiles.NewDir(), "return.xlsm"))
+        Dim before = ChildProgram.Windows().Keys.ToList()
+        WithChild(Sub(p)
+                      Dim w = ChildProgram.WaitWindow(Function(n) n = "ExcelTestVB", before)
+                      Assert.NotNull(w)
+                      ChildProgram.CloseWindow(w)
+                      Assert.True(p.WaitForExit(30000))
+                      Assert.Equal(0, p.ExitCode)
+                  End Sub, wb)
+    End Sub
+
+    ' Job 2: a workbook that doesn't exist ends the program quietly.
+    <Fact>
+    Public Sub MissingWorkbook_EndsQuietly()
+        WithChild(Sub(p)
+                      Assert.True(p.WaitForExit(60000))
+                      Assert.Equal(0, p.ExitCode)
+                  End Sub, Path.Combine(TestFiles.NewDir(), "none.xlsm"), "", TypeExcel)
+    End Sub
+
+    ' Job 2 in the test process: Timer1_Tick loads the workbook and Excel_Load lays it out for the type.
+    <Theory>
+    <InlineData(18055, False)>
+    <InlineData(29148, True)>
+    <InlineData(29157, False)>
+    Public Sub OpenWorkbook_LaysOutSheets(typeToken As Integer, opensOnDataSheet As Boolean)
+        Dim type = T(typeToken)
+        Dim wb = TestWorkbook.Create(Path.Combine(TestFiles.NewDir(), "return.xlsm"))
+        Ui.Run(Sub()
+                   Using d As New Dialogs()
+                       Dim f = MainWindow.Open(wb, "", type)
+                       Try
+                           Assert.Equal(type, f.Label6.Text)
+                           Assert.Equal(Deductor, f.lblAssessName.Text)
+                           Assert.Equal("2019-20", f.lblFinYear.Text)
+                           Assert.Contains(Deductor & "- 2019-20- " & type, f.Text)
+                           Assert.Equal(If(opensOnDataSheet, T(32446), "deductorandfinyear"), f.SpreadsheetControl1.Document.Worksheets.ActiveWorksheet.Name)
+                           Assert.True(f.cboDeductee.Items.Count > 0 AndAlso f.cboChallanNo.Items.Count > 0)
+                           Using x = TestWorkbook.Saved(f)
+                               Assert.Equal("#,##0.00", x.Worksheet(TestWorkbook.ChallanSheet).Cell(T(50861)).Style.NumberFormat.Format)
+                               If opensOnDataSheet Then Assert.True(x.Worksheet(T(32446)).IsProtected)
+                           End Using
+                           ' The update check fails quietly offline: no dialog.
+                           Assert.Empty(d.Seen)
+                       Finally
+                           MainWindow.Close(f)
+                       End Try
+                   End Using
+               End Sub)
+    End Sub
+
+    ' Job 3 at start (ImportExcelFile): challans go to the report sheet from row 3, deductees to S30733 from row 2.
+    <Fact>
+    Public Sub TextFileArgument_ImportsRecords()
+        Dim dir = TestFiles.NewDir()
+        Dim wb = TestWorkbook.Create(Path.Combine(dir, "return.xlsm"))
+        Dim txt = ReturnFile.Sample(TypeExcel, 2, 2).Save(Path.Combine(dir, "return.txt"))
+        Ui.Run(Sub()
+                   Using d As New Dialogs()
+                       Dim f = MainWindow.Open(wb, txt, TypeExcel)
+                       Try
+                           AssertImported(f, d)
+                       Finally
+                           MainWindow.Close(f)
+                       End Try
+                   End Using
+               End Sub)
+    End Sub
+
+    Private Shared Sub AssertImported(f As Global.ExcelTestVB.Frm_ExcelUtility, d As Dialogs)
+        Dim cs = TestWorkbook.ChallanSheet, ds = T(30733)
+        Assert.Equal({"1", "2"}, {Cell(f, cs, 3, 0), Cell(f, cs, 4, 0)})
+        Assert.Equal({5000.0, 10000.0}, {Activation.TextHelper.ParseAmount(Cell(f, cs, 3, 8)), Activation.TextHelper.ParseAmount(Cell(f, cs, 4, 8))})
+        Assert.Equal({"DEDUCTEE 1-1", "DEDUCTEE 1-2", "DEDUCTEE 2-1", "DEDUCTEE 2-2"}, Enumerable.Range(2, 4).Select(Function(r) Cell(f, ds, r, 4)).ToArray())
+        Assert.Equal({"1", "1", "2", "2"}, Enumerable.Range(2, 4).Select(Function(r) Cell(f, ds, r, 19)).ToArray())
+        Assert.True(d.Saw(T(29357)), String.Join("; ", d.Seen))
+        Assert.Equal(Deductor, f.lblAssessName.Text)
+    End Sub
+
+    ' Job 3 from the open window: BtnImport imports the start's text file again, over cells changed since.
+    ' (ImportExcelFile leaves that file open, so it can't be rewritten while the window is open.)
+    <Fact>
+    Public Sub ImportButton_ImportsRecords()
+        Dim dir = TestFiles.NewDir()
+        Dim wb = TestWorkbook.Create(Path.Combine(dir, "return.xlsm"))
+        Dim txt = ReturnFile.Sample(TypeExcel, 2, 2).Save(Path.Combine(dir, "return.txt"))
+        Ui.Run(Sub()
+                   Using d As New Dialogs()
+                       Dim f = MainWindow.Open(wb, txt, TypeExcel)
+                       Try
+                           f.SpreadsheetControl1.Document.Worksheets(TestWorkbook.ChallanSheet).Cells(3, 8).SetValue(0)
+                           f.SpreadsheetControl1.Document.Worksheets(T(30733)).Cells(5, 4).SetValue("")
+                           MainWindow.Click(f.BtnImport)
+                           AssertImported(f, d)
+                           Assert.Equal(2, d.Seen.Count)
+                       Finally
+                           MainWindow.Close(f)
+                       End Try
+                   End Using
+               End Sub)
+    End Sub
+
+    ' Job 3 from a window opened without a text file: BtnImport would ask for the file, but the file
+    ' dialog's filter is the hidden string S1, which the dialog refuses (Frm_ExcelUtility.6.vb, ImportExcelFile).
+    <Fact>
+    Public Sub ImportButton_WithoutFile_StopsOnHiddenFilter()
+        Dim wb = TestWorkbook.Create(Path.Combine(TestFiles.NewDir(), "return.xlsm"))
+        Ui.Run(Sub()
+                   Using d As New Dialogs()
+                       Dim f = MainWindow.Open(wb, "", TypeExcel)
+                       Try
+                           MainWindow.Click(f.BtnImport)
+                           Assert.Contains("filter", d.Seen.First().ToLower())
+                           Assert.True(d.Saw(T(29357)), String.Join("; ", d.Seen))
+                           Assert.Equal(1000.0, Activation.TextHelper.ParseAmount(Cell(f, TestWorkbook.ChallanSheet, 3, 1)))
+                       Finally
+                           MainWindow.Close(f)
+                       End Try
+                   End Using
+               End Sub)
+    End Sub
+
+    ' Job 3, a rejected record: a deductee without a date stops ImportExcelFile with its message;
+    ' the records before it stay.
+    <Fact>
+    Public Sub RecordWithoutDate_IsRejected()
+        Dim dir = TestFiles.NewDir()
+        Dim wb = TestWorkbook.Create(Path.Combine(dir, "return.xlsm"))
+        Dim txt = ReturnFile.Sample(TypeExcel, 1, 2).Deductee(3, "NO DATE", 300, "").Save(Path.Combine(dir, "return.txt"))
+        Ui.Run(Sub()
+                   Using d As New Dialogs()
+                       Dim f = MainWindow.Open(wb, txt, TypeExcel)
+                       Try
+                           Assert.Equal({"DEDUCTEE 1-1", "DEDUCTEE 1-2"}, {Cell(f, T(30733), 2, 4), Cell(f, T(30733), 3, 4)})
+                           Assert.Equal("", Cell(f, T(30733), 4, 7))
+                           Assert.Equal("NO DATE", Cell(f, T(30733), 4, 4))
+                           Assert.Contains("Date", d.Seen(0))
+                       Finally
+                           MainWindow.Close(f)
+                       End Try
+                   End Using
+               End Sub)
+    End Sub
+
+    ' Job 3 with ImportExcelFile3: a batch whose challan value is not 15 characters is refused with
+    ' the message S275 and nothing is imported.
+    <Fact>
+    Public Sub ShortChallanValue_IsRejected()
+        Dim dir = TestFiles.NewDir()
+        Dim wb = TestWorkbook.Create(Path.Combine(dir, "return.xlsm"))
+        Dim txt = New ReturnFile(TypeExcel3).Header().Batch(challanValue:="SHORT").Challan(1, 5000).Save(Path.Combine(dir, "return.txt"))
+        Ui.Run(Sub()
+                   Using d As New Dialogs()
+                       Dim f = MainWindow.Open(wb, txt, TypeExcel3)
+                       Try
+                           Assert.True(d.Saw(T(275)), String.Join("; ", d.Seen))
+                           Assert.Equal(1000.0, Activation.TextHelper.ParseAmount(Cell(f, TestWorkbook.ChallanSheet, 3, 1)))
+                       Finally
+                           MainWindow.Close(f)
+                       End Try
+                   End Using
+               End Sub)
+    End Sub
+
+    ' Job 3 with ImportExcelFile3: challans import; the first deductee record stops the import where its
+    ' date is joined with the hidden separator S356 and read by CDate (Frm_ExcelUtility.4.vb, summary record).
+    <Fact>
+    Public Sub Excel3Import_ChallansThenStopsOnHiddenDateSeparator()
+        Dim dir = TestFiles.NewDir()
+        Dim wb = TestWorkbook.Create(Path.Combine(dir, "return.xlsm"))
+        Dim txt = ReturnFile.Sample(TypeExcel3, 1, 1).Challan(2, 10000).Save(Path.Combine(dir, "return.txt"))
+        Dim mark = AppLog.Mark()
+        Ui.Run(Sub()
+                   Using d As New Dialogs()
+                       Dim f = MainWindow.Open(wb, txt, TypeExcel3)
+                       Try
+                           Dim cs = TestWorkbook.ChallanSheet, hiddenDate = "05" & T(356) & "04" & T(356) & "2019"
+                           Assert.Equal("1", Cell(f, cs, 3, 0))
+                           Assert.Equal(5000.0, Activation.TextHelper.ParseAmount(Cell(f, cs, 3, 7)))
+                           Assert.Equal(hiddenDate, Cell(f, cs, 3, 10))
+                           Assert.Equal("DEDUCTEE 1-1", Cell(f, T(29541), 2, 4))
+                           Assert.Equal("", Cell(f, T(29541), 2, 5))
+                           Assert.NotEqual(10000.0, Activation.TextHelper.ParseAmount(Cell(f, cs, 4, 7)))
+                           Assert.Contains(hiddenDate, AppLog.Since(mark))
+                           Assert.True(d.Saw(T(29357)), String.Join("; ", d.Seen))
+                       Finally
+                           MainWindow.Close(f)
+                       End Try
+                   End Using
+               End Sub)
+    End Sub
+
+    ' Job 3 with ImportDataFile: the batch record stops the import where the header date is joined
+    ' with the hidden separator S356 and read by CDate (Frm_ExcelUtility.8.vb, batch record).
+    <Fact>
+    Public Sub DataImport_StopsOnHiddenDateSeparator()
+        Dim dir = TestFiles.NewDir()
+        Dim wb = TestWorkbook.Create(Path.Combine(dir, "return.xlsm"))
+        Dim txt = ReturnFile.Sample(TypeData, 1, 1).Save(Path.Combine(dir, "return.txt"))
+        Dim mark = AppLog.Mark()
+        Ui.Run(Sub()
+                   Using d As New Dialogs()
+                       Dim f = MainWindow.Open(wb, txt, TypeData)
+                       Try
+                           Assert.Contains("05" & T(356) & "04" & T(356) & "2019", AppLog.Since(mark))
+                           Assert.Equal(1000.0, Activation.TextHelper.ParseAmount(Cell(f, TestWorkbook.ChallanSheet, 3, 1)))
+                           Assert.True(d.Saw(T(29357)), String.Join("; ", d.Seen))
+                           Assert.Equal(TypeData, f.Label6.Text)
+                       Finally
+                           MainWindow.Close(f)
+                       End Try
+                   End Using
+               End Sub)
+    End Sub
+
+    ' Job 26: a click on the window's own surface opens the About form.
+    <Fact>
+    Public Sub WindowClick_ShowsAbout()
+        Dim wb = TestWorkbook.Create(Path.Combine(TestFiles.NewDir(), "return.xlsm"))
+        Ui.Run(Sub()
+                   Using d As New Dialogs()
+                       Dim f = MainWindow.Open(wb, "", TypeExcel)
+                       Try
+                           GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f, {EventArgs.Empty})
+                           Assert.True(d.Saw("About: "), String.Join("; ", d.Seen))
+                           Assert.True(Activation.AppStartup.AboutForm.IsDisposed OrElse Not Activation.AppStartup.AboutForm.Visible)
+                       Finally
+                           MainWindow.Close(f)
+                       End Try
+                   End Using
+               End Sub)
+    End Sub
+End Class

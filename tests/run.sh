@@ -1,0 +1,17 @@
+#!/bin/bash
+# Builds the program, the stand-ins and the tests, and runs the tests under Mono inside Xvfb.
+set -eo pipefail
+cd "$(dirname "$0")/.."
+missing=""
+for p in mono-complete xvfb xauth; do dpkg -s "$p" >/dev/null 2>&1 || missing="$missing $p"; done
+if [ -n "$missing" ]; then
+  apt-get update && DEBIAN_FRONTEND=noninteractive apt-get install -y $missing
+fi
+dotnet build tests/ExcelTestVB.Tests.vbproj -nologo -v q -clp:NoSummary
+packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
+export MONO_IOMAP=all
+out=$(mktemp)
+xvfb-run -a mono "$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
+  tests/bin/Debug/net48/ExcelTestVB.Tests.dll -parallel none -noshadow | tee "$out"
+sed -nE 's/.*Total: ([0-9]+), Errors: ([0-9]+), Failed: ([0-9]+), Skipped: ([0-9]+).*/\1 \2 \3 \4/p' "$out" | tail -1 |
+  { read t e f s; echo "$((t - f - s)) passed, $f failed, $s skipped"; [ "$t" -gt 0 ] && [ "$f" -eq 0 ] && [ "$e" -eq 0 ]; }
