@@ -22,7 +22,7 @@ Partial Public Class Frm_ExcelUtility
             Dim pDrive As String
             ' Takes the root of the system directory, cut to three characters;
             ' "C:\Windows\System32" gives "C:\".
-            pDrive = Strings.Left(System.IO.Path.GetPathRoot(System.Environment.SystemDirectory), 3)
+            pDrive = Strings.Left(System.IO.Path.GetPathRoot(System.Environment.SystemDirectory & System.IO.Path.DirectorySeparatorChar), 3)
 
             LicenseValidator.IsInitialized = True
             ' Whichever branch runs, a failed RegisterComponent clears IsInitialized and

@@ -29,10 +29,10 @@ Partial Public Class Frm_ExcelUtility
             ' The first three characters of the system directory's root are the drive, e.g. "C:\".
             ' The FVU folder is preferred and the tds folder is the fallback; the fallback is not
             ' checked here, only at the read below.
-            If fso.FileExists(Strings.Left(System.IO.Path.GetPathRoot(Environment.SystemDirectory), 3) & "FVU\FVU_EXE.ini") Then
-                CollactedDetails = Strings.Left(System.IO.Path.GetPathRoot(Environment.SystemDirectory), 3) & "FVU\FVU_EXE.ini"
+            If fso.FileExists(Strings.Left(System.IO.Path.GetPathRoot(Environment.SystemDirectory & System.IO.Path.DirectorySeparatorChar), 3) & "FVU\FVU_EXE.ini") Then
+                CollactedDetails = Strings.Left(System.IO.Path.GetPathRoot(Environment.SystemDirectory & System.IO.Path.DirectorySeparatorChar), 3) & "FVU\FVU_EXE.ini"
             Else
-                CollactedDetails = Strings.Left(System.IO.Path.GetPathRoot(Environment.SystemDirectory), 3) & "tds\FVU_EXE.ini"
+                CollactedDetails = Strings.Left(System.IO.Path.GetPathRoot(Environment.SystemDirectory & System.IO.Path.DirectorySeparatorChar), 3) & "tds\FVU_EXE.ini"
             End If
 
             Dim strm As StreamReader

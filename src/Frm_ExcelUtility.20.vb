@@ -37,7 +37,7 @@ Partial Public Class Frm_ExcelUtility
                     Exit Sub
                 Else
                     ' Substring(0, Len(text)) passes the whole text unchanged.
-                    SearchDeducteebyFilter(cboDeductee.Text.Substring(0, Len(cboDeductee.Text)), "Party")
+                    SearchDeducteebyFilter(cboDeductee.Text.Substring(0, Len(cboDeductee.Text)), "Deducteename")
                 End If
             ElseIf rdoPAN.Checked = True Then
                 If txtPAN.Text = "" Then
@@ -141,7 +141,7 @@ Partial Public Class Frm_ExcelUtility
                 AppStartup.DataSheet.SelectedCell.FillColor = Color.Red
                 ' SendKeys.Send does not wait for the keys to be handled, so the selection and
                 ' scroll set next are in place before F2 opens the cell editor.
-                System.Windows.Forms.SendKeys.Send("{ENT}")
+                System.Windows.Forms.SendKeys.Send("{ENTER}")
                 System.Windows.Forms.SendKeys.Send("{F2}")
                 SpreadsheetControl1.ActiveWorksheet.SelectedCell = SpreadsheetControl1.ActiveWorksheet.Cells(celladdress)
                 SpreadsheetControl1.ActiveWorksheet.ScrollTo(SpreadsheetControl1.ActiveWorksheet.SelectedCell)
@@ -156,7 +156,7 @@ Partial Public Class Frm_ExcelUtility
             AppStartup.DataSheet.SelectedCell = AppStartup.DataSheet.Range(celladdress)
             AppStartup.SourceWorkbook.Worksheets.ActiveWorksheet.SelectedCell = AppStartup.SourceWorkbook.Worksheets.ActiveWorksheet.Cells(celladdress)
             AppStartup.DataSheet.SelectedCell.FillColor = Color.Red
-            System.Windows.Forms.SendKeys.Send("{ENT}")
+            System.Windows.Forms.SendKeys.Send("{ENTER}")
             System.Windows.Forms.SendKeys.Send("{F2}")
             SpreadsheetControl1.ActiveWorksheet.SelectedCell = SpreadsheetControl1.ActiveWorksheet.Cells(celladdress)
             SpreadsheetControl1.ActiveWorksheet.ScrollTo(SpreadsheetControl1.ActiveWorksheet.SelectedCell)
@@ -175,7 +175,7 @@ Partial Public Class Frm_ExcelUtility
             AppStartup.ReportSheet.SelectedCell = AppStartup.ReportSheet.Range(celladdress)
             AppStartup.SourceWorkbook.Worksheets.ActiveWorksheet.SelectedCell = AppStartup.SourceWorkbook.Worksheets.ActiveWorksheet.Cells(celladdress)
             AppStartup.ReportSheet.SelectedCell.FillColor = Color.Red
-            System.Windows.Forms.SendKeys.Send("{ENT}")
+            System.Windows.Forms.SendKeys.Send("{ENTER}")
             System.Windows.Forms.SendKeys.Send("{F2}")
             SpreadsheetControl1.ActiveWorksheet.SelectedCell = SpreadsheetControl1.ActiveWorksheet.Cells(celladdress)
             SpreadsheetControl1.ActiveWorksheet.ScrollTo(SpreadsheetControl1.ActiveWorksheet.SelectedCell)
@@ -196,7 +196,7 @@ Partial Public Class Frm_ExcelUtility
                     AppStartup.SummarySheet.SelectedCell = AppStartup.SummarySheet.Range(celladdress)
                     .Worksheets.ActiveWorksheet.SelectedCell = .Worksheets.ActiveWorksheet.Cells(celladdress)
                     AppStartup.SummarySheet.SelectedCell.FillColor = Color.Red
-                    System.Windows.Forms.SendKeys.Send("{ENT}")
+                    System.Windows.Forms.SendKeys.Send("{ENTER}")
                     System.Windows.Forms.SendKeys.Send("{F2}")
                     SpreadsheetControl1.ActiveWorksheet.SelectedCell = SpreadsheetControl1.ActiveWorksheet.Cells(celladdress)
                     SpreadsheetControl1.ActiveWorksheet.ScrollTo(SpreadsheetControl1.ActiveWorksheet.SelectedCell)
@@ -213,7 +213,7 @@ Partial Public Class Frm_ExcelUtility
                 AppStartup.SummarySheet.SelectedCell = AppStartup.SummarySheet.Range(celladdress)
                 .Worksheets.ActiveWorksheet.SelectedCell = .Worksheets.ActiveWorksheet.Cells(celladdress)
                 AppStartup.SummarySheet.SelectedCell.FillColor = Color.Red
-                System.Windows.Forms.SendKeys.Send("{ENT}")
+                System.Windows.Forms.SendKeys.Send("{ENTER}")
                 System.Windows.Forms.SendKeys.Send("{F2}")
                 SpreadsheetControl1.ActiveWorksheet.SelectedCell = SpreadsheetControl1.ActiveWorksheet.Cells(celladdress)
                 SpreadsheetControl1.ActiveWorksheet.ScrollTo(SpreadsheetControl1.ActiveWorksheet.SelectedCell)
@@ -232,7 +232,7 @@ Partial Public Class Frm_ExcelUtility
                 AppStartup.ArchiveSheet.SelectedCell = AppStartup.ArchiveSheet.Range(celladdress)
                 .Worksheets.ActiveWorksheet.SelectedCell = .Worksheets.ActiveWorksheet.Cells(celladdress)
                 AppStartup.ArchiveSheet.SelectedCell.FillColor = Color.Red
-                System.Windows.Forms.SendKeys.Send("{ENT}")
+                System.Windows.Forms.SendKeys.Send("{ENTER}")
                 System.Windows.Forms.SendKeys.Send("{F2}")
                 SpreadsheetControl1.ActiveWorksheet.SelectedCell = SpreadsheetControl1.ActiveWorksheet.Cells(celladdress)
                 SpreadsheetControl1.ActiveWorksheet.ScrollTo(SpreadsheetControl1.ActiveWorksheet.SelectedCell)
@@ -250,7 +250,7 @@ Partial Public Class Frm_ExcelUtility
                 AppStartup.ArchiveSheet.SelectedCell = AppStartup.ArchiveSheet.Range(celladdress)
                 .Worksheets.ActiveWorksheet.SelectedCell = .Worksheets.ActiveWorksheet.Cells(celladdress)
                 AppStartup.ArchiveSheet.SelectedCell.FillColor = Color.Red
-                System.Windows.Forms.SendKeys.Send("{ENT}")
+                System.Windows.Forms.SendKeys.Send("{ENTER}")
                 System.Windows.Forms.SendKeys.Send("{F2}")
                 SpreadsheetControl1.ActiveWorksheet.SelectedCell = SpreadsheetControl1.ActiveWorksheet.Cells(celladdress)
                 SpreadsheetControl1.ActiveWorksheet.ScrollTo(SpreadsheetControl1.ActiveWorksheet.SelectedCell)
@@ -270,7 +270,7 @@ Partial Public Class Frm_ExcelUtility
                 AppStartup.ArchiveSheet.SelectedCell = AppStartup.ArchiveSheet.Range(celladdress)
                 .Worksheets.ActiveWorksheet.SelectedCell = .Worksheets.ActiveWorksheet.Cells(celladdress)
                 AppStartup.ArchiveSheet.SelectedCell.FillColor = Color.Red
-                System.Windows.Forms.SendKeys.Send("{ENT}")
+                System.Windows.Forms.SendKeys.Send("{ENTER}")
                 System.Windows.Forms.SendKeys.Send("{F2}")
                 SpreadsheetControl1.ActiveWorksheet.SelectedCell = SpreadsheetControl1.ActiveWorksheet.Cells(celladdress)
                 SpreadsheetControl1.ActiveWorksheet.ScrollTo(SpreadsheetControl1.ActiveWorksheet.SelectedCell)

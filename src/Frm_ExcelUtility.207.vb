@@ -107,7 +107,7 @@ Partial Public Class Frm_ExcelUtility
 
                     Dim FilterLastRow As Integer
                     FilterLastRow = AppStartup.SummarySheet.GetDataRange().BottomRowIndex + 100
-                    CType(AppStartup.SummarySheet.Range("AX5:" + CType((FilterLastRow + 1), String)), DevExpress.Spreadsheet.Formatting).NumberFormat = "@"
+                    CType(AppStartup.SummarySheet.Range("AX5:AX" + CType((FilterLastRow + 1), String)), DevExpress.Spreadsheet.Formatting).NumberFormat = "@"
                     AppStartup.SummarySheet.AutoFilter.Apply(rR)
                     ' Filtering and clearing happen only if SERVICE_REGISTER is already active,
                     ' because this branch does not switch sheets. The success message below is

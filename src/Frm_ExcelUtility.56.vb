@@ -20,7 +20,7 @@ Partial Public Class Frm_ExcelUtility
             LicenseValidator.IsConfigured = True
             licensePath = AppStartup.GetLicenseFilePath()
             ' Takes the first three characters of the system drive root, for example "C:\".
-            Dim driveLetter As String = Strings.Left(Path.GetPathRoot(Environment.SystemDirectory), 3)
+            Dim driveLetter As String = Strings.Left(Path.GetPathRoot(Environment.SystemDirectory & Path.DirectorySeparatorChar), 3)
             AppStartup.WriteLog(StringDecoder.ReadString(60992) & CStr(LicenseValidator.IsInitialized), StringDecoder.ReadString(61095) & AppStartup.DownloadUrl, StringDecoder.ReadString(61110))
             ' Registration is attempted only when the validator is not yet initialised. Mode 0
             ' is used when the licence folder exists and mode 1 otherwise. Either failure

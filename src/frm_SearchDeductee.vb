@@ -31,6 +31,6 @@ Public Class frm_SearchDeductee
     Private Sub cmdSearch_Click(sender As Object, e As EventArgs) Handles cmdSearch.Click
         ' Math.Min keeps Substring in range: "Smith" passes "Smit", "Al" passes "Al", empty text
         ' passes "".
-        Call SearchDeductee.SearchDeducteebyFilter(cboDeductee.Text.Substring(0, Math.Min(4, cboDeductee.Text.Length)), "DeducteeName")
+        Call SearchDeductee.SearchDeducteebyFilter(cboDeductee.Text.Substring(0, Math.Min(4, cboDeductee.Text.Length)), "Deducteename")
     End Sub
 End Class

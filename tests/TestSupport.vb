@@ -184,24 +184,28 @@ End Class
 ''' piece of test code to it and waits; its exceptions (assertions too) come back to the caller.
 ''' </summary>
 Public Module Ui
-    Private ReadOnly Work As New BlockingCollection(Of Action)
-    Private _thread As Thread
+    Private ReadOnly Gate As New Object
+    Private _work As BlockingCollection(Of Action)
 
     Public Sub Run(action As Action, Optional timeoutSeconds As Integer = 240)
-        SyncLock Work
-            If _thread Is Nothing Then
-                _thread = New Thread(Sub()
-                                         For Each a In Work.GetConsumingEnumerable()
+        Dim work As BlockingCollection(Of Action)
+        SyncLock Gate
+            If _work Is Nothing Then
+                Dim q As New BlockingCollection(Of Action)()
+                Dim th As New Thread(Sub()
+                                         For Each a In q.GetConsumingEnumerable()
                                              a()
                                          Next
                                      End Sub) With {.IsBackground = True, .Name = "UI"}
-                _thread.SetApartmentState(ApartmentState.STA)
-                _thread.Start()
+                th.SetApartmentState(ApartmentState.STA)
+                th.Start()
+                _work = q
             End If
+            work = _work
         End SyncLock
         Dim err As Exception = Nothing
         Dim done As New ManualResetEventSlim()
-        Work.Add(Sub()
+        work.Add(Sub()
                      Try
                          action()
                      Catch ex As Exception
@@ -210,7 +214,13 @@ Public Module Ui
                          done.Set()
                      End Try
                  End Sub)
-        If Not done.Wait(TimeSpan.FromSeconds(timeoutSeconds)) Then Throw New TimeoutException("UI work did not finish")
+        If Not done.Wait(TimeSpan.FromSeconds(timeoutSeconds)) Then
+            ' The thread is stuck (an unanswered dialog?): later tests get a fresh UI thread.
+            SyncLock Gate
+                If _work Is work Then _work = Nothing
+            End SyncLock
+            Throw New TimeoutException("UI work did not finish")
+        End If
         If err IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(err).Throw()
     End Sub
 

@@ -564,10 +564,10 @@ Module AppStartup
     Public Function GetLicenseFilePath() As String
         Dim licensePath As String = Nothing
         Dim settingsFile As String
-        If (New Scripting.FileSystemObject).FileExists(Left(Path.GetPathRoot(Environment.SystemDirectory), 3) + StringDecoder.ReadString(61387)) Then
-            settingsFile = Left(Path.GetPathRoot(Environment.SystemDirectory), 3) + StringDecoder.ReadString(61387)
+        If (New Scripting.FileSystemObject).FileExists(Left(Path.GetPathRoot(Environment.SystemDirectory & Path.DirectorySeparatorChar), 3) + StringDecoder.ReadString(61387)) Then
+            settingsFile = Left(Path.GetPathRoot(Environment.SystemDirectory & Path.DirectorySeparatorChar), 3) + StringDecoder.ReadString(61387)
         Else
-            settingsFile = Left(Path.GetPathRoot(Environment.SystemDirectory), 3) + StringDecoder.ReadString(61410)
+            settingsFile = Left(Path.GetPathRoot(Environment.SystemDirectory & Path.DirectorySeparatorChar), 3) + StringDecoder.ReadString(61410)
         End If
         WriteLog(StringDecoder.ReadString(96398), StringDecoder.ReadString(96415), StringDecoder.ReadString(96450) + licensePath)
         If (New Scripting.FileSystemObject).FileExists(settingsFile.Trim().ToUpper()) Then
@@ -577,7 +577,7 @@ Module AppStartup
             reader.Dispose()
             WriteLog(StringDecoder.ReadString(96499), StringDecoder.ReadString(96415), StringDecoder.ReadString(96450) + licensePath)
         Else
-            licensePath = Left(Path.GetPathRoot(Environment.SystemDirectory), 3) + StringDecoder.ReadString(96512)
+            licensePath = Left(Path.GetPathRoot(Environment.SystemDirectory & Path.DirectorySeparatorChar), 3) + StringDecoder.ReadString(96512)
             WriteLog(StringDecoder.ReadString(96662), StringDecoder.ReadString(96415), StringDecoder.ReadString(96450) + licensePath)
         End If
         Return licensePath

@@ -187,6 +187,9 @@ Namespace DevExpress.Spreadsheet
             Dim v = Cell.RawOf(c), d As Double
             If Raw Is Nothing OrElse v Is Nothing Then Return Raw Is v
             If TypeOf Raw Is Double AndAlso (TypeOf v Is Double OrElse Double.TryParse(Cell.TextOf(c), d)) Then Return If(TypeOf v Is Double, CDbl(v), d) = CDbl(Raw)
+            ' A text criterion with * or ? matches as a wildcard pattern ("*ABC*": contains ABC).
+            Dim pattern = "^" & Text.RegularExpressions.Regex.Escape(Raw.ToString()).Replace("\*", ".*").Replace("\?", ".") & "$"
+            If Raw.ToString().IndexOfAny({"*"c, "?"c}) >= 0 Then Return Text.RegularExpressions.Regex.IsMatch(Cell.TextOf(c), pattern, Text.RegularExpressions.RegexOptions.IgnoreCase Or Text.RegularExpressions.RegexOptions.Singleline)
             Return String.Equals(Cell.TextOf(c), Raw.ToString(), StringComparison.OrdinalIgnoreCase)
         End Function
     End Class

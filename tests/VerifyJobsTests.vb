@@ -1,0 +1,132 @@
+' Jobs 4-5 of shared/JOBS.md: Verify data and Generate the text file, and the licence gate before them.
+' No licence is present: as a user runs them both stop at LicenseValidator.RegisterComponent. Behind
+' the gate the tests call the code that runs after it, with the licence module's state set here.
+Public Class VerifyJobsTests
+
+    ''' <summary>TestWorkbook with what Verify checks filled in: deductor details (S32446 column B),
+    ''' the year on S31610, two challans and three deductee rows of a checked kind on S30733
+    ''' (zero-based cells). badDate puts a date in the wrong format on the second deductee (H4).</summary>
+    Private Shared Function Workbook(badDate As Boolean) As String
+        Dim p = TestWorkbook.Create(Path.Combine(TestFiles.NewDir(), "return.xlsm"), 2, 3)
+        Using x As New ClosedXML.Excel.XLWorkbook(p)
+            Dim put = Sub(sheet As String, r As Integer, c As Integer, v As String) x.Worksheet(sheet).Cell(r + 1, c + 1).SetValue(v)
+            put(T(31610), 29, 1, "2019-20")
+            For Each rv In {"0=12345", "3=ADDR1", "4=ADDR2", "9=" & T(1424), "10=110001", "13=123", "14=X", "15=X", "16=X",
+                            "17=X", "18=X", "23=" & T(1424), "24=X", "26=X", "27=X"}
+                put(T(32446), CInt(rv.Split("="c)(0)), 1, rv.Split("="c)(1))
+            Next
+            put(T(32446), 17, 2, "NA")
+            For r = 3 To 4
+                put(TestWorkbook.ChallanSheet, r, 1, "") : put(TestWorkbook.ChallanSheet, r, 11, "05/04/2019")
+            Next
+            For r = 2 To 4
+                For Each cv In {"0=D00" & r, "1=1", "2=NA", "6=1000", "7=05/04/2019", "11=", "20=" & T(34641), "28=Directorate of Sugarcane Development"}
+                    put(T(30733), r, CInt(cv.Split("="c)(0)), cv.Split("="c)(1))
+                Next
+            Next
+            If badDate Then put(T(30733), 3, 7, "2019-04-05")
+            x.Save()
+        End Using
+        Return p
+    End Function
+
+    Private Shared Function Errors(f As Global.ExcelTestVB.Frm_ExcelUtility) As String()
+        Return f.LVErrorList.Items.Cast(Of ListViewItem)().Select(Function(i) String.Join("|", i.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Skip(1).Select(Function(s) s.Text))).ToArray()
+    End Function
+
+    Private Shared Function Red(f As Global.ExcelTestVB.Frm_ExcelUtility, sheet As String, r As Integer, c As Integer) As Boolean
+        Return f.SpreadsheetControl1.Document.Worksheets(sheet).Cells(r, c).FillColor.ToArgb() = Drawing.Color.Red.ToArgb()
+    End Function
+
+    ' The gate as a user meets it: Verify data and Generate text file stop at RegisterComponent, which
+    ' finds no licence and shows its message S105216; no check runs, nothing is marked or listed, and
+    ' Generate then asks to verify first.
+    <Fact>
+    Public Sub Gate_RefusesVerifyAndGenerate()
+        Dim wb = Workbook(badDate:=True)
+        Ui.Run(Sub()
+                   Using d As New Dialogs()
+                       Dim f = MainWindow.Open(wb, "", TypeExcel)
+                       Try
+                           Activation.LicenseValidator.ProxyPassword = Nothing ' as on a fresh start (the ADP job sets it)
+                           MainWindow.Click(f.VerifyDataToolStripMenuItem)
+                           Assert.Equal("ExcelTestVB: " & T(105216), d.Seen.First())
+                           Assert.Empty(Errors(f))
+                           Assert.False(Red(f, T(30733), 3, 7))
+                           Assert.False(f.pnlErrorList.Visible)
+                           MainWindow.Click(f.btn_GenerateText)
+                           Assert.Equal("ExcelTestVB: Please verify the file first", d.Seen.Last())
+                           Assert.Empty(Errors(f))
+                       Finally
+                           MainWindow.Close(f)
+                       End Try
+                   End Using
+               End Sub)
+    End Sub
+
+    ' Job 4 behind the gate (IsInitialized set, so VerifyData_Brasatia_ETDS asks for no licence): the
+    ' wrongly written date is marked red and listed; once mended, the sheet verifies with no errors
+    ' (the red fill stays: the date check only ever sets it).
+    ' (The offer to write the text file follows inline in BtnVerify_Click, after the gate.)
+    <Fact>
+    Public Sub Verify_MarksAndListsBadCells()
+        Dim wb = Workbook(badDate:=True)
+        Ui.Run(Sub()
+                   Using d As New Dialogs()
+                       Dim f = MainWindow.Open(wb, "", TypeExcel)
+                       Try
+                           Activation.LicenseValidator.IsInitialized = True
+                           f.VerifyData_Brasatia_ETDS()
+                           Assert.Equal({T(30733) & "|4|2019-04-05|" & T(69668) & "|H4|" & T(21330)}, Errors(f))
+                           Assert.True(Red(f, T(30733), 3, 7))
+                           f.SpreadsheetControl1.Document.Worksheets(T(30733)).Cells(3, 7).SetValue("05/04/2019")
+                           f.VerifyData_Brasatia_ETDS()
+                           Assert.Empty(Errors(f))
+                           Assert.Empty(d.Seen)
+                       Finally
+                           MainWindow.Close(f)
+                       End Try
+                   End Using
+               End Sub)
+    End Sub
+
+    ' Job 5 behind the gate (a year tier set): the steps BtnVerify_Click runs after a clean
+    ' verification and a Yes to its offer. ExportAssessmentData stops before the save dialog opens,
+    ' on its hidden filter S62947, so no path is chosen and frmcsidate is not reached. GetTextdata,
+    ' given the chosen path, writes the file header (the deductor's TAN in field 7) and stops on the
+    ' hidden row filter S83166.
+    <Fact>
+    Public Sub Generate_StopsOnHiddenFilters()
+        Dim wb = Workbook(badDate:=False)
+        Dim txt = Path.Combine(TestFiles.NewDir(), "return.txt")
+        Ui.Run(Sub()
+                   Using d As New Dialogs()
+                       Dim f = MainWindow.Open(wb, "", TypeExcel)
+                       Try
+                           Activation.LicenseValidator.IsInitialized = True
+                           Activation.LicenseValidator.IsSecureChannel = True
+                           Activation.AppStartup.StatusText = ""
+                           Dim exLog = AppLog.FilePath.Replace(T(97678), T(97718)), mark = If(File.Exists(exLog), File.ReadAllText(exLog).Length, 0)
+                           f.VerifyData_Brasatia_ETDS()
+                           Assert.Empty(Errors(f))
+                           For Each name In {"New1DataPinFy", "ImportSheetRows2", "ExportAssessmentData"}
+                               Dim m = f.GetType().GetMethod(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+                               m.Invoke(f, If(m.GetParameters().Length = 0, Nothing, {f.btn_GenerateText, EventArgs.Empty}))
+                           Next
+                           Assert.Equal("", Activation.AppStartup.StatusText)
+                           Assert.Contains("filter", File.ReadAllText(exLog).Substring(mark))
+                           Activation.AppStartup.StatusText = txt
+                           Dim ex = Assert.ThrowsAny(Of Exception)(Function() f.GetTextdata())
+                           Assert.Contains(T(83166), ex.Message)
+                           Activation.LicenseValidator.LogWriter.Close()
+                           Dim header = File.ReadAllLines(txt).Single().Split(ControlChars.Tab)
+                           Assert.Equal({"1", "1", T(84188), T(34647)}, header.Take(4))
+                           Assert.Equal("12345", header(7))
+                       Finally
+                           Activation.LicenseValidator.IsSecureChannel = False
+                           MainWindow.Close(f)
+                       End Try
+                   End Using
+               End Sub)
+    End Sub
+End Class
