@@ -18,7 +18,7 @@ Public Class EditJobsTests
                 Next
             Next
             ' UpdateWorksheetByYear unlocks the range named FY on the 2018 salary sheet.
-            wb.Worksheet(T(29630)).NamedRanges.Add("FY", wb.Worksheet(T(29630)).Range("FY:FY"))
+            wb.Worksheet(T(29630)).NamedRanges.Add("FY", wb.Worksheet(T(29630)).Range("FY1:FY50"))
             ' PAN in column D, name in column E (LoadDeducteeList); rows 3 and 5 share a PAN.
             Dim ds = wb.Worksheet(T(30733))
             ds.Cell(1, 5).SetValue("Deductees")
@@ -41,8 +41,12 @@ Public Class EditJobsTests
 
     ''' <summary>A function key released on the window: the form's KeyUp handler (Frm.ExcelUtility.vb).</summary>
     Private Shared Sub Key(f As Frm, k As Keys)
-        GetType(Control).GetMethod("OnKeyUp", Flags).Invoke(f, {New KeyEventArgs(k)})
-        Ui.Pump(200)
+        Raise(f, "OnKeyUp", New KeyEventArgs(k))
+    End Sub
+
+    ''' <summary>Lifts the protection the program put on a sheet (ActiveSheetChanged's or the edit code's password).</summary>
+    Private Shared Sub Unlock(ws As DevExpress.Spreadsheet.Worksheet)
+        Assert.True(ws.Unprotect(T(31643)) OrElse ws.Unprotect("S8LXd4WCZ7FQ"))
     End Sub
 
     Private Shared Sub Raise(c As Control, method As String, args As EventArgs)
@@ -81,42 +85,38 @@ Public Class EditJobsTests
     ' Job 12: F2 on the salary sheet of the year (UpdateWorksheetByYear 26), then the Add menu item on
     ' "Deductee List": each adds a numbered row, its input cells unlocked and light green, the FY column
     ' unlocked, and the sheet protected again. F2 on the deductee sheet (FillNumberedRows 29) marks the
-    ' new row, then stops on its hidden range address (S36612).
+    ' new row, then stops on its hidden range address (S36612). F2 on the challan sheet (RefreshReportSheet
+    ' 34) refuses unless B16 is S34644/S34677 and the year 2012 or earlier.
     <Fact>
     Public Sub AddRows_F2AndMenu()
         WithWindow(TypeExcel, Sub(f, a)
-                                  Dim sw = Stopwatch.StartNew()
-                                  Go(f, T(29630))
-                                  Console.WriteLine("go " & sw.ElapsedMilliseconds)
-                                  Key(f, Keys.F2)
-                                  Console.WriteLine("f2 " & sw.ElapsedMilliseconds)
-                                  Go(f, T(30733), 2, 4)
-                                  Console.WriteLine("go " & sw.ElapsedMilliseconds)
-                                  Key(f, Keys.F2)
-                                  Console.WriteLine("f2 " & sw.ElapsedMilliseconds)
-                                  Go(f, "Deductee List")
-                                  Console.WriteLine("go " & sw.ElapsedMilliseconds)
-                                  MainWindow.Click(f.AddEditMenuItem)
-                                  Console.WriteLine("menu " & sw.ElapsedMilliseconds)
-                                  Using x = TestWorkbook.Saved(f)
-                                  Console.WriteLine("saved " & sw.ElapsedMilliseconds)
-                                      Dim s = x.Worksheet(T(29630))
-                                      Assert.True(s.IsProtected)
-                                      For r = 4 To 5
-                                          Assert.Equal(CStr(r - 1), s.Cell(r, 1).GetFormattedString())
-                                          Assert.Equal(T(28087), s.Cell(r, 93).GetFormattedString())
-                                          For Each c As String In {"BZ", "CA", "ED"}
-                                              Assert.False(s.Cell(r, c).Style.Protection.Locked)
-                                              Assert.Equal(Drawing.Color.LightGreen.ToArgb(), Argb(s.Cell(r, c)))
-                                          Next
-                                          Assert.True(s.Cell(r, "A").Style.Protection.Locked)
-                                      Next
-                                      Assert.False(s.Cell(9, "FY").Style.Protection.Locked)
-                                      Dim d = x.Worksheet(T(30733))
-                                      Assert.Equal("54", d.Cell(6, 29).GetFormattedString())
-                                      Assert.Equal(0, Argb(d.Cell(6, 1)))
-                                  End Using
-                              End Sub, "1")
+            Unlock(Go(f, T(29630)))
+            Key(f, Keys.F2)
+            Go(f, T(30733), 2, 4)
+            Key(f, Keys.F2)
+            Go(f, TestWorkbook.ChallanSheet)
+            Key(f, Keys.F2)
+            Assert.True(a.Saw("This option is not implemented."), String.Join("; ", a.Seen))
+            Go(f, "Deductee List")
+            MainWindow.Click(f.AddEditMenuItem)
+            Using x = TestWorkbook.Saved(f)
+                Dim s = x.Worksheet(T(29630))
+                Assert.True(s.IsProtected)
+                For r = 4 To 5
+                    Assert.Equal(CStr(r - 1), s.Cell(r, 1).GetFormattedString())
+                    Assert.Equal(T(28087), s.Cell(r, 93).GetFormattedString())
+                    For Each c As String In {"BZ", "CA", "ED"}
+                        Assert.False(s.Cell(r, c).Style.Protection.Locked)
+                        Assert.Equal(Drawing.Color.LightGreen.ToArgb(), Argb(s.Cell(r, c)))
+                    Next
+                    Assert.True(s.Cell(r, "A").Style.Protection.Locked)
+                Next
+                Assert.False(s.Cell(9, "FY").Style.Protection.Locked)
+                Dim d = x.Worksheet(T(30733))
+                Assert.Equal("54", d.Cell(6, 29).GetFormattedString())
+                Assert.Equal(0, Argb(d.Cell(6, 1)))
+            End Using
+        End Sub, "1")
     End Sub
 
     ' Job 13: F3 on the deductee sheet (HighlightEditableCells 30) marks the row modified (S28448 in
@@ -125,15 +125,15 @@ Public Class EditJobsTests
     <Fact>
     Public Sub ModifyRow_F3()
         WithWindow(TypeExcel, Sub(f, a)
-                                  Go(f, T(30733), 3, 4)
-                                  Key(f, Keys.F3)
-                                  Assert.Equal(T(28448), Cell(f, T(30733), 3, 28))
-                                  Assert.True(f.SpreadsheetControl1.Document.Worksheets(T(30733)).Cells(3, 4).FillColor.IsEmpty)
-                                  Go(f, T(29630), 1, 1)
-                                  Key(f, Keys.F3)
-                                  Assert.True(a.Saw(T(48966)), String.Join("; ", a.Seen))
-                                  Assert.Equal("", Cell(f, T(29630), 1, 92))
-                              End Sub)
+            Go(f, T(30733), 3, 4)
+            Key(f, Keys.F3)
+            Assert.Equal(T(28448), Cell(f, T(30733), 3, 28))
+            Assert.True(f.SpreadsheetControl1.Document.Worksheets(T(30733)).Cells(3, 4).FillColor.IsEmpty)
+            Go(f, T(29630), 1, 1)
+            Key(f, Keys.F3)
+            Assert.True(a.Saw(T(48966)), String.Join("; ", a.Seen))
+            Assert.Equal("", Cell(f, T(29630), 1, 92))
+        End Sub)
     End Sub
 
     ' Job 14: F4 on the deductee sheet (DeleteRowOnClick 31) deletes an added row (marker S28087 in
@@ -141,17 +141,17 @@ Public Class EditJobsTests
     <Fact>
     Public Sub DeleteRow_F4()
         WithWindow(TypeExcel, Sub(f, a)
-                                  Dim ws = Go(f, T(30733), 3, 4)
-                                  ws.Unprotect(T(31643))
-                                  ws.Cells(3, 28).SetValue(T(28087))
-                                  Key(f, Keys.F4)
-                                  Assert.Equal({"DEDUCTEE 1", "DEDUCTEE 3", ""}, {Cell(f, T(30733), 2, 4), Cell(f, T(30733), 3, 4), Cell(f, T(30733), 4, 4)})
-                                  Assert.True(ws.IsProtected)
-                                  Assert.Empty(a.Seen)
-                                  Key(f, Keys.F4)
-                                  Assert.True(a.Saw(T(49259)), String.Join("; ", a.Seen))
-                                  Assert.Equal("DEDUCTEE 3", Cell(f, T(30733), 3, 4))
-                              End Sub)
+            Dim ws = Go(f, T(30733), 3, 4)
+            Unlock(ws)
+            ws.Cells(3, 28).SetValue(T(28087))
+            Key(f, Keys.F4)
+            Assert.Equal({"DEDUCTEE 1", "DEDUCTEE 3", ""}, {Cell(f, T(30733), 2, 4), Cell(f, T(30733), 3, 4), Cell(f, T(30733), 4, 4)})
+            Assert.True(ws.IsProtected)
+            Assert.Empty(a.Seen)
+            Key(f, Keys.F4)
+            Assert.True(a.Saw(T(49259)), String.Join("; ", a.Seen))
+            Assert.Equal("DEDUCTEE 3", Cell(f, T(30733), 3, 4))
+        End Sub)
     End Sub
 
     ' Job 15: F5 on a salary row (AppendDataRowByYear 205) marks it old (S28199 in column CO), then
@@ -159,15 +159,15 @@ Public Class EditJobsTests
     <Fact>
     Public Sub MarkRow_F5()
         WithWindow(TypeExcel, Sub(f, a)
-                                  Dim ws = Go(f, T(29630), 1, 1)
-                                  Key(f, Keys.F5)
-                                  Assert.Equal(T(28199), Cell(f, T(29630), 1, 92))
-                                  Assert.Empty(a.Seen)
-                                  ws.Cells(2, 92).SetValue(T(28087))
-                                  ws.SelectedCell = ws.Cells(2, 1)
-                                  Key(f, Keys.F5)
-                                  Assert.True(a.Saw(T(48861)), String.Join("; ", a.Seen))
-                              End Sub)
+            Dim ws = Go(f, T(29630), 1, 1)
+            Key(f, Keys.F5)
+            Assert.Equal(T(28199), Cell(f, T(29630), 1, 92))
+            Assert.Empty(a.Seen)
+            ws.Cells(2, 92).SetValue(T(28087))
+            ws.SelectedCell = ws.Cells(2, 1)
+            Key(f, Keys.F5)
+            Assert.True(a.Saw(T(48861)), String.Join("; ", a.Seen))
+        End Sub)
     End Sub
 
     ' Job 16: F6 on the deductee sheet opens GroupBox5 with the row's PAN and the names holding it;
@@ -176,28 +176,28 @@ Public Class EditJobsTests
     <Fact>
     Public Sub PanModify_F6()
         WithWindow(TypeExcel, Sub(f, a)
-                                  Go(f, T(30733), 4, 4)
-                                  Key(f, Keys.F6)
-                                  Assert.True(f.GroupBox5.Visible)
-                                  Assert.Equal("AAAPA1111A", f.txtOLDPan.Text)
-                                  Assert.Equal({"DEDUCTEE 1", "DEDUCTEE 3"}, f.CboDeducteePan.Items.Cast(Of String)().ToArray())
-                                  f.txtNewPAN.Text = "CCCPC3333C"
-                                  MainWindow.Click(f.BtnOK)
-                                  Assert.False(f.GroupBox5.Visible)
-                                  Assert.Equal({"CCCPC3333C", "BBBPB2222B", "CCCPC3333C"}, Enumerable.Range(2, 3).Select(Function(r) Cell(f, T(30733), r, 3)).ToArray())
-                                  Key(f, Keys.F6)
-                                  Assert.True(f.GroupBox5.Visible)
-                                  f.txtNewPAN.Text = "DDDPD4444D"
-                                  MainWindow.Click(f.BtnPanClose)
-                                  Assert.False(f.GroupBox5.Visible)
-                                  Assert.Equal("CCCPC3333C", Cell(f, T(30733), 4, 3))
+            Go(f, T(30733), 4, 4)
+            Key(f, Keys.F6)
+            Assert.True(f.GroupBox5.Visible)
+            Assert.Equal("AAAPA1111A", f.txtOLDPan.Text)
+            Assert.Equal({"DEDUCTEE 1", "DEDUCTEE 3"}, f.CboDeducteePan.Items.Cast(Of String)().ToArray())
+            f.txtNewPAN.Text = "CCCPC3333C"
+            MainWindow.Click(f.BtnOK)
+            Assert.False(f.GroupBox5.Visible)
+            Assert.Equal({"CCCPC3333C", "BBBPB2222B", "CCCPC3333C"}, Enumerable.Range(2, 3).Select(Function(r) Cell(f, T(30733), r, 3)).ToArray())
+            Key(f, Keys.F6)
+            Assert.True(f.GroupBox5.Visible)
+            f.txtNewPAN.Text = "DDDPD4444D"
+            MainWindow.Click(f.BtnPanClose)
+            Assert.False(f.GroupBox5.Visible)
+            Assert.Equal("CCCPC3333C", Cell(f, T(30733), 4, 3))
 
-                                  f.SpreadsheetControl1.Document.Worksheets("Deductee List").Cells(1, 92).SetValue("TRUE")
-                                  Go(f, T(29630), 1, 1)
-                                  Key(f, Keys.F6)
-                                  Assert.Equal("EMPLOYEE 2", Cell(f, "Deductee List", 1, 1))
-                                  Assert.True(f.SpreadsheetControl1.Document.Worksheets("Deductee List").IsProtected)
-                              End Sub)
+            f.SpreadsheetControl1.Document.Worksheets("Deductee List").Cells(1, 92).SetValue("TRUE")
+            Go(f, T(29630), 1, 1)
+            Key(f, Keys.F6)
+            Assert.Equal("EMPLOYEE 2", Cell(f, "Deductee List", 1, 1))
+            Assert.True(f.SpreadsheetControl1.Document.Worksheets("Deductee List").IsProtected)
+        End Sub)
     End Sub
 
     ' Job 17: F7 (DeleteBlankAddedRecordMenuItem, RemoveMatchingEmptyRows 37) for the type compared in
@@ -205,51 +205,57 @@ Public Class EditJobsTests
     <Fact>
     Public Sub DeleteBlankAddedRows_F7()
         WithWindow("Refund Adjustment", Sub(f, a)
-                                            Dim ws = Activation.AppStartup.SummarySheet
-                                            ws.Cells(4, 4).SetValue("DEDUCTEE 3")
-                                            For r = 5 To 7
-                                                ws.Cells(r, 2).SetValue("-Kolkata") : ws.Cells(r, 28).SetValue("Searchstring")
-                                            Next
-                                            ws.Cells(6, 4).SetValue("FILLED")
-                                            ws.Cells(6, 2).SetValue("")
-                                            ' The handler searches again until nothing is found, so a search that is not run anew on
-                                            ' each pass would never end: check that first.
-                                            Dim found = ws.Search("-Kolkata", New DevExpress.Spreadsheet.SearchOptions With {.MatchEntireCellContents = True})
-                                            Assert.Equal(2, found.Count())
-                                            ws.Cells(5, 2).SetValue("")
-                                            Assert.True(found.Count() = 1, "Worksheet.Search must search anew when enumerated again")
-                                            ws.Cells(5, 2).SetValue("-Kolkata")
-                                            MainWindow.Click(f.DeleteBlankAddedRecordMenuItem)
-                                            Assert.Equal({"DEDUCTEE 3", "FILLED", ""}, {ws.Cells(4, 4).DisplayText, ws.Cells(5, 4).DisplayText, ws.Cells(6, 28).DisplayText})
-                                            Assert.True(ws.IsProtected)
-                                        End Sub)
+            Dim ws = Activation.AppStartup.SummarySheet
+            ws.Cells(4, 4).SetValue("DEDUCTEE 3")
+            For r = 5 To 7
+                ws.Cells(r, 2).SetValue("-Kolkata") : ws.Cells(r, 28).SetValue("Searchstring")
+            Next
+            ws.Cells(6, 4).SetValue("FILLED")
+            ws.Cells(6, 2).SetValue("")
+            ' The handler searches again until nothing is found, so a search that is not run anew on
+            ' each pass would never end: check that first.
+            Dim found = ws.Search("-Kolkata", New DevExpress.Spreadsheet.SearchOptions With {.MatchEntireCellContents = True})
+            Assert.Equal(2, found.Count())
+            ws.Cells(5, 2).SetValue("")
+            Assert.True(found.Count() = 1, "Worksheet.Search must search anew when enumerated again")
+            ws.Cells(5, 2).SetValue("-Kolkata")
+            MainWindow.Click(f.DeleteBlankAddedRecordMenuItem)
+            Assert.Equal({"DEDUCTEE 3", "FILLED", ""}, {ws.Cells(4, 4).DisplayText, ws.Cells(5, 4).DisplayText, ws.Cells(6, 28).DisplayText})
+            Assert.True(ws.IsProtected)
+        End Sub)
     End Sub
 
     ' Job 18: the main menu's "delete all within challan" (FilterAndHighlightMatches 207) for SERVICE:
     ' rows with the challan number lose their amounts, get yellow K:M and E:F and "NO" in AC. F8
     ' (HandleKeyDown) for the token type switches to S29541, filters, then stops on the hidden address
-    ' S92771 + row.
+    ' S92771 + row; the challan menu's item (ApplyFilterFromInput 67) for AORTDS likewise on S66885 + row.
     <Fact>
     Public Sub DeleteAllWithinChallan_F8()
         WithWindow("SERVICE", Sub(f, a)
-                                  Dim ws = Go(f, "SERVICE_REGISTER", 5, 1)
-                                  Raise(f.SpreadsheetControl1, "OnKeyDown", New KeyEventArgs(Keys.Right))
-                                  For r = 5 To 6
-                                      ws.Cells(r, 5).SetValue(100 * r) : ws.Cells(r, 6).SetValue(10 * r) : ws.Cells(r, 19).SetValue(r - 4)
-                                  Next
-                                  MainWindow.Click(f.DeleteAllWithinchallanMainMenu)
-                                  Assert.True(a.Saw("Data deleted Sucessfully !"), String.Join("; ", a.Seen))
-                                  Assert.Equal({"", "", "NO"}, {Cell(f, "SERVICE_REGISTER", 5, 5), Cell(f, "SERVICE_REGISTER", 5, 6), Cell(f, "SERVICE_REGISTER", 5, 28)})
-                                  Assert.Equal(Drawing.Color.Yellow, ws.Cells(5, 11).FillColor)
-                                  Assert.Equal({"600", "60", ""}, {Cell(f, "SERVICE_REGISTER", 6, 5), Cell(f, "SERVICE_REGISTER", 6, 6), Cell(f, "SERVICE_REGISTER", 6, 28)})
-                              End Sub, "1")
+            Dim ws = Go(f, "SERVICE_REGISTER", 5, 1)
+            Raise(f.SpreadsheetControl1, "OnKeyDown", New KeyEventArgs(Keys.Right))
+            For r = 5 To 6
+                ws.Cells(r, 5).SetValue(100 * r) : ws.Cells(r, 6).SetValue(10 * r) : ws.Cells(r, 19).SetValue(r - 4)
+            Next
+            MainWindow.Click(f.DeleteAllWithinchallanMainMenu)
+            Assert.True(a.Saw("Data deleted Sucessfully !"), String.Join("; ", a.Seen))
+            Assert.Equal({"", "", "NO"}, {Cell(f, "SERVICE_REGISTER", 5, 5), Cell(f, "SERVICE_REGISTER", 5, 6), Cell(f, "SERVICE_REGISTER", 5, 28)})
+            Assert.Equal(Drawing.Color.Yellow, ws.Cells(5, 11).FillColor)
+            Assert.Equal({"600", "60", ""}, {Cell(f, "SERVICE_REGISTER", 6, 5), Cell(f, "SERVICE_REGISTER", 6, 6), Cell(f, "SERVICE_REGISTER", 6, 28)})
+        End Sub, "1")
         WithWindow(TypeExcel3, Sub(f, a)
-                                   Go(f, T(29630))
-                                   Key(f, Keys.F8)
-                                   Assert.True(a.Saw(T(66767)), String.Join("; ", a.Seen))
-                                   Assert.Equal(T(29541), f.SpreadsheetControl1.ActiveWorksheet.Name)
-                                   Assert.Equal("DEDUCTEE 1", Cell(f, T(29541), 2, 4))
-                               End Sub, "1")
+            Go(f, T(29630))
+            Key(f, Keys.F8)
+            Assert.True(a.Saw(T(66767)), String.Join("; ", a.Seen))
+            Assert.Equal(T(29541), f.SpreadsheetControl1.ActiveWorksheet.Name)
+            Assert.Equal("DEDUCTEE 1", Cell(f, T(29541), 2, 4))
+        End Sub, "1")
+        WithWindow("AORTDS", Sub(f, a)
+            MainWindow.Click(f.DeleteAllWithinChallanMenu)
+            Assert.True(a.Saw("Enter Amount"), String.Join("; ", a.Seen))
+            Assert.Equal(T(29541), f.SpreadsheetControl1.ActiveWorksheet.Name)
+            Assert.Equal("DEDUCTEE 1", Cell(f, T(29541), 2, 4))
+        End Sub, "1")
     End Sub
 
     ' Job 8: Save writes the workbook back to its file. (The menu item is disabled in the designer.)
@@ -257,11 +263,11 @@ Public Class EditJobsTests
     Public Sub Save_WritesFile()
         Dim wb As String = Nothing
         WithWindow(TypeExcel, Sub(f, a)
-                                  wb = Activation.AppStartup.ActiveFilePath
-                                  f.SpreadsheetControl1.Document.Worksheets(T(30733)).Cells(2, 4).SetValue("CHANGED")
-                                  MainWindow.Click(f.btn_Save)
-                                  Assert.True(a.Saw("Do you want to save?") AndAlso a.Saw("Data Save succesfully..."), String.Join("; ", a.Seen))
-                              End Sub)
+            wb = Activation.AppStartup.ActiveFilePath
+            f.SpreadsheetControl1.Document.Worksheets(T(30733)).Cells(2, 4).SetValue("CHANGED")
+            MainWindow.Click(f.btn_Save)
+            Assert.True(a.Saw("Do you want to save?") AndAlso a.Saw("Data Save succesfully..."), String.Join("; ", a.Seen))
+        End Sub)
         Using x As New XLWorkbook(wb)
             Assert.Equal("CHANGED", x.Worksheet(T(30733)).Cell(3, 5).GetString())
         End Using
@@ -271,42 +277,42 @@ Public Class EditJobsTests
     <Fact>
     Public Sub Exit_AsksToSave()
         WithWindow(TypeExcel, Sub(f, a)
-                                  a.Buttons = {"No"}
-                                  MainWindow.Click(f.btn_close)
-                                  MainWindow.Click(f.ExitToolStripMenuItem)
-                                  Assert.Equal(2, a.Seen.Where(Function(s) s.Contains("Save before exiting?")).Count())
-                                  Assert.True(f.Visible AndAlso Not f.IsDisposed)
-                              End Sub)
+            a.Buttons = {"No"}
+            MainWindow.Click(f.btn_close)
+            MainWindow.Click(f.ExitToolStripMenuItem)
+            Assert.Equal(2, a.Seen.Where(Function(s) s.Contains("Save before exiting?")).Count())
+            Assert.True(f.Visible AndAlso Not f.IsDisposed)
+        End Sub)
     End Sub
 
     ' Job 21: a right click opens the sheet's context menu (OnSheetMouseUp 206); a left click none.
     <Fact>
     Public Sub RightClick_OpensSheetMenu()
         WithWindow(TypeExcel, Sub(f, a)
-                                  For Each p In {("Deductee", f.cmsDeductee), ("ChallanDetails", f.CmsChallanDetails), ("Salary", f.cmsSalarynew)}
-                                      Go(f, p.Item1, 3, 3)
-                                      Raise(f.SpreadsheetControl1, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, 50, 50, 0))
-                                      Assert.False(p.Item2.Visible)
-                                      Raise(f.SpreadsheetControl1, "OnMouseUp", New MouseEventArgs(MouseButtons.Right, 1, 50, 50, 0))
-                                      Assert.True(p.Item2.Visible, p.Item1)
-                                      p.Item2.Close()
-                                  Next
-                              End Sub)
+            For Each p In {("Deductee", f.cmsDeductee), ("ChallanDetails", f.CmsChallanDetails), ("Salary", f.cmsSalarynew)}
+                Go(f, p.Item1, 3, 3)
+                Raise(f.SpreadsheetControl1, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, 50, 50, 0))
+                Assert.False(p.Item2.Visible)
+                Raise(f.SpreadsheetControl1, "OnMouseUp", New MouseEventArgs(MouseButtons.Right, 1, 50, 50, 0))
+                Assert.True(p.Item2.Visible, p.Item1)
+                p.Item2.Close()
+            Next
+        End Sub)
     End Sub
 
     ' Job 21: ActiveSheetChanged (201) lays out the window for the sheet.
     <Fact>
     Public Sub ActiveSheetChanged_LaysOut()
         WithWindow(TypeExcel, Sub(f, a)
-                                  Go(f, "Salary Register")
-                                  Assert.True(f.GroupBox4.Visible AndAlso Not f.GroupBox3.Visible AndAlso f.btnImportTemplate.Visible)
-                                  Assert.Equal("Add Employee Salary", f.AddEditMenuItem.Text)
-                                  Dim ws = Go(f, "Contractor 194C")
-                                  Assert.True(f.GroupBox3.Visible AndAlso Not f.GroupBox4.Visible AndAlso Not f.btnImportTemplate.Visible)
-                                  Assert.Equal({"Add Contractor 194C", "PAN Modify 194C"}, {f.AddEditMenuItem.Text, f.PANModifyDeducteeMenuItem.Text})
-                                  Assert.True(ws.IsProtected AndAlso f.SpreadsheetControl1.Document.IsProtected)
-                                  Assert.Empty(a.Seen)
-                              End Sub)
+            Go(f, "Salary Register")
+            Assert.True(f.GroupBox4.Visible AndAlso Not f.GroupBox3.Visible AndAlso f.btnImportTemplate.Visible)
+            Assert.Equal("Add Employee Salary", f.AddEditMenuItem.Text)
+            Dim ws = Go(f, "Contractor 194C")
+            Assert.True(f.GroupBox3.Visible AndAlso Not f.GroupBox4.Visible AndAlso Not f.btnImportTemplate.Visible)
+            Assert.Equal({"Add Contractor 194C", "PAN Modify 194C"}, {f.AddEditMenuItem.Text, f.PANModifyDeducteeMenuItem.Text})
+            Assert.True(ws.IsProtected AndAlso f.SpreadsheetControl1.Document.IsProtected)
+            Assert.Empty(a.Seen)
+        End Sub)
     End Sub
 
     ' Job 21: CellValueChanged (198) protects an open S29541 sheet after an edit; the marker S28448
@@ -314,16 +320,16 @@ Public Class EditJobsTests
     <Fact>
     Public Sub CellValueChanged_ProtectsSheet()
         WithWindow(TypeExcel3, Sub(f, a)
-                                   Dim ws = Go(f, T(29541), 2, 6)
-                                   Assert.True(ws.Unprotect(T(31643)) OrElse ws.Unprotect("S8LXd4WCZ7FQ"))
-                                   Type(f, "X")
-                                   Assert.Equal("X", Cell(f, T(29541), 2, 6))
-                                   Assert.True(ws.IsProtected)
-                                   Assert.Empty(a.Seen)
-                                   ws.Unprotect(T(31643))
-                                   Type(f, T(28448))
-                                   Assert.Single(a.Seen)
-                               End Sub)
+            Dim ws = Go(f, T(29541), 2, 6)
+            Unlock(ws)
+            Type(f, "X")
+            Assert.Equal("X", Cell(f, T(29541), 2, 6))
+            Assert.True(ws.IsProtected)
+            Assert.Empty(a.Seen)
+            Unlock(ws)
+            Type(f, T(28448))
+            Assert.Single(a.Seen)
+        End Sub)
     End Sub
 
     ' Job 21: KeyPress (203) on the "Data" sheet of type "sal": Tab goes back to column B of the row
@@ -331,15 +337,15 @@ Public Class EditJobsTests
     <Fact>
     Public Sub KeyPressTab_GoesToColumnB()
         WithWindow("sal", Sub(f, a)
-                              Go(f, "Data", 6, 4)
-                              Raise(f.SpreadsheetControl1, "OnKeyPress", New KeyPressEventArgs(ChrW(9)))
-                              Assert.Equal({6, 1}, {f.SpreadsheetControl1.ActiveCell.RowIndex, f.SpreadsheetControl1.ActiveCell.ColumnIndex})
-                              Raise(f.SpreadsheetControl1, "OnKeyPress", New KeyPressEventArgs("n"c))
-                              Assert.False(f.SpreadsheetControl1.CloseCellEditor(DevExpress.XtraSpreadsheet.CellEditorEnterValueMode.Default))
-                              Go(f, "Data", 0, 4)
-                              Raise(f.SpreadsheetControl1, "OnKeyPress", New KeyPressEventArgs(ChrW(9)))
-                              Assert.Equal(2, f.SpreadsheetControl1.ActiveCell.RowIndex)
-                          End Sub)
+            Go(f, "Data", 6, 4)
+            Raise(f.SpreadsheetControl1, "OnKeyPress", New KeyPressEventArgs(ChrW(9)))
+            Assert.Equal({6, 1}, {f.SpreadsheetControl1.ActiveCell.RowIndex, f.SpreadsheetControl1.ActiveCell.ColumnIndex})
+            Raise(f.SpreadsheetControl1, "OnKeyPress", New KeyPressEventArgs("n"c))
+            Assert.False(f.SpreadsheetControl1.CloseCellEditor(DevExpress.XtraSpreadsheet.CellEditorEnterValueMode.Default))
+            Go(f, "Data", 0, 4)
+            Raise(f.SpreadsheetControl1, "OnKeyPress", New KeyPressEventArgs(ChrW(9)))
+            Assert.Equal(2, f.SpreadsheetControl1.ActiveCell.RowIndex)
+        End Sub)
     End Sub
 
 

@@ -20,7 +20,7 @@ Public Class TemplateJobsTests
         Dim placedDir = Not Directory.Exists(Path.GetDirectoryName(runnerCopy)), placed = Not File.Exists(runnerCopy)
         If placed Then
             Directory.CreateDirectory(Path.GetDirectoryName(runnerCopy))
-            File.Copy(Path.Combine(ChildProgram.BinDir, "XLTemplateOutput", "Form.xls"), runnerCopy)
+            File.Copy(Path.Combine(ChildProgram.BinDir, "XLTemplateOutput", "Form.xls"), runnerCopy, True)
         End If
         Dim out = Path.Combine(dir, "Form_26Q.xls")
         Try
@@ -40,7 +40,7 @@ Public Class TemplateJobsTests
                    End Sub)
         Finally
             If placed Then File.Delete(runnerCopy)
-            If placedDir Then Directory.Delete(Path.GetDirectoryName(runnerCopy))
+            If placedDir AndAlso Not Directory.EnumerateFileSystemEntries(Path.GetDirectoryName(runnerCopy)).Any() Then Directory.Delete(Path.GetDirectoryName(runnerCopy))
         End Try
         Using x As New XLWorkbook(File.OpenRead(out))
             Assert.Equal("2018", x.Worksheet("ChallaNo").Cell(1, 1).GetString())

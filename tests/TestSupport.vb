@@ -243,7 +243,8 @@ End Module
 ''' <summary>
 ''' Answers every modal form on the UI thread (MsgBox and MessageBox are forms under Mono too): records
 ''' "caption: text" in Seen, types FileName into a file dialog, and presses the first of Buttons it
-''' finds, else closes the form. Create it on the UI thread before the step that opens dialogs.
+''' finds, else closes the form. Create it on the UI thread before the step that opens dialogs; forms
+''' of other threads (a stuck earlier test's) are left alone.
 ''' </summary>
 Public NotInheritable Class Dialogs
     Implements IDisposable
@@ -263,7 +264,7 @@ Public NotInheritable Class Dialogs
     End Function
 
     Private Sub Answer(sender As Object, e As EventArgs) Handles _timer.Tick
-        For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal AndAlso x.Visible).ToList()
+        For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal AndAlso x.Visible AndAlso Not x.InvokeRequired).ToList()
             If f.IsDisposed OrElse Not f.Visible Then Continue For
             If _known.Add(f) Then Seen.Add(Describe(f))
             Dim all = Controls(f)

@@ -553,7 +553,8 @@ Namespace DevExpress.Spreadsheet
         End Sub
 
         ''' <summary>The used cells whose value (or formula) matches, row by row or column by column.</summary>
-        Public Function Search(text As String, options As SearchOptions) As IEnumerable(Of Cell)
+        ' Lazy, as the real one: each enumeration searches the sheet anew.
+        Public Iterator Function Search(text As String, options As SearchOptions) As IEnumerable(Of Cell)
             Dim found As New List(Of Cell)
             For Each c As IXLCell In XL.CellsUsed()
                 Dim s As String = If(options.SearchIn = SearchIn.Formulas AndAlso c.HasFormula, "=" & c.FormulaA1, Cell.TextOf(c))
@@ -562,8 +563,9 @@ Namespace DevExpress.Spreadsheet
                     found.Add(New Cell(Me, c.Address.RowNumber - 1, c.Address.ColumnNumber - 1))
                 End If
             Next
-            If options.SearchBy = SearchBy.Columns Then Return found.OrderBy(Function(x) x.ColumnIndex).ThenBy(Function(x) x.RowIndex).ToList()
-            Return found.OrderBy(Function(x) x.RowIndex).ThenBy(Function(x) x.ColumnIndex).ToList()
+            For Each c As Cell In If(options.SearchBy = SearchBy.Columns, found.OrderBy(Function(x) x.ColumnIndex).ThenBy(Function(x) x.RowIndex), found.OrderBy(Function(x) x.RowIndex).ThenBy(Function(x) x.ColumnIndex)).ToList()
+                Yield c
+            Next
         End Function
     End Class
 
