@@ -405,8 +405,4 @@ Public Module ChildProgram
         XSendEvent(d, ev.Window, False, IntPtr.Zero, ev)
         XCloseDisplay(d)
     End Sub
-
-    Public Sub Screenshot(path As String)
-        Run("import", "-window root """ & path & """")
-    End Sub
 End Module

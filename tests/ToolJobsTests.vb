@@ -66,8 +66,8 @@ Public Class ToolJobsTests
     End Class
 
     ''' <summary>Opens the main window on a fresh workbook, runs body, closes the window.</summary>
-    Private Shared Sub WithMain(d As Driver, body As Action(Of Global.ExcelTestVB.Frm_ExcelUtility), Optional workbook As String = Nothing, Optional textFile As String = "")
-        Dim f = MainWindow.Open(If(workbook, TestWorkbook.Create(Path.Combine(TestFiles.NewDir(), "return.xlsm"))), textFile, TypeExcel3)
+    Private Shared Sub WithMain(body As Action(Of Global.ExcelTestVB.Frm_ExcelUtility), Optional workbook As String = Nothing)
+        Dim f = MainWindow.Open(If(workbook, TestWorkbook.Create(Path.Combine(TestFiles.NewDir(), "return.xlsm"))), "", TypeExcel3)
         Try
             body(f)
         Finally
@@ -97,14 +97,14 @@ Public Class ToolJobsTests
                        For Each x In {a, other, b, merged}
                            d.Files.Enqueue(x)
                        Next
-                       WithMain(d, Sub(f)
-                                       For Each name In {"Command1", "Command2", "cmdMerge", "Command2", "cmdMerge"}
-                                           Dim n = name
-                                           d.Steps.Enqueue(Sub(m) CType(m.Controls.Find(n, True)(0), Button).PerformClick())
-                                       Next
-                                       d.Steps.Enqueue(Sub(m) m.Close())
-                                       MainWindow.Click(f.FileMergingToolStripMenuItem)
-                                   End Sub)
+                       WithMain(Sub(f)
+                                    For Each name In {"Command1", "Command2", "cmdMerge", "Command2", "cmdMerge"}
+                                        Dim n = name
+                                        d.Steps.Enqueue(Sub(m) CType(m.Controls.Find(n, True)(0), Button).PerformClick())
+                                    Next
+                                    d.Steps.Enqueue(Sub(m) m.Close())
+                                    MainWindow.Click(f.FileMergingToolStripMenuItem)
+                                End Sub)
                        Assert.True(d.Saw("Both Files must have same type"), String.Join("; ", d.Seen))
                        Assert.True(d.Saw("Merge Successfully Completed"), String.Join("; ", d.Seen))
                    End Using
@@ -112,9 +112,9 @@ Public Class ToolJobsTests
         Dim sep = Activation.TextHelper.FieldSeparator()
         Dim la = File.ReadAllLines(a), lb = File.ReadAllLines(b)
         Dim setField = Function(l As String, i As Integer, v As String)
-                           Dim x = l.Split({sep}, StringSplitOptions.None)
-                           x(i) = v
-                           Return String.Join(sep, x)
+                        Dim x = l.Split({sep}, StringSplitOptions.None)
+                        x(i) = v
+                        Return String.Join(sep, x)
                        End Function
         Dim expected = {setField(la(0), 8, "1"), setField(la(1), 3, "3")}.ToList()
         expected.AddRange(la.Skip(2))
@@ -131,26 +131,26 @@ Public Class ToolJobsTests
         Ui.Run(Sub()
                    Dim video = Path.Combine(Application.StartupPath, "Invoice.wmv")
                    Using d As New Driver(Nothing)
-                       WithMain(d, Sub(f)
-                                       MainWindow.Click(f.EnglishDemoMenuItem)
-                                       Dim v = Global.Activation.AppStartup.VideoForm
-                                       Assert.True(d.Saw("does Not contains demo videos"), String.Join("; ", d.Seen))
-                                       Assert.True(d.Saw("Frm_DownloadVideo"), String.Join("; ", d.Seen))
-                                       Assert.Equal("", v.AxWindowsMediaPlayer1.URL)
-                                       v.Close()
-                                       Try
-                                           Using s = File.Create(video)
-                                               s.SetLength(24233801)
-                                           End Using
-                                           MainWindow.Click(f.HindiDemoMenuItem)
-                                           v = Global.Activation.AppStartup.VideoForm
-                                           Assert.Equal(video, v.AxWindowsMediaPlayer1.URL.Replace("\", "/"))
-                                           Assert.Equal(WMPLib.WMPPlayState.wmppsPlaying, v.AxWindowsMediaPlayer1.Ctlcontrols.playState)
-                                           v.Close()
-                                       Finally
-                                           File.Delete(video)
-                                       End Try
-                                   End Sub)
+                       WithMain(Sub(f)
+                                    MainWindow.Click(f.EnglishDemoMenuItem)
+                                    Dim v = Global.Activation.AppStartup.VideoForm
+                                    Assert.True(d.Saw("does Not contains demo videos"), String.Join("; ", d.Seen))
+                                    Assert.True(d.Saw("Frm_DownloadVideo"), String.Join("; ", d.Seen))
+                                    Assert.Equal("", v.AxWindowsMediaPlayer1.URL)
+                                    v.Close()
+                                    Try
+                                        Using s = File.Create(video)
+                                            s.SetLength(24233801)
+                                        End Using
+                                        MainWindow.Click(f.HindiDemoMenuItem)
+                                        v = Global.Activation.AppStartup.VideoForm
+                                        Assert.Equal(video, v.AxWindowsMediaPlayer1.URL.Replace("\", "/"))
+                                        Assert.Equal(WMPLib.WMPPlayState.wmppsPlaying, v.AxWindowsMediaPlayer1.Ctlcontrols.playState)
+                                        v.Close()
+                                    Finally
+                                        File.Delete(video)
+                                    End Try
+                                End Sub)
                    End Using
                End Sub)
     End Sub
@@ -161,23 +161,23 @@ Public Class ToolJobsTests
         Dim wb = TestWorkbook.Create(Path.Combine(TestFiles.NewDir(), "return.xlsm"))
         Ui.Run(Sub()
                    Using d As New Driver(GetType(Global.ExcelTestVB.RecentFileList))
-                       WithMain(d, Sub(f)
-                                       f.SpreadsheetControl1.Document.Worksheets(TestWorkbook.ChallanSheet).Cells(3, 0).SetValue("changed")
-                                       Dim listed As Object = Nothing
-                                       d.Steps.Enqueue(Sub(r)
-                                                           Dim l = CType(r, Global.ExcelTestVB.RecentFileList)
-                                                           listed = l.lstFiles.SelectedItem
-                                                           l.btnOpen.PerformClick()
-                                                       End Sub)
-                                       Try
-                                           MainWindow.Click(f.RecentFilesToolStripMenuItem1)
-                                       Finally
-                                           Global.Activation.AppStartup.IsStarted = False
-                                           Global.ExcelTestVB.MdlMain.IsOpenfromRecentfile = False
-                                       End Try
-                                       Assert.Equal(wb, listed)
-                                       Assert.Equal("1", TestWorkbook.Cell(f, TestWorkbook.ChallanSheet, 3, 0))
-                                   End Sub, wb)
+                       WithMain(Sub(f)
+                                    f.SpreadsheetControl1.Document.Worksheets(TestWorkbook.ChallanSheet).Cells(3, 0).SetValue("changed")
+                                    Dim listed As Object = Nothing
+                                    d.Steps.Enqueue(Sub(r)
+                                                        Dim l = CType(r, Global.ExcelTestVB.RecentFileList)
+                                                        listed = l.lstFiles.SelectedItem
+                                                        l.btnOpen.PerformClick()
+                                                    End Sub)
+                                    Try
+                                        MainWindow.Click(f.RecentFilesToolStripMenuItem1)
+                                    Finally
+                                        Global.Activation.AppStartup.IsStarted = False
+                                        Global.ExcelTestVB.MdlMain.IsOpenfromRecentfile = False
+                                    End Try
+                                    Assert.Equal(wb, listed)
+                                    Assert.Equal("1", TestWorkbook.Cell(f, TestWorkbook.ChallanSheet, 3, 0))
+                                End Sub, wb)
                    End Using
                End Sub)
     End Sub
@@ -223,10 +223,10 @@ Public Class ToolJobsTests
                                       Global.Activation.AppStartup.StatusText = Nothing
                                       Using d As New Driver(Nothing)
                                           d.Files.Enqueue(ret) : d.Files.Enqueue(cpj)
-                                          WithMain(d, Sub(f)
-                                                          MainWindow.Click(f.btnReValidate)
-                                                          Assert.Equal(cpj, TestWorkbook.Cell(f, "TDS", 15, 5))
-                                                      End Sub, wb)
+                                          WithMain(Sub(f)
+                                                       MainWindow.Click(f.btnReValidate)
+                                                       Assert.Equal(cpj, TestWorkbook.Cell(f, "TDS", 15, 5))
+                                                   End Sub, wb)
                                           Assert.Empty(d.Files)
                                       End Using
                                   End Sub))
@@ -250,11 +250,11 @@ Public Class ToolJobsTests
         WithRootFile("/" & T(61387), data & ChrW(8234) & vbCrLf,
                      Sub() Ui.Run(Sub()
                                       Using d As New Driver(Nothing)
-                                          WithMain(d, Sub(f)
-                                                          ' The text file the export wrote last (job 5, behind the licence gate).
-                                                          Global.Activation.AppStartup.StatusText = mapping
-                                                          MainWindow.Click(f.ADPToolStripMenuItem)
-                                                      End Sub, wb)
+                                          WithMain(Sub(f)
+                                                       ' The text file the export wrote last (job 5, behind the licence gate).
+                                                       Global.Activation.AppStartup.StatusText = mapping
+                                                       MainWindow.Click(f.ADPToolStripMenuItem)
+                                                   End Sub, wb)
                                           Assert.Empty(d.Seen)
                                       End Using
                                   End Sub))

@@ -3,7 +3,7 @@
 set -eo pipefail
 cd "$(dirname "$0")/.."
 missing=""
-for p in mono-complete xvfb xauth; do dpkg -s "$p" >/dev/null 2>&1 || missing="$missing $p"; done
+for p in mono-complete xvfb xauth x11-utils; do dpkg -s "$p" >/dev/null 2>&1 || missing="$missing $p"; done
 if [ -n "$missing" ]; then
   apt-get update && DEBIAN_FRONTEND=noninteractive apt-get install -y $missing
 fi
@@ -12,6 +12,6 @@ packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //'
 export MONO_IOMAP=all
 out=$(mktemp)
 xvfb-run -a mono "$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
-  tests/bin/Debug/net48/ExcelTestVB.Tests.dll -parallel none -noshadow -noappdomain | tee "$out"
+  tests/bin/Debug/net48/ExcelTestVB.Tests.dll -parallel none -noshadow -noappdomain | tee "$out" || true
 sed -nE 's/.*Total: ([0-9]+), Errors: ([0-9]+), Failed: ([0-9]+), Skipped: ([0-9]+).*/\1 \2 \3 \4/p' "$out" | tail -1 |
   { read t e f s; echo "$((t - f - s)) passed, $f failed, $s skipped"; [ "$t" -gt 0 ] && [ "$f" -eq 0 ] && [ "$e" -eq 0 ]; }
