@@ -258,7 +258,7 @@ Partial Public Class Frm_ExcelUtility
                 vv7 = FormatNumber(Val("" & tbl("QtyReceived")), 2, TriState.True, TriState.False, TriState.False) & st
                 vv8 = "" & st
                 vv9 = "" & st
-                Activation.RowCounter.Add(vv1 & vv2 & vv3 & vv4 & vv5 & vv6 & vv7 & vv8 & vv9 & vv10 & Environment.NewLine)
+                sb.Append(vv1 & vv2 & vv3 & vv4 & vv5 & vv6 & vv7 & vv8 & vv9 & vv10 & Environment.NewLine)
                 i = i + 1
             End If
 

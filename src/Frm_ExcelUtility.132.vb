@@ -301,7 +301,7 @@ Partial Public Class Frm_ExcelUtility
                 ' lines keep the same column count as newer ones.
                 InterestBeforeTax = "" & TextHelper.GetDTDetailField()
                 InterestAfterTax2 = "" & TextHelper.GetDTDetailField()
-                Activation.RowCounter.AddLine(tmpRefrenceId & PaymentDate & AckNum & DateofFurnishingState & NatureofRemittance & DateofDtl _
+                SBDetails.Append(tmpRefrenceId & PaymentDate & AckNum & DateofFurnishingState & NatureofRemittance & DateofDtl _
                     & InterestAfterTax & InterestBeforeTax & InterestAfterTax2 & InterestBeforeTax2 & Environment.NewLine)
                 totalLine = totalLine + 1
             End If

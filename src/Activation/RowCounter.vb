@@ -11,17 +11,6 @@ Namespace Global.Activation
         Public Shared FormCode As String
         Public Shared ReportYear As Integer
         Public Shared DeductorName As String
-        ' Lines handed over by Add / AddLine, in the order given.
-        Public Shared ReadOnly Lines As New System.Text.StringBuilder
-
-        Public Shared Sub Add(ByVal text As String)
-            Lines.Append(text)
-        End Sub
-
-        Public Shared Sub AddLine(ByVal text As String)
-            Lines.Append(text)
-        End Sub
-
         ' Licence database of a multi-user install (server, database, install folder): points the
         ' licence checks' connection (LicenseValidator.ProxyUserName) at it and opens it once.
         ' False when the server does not answer; nothing else lets it pass.
