@@ -11,7 +11,7 @@ Partial Public Class Frm_ExcelUtility
     ''' SpreadsheetControl1's document, highlights them, saves, and ends the application. Every
     ''' Exit Sub path leaves without saving and keeps the form open.
     ''' </summary>
-    Private Sub ImportSpreadsheetData()
+    Private Sub ImportSpreadsheetData() Handles btnImportTemplate.Click
         Dim OFD As New OpenFileDialog
         Dim RefFile As String
         Dim cntTotalETDSPayment As Double = 0
