@@ -15,13 +15,7 @@ Namespace Global.Activation
         ' licence checks' connection (LicenseValidator.ProxyUserName) at it and opens it once.
         ' False when the server does not answer; nothing else lets it pass.
         Public Shared Function ValidateCode(ByVal server As String, ByVal dbName As String, ByVal folderPath As String) As Boolean
-            Dim ok As Boolean = False
-            Try
-                ok = Global.ExcelTestVB.mdlregistrationcheck.openConnection(server, dbName, folderPath)
-            Catch ex As Exception
-            End Try
-            LicenseValidator.ProxyUserName = If(ok, Global.ExcelTestVB.mdlregistrationcheck.Glb_ConStr, "")
-            Return ok
+            Return UseLicenceConnection(Function() Global.ExcelTestVB.mdlregistrationcheck.openConnection(server, dbName, folderPath))
         End Function
 
         Public Shared Function chkoffice1(ByVal server As String, ByVal dbName As String, ByVal folderPath As String) As Boolean
@@ -31,9 +25,14 @@ Namespace Global.Activation
         ' Single-user install: the year folder's data file names the licence database on this
         ' machine. An empty path or no answer gives False.
         Public Shared Function VerifyFile(ByVal dbFilePath As String) As Boolean
+            Return UseLicenceConnection(Function() Global.ExcelTestVB.mdlregistrationcheck.openConnectionSingleuser(dbFilePath))
+        End Function
+
+        ' Opens the connection and hands its string to the licence checks, or "" when it fails.
+        Private Shared Function UseLicenceConnection(ByVal open As Func(Of Boolean)) As Boolean
             Dim ok As Boolean = False
             Try
-                ok = Global.ExcelTestVB.mdlregistrationcheck.openConnectionSingleuser(dbFilePath)
+                ok = open()
             Catch ex As Exception
             End Try
             LicenseValidator.ProxyUserName = If(ok, Global.ExcelTestVB.mdlregistrationcheck.Glb_ConStr, "")
