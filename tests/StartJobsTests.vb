@@ -70,27 +70,20 @@ Public Class StartJobsTests
     Public Sub OpenWorkbook_LaysOutSheets(typeToken As Integer, opensOnDataSheet As Boolean)
         Dim type = T(typeToken)
         Dim wb = TestWorkbook.Create(Path.Combine(TestFiles.NewDir(), "return.xlsm"))
-        Ui.Run(Sub()
-                   Using d As New Dialogs()
-                       Dim f = MainWindow.Open(wb, "", type)
-                       Try
-                           Assert.Equal(type, f.Label6.Text)
-                           Assert.Equal(Deductor, f.lblAssessName.Text)
-                           Assert.Equal("2019-20", f.lblFinYear.Text)
-                           Assert.Contains(Deductor & "- 2019-20- " & type, f.Text)
-                           Assert.Equal(If(opensOnDataSheet, T(32446), "deductorandfinyear"), f.SpreadsheetControl1.Document.Worksheets.ActiveWorksheet.Name)
-                           Assert.True(f.cboDeductee.Items.Count > 0 AndAlso f.cboChallanNo.Items.Count > 0)
-                           Using x = TestWorkbook.Saved(f)
-                               Assert.Equal("#,##0.00", x.Worksheet(TestWorkbook.ChallanSheet).Cell(T(50861)).Style.NumberFormat.Format)
-                               If opensOnDataSheet Then Assert.True(x.Worksheet(T(32446)).IsProtected)
-                           End Using
-                           ' The update check fails quietly offline: no dialog.
-                           Assert.Empty(d.Seen)
-                       Finally
-                           MainWindow.Close(f)
-                       End Try
-                   End Using
-               End Sub)
+        MainWindow.Use(wb, "", type, Sub(f, d)
+            Assert.Equal(type, f.Label6.Text)
+            Assert.Equal(Deductor, f.lblAssessName.Text)
+            Assert.Equal("2019-20", f.lblFinYear.Text)
+            Assert.Contains(Deductor & "- 2019-20- " & type, f.Text)
+            Assert.Equal(If(opensOnDataSheet, T(32446), "deductorandfinyear"), f.SpreadsheetControl1.Document.Worksheets.ActiveWorksheet.Name)
+            Assert.True(f.cboDeductee.Items.Count > 0 AndAlso f.cboChallanNo.Items.Count > 0)
+            Using x = TestWorkbook.Saved(f)
+                Assert.Equal("#,##0.00", x.Worksheet(TestWorkbook.ChallanSheet).Cell(T(50861)).Style.NumberFormat.Format)
+                If opensOnDataSheet Then Assert.True(x.Worksheet(T(32446)).IsProtected)
+            End Using
+            ' The update check fails quietly offline: no dialog.
+            Assert.Empty(d.Seen)
+        End Sub)
     End Sub
 
     ' Job 3 at start (ImportExcelFile): challans go to the report sheet from row 3, deductees to S30733 from row 2.
@@ -99,16 +92,9 @@ Public Class StartJobsTests
         Dim dir = TestFiles.NewDir()
         Dim wb = TestWorkbook.Create(Path.Combine(dir, "return.xlsm"))
         Dim txt = ReturnFile.Sample(TypeExcel, 2, 2).Save(Path.Combine(dir, "return.txt"))
-        Ui.Run(Sub()
-                   Using d As New Dialogs()
-                       Dim f = MainWindow.Open(wb, txt, TypeExcel)
-                       Try
-                           AssertImported(f, d)
-                       Finally
-                           MainWindow.Close(f)
-                       End Try
-                   End Using
-               End Sub)
+        MainWindow.Use(wb, txt, TypeExcel, Sub(f, d)
+            AssertImported(f, d)
+        End Sub)
     End Sub
 
     Private Shared Sub AssertImported(f As Global.ExcelTestVB.Frm_ExcelUtility, d As Dialogs)
@@ -128,20 +114,13 @@ Public Class StartJobsTests
         Dim dir = TestFiles.NewDir()
         Dim wb = TestWorkbook.Create(Path.Combine(dir, "return.xlsm"))
         Dim txt = ReturnFile.Sample(TypeExcel, 2, 2).Save(Path.Combine(dir, "return.txt"))
-        Ui.Run(Sub()
-                   Using d As New Dialogs()
-                       Dim f = MainWindow.Open(wb, txt, TypeExcel)
-                       Try
-                           f.SpreadsheetControl1.Document.Worksheets(TestWorkbook.ChallanSheet).Cells(3, 8).SetValue(0)
-                           f.SpreadsheetControl1.Document.Worksheets(T(30733)).Cells(5, 4).SetValue("")
-                           MainWindow.Click(f.BtnImport)
-                           AssertImported(f, d)
-                           Assert.Equal(2, d.Seen.Count)
-                       Finally
-                           MainWindow.Close(f)
-                       End Try
-                   End Using
-               End Sub)
+        MainWindow.Use(wb, txt, TypeExcel, Sub(f, d)
+            f.SpreadsheetControl1.Document.Worksheets(TestWorkbook.ChallanSheet).Cells(3, 8).SetValue(0)
+            f.SpreadsheetControl1.Document.Worksheets(T(30733)).Cells(5, 4).SetValue("")
+            MainWindow.Click(f.BtnImport)
+            AssertImported(f, d)
+            Assert.Equal(2, d.Seen.Count)
+        End Sub)
     End Sub
 
     ' Job 3 from a window opened without a text file: BtnImport would ask for the file, but the file
@@ -149,19 +128,12 @@ Public Class StartJobsTests
     <Fact>
     Public Sub ImportButton_WithoutFile_StopsOnHiddenFilter()
         Dim wb = TestWorkbook.Create(Path.Combine(TestFiles.NewDir(), "return.xlsm"))
-        Ui.Run(Sub()
-                   Using d As New Dialogs()
-                       Dim f = MainWindow.Open(wb, "", TypeExcel)
-                       Try
-                           MainWindow.Click(f.BtnImport)
-                           Assert.Contains("filter", d.Seen.First().ToLower())
-                           Assert.True(d.Saw(T(29357)), String.Join("; ", d.Seen))
-                           Assert.Equal(1000.0, Activation.TextHelper.ParseAmount(Cell(f, TestWorkbook.ChallanSheet, 3, 1)))
-                       Finally
-                           MainWindow.Close(f)
-                       End Try
-                   End Using
-               End Sub)
+        MainWindow.Use(wb, "", TypeExcel, Sub(f, d)
+            MainWindow.Click(f.BtnImport)
+            Assert.Contains("filter", d.Seen.First().ToLower())
+            Assert.True(d.Saw(T(29357)), String.Join("; ", d.Seen))
+            Assert.Equal(1000.0, Activation.TextHelper.ParseAmount(Cell(f, TestWorkbook.ChallanSheet, 3, 1)))
+        End Sub)
     End Sub
 
     ' Job 3, a rejected record: a deductee without a date stops ImportExcelFile with its message;
@@ -171,19 +143,12 @@ Public Class StartJobsTests
         Dim dir = TestFiles.NewDir()
         Dim wb = TestWorkbook.Create(Path.Combine(dir, "return.xlsm"))
         Dim txt = ReturnFile.Sample(TypeExcel, 1, 2).Deductee(3, "NO DATE", 300, "").Save(Path.Combine(dir, "return.txt"))
-        Ui.Run(Sub()
-                   Using d As New Dialogs()
-                       Dim f = MainWindow.Open(wb, txt, TypeExcel)
-                       Try
-                           Assert.Equal({"DEDUCTEE 1-1", "DEDUCTEE 1-2"}, {Cell(f, T(30733), 2, 4), Cell(f, T(30733), 3, 4)})
-                           Assert.Equal("", Cell(f, T(30733), 4, 7))
-                           Assert.Equal("NO DATE", Cell(f, T(30733), 4, 4))
-                           Assert.Contains("Date", d.Seen(0))
-                       Finally
-                           MainWindow.Close(f)
-                       End Try
-                   End Using
-               End Sub)
+        MainWindow.Use(wb, txt, TypeExcel, Sub(f, d)
+            Assert.Equal({"DEDUCTEE 1-1", "DEDUCTEE 1-2"}, {Cell(f, T(30733), 2, 4), Cell(f, T(30733), 3, 4)})
+            Assert.Equal("", Cell(f, T(30733), 4, 7))
+            Assert.Equal("NO DATE", Cell(f, T(30733), 4, 4))
+            Assert.Contains("Date", d.Seen(0))
+        End Sub)
     End Sub
 
     ' Job 3 with ImportExcelFile3: a batch whose challan value is not 15 characters is refused with
@@ -193,17 +158,10 @@ Public Class StartJobsTests
         Dim dir = TestFiles.NewDir()
         Dim wb = TestWorkbook.Create(Path.Combine(dir, "return.xlsm"))
         Dim txt = New ReturnFile(TypeExcel3).Header().Batch(challanValue:="SHORT").Challan(1, 5000).Save(Path.Combine(dir, "return.txt"))
-        Ui.Run(Sub()
-                   Using d As New Dialogs()
-                       Dim f = MainWindow.Open(wb, txt, TypeExcel3)
-                       Try
-                           Assert.True(d.Saw(T(275)), String.Join("; ", d.Seen))
-                           Assert.Equal(1000.0, Activation.TextHelper.ParseAmount(Cell(f, TestWorkbook.ChallanSheet, 3, 1)))
-                       Finally
-                           MainWindow.Close(f)
-                       End Try
-                   End Using
-               End Sub)
+        MainWindow.Use(wb, txt, TypeExcel3, Sub(f, d)
+            Assert.True(d.Saw(T(275)), String.Join("; ", d.Seen))
+            Assert.Equal(1000.0, Activation.TextHelper.ParseAmount(Cell(f, TestWorkbook.ChallanSheet, 3, 1)))
+        End Sub)
     End Sub
 
     ' Job 3 with ImportExcelFile3: challans import; the first deductee record stops the import where its
@@ -214,24 +172,17 @@ Public Class StartJobsTests
         Dim wb = TestWorkbook.Create(Path.Combine(dir, "return.xlsm"))
         Dim txt = ReturnFile.Sample(TypeExcel3, 1, 1).Challan(2, 10000).Save(Path.Combine(dir, "return.txt"))
         Dim mark = AppLog.Mark()
-        Ui.Run(Sub()
-                   Using d As New Dialogs()
-                       Dim f = MainWindow.Open(wb, txt, TypeExcel3)
-                       Try
-                           Dim cs = TestWorkbook.ChallanSheet, hiddenDate = "05" & T(356) & "04" & T(356) & "2019"
-                           Assert.Equal("1", Cell(f, cs, 3, 0))
-                           Assert.Equal(5000.0, Activation.TextHelper.ParseAmount(Cell(f, cs, 3, 7)))
-                           Assert.Equal(hiddenDate, Cell(f, cs, 3, 10))
-                           Assert.Equal("DEDUCTEE 1-1", Cell(f, T(29541), 2, 4))
-                           Assert.Equal("", Cell(f, T(29541), 2, 5))
-                           Assert.NotEqual(10000.0, Activation.TextHelper.ParseAmount(Cell(f, cs, 4, 7)))
-                           Assert.Contains(hiddenDate, AppLog.Since(mark))
-                           Assert.True(d.Saw(T(29357)), String.Join("; ", d.Seen))
-                       Finally
-                           MainWindow.Close(f)
-                       End Try
-                   End Using
-               End Sub)
+        MainWindow.Use(wb, txt, TypeExcel3, Sub(f, d)
+            Dim cs = TestWorkbook.ChallanSheet, hiddenDate = "05" & T(356) & "04" & T(356) & "2019"
+            Assert.Equal("1", Cell(f, cs, 3, 0))
+            Assert.Equal(5000.0, Activation.TextHelper.ParseAmount(Cell(f, cs, 3, 7)))
+            Assert.Equal(hiddenDate, Cell(f, cs, 3, 10))
+            Assert.Equal("DEDUCTEE 1-1", Cell(f, T(29541), 2, 4))
+            Assert.Equal("", Cell(f, T(29541), 2, 5))
+            Assert.NotEqual(10000.0, Activation.TextHelper.ParseAmount(Cell(f, cs, 4, 7)))
+            Assert.Contains(hiddenDate, AppLog.Since(mark))
+            Assert.True(d.Saw(T(29357)), String.Join("; ", d.Seen))
+        End Sub)
     End Sub
 
     ' Job 3 with ImportDataFile: the batch record stops the import where the header date is joined
@@ -242,36 +193,22 @@ Public Class StartJobsTests
         Dim wb = TestWorkbook.Create(Path.Combine(dir, "return.xlsm"))
         Dim txt = ReturnFile.Sample(TypeData, 1, 1).Save(Path.Combine(dir, "return.txt"))
         Dim mark = AppLog.Mark()
-        Ui.Run(Sub()
-                   Using d As New Dialogs()
-                       Dim f = MainWindow.Open(wb, txt, TypeData)
-                       Try
-                           Assert.Contains("05" & T(356) & "04" & T(356) & "2019", AppLog.Since(mark))
-                           Assert.Equal(1000.0, Activation.TextHelper.ParseAmount(Cell(f, TestWorkbook.ChallanSheet, 3, 1)))
-                           Assert.True(d.Saw(T(29357)), String.Join("; ", d.Seen))
-                           Assert.Equal(TypeData, f.Label6.Text)
-                       Finally
-                           MainWindow.Close(f)
-                       End Try
-                   End Using
-               End Sub)
+        MainWindow.Use(wb, txt, TypeData, Sub(f, d)
+            Assert.Contains("05" & T(356) & "04" & T(356) & "2019", AppLog.Since(mark))
+            Assert.Equal(1000.0, Activation.TextHelper.ParseAmount(Cell(f, TestWorkbook.ChallanSheet, 3, 1)))
+            Assert.True(d.Saw(T(29357)), String.Join("; ", d.Seen))
+            Assert.Equal(TypeData, f.Label6.Text)
+        End Sub)
     End Sub
 
     ' Job 26: a click on the window's own surface opens the About form.
     <Fact>
     Public Sub WindowClick_ShowsAbout()
         Dim wb = TestWorkbook.Create(Path.Combine(TestFiles.NewDir(), "return.xlsm"))
-        Ui.Run(Sub()
-                   Using d As New Dialogs()
-                       Dim f = MainWindow.Open(wb, "", TypeExcel)
-                       Try
-                           GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f, {EventArgs.Empty})
-                           Assert.True(d.Saw("About: "), String.Join("; ", d.Seen))
-                           Assert.True(Activation.AppStartup.AboutForm.IsDisposed OrElse Not Activation.AppStartup.AboutForm.Visible)
-                       Finally
-                           MainWindow.Close(f)
-                       End Try
-                   End Using
-               End Sub)
+        MainWindow.Use(wb, "", TypeExcel, Sub(f, d)
+            GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f, {EventArgs.Empty})
+            Assert.True(d.Saw("About: "), String.Join("; ", d.Seen))
+            Assert.True(Activation.AppStartup.AboutForm.IsDisposed OrElse Not Activation.AppStartup.AboutForm.Visible)
+        End Sub)
     End Sub
 End Class

@@ -24,20 +24,13 @@ Public Class TemplateJobsTests
         End If
         Dim out = Path.Combine(dir, "Form_26Q.xls")
         Try
-            Ui.Run(Sub()
-                       Using d As New Dialogs(out) With {.Buttons = {"Save", "OK"}}
-                           Dim f = MainWindow.Open(wb, "", TypeExcel)
-                           Try
-                               Dim sheets = f.SpreadsheetControl1.Document.Worksheets
-                               sheets.ActiveWorksheet = sheets("Salary Register")
-                               Ui.Pump(200)
-                               MainWindow.Click(f.btnExportTemplate)
-                               Assert.True(d.Saw("Template Exported Successfully"), String.Join("; ", d.Seen))
-                           Finally
-                               MainWindow.Close(f)
-                           End Try
-                       End Using
-                   End Sub)
+            MainWindow.Use(wb, "", TypeExcel, Sub(f, d)
+                Dim sheets = f.SpreadsheetControl1.Document.Worksheets
+                sheets.ActiveWorksheet = sheets("Salary Register")
+                Ui.Pump(200)
+                MainWindow.Click(f.btnExportTemplate)
+                Assert.True(d.Saw("Template Exported Successfully"), String.Join("; ", d.Seen))
+            End Sub, Function() New Dialogs(out) With {.Buttons = {"Save", "OK"}})
         Finally
             If placed Then File.Delete(runnerCopy)
             If placedDir AndAlso Not Directory.EnumerateFileSystemEntries(Path.GetDirectoryName(runnerCopy)).Any() Then Directory.Delete(Path.GetDirectoryName(runnerCopy))

@@ -309,6 +309,21 @@ Public Module MainWindow
         Return f
     End Function
 
+    ''' <summary>On the UI thread: opens the window, runs body with it and the dialog answerer (a plain
+    ''' Dialogs unless answerer makes another), then closes the window.</summary>
+    Public Sub Use(workbook As String, textFile As String, formType As String, body As Action(Of Global.ExcelTestVB.Frm_ExcelUtility, Dialogs), Optional answerer As Func(Of Dialogs) = Nothing)
+        Ui.Run(Sub()
+                   Using d = If(answerer, Function() New Dialogs())()
+                       Dim f = Open(workbook, textFile, formType)
+                       Try
+                           body(f, d)
+                       Finally
+                           Close(f)
+                       End Try
+                   End Using
+               End Sub)
+    End Sub
+
     ''' <summary>PerformClick on a button or menu item, then lets its timers and dialogs run.</summary>
     Public Sub Click(item As Object)
         item.PerformClick()

@@ -44,24 +44,17 @@ Public Class VerifyJobsTests
     <Fact>
     Public Sub Gate_RefusesVerifyAndGenerate()
         Dim wb = Workbook(badDate:=True)
-        Ui.Run(Sub()
-                   Using d As New Dialogs()
-                       Dim f = MainWindow.Open(wb, "", TypeExcel)
-                       Try
-                           Activation.LicenseValidator.ProxyPassword = Nothing ' as on a fresh start (the ADP job sets it)
-                           MainWindow.Click(f.VerifyDataToolStripMenuItem)
-                           Assert.Equal("ExcelTestVB: " & T(105216), d.Seen.First())
-                           Assert.Empty(Errors(f))
-                           Assert.False(Red(f, T(30733), 3, 7))
-                           Assert.False(f.pnlErrorList.Visible)
-                           MainWindow.Click(f.btn_GenerateText)
-                           Assert.Equal("ExcelTestVB: Please verify the file first", d.Seen.Last())
-                           Assert.Empty(Errors(f))
-                       Finally
-                           MainWindow.Close(f)
-                       End Try
-                   End Using
-               End Sub)
+        MainWindow.Use(wb, "", TypeExcel, Sub(f, d)
+            Activation.LicenseValidator.ProxyPassword = Nothing ' as on a fresh start (the ADP job sets it)
+            MainWindow.Click(f.VerifyDataToolStripMenuItem)
+            Assert.Equal("ExcelTestVB: " & T(105216), d.Seen.First())
+            Assert.Empty(Errors(f))
+            Assert.False(Red(f, T(30733), 3, 7))
+            Assert.False(f.pnlErrorList.Visible)
+            MainWindow.Click(f.btn_GenerateText)
+            Assert.Equal("ExcelTestVB: Please verify the file first", d.Seen.Last())
+            Assert.Empty(Errors(f))
+        End Sub)
     End Sub
 
     ' Job 4 behind the gate (IsInitialized set, so VerifyData_Brasatia_ETDS asks for no licence): the
@@ -71,23 +64,16 @@ Public Class VerifyJobsTests
     <Fact>
     Public Sub Verify_MarksAndListsBadCells()
         Dim wb = Workbook(badDate:=True)
-        Ui.Run(Sub()
-                   Using d As New Dialogs()
-                       Dim f = MainWindow.Open(wb, "", TypeExcel)
-                       Try
-                           Activation.LicenseValidator.IsInitialized = True
-                           f.VerifyData_Brasatia_ETDS()
-                           Assert.Equal({T(30733) & "|4|2019-04-05|" & T(69668) & "|H4|" & T(21330)}, Errors(f))
-                           Assert.True(Red(f, T(30733), 3, 7))
-                           f.SpreadsheetControl1.Document.Worksheets(T(30733)).Cells(3, 7).SetValue("05/04/2019")
-                           f.VerifyData_Brasatia_ETDS()
-                           Assert.Empty(Errors(f))
-                           Assert.Empty(d.Seen)
-                       Finally
-                           MainWindow.Close(f)
-                       End Try
-                   End Using
-               End Sub)
+        MainWindow.Use(wb, "", TypeExcel, Sub(f, d)
+            Activation.LicenseValidator.IsInitialized = True
+            f.VerifyData_Brasatia_ETDS()
+            Assert.Equal({T(30733) & "|4|2019-04-05|" & T(69668) & "|H4|" & T(21330)}, Errors(f))
+            Assert.True(Red(f, T(30733), 3, 7))
+            f.SpreadsheetControl1.Document.Worksheets(T(30733)).Cells(3, 7).SetValue("05/04/2019")
+            f.VerifyData_Brasatia_ETDS()
+            Assert.Empty(Errors(f))
+            Assert.Empty(d.Seen)
+        End Sub)
     End Sub
 
     ' Job 5 behind the gate (a year tier set): the steps BtnVerify_Click runs after a clean
