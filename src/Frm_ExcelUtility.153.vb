@@ -84,50 +84,50 @@ Partial Public Class Frm_ExcelUtility
                     ' written earlier, this line gets 3.
                     RowCounter.GrossIncome += 1
 
-                    _currentChallan.RowNumber = CStr(RowCounter.GrossIncome)
+                    ReportLine.RowNumber = CStr(RowCounter.GrossIncome)
 
                     ' The order of these appends fixes the column positions in the output.
                     ' Inserting or dropping a field shifts every field after it.
-                    StrVal = StrVal & _currentChallan.RowNumber & TextHelper.FieldSeparator()
+                    StrVal = StrVal & ReportLine.RowNumber & TextHelper.FieldSeparator()
 
-                    _currentChallan.Header = "Inserted Line No"
+                    ReportLine.Header = "Inserted Line No"
 
-                    StrVal = StrVal & _currentChallan.Header & TextHelper.FieldSeparator()
+                    StrVal = StrVal & ReportLine.Header & TextHelper.FieldSeparator()
 
-                    _currentChallan.Code = CStr(_totalAmount)
+                    ReportLine.Code = CStr(_totalAmount)
 
-                    StrVal = StrVal & _currentChallan.Code & TextHelper.FieldSeparator()
+                    StrVal = StrVal & ReportLine.Code & TextHelper.FieldSeparator()
 
-                    _currentChallan.Ordinal = CStr(Yr)
+                    ReportLine.Ordinal = CStr(Yr)
 
-                    StrVal = StrVal & _currentChallan.Ordinal & TextHelper.FieldSeparator()
+                    StrVal = StrVal & ReportLine.Ordinal & TextHelper.FieldSeparator()
 
                     If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28087) Then
                         ' For this mode the line number comes from IncrementRowCounter, keyed by
                         ' the serial number, instead of the entry's stored RecordNo.
-                        _currentChallan.Quantity = CStr(IncrementRowCounter(CDbl(AppStartup.HistorySections(i).SerialNo)))
+                        ReportLine.Quantity = CStr(IncrementRowCounter(CDbl(AppStartup.HistorySections(i).SerialNo)))
                     Else
-                        _currentChallan.Quantity = CStr(Val(AppStartup.HistorySections(i).RecordNo))
+                        ReportLine.Quantity = CStr(Val(AppStartup.HistorySections(i).RecordNo))
                     End If
                     ' CInt throws if Quantity is not numeric.
-                    RecNo = CInt(_currentChallan.Quantity)
-                    StrVal = StrVal & _currentChallan.Quantity & TextHelper.FieldSeparator()
+                    RecNo = CInt(ReportLine.Quantity)
+                    StrVal = StrVal & ReportLine.Quantity & TextHelper.FieldSeparator()
 
                     ' Only these three modes write a status field. A mode matching none of them
                     ' adds no field at this position.
                     If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28448) Then
 
-                        _currentChallan.StatusText = StringDecoder.ReadString(29815)
-                        StrVal = StrVal & _currentChallan.StatusText & TextHelper.FieldSeparator()
+                        ReportLine.StatusText = StringDecoder.ReadString(29815)
+                        StrVal = StrVal & ReportLine.StatusText & TextHelper.FieldSeparator()
 
                     ElseIf AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28199) Then
 
-                        _currentChallan.StatusText = StringDecoder.ReadString(34671)
-                        StrVal = StrVal & _currentChallan.StatusText & TextHelper.FieldSeparator()
+                        ReportLine.StatusText = StringDecoder.ReadString(34671)
+                        StrVal = StrVal & ReportLine.StatusText & TextHelper.FieldSeparator()
                     ElseIf AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28087) Then
 
-                        _currentChallan.StatusText = StringDecoder.ReadString(34644)
-                        StrVal = StrVal & _currentChallan.StatusText & TextHelper.FieldSeparator()
+                        ReportLine.StatusText = StringDecoder.ReadString(34644)
+                        StrVal = StrVal & ReportLine.StatusText & TextHelper.FieldSeparator()
                     End If
 
                     ' From 2010 on, the short code is written only for the three listed PAN
@@ -135,284 +135,284 @@ Partial Public Class Frm_ExcelUtility
                     ' number. The value is padded to width 9.
                     If CDbl(Rev) > 2009 Then
                         If Trim(UCase(AppStartup.HistorySections(i).PAN)) = StringDecoder.ReadString(34445) Or Trim(UCase(AppStartup.HistorySections(i).PAN)) = StringDecoder.ReadString(34466) Or Trim(UCase(AppStartup.HistorySections(i).PAN)) = StringDecoder.ReadString(34487) Then
-                            _currentChallan.ShortCode = AppStartup.FormatAmountToWidth(AppStartup.HistorySections(i).PanRefNo, 9)
+                            ReportLine.ShortCode = AppStartup.FormatAmountToWidth(AppStartup.HistorySections(i).PanRefNo, 9)
                         Else
-                            _currentChallan.ShortCode = ""
+                            ReportLine.ShortCode = ""
                         End If
                     ElseIf AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28087) Or AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28448) Then
                         If Trim(UCase(AppStartup.HistorySections(i).PAN)) = StringDecoder.ReadString(34445) Or Trim(UCase(AppStartup.HistorySections(i).PAN)) = StringDecoder.ReadString(34466) Or Trim(UCase(AppStartup.HistorySections(i).PAN)) = StringDecoder.ReadString(34487) Then
-                            _currentChallan.ShortCode = AppStartup.FormatAmountToWidth(AppStartup.HistorySections(i).PanRefNo, 9)
+                            ReportLine.ShortCode = AppStartup.FormatAmountToWidth(AppStartup.HistorySections(i).PanRefNo, 9)
                         ElseIf Len(Trim(AppStartup.HistorySections(i).PanRefNo)) > 0 Then
                             If Val(Trim(AppStartup.HistorySections(i).PanRefNo)) > 0 Then
-                                _currentChallan.ShortCode = AppStartup.FormatAmountToWidth(AppStartup.HistorySections(i).PanRefNo, 9)
+                                ReportLine.ShortCode = AppStartup.FormatAmountToWidth(AppStartup.HistorySections(i).PanRefNo, 9)
                             Else
-                                _currentChallan.ShortCode = ""
+                                ReportLine.ShortCode = ""
                             End If
                         Else
-                            _currentChallan.ShortCode = ""
+                            ReportLine.ShortCode = ""
                         End If
                     End If
-                    StrVal = StrVal & _currentChallan.ShortCode & TextHelper.FieldSeparator()
+                    StrVal = StrVal & ReportLine.ShortCode & TextHelper.FieldSeparator()
 
                     If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28199) Then
-                        _currentChallan.Description = ""
-                        StrVal = StrVal & _currentChallan.Description & TextHelper.FieldSeparator()
+                        ReportLine.Description = ""
+                        StrVal = StrVal & ReportLine.Description & TextHelper.FieldSeparator()
                     Else
-                        _currentChallan.Description = AppStartup.HistorySections(i).DeducteeCode
-                        StrVal = StrVal & _currentChallan.Description & TextHelper.FieldSeparator()
+                        ReportLine.Description = AppStartup.HistorySections(i).DeducteeCode
+                        StrVal = StrVal & ReportLine.Description & TextHelper.FieldSeparator()
                     End If
 
                     If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28087) Then
-                        _currentChallan.Name2 = ""
-                        StrVal = StrVal & _currentChallan.Name2 & TextHelper.FieldSeparator()
+                        ReportLine.Name2 = ""
+                        StrVal = StrVal & ReportLine.Name2 & TextHelper.FieldSeparator()
                     Else
                         ' The current PAN is used when RowExists accepts it; otherwise the
                         ' previous PAN is written.
                         If RowExists(AppStartup.HistorySections(i).PAN) Then
-                            _currentChallan.Name2 = AppStartup.HistorySections(i).PAN
+                            ReportLine.Name2 = AppStartup.HistorySections(i).PAN
                         Else
-                            _currentChallan.Name2 = AppStartup.HistorySections(i).LastPAN
+                            ReportLine.Name2 = AppStartup.HistorySections(i).LastPAN
                         End If
-                        StrVal = StrVal & _currentChallan.Name2 & TextHelper.FieldSeparator()
+                        StrVal = StrVal & ReportLine.Name2 & TextHelper.FieldSeparator()
                     End If
 
                     If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28087) Then
-                        _currentChallan.Owner = AppStartup.HistorySections(i).PAN
+                        ReportLine.Owner = AppStartup.HistorySections(i).PAN
                     Else
-                        _currentChallan.Owner = AppStartup.HistorySections(i).PAN
+                        ReportLine.Owner = AppStartup.HistorySections(i).PAN
                     End If
-                    StrVal = StrVal & _currentChallan.Owner & TextHelper.FieldSeparator()
+                    StrVal = StrVal & ReportLine.Owner & TextHelper.FieldSeparator()
 
                     If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28087) Then
-                        _currentChallan.Notes = ""
+                        ReportLine.Notes = ""
                     Else
-                        _currentChallan.Notes = ""
+                        ReportLine.Notes = ""
                     End If
-                    StrVal = StrVal & _currentChallan.Notes & TextHelper.FieldSeparator()
+                    StrVal = StrVal & ReportLine.Notes & TextHelper.FieldSeparator()
 
                     ' The reference field is padded to width 10. For the 28199 mode the previous
                     ' reference is used instead, and only when one is present.
                     If CDbl(Rev) > 2009 Then
                         If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28087) Or AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28448) Then
-                            _currentChallan.Tag = AppStartup.FormatAmountToWidth(AppStartup.HistorySections(i).PanRefNo, 10)
+                            ReportLine.Tag = AppStartup.FormatAmountToWidth(AppStartup.HistorySections(i).PanRefNo, 10)
                         ElseIf AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28199) Then
                             If Len(AppStartup.HistorySections(i).LastPanRefNo) > 0 Then
-                                _currentChallan.Tag = AppStartup.FormatAmountToWidth(AppStartup.HistorySections(i).LastPanRefNo, 10)
+                                ReportLine.Tag = AppStartup.FormatAmountToWidth(AppStartup.HistorySections(i).LastPanRefNo, 10)
                             Else
-                                _currentChallan.Tag = ""
+                                ReportLine.Tag = ""
                             End If
                         ElseIf Len(Trim(AppStartup.HistorySections(i).LastPanRefNo)) > 0 Then
-                            _currentChallan.Tag = AppStartup.FormatAmountToWidth(AppStartup.HistorySections(i).PanRefNo, 10)
+                            ReportLine.Tag = AppStartup.FormatAmountToWidth(AppStartup.HistorySections(i).PanRefNo, 10)
                         Else
-                            _currentChallan.Tag = ""
+                            ReportLine.Tag = ""
                         End If
                     ElseIf AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28199) Then
                         If Len(AppStartup.HistorySections(i).LastPanRefNo) > 0 Then
-                            _currentChallan.Tag = AppStartup.FormatAmountToWidth(AppStartup.HistorySections(i).LastPanRefNo, 10)
+                            ReportLine.Tag = AppStartup.FormatAmountToWidth(AppStartup.HistorySections(i).LastPanRefNo, 10)
                         Else
-                            _currentChallan.Tag = ""
+                            ReportLine.Tag = ""
                         End If
                     Else
-                        _currentChallan.Tag = ""
+                        ReportLine.Tag = ""
                     End If
-                    StrVal = StrVal & _currentChallan.Tag & TextHelper.FieldSeparator()
+                    StrVal = StrVal & ReportLine.Tag & TextHelper.FieldSeparator()
 
                     If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28199) Then
-                        _currentChallan.Reference = ""
-                        StrVal = StrVal & _currentChallan.Reference & TextHelper.FieldSeparator()
+                        ReportLine.Reference = ""
+                        StrVal = StrVal & ReportLine.Reference & TextHelper.FieldSeparator()
                     Else
-                        _currentChallan.Reference = StripDisallowedChars(AppStartup.HistorySections(i).DeducteeName)
-                        StrVal = StrVal & _currentChallan.Reference & TextHelper.FieldSeparator()
+                        ReportLine.Reference = StripDisallowedChars(AppStartup.HistorySections(i).DeducteeName)
+                        StrVal = StrVal & ReportLine.Reference & TextHelper.FieldSeparator()
                     End If
 
                     ' Two decimals, a leading zero, no parentheses and no digit grouping. For
                     ' example, 1234.5 becomes "1234.50", and a blank value becomes "0.00" through
                     ' Val.
-                    _currentChallan.Weight = FormatNumber(Val(AppStartup.HistorySections(i).TDSAmount), 2, TriState.True, TriState.False, TriState.False)
-                    StrVal = StrVal & _currentChallan.Weight & TextHelper.FieldSeparator()
-                    _currentChallan.Width2 = FormatNumber(Val(AppStartup.HistorySections(i).Surcharge), 2, TriState.True, TriState.False, TriState.False)
-                    StrVal = StrVal & _currentChallan.Width2 & TextHelper.FieldSeparator()
-                    _currentChallan.Height = FormatNumber(Val(AppStartup.HistorySections(i).EduCess), 2, TriState.True, TriState.False, TriState.False)
-                    StrVal = StrVal & _currentChallan.Height & TextHelper.FieldSeparator()
-                    _currentChallan.Total = FormatNumber(Val(AppStartup.HistorySections(i).TotalDeducted), 2, TriState.True, TriState.False, TriState.False)
-                    StrVal = StrVal & _currentChallan.Total & TextHelper.FieldSeparator()
+                    ReportLine.Weight = FormatNumber(Val(AppStartup.HistorySections(i).TDSAmount), 2, TriState.True, TriState.False, TriState.False)
+                    StrVal = StrVal & ReportLine.Weight & TextHelper.FieldSeparator()
+                    ReportLine.Width2 = FormatNumber(Val(AppStartup.HistorySections(i).Surcharge), 2, TriState.True, TriState.False, TriState.False)
+                    StrVal = StrVal & ReportLine.Width2 & TextHelper.FieldSeparator()
+                    ReportLine.Height = FormatNumber(Val(AppStartup.HistorySections(i).EduCess), 2, TriState.True, TriState.False, TriState.False)
+                    StrVal = StrVal & ReportLine.Height & TextHelper.FieldSeparator()
+                    ReportLine.Total = FormatNumber(Val(AppStartup.HistorySections(i).TotalDeducted), 2, TriState.True, TriState.False, TriState.False)
+                    StrVal = StrVal & ReportLine.Total & TextHelper.FieldSeparator()
 
                     If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28087) Then
-                        _currentChallan.Discount = ""
-                        StrVal = StrVal & _currentChallan.Discount & TextHelper.FieldSeparator()
+                        ReportLine.Discount = ""
+                        StrVal = StrVal & ReportLine.Discount & TextHelper.FieldSeparator()
                     Else
-                        _currentChallan.Discount = FormatNumber(Val(AppStartup.HistorySections(i).LastTotalDeducted), 2, TriState.True, TriState.False, TriState.False)
-                        StrVal = StrVal & _currentChallan.Discount & TextHelper.FieldSeparator()
+                        ReportLine.Discount = FormatNumber(Val(AppStartup.HistorySections(i).LastTotalDeducted), 2, TriState.True, TriState.False, TriState.False)
+                        StrVal = StrVal & ReportLine.Discount & TextHelper.FieldSeparator()
                     End If
 
                     If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28087) Then
-                        _currentChallan.Tax = FormatNumber(Val(AppStartup.HistorySections(i).TotalDeposited), 2, TriState.True, TriState.False, TriState.False)
-                        StrVal = StrVal & _currentChallan.Tax & TextHelper.FieldSeparator()
+                        ReportLine.Tax = FormatNumber(Val(AppStartup.HistorySections(i).TotalDeposited), 2, TriState.True, TriState.False, TriState.False)
+                        StrVal = StrVal & ReportLine.Tax & TextHelper.FieldSeparator()
                     Else
                         ' This branch formats the raw value without Val, so a blank or non-numeric
                         ' TotalDeposited throws here rather than printing 0.00.
-                        _currentChallan.Tax = FormatNumber(AppStartup.HistorySections(i).TotalDeposited, 2, TriState.True, TriState.False, TriState.False)
-                        StrVal = StrVal & _currentChallan.Tax & TextHelper.FieldSeparator()
+                        ReportLine.Tax = FormatNumber(AppStartup.HistorySections(i).TotalDeposited, 2, TriState.True, TriState.False, TriState.False)
+                        StrVal = StrVal & ReportLine.Tax & TextHelper.FieldSeparator()
                     End If
 
                     If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28087) Then
-                        _currentChallan.Subtotal = ""
-                        StrVal = StrVal & _currentChallan.Subtotal & TextHelper.FieldSeparator()
+                        ReportLine.Subtotal = ""
+                        StrVal = StrVal & ReportLine.Subtotal & TextHelper.FieldSeparator()
                     Else
-                        _currentChallan.Subtotal = FormatNumber(AppStartup.HistorySections(i).LastTotalDeposited, 2, TriState.True, TriState.False, TriState.False)
-                        StrVal = StrVal & _currentChallan.Subtotal & TextHelper.FieldSeparator()
+                        ReportLine.Subtotal = FormatNumber(AppStartup.HistorySections(i).LastTotalDeposited, 2, TriState.True, TriState.False, TriState.False)
+                        StrVal = StrVal & ReportLine.Subtotal & TextHelper.FieldSeparator()
                     End If
 
-                    _currentChallan.Remarks = ""
-                    StrVal = StrVal & _currentChallan.Remarks & TextHelper.FieldSeparator()
+                    ReportLine.Remarks = ""
+                    StrVal = StrVal & ReportLine.Remarks & TextHelper.FieldSeparator()
 
                     If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28199) Then
-                        _currentChallan.Rate = ""
-                        StrVal = StrVal & _currentChallan.Rate & TextHelper.FieldSeparator()
+                        ReportLine.Rate = ""
+                        StrVal = StrVal & ReportLine.Rate & TextHelper.FieldSeparator()
                     Else
-                        _currentChallan.Rate = FormatNumber(AppStartup.HistorySections(i).AmountPaid, 2, TriState.True, TriState.False, TriState.False)
-                        StrVal = StrVal & _currentChallan.Rate & TextHelper.FieldSeparator()
+                        ReportLine.Rate = FormatNumber(AppStartup.HistorySections(i).AmountPaid, 2, TriState.True, TriState.False, TriState.False)
+                        StrVal = StrVal & ReportLine.Rate & TextHelper.FieldSeparator()
                     End If
 
                     If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28199) Then
-                        _currentChallan.DueDate = ""
-                        StrVal = StrVal & _currentChallan.DueDate & TextHelper.FieldSeparator()
+                        ReportLine.DueDate = ""
+                        StrVal = StrVal & ReportLine.DueDate & TextHelper.FieldSeparator()
                     Else
                         ' CDate throws on a blank or unparsable PaymentDate, so every entry not in
                         ' the 28199 mode needs a payment date.
-                        _currentChallan.DueDate = FormatDateKey(CDate(AppStartup.HistorySections(i).PaymentDate))
-                        StrVal = StrVal & _currentChallan.DueDate & TextHelper.FieldSeparator()
+                        ReportLine.DueDate = FormatDateKey(CDate(AppStartup.HistorySections(i).PaymentDate))
+                        StrVal = StrVal & ReportLine.DueDate & TextHelper.FieldSeparator()
                     End If
 
                     If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28199) Then
-                        _currentChallan.StartDate = ""
-                        StrVal = StrVal & _currentChallan.StartDate & TextHelper.FieldSeparator()
+                        ReportLine.StartDate = ""
+                        StrVal = StrVal & ReportLine.StartDate & TextHelper.FieldSeparator()
                     Else
                         ' The deduction date is written only when the total deducted, read back
                         ' from its formatted text, is above zero. "0.00" gives 0 and leaves the
                         ' date blank.
-                        If Val(_currentChallan.Total) > 0 Then
+                        If Val(ReportLine.Total) > 0 Then
                             If AppStartup.HistorySections(i).DeductionDate <> "" Then
-                                _currentChallan.StartDate = FormatDateKey(CDate(AppStartup.HistorySections(i).DeductionDate))
+                                ReportLine.StartDate = FormatDateKey(CDate(AppStartup.HistorySections(i).DeductionDate))
                             Else
-                                _currentChallan.StartDate = ""
+                                ReportLine.StartDate = ""
                             End If
                         Else
-                            _currentChallan.StartDate = ""
+                            ReportLine.StartDate = ""
                         End If
-                        StrVal = StrVal & _currentChallan.StartDate & TextHelper.FieldSeparator()
+                        StrVal = StrVal & ReportLine.StartDate & TextHelper.FieldSeparator()
                     End If
 
                     If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28199) Then
-                        _currentChallan.EndDate = ""
-                        StrVal = StrVal & _currentChallan.EndDate & TextHelper.FieldSeparator()
+                        ReportLine.EndDate = ""
+                        StrVal = StrVal & ReportLine.EndDate & TextHelper.FieldSeparator()
                     Else
                         ' A blank deposit date falls back to StrBy. Only real deposit dates are
                         ' remembered, and the last one is passed to BuildRecordText. It stays
                         ' Nothing if no entry had one.
                         If AppStartup.HistorySections(i).DepositDate <> "" Then
-                            _currentChallan.EndDate = FormatDateKey(CDate(AppStartup.HistorySections(i).DepositDate))
+                            ReportLine.EndDate = FormatDateKey(CDate(AppStartup.HistorySections(i).DepositDate))
                             LastDepositDate = AppStartup.HistorySections(i).DepositDate
                         Else
-                            _currentChallan.EndDate = FormatDateKey(CDate(StrBy))
+                            ReportLine.EndDate = FormatDateKey(CDate(StrBy))
                         End If
-                        StrVal = StrVal & _currentChallan.EndDate & TextHelper.FieldSeparator()
+                        StrVal = StrVal & ReportLine.EndDate & TextHelper.FieldSeparator()
                     End If
 
                     If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28199) Then
-                        _currentChallan.Category = ""
-                        StrVal = StrVal & _currentChallan.Category & TextHelper.FieldSeparator()
+                        ReportLine.Category = ""
+                        StrVal = StrVal & ReportLine.Category & TextHelper.FieldSeparator()
                     Else
-                        _currentChallan.Category = ""
-                        StrVal = StrVal & _currentChallan.Category & TextHelper.FieldSeparator()
+                        ReportLine.Category = ""
+                        StrVal = StrVal & ReportLine.Category & TextHelper.FieldSeparator()
                     End If
 
-                    _currentChallan.Channel = ""
-                    StrVal = StrVal & _currentChallan.Channel & TextHelper.FieldSeparator()
+                    ReportLine.Channel = ""
+                    StrVal = StrVal & ReportLine.Channel & TextHelper.FieldSeparator()
 
                     If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28199) Then
-                        _currentChallan.Region = ""
-                        StrVal = StrVal & _currentChallan.Region & TextHelper.FieldSeparator()
+                        ReportLine.Region = ""
+                        StrVal = StrVal & ReportLine.Region & TextHelper.FieldSeparator()
                     Else
                         ' After 2012 BookEntry is not written in this field, but it still selects
                         ' the value written in the later field.
                         If CDbl(Rev) > 2012 Then
-                            _currentChallan.Region = ""
+                            ReportLine.Region = ""
                         Else
-                            _currentChallan.Region = AppStartup.HistorySections(i).BookEntry
+                            ReportLine.Region = AppStartup.HistorySections(i).BookEntry
                         End If
-                        StrVal = StrVal & _currentChallan.Region & TextHelper.FieldSeparator()
+                        StrVal = StrVal & ReportLine.Region & TextHelper.FieldSeparator()
                     End If
 
-                    _currentChallan.Prefix = ""
-                    StrVal = StrVal & _currentChallan.Prefix & TextHelper.FieldSeparator()
+                    ReportLine.Prefix = ""
+                    StrVal = StrVal & ReportLine.Prefix & TextHelper.FieldSeparator()
 
                     ' From 2010 on, RemarkCode is written unchanged. Up to 2009, one specific code
                     ' is blanked out.
                     If CDbl(Rev) > 2009 Then
-                        _currentChallan.Unit = AppStartup.HistorySections(i).RemarkCode
+                        ReportLine.Unit = AppStartup.HistorySections(i).RemarkCode
                     ElseIf Trim(UCase(AppStartup.HistorySections(i).RemarkCode)) = StringDecoder.ReadString(34647) Then
-                        _currentChallan.Unit = ""
+                        ReportLine.Unit = ""
                     Else
-                        _currentChallan.Unit = AppStartup.HistorySections(i).RemarkCode
+                        ReportLine.Unit = AppStartup.HistorySections(i).RemarkCode
                     End If
-                    StrVal = StrVal & _currentChallan.Unit & TextHelper.FieldSeparator()
+                    StrVal = StrVal & ReportLine.Unit & TextHelper.FieldSeparator()
 
-                    _currentChallan.Suffix = ""
-                    StrVal = StrVal & _currentChallan.Suffix & TextHelper.FieldSeparator()
-                    _currentChallan.Comment = ""
-                    StrVal = StrVal & _currentChallan.Comment & TextHelper.FieldSeparator()
+                    ReportLine.Suffix = ""
+                    StrVal = StrVal & ReportLine.Suffix & TextHelper.FieldSeparator()
+                    ReportLine.Comment = ""
+                    StrVal = StrVal & ReportLine.Comment & TextHelper.FieldSeparator()
 
                     ' These two fields are filled only after 2012 and never for the 28199 mode.
                     ' Before that they stay empty but still occupy their columns.
                     If CDbl(Rev) > 2012 Then
                         If AppStartup.HistorySections(i).Mode = StringDecoder.ReadString(28199) Then
-                            _currentChallan.Phone = ""
-                            _currentChallan.Email = ""
+                            ReportLine.Phone = ""
+                            ReportLine.Email = ""
                         Else
                             If Trim(AppStartup.HistorySections(i).BookEntry) = StringDecoder.ReadString(958) Then
-                                _currentChallan.Phone = Trim(StringDecoder.ReadString(59297))
+                                ReportLine.Phone = Trim(StringDecoder.ReadString(59297))
                             Else
-                                _currentChallan.Phone = Trim(StringDecoder.ReadString(59304))
+                                ReportLine.Phone = Trim(StringDecoder.ReadString(59304))
                             End If
-                            _currentChallan.Email = AppStartup.HistorySections(i).SectionInfo
+                            ReportLine.Email = AppStartup.HistorySections(i).SectionInfo
                         End If
                     Else
-                        _currentChallan.Phone = ""
-                        _currentChallan.Email = ""
+                        ReportLine.Phone = ""
+                        ReportLine.Email = ""
                     End If
-                    StrVal = StrVal & _currentChallan.Phone & TextHelper.FieldSeparator()
-                    StrVal = StrVal & _currentChallan.Email & TextHelper.FieldSeparator()
+                    StrVal = StrVal & ReportLine.Phone & TextHelper.FieldSeparator()
+                    StrVal = StrVal & ReportLine.Email & TextHelper.FieldSeparator()
 
-                    _currentChallan.Street = ""
-                    _currentChallan.City = ""
-                    _currentChallan.Zip = ""
-                    _currentChallan.Country = ""
-                    StrVal = StrVal & _currentChallan.Street & TextHelper.FieldSeparator()
-                    StrVal = StrVal & _currentChallan.City & TextHelper.FieldSeparator()
-                    StrVal = StrVal & _currentChallan.Zip & TextHelper.FieldSeparator()
-                    _currentChallan.Note = ""
-                    _currentChallan.Fax = ""
-                    _currentChallan.Website = ""
-                    _currentChallan.Mobile = ""
-                    _currentChallan.Landline = ""
-                    _currentChallan.Department = ""
-                    _currentChallan.Title = ""
-                    _currentChallan.Salutation = ""
-                    _currentChallan.Nickname = ""
-                    StrVal = StrVal & _currentChallan.Country & TextHelper.FieldSeparator()
-                    StrVal = StrVal & _currentChallan.Note & TextHelper.FieldSeparator()
-                    StrVal = StrVal & _currentChallan.Fax & TextHelper.FieldSeparator()
-                    StrVal = StrVal & _currentChallan.Website & TextHelper.FieldSeparator()
-                    StrVal = StrVal & _currentChallan.Mobile & TextHelper.FieldSeparator()
-                    StrVal = StrVal & _currentChallan.Landline & TextHelper.FieldSeparator()
-                    StrVal = StrVal & _currentChallan.Department & TextHelper.FieldSeparator()
-                    StrVal = StrVal & _currentChallan.Title & TextHelper.FieldSeparator()
-                    StrVal = StrVal & _currentChallan.Salutation & TextHelper.FieldSeparator()
+                    ReportLine.Street = ""
+                    ReportLine.City = ""
+                    ReportLine.Zip = ""
+                    ReportLine.Country = ""
+                    StrVal = StrVal & ReportLine.Street & TextHelper.FieldSeparator()
+                    StrVal = StrVal & ReportLine.City & TextHelper.FieldSeparator()
+                    StrVal = StrVal & ReportLine.Zip & TextHelper.FieldSeparator()
+                    ReportLine.Note = ""
+                    ReportLine.Fax = ""
+                    ReportLine.Website = ""
+                    ReportLine.Mobile = ""
+                    ReportLine.Landline = ""
+                    ReportLine.Department = ""
+                    ReportLine.Title = ""
+                    ReportLine.Salutation = ""
+                    ReportLine.Nickname = ""
+                    StrVal = StrVal & ReportLine.Country & TextHelper.FieldSeparator()
+                    StrVal = StrVal & ReportLine.Note & TextHelper.FieldSeparator()
+                    StrVal = StrVal & ReportLine.Fax & TextHelper.FieldSeparator()
+                    StrVal = StrVal & ReportLine.Website & TextHelper.FieldSeparator()
+                    StrVal = StrVal & ReportLine.Mobile & TextHelper.FieldSeparator()
+                    StrVal = StrVal & ReportLine.Landline & TextHelper.FieldSeparator()
+                    StrVal = StrVal & ReportLine.Department & TextHelper.FieldSeparator()
+                    StrVal = StrVal & ReportLine.Title & TextHelper.FieldSeparator()
+                    StrVal = StrVal & ReportLine.Salutation & TextHelper.FieldSeparator()
                     ' xplaceHidetxt is applied to the whole line, including its trailing
                     ' separator, before the newline is added. Every line therefore ends with a
                     ' separator.
-                    StrVal = xplaceHidetxt(StrVal & _currentChallan.Nickname & TextHelper.FieldSeparator()) & System.Environment.NewLine
+                    StrVal = xplaceHidetxt(StrVal & ReportLine.Nickname & TextHelper.FieldSeparator()) & System.Environment.NewLine
 
                     SBField.Append(StrVal)
 

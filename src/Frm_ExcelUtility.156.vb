@@ -68,270 +68,270 @@ Partial Public Class Frm_ExcelUtility
                     ' shows the number of the failing row.
                     RowCounter.GrossIncome += 1
 
-                    _currentChallan.RowNumber = CStr(RowCounter.GrossIncome)
-                    str = str & _currentChallan.RowNumber & TextHelper.FieldSeparator()
+                    ReportLine.RowNumber = CStr(RowCounter.GrossIncome)
+                    str = str & ReportLine.RowNumber & TextHelper.FieldSeparator()
 
-                    _currentChallan.Header = StringDecoder.ReadString(961)
-                    str = str & _currentChallan.Header & TextHelper.FieldSeparator()
-                    _currentChallan.Code = CStr(_totalAmount)
-                    str = str & _currentChallan.Code & TextHelper.FieldSeparator()
-                    _currentChallan.Ordinal = CStr(refno)
-                    str = str & _currentChallan.Ordinal & TextHelper.FieldSeparator()
+                    ReportLine.Header = StringDecoder.ReadString(961)
+                    str = str & ReportLine.Header & TextHelper.FieldSeparator()
+                    ReportLine.Code = CStr(_totalAmount)
+                    str = str & ReportLine.Code & TextHelper.FieldSeparator()
+                    ReportLine.Ordinal = CStr(refno)
+                    str = str & ReportLine.Ordinal & TextHelper.FieldSeparator()
 
                     If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
-                        _currentChallan.Quantity = CStr(IncrementRowCounter(CDbl(AzRw(StringDecoder.ReadString(58298)))))
+                        ReportLine.Quantity = CStr(IncrementRowCounter(CDbl(AzRw(StringDecoder.ReadString(58298)))))
                     Else
-                        _currentChallan.Quantity = CStr(AzRw(StringDecoder.ReadString(24119)))
+                        ReportLine.Quantity = CStr(AzRw(StringDecoder.ReadString(24119)))
                     End If
                     ' Val gives 0 for text that does not start with a number. trcount keeps only
                     ' the value from the last row written.
-                    trcount = CInt(Val(_currentChallan.Quantity))
-                    str = str & _currentChallan.Quantity & TextHelper.FieldSeparator()
+                    trcount = CInt(Val(ReportLine.Quantity))
+                    str = str & ReportLine.Quantity & TextHelper.FieldSeparator()
 
                     If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(52093) Then
-                        _currentChallan.StatusText = StringDecoder.ReadString(29815)
-                        str = str & _currentChallan.StatusText & TextHelper.FieldSeparator()
+                        ReportLine.StatusText = StringDecoder.ReadString(29815)
+                        str = str & ReportLine.StatusText & TextHelper.FieldSeparator()
                     ElseIf AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
-                        _currentChallan.StatusText = StringDecoder.ReadString(34671)
-                        str = str & _currentChallan.StatusText & TextHelper.FieldSeparator()
+                        ReportLine.StatusText = StringDecoder.ReadString(34671)
+                        str = str & ReportLine.StatusText & TextHelper.FieldSeparator()
                     ElseIf AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
-                        _currentChallan.StatusText = StringDecoder.ReadString(34644)
-                        str = str & _currentChallan.StatusText & TextHelper.FieldSeparator()
+                        ReportLine.StatusText = StringDecoder.ReadString(34644)
+                        str = str & ReportLine.StatusText & TextHelper.FieldSeparator()
                     End If
 
                     ' These fixed blank columns keep every later field in place; removing one
                     ' shifts every field that follows.
-                    _currentChallan.ShortCode = ""
-                    str = str & _currentChallan.ShortCode & TextHelper.FieldSeparator()
+                    ReportLine.ShortCode = ""
+                    str = str & ReportLine.ShortCode & TextHelper.FieldSeparator()
 
                     If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
-                        _currentChallan.Description = ""
-                        str = str & _currentChallan.Description & TextHelper.FieldSeparator()
+                        ReportLine.Description = ""
+                        str = str & ReportLine.Description & TextHelper.FieldSeparator()
                     Else
-                        _currentChallan.Description = Trim("" & AzRw(StringDecoder.ReadString(57694)))
-                        str = str & _currentChallan.Description & TextHelper.FieldSeparator()
+                        ReportLine.Description = Trim("" & AzRw(StringDecoder.ReadString(57694)))
+                        str = str & ReportLine.Description & TextHelper.FieldSeparator()
                     End If
 
                     If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
-                        _currentChallan.Name2 = ""
-                        str = str & _currentChallan.Name2 & TextHelper.FieldSeparator()
+                        ReportLine.Name2 = ""
+                        str = str & ReportLine.Name2 & TextHelper.FieldSeparator()
                     Else
                         ' CallByName reads two properties by name at run time, so a missing member
                         ' raises and ends in the Catch. CStr on an empty (DBNull) cell also
                         ' raises, whereas the "" & form used elsewhere yields an empty string.
                         If RowExists(CStr(AzRw(StringDecoder.ReadString(57719)))) Then
-                            _currentChallan.Name2 = CStr(CallByName(CallByName(AzRw(StringDecoder.ReadString(57719)), StringDecoder.ReadString(83865), CallType.Get), StringDecoder.ReadString(83881), CallType.Get))
+                            ReportLine.Name2 = CStr(CallByName(CallByName(AzRw(StringDecoder.ReadString(57719)), StringDecoder.ReadString(83865), CallType.Get), StringDecoder.ReadString(83881), CallType.Get))
                         Else
-                            _currentChallan.Name2 = CStr(CallByName(CallByName(AzRw(StringDecoder.ReadString(58553)), StringDecoder.ReadString(83865), CallType.Get), StringDecoder.ReadString(83881), CallType.Get))
+                            ReportLine.Name2 = CStr(CallByName(CallByName(AzRw(StringDecoder.ReadString(58553)), StringDecoder.ReadString(83865), CallType.Get), StringDecoder.ReadString(83881), CallType.Get))
                         End If
-                        str = str & _currentChallan.Name2 & TextHelper.FieldSeparator()
+                        str = str & ReportLine.Name2 & TextHelper.FieldSeparator()
                     End If
 
                     If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
-                        _currentChallan.Owner = CStr(CallByName(CallByName(AzRw(StringDecoder.ReadString(57719)), StringDecoder.ReadString(83865), CallType.Get), StringDecoder.ReadString(83881), CallType.Get))
+                        ReportLine.Owner = CStr(CallByName(CallByName(AzRw(StringDecoder.ReadString(57719)), StringDecoder.ReadString(83865), CallType.Get), StringDecoder.ReadString(83881), CallType.Get))
                     Else
-                        _currentChallan.Owner = CStr(CallByName(CallByName(AzRw(StringDecoder.ReadString(57719)), StringDecoder.ReadString(83865), CallType.Get), StringDecoder.ReadString(83881), CallType.Get))
+                        ReportLine.Owner = CStr(CallByName(CallByName(AzRw(StringDecoder.ReadString(57719)), StringDecoder.ReadString(83865), CallType.Get), StringDecoder.ReadString(83881), CallType.Get))
                     End If
-                    str = str & _currentChallan.Owner & TextHelper.FieldSeparator()
+                    str = str & ReportLine.Owner & TextHelper.FieldSeparator()
 
                     If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
-                        _currentChallan.Notes = ""
+                        ReportLine.Notes = ""
                     Else
-                        _currentChallan.Notes = AppStartup.FormatAmountToWidth(CStr(AzRw(StringDecoder.ReadString(57781))), 10)
+                        ReportLine.Notes = AppStartup.FormatAmountToWidth(CStr(AzRw(StringDecoder.ReadString(57781))), 10)
                     End If
-                    str = str & _currentChallan.Notes & TextHelper.FieldSeparator()
+                    str = str & ReportLine.Notes & TextHelper.FieldSeparator()
 
                     ' Two kinds take the first amount column. The third kind takes the second
                     ' column only when it is not empty. Every other kind takes the first column
                     ' only when the second is not blank.
                     If (AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190)) Or (AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(52093)) Then
-                        _currentChallan.Tag = AppStartup.FormatAmountToWidth(CStr(AzRw(StringDecoder.ReadString(57764))), 10)
+                        ReportLine.Tag = AppStartup.FormatAmountToWidth(CStr(AzRw(StringDecoder.ReadString(57764))), 10)
                     ElseIf AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
                         If Len(AzRw(StringDecoder.ReadString(57781))) > 0 Then
-                            _currentChallan.Tag = AppStartup.FormatAmountToWidth(CStr(AzRw(StringDecoder.ReadString(57781))), 10)
+                            ReportLine.Tag = AppStartup.FormatAmountToWidth(CStr(AzRw(StringDecoder.ReadString(57781))), 10)
                         Else
-                            _currentChallan.Tag = ""
+                            ReportLine.Tag = ""
                         End If
                     ElseIf Len(Trim(CStr(AzRw(StringDecoder.ReadString(57781))))) > 0 Then
-                        _currentChallan.Tag = AppStartup.FormatAmountToWidth(CStr(AzRw(StringDecoder.ReadString(57764))), 10)
+                        ReportLine.Tag = AppStartup.FormatAmountToWidth(CStr(AzRw(StringDecoder.ReadString(57764))), 10)
                     Else
-                        _currentChallan.Tag = ""
+                        ReportLine.Tag = ""
                     End If
-                    str = str & _currentChallan.Tag & TextHelper.FieldSeparator()
+                    str = str & ReportLine.Tag & TextHelper.FieldSeparator()
 
                     If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
-                        _currentChallan.Reference = ""
-                        str = str & _currentChallan.Reference & TextHelper.FieldSeparator()
+                        ReportLine.Reference = ""
+                        str = str & ReportLine.Reference & TextHelper.FieldSeparator()
                     Else
-                        _currentChallan.Reference = StripDisallowedChars("" & AzRw(StringDecoder.ReadString(57820)))
-                        str = str & _currentChallan.Reference & TextHelper.FieldSeparator()
+                        ReportLine.Reference = StripDisallowedChars("" & AzRw(StringDecoder.ReadString(57820)))
+                        str = str & ReportLine.Reference & TextHelper.FieldSeparator()
                     End If
 
                     ' Each amount gets two decimals, a leading zero, no parentheses and no
                     ' grouping. 1234.5 gives "1234.50", 0.5 gives "0.50" and -3 gives "-3.00". No
                     ' thousands separator enters the field. Val turns an empty cell into 0, which
                     ' gives "0.00".
-                    _currentChallan.Weight = FormatNumber(Val("" & AzRw(StringDecoder.ReadString(15639))), 2, TriState.True, TriState.False, TriState.False)
-                    str = str & _currentChallan.Weight & TextHelper.FieldSeparator()
-                    _currentChallan.Width2 = FormatNumber(Val("" & AzRw(StringDecoder.ReadString(23733))), 2, TriState.True, TriState.False, TriState.False)
-                    str = str & _currentChallan.Width2 & TextHelper.FieldSeparator()
-                    _currentChallan.Height = FormatNumber(Val("" & AzRw(StringDecoder.ReadString(52717))), 2, TriState.True, TriState.False, TriState.False)
-                    str = str & _currentChallan.Height & TextHelper.FieldSeparator()
-                    _currentChallan.Total = FormatNumber(Val("" & AzRw(StringDecoder.ReadString(58095))), 2, TriState.True, TriState.False, TriState.False)
-                    str = str & _currentChallan.Total & TextHelper.FieldSeparator()
+                    ReportLine.Weight = FormatNumber(Val("" & AzRw(StringDecoder.ReadString(15639))), 2, TriState.True, TriState.False, TriState.False)
+                    str = str & ReportLine.Weight & TextHelper.FieldSeparator()
+                    ReportLine.Width2 = FormatNumber(Val("" & AzRw(StringDecoder.ReadString(23733))), 2, TriState.True, TriState.False, TriState.False)
+                    str = str & ReportLine.Width2 & TextHelper.FieldSeparator()
+                    ReportLine.Height = FormatNumber(Val("" & AzRw(StringDecoder.ReadString(52717))), 2, TriState.True, TriState.False, TriState.False)
+                    str = str & ReportLine.Height & TextHelper.FieldSeparator()
+                    ReportLine.Total = FormatNumber(Val("" & AzRw(StringDecoder.ReadString(58095))), 2, TriState.True, TriState.False, TriState.False)
+                    str = str & ReportLine.Total & TextHelper.FieldSeparator()
 
                     If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
-                        _currentChallan.Discount = ""
-                        str = str & _currentChallan.Discount & TextHelper.FieldSeparator()
+                        ReportLine.Discount = ""
+                        str = str & ReportLine.Discount & TextHelper.FieldSeparator()
                     Else
-                        _currentChallan.Discount = FormatNumber(Val("" & AzRw(StringDecoder.ReadString(58588))), 2, TriState.True, TriState.False, TriState.False)
-                        str = str & _currentChallan.Discount & TextHelper.FieldSeparator()
+                        ReportLine.Discount = FormatNumber(Val("" & AzRw(StringDecoder.ReadString(58588))), 2, TriState.True, TriState.False, TriState.False)
+                        str = str & ReportLine.Discount & TextHelper.FieldSeparator()
                     End If
 
                     If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
-                        _currentChallan.Tax = FormatNumber(Val("" & AzRw(StringDecoder.ReadString(23811))), 2, TriState.True, TriState.False, TriState.False)
-                        str = str & _currentChallan.Tax & TextHelper.FieldSeparator()
+                        ReportLine.Tax = FormatNumber(Val("" & AzRw(StringDecoder.ReadString(23811))), 2, TriState.True, TriState.False, TriState.False)
+                        str = str & ReportLine.Tax & TextHelper.FieldSeparator()
                     Else
                         ' Unlike the Val form above, the cell text goes straight to FormatNumber.
                         ' An empty or non-numeric cell therefore raises and ends the export
                         ' through the Catch. The same holds for Subtotal, Rate and Category.
-                        _currentChallan.Tax = FormatNumber("" & AzRw(StringDecoder.ReadString(23811)), 2, TriState.True, TriState.False, TriState.False)
-                        str = str & _currentChallan.Tax & TextHelper.FieldSeparator()
+                        ReportLine.Tax = FormatNumber("" & AzRw(StringDecoder.ReadString(23811)), 2, TriState.True, TriState.False, TriState.False)
+                        str = str & ReportLine.Tax & TextHelper.FieldSeparator()
                     End If
 
                     If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
-                        _currentChallan.Subtotal = ""
-                        str = str & _currentChallan.Subtotal & TextHelper.FieldSeparator()
+                        ReportLine.Subtotal = ""
+                        str = str & ReportLine.Subtotal & TextHelper.FieldSeparator()
                     Else
-                        _currentChallan.Subtotal = FormatNumber("" & AzRw(StringDecoder.ReadString(53457)), 2, TriState.True, TriState.False, TriState.False)
-                        str = str & _currentChallan.Subtotal & TextHelper.FieldSeparator()
+                        ReportLine.Subtotal = FormatNumber("" & AzRw(StringDecoder.ReadString(53457)), 2, TriState.True, TriState.False, TriState.False)
+                        str = str & ReportLine.Subtotal & TextHelper.FieldSeparator()
                     End If
 
-                    _currentChallan.Remarks = ""
-                    str = str & _currentChallan.Remarks & TextHelper.FieldSeparator()
+                    ReportLine.Remarks = ""
+                    str = str & ReportLine.Remarks & TextHelper.FieldSeparator()
 
                     If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
-                        _currentChallan.Rate = ""
-                        str = str & _currentChallan.Rate & TextHelper.FieldSeparator()
+                        ReportLine.Rate = ""
+                        str = str & ReportLine.Rate & TextHelper.FieldSeparator()
                     Else
-                        _currentChallan.Rate = FormatNumber("" & AzRw(StringDecoder.ReadString(57849)), 2, TriState.True, TriState.False, TriState.False)
-                        str = str & _currentChallan.Rate & TextHelper.FieldSeparator()
+                        ReportLine.Rate = FormatNumber("" & AzRw(StringDecoder.ReadString(57849)), 2, TriState.True, TriState.False, TriState.False)
+                        str = str & ReportLine.Rate & TextHelper.FieldSeparator()
                     End If
 
                     If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
-                        _currentChallan.DueDate = ""
-                        str = str & _currentChallan.DueDate & TextHelper.FieldSeparator()
+                        ReportLine.DueDate = ""
+                        str = str & ReportLine.DueDate & TextHelper.FieldSeparator()
                     Else
                         ' CDate parses using the current culture and raises on an empty cell; that
                         ' also lands in the Catch.
-                        _currentChallan.DueDate = FormatDateKey(CDate(AzRw(StringDecoder.ReadString(57935))))
-                        str = str & _currentChallan.DueDate & TextHelper.FieldSeparator()
+                        ReportLine.DueDate = FormatDateKey(CDate(AzRw(StringDecoder.ReadString(57935))))
+                        str = str & ReportLine.DueDate & TextHelper.FieldSeparator()
                     End If
 
                     If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
-                        _currentChallan.StartDate = ""
-                        str = str & _currentChallan.StartDate & TextHelper.FieldSeparator()
+                        ReportLine.StartDate = ""
+                        str = str & ReportLine.StartDate & TextHelper.FieldSeparator()
                     Else
                         ' Val reads back the Total text just formatted. A total of "0.00" or a
                         ' negative one gives no start date, and the date cell is then not read at
                         ' all.
-                        If Val(_currentChallan.Total) > 0 Then
-                            _currentChallan.StartDate = FormatDateKey(CDate("" & AzRw(StringDecoder.ReadString(58144))))
+                        If Val(ReportLine.Total) > 0 Then
+                            ReportLine.StartDate = FormatDateKey(CDate("" & AzRw(StringDecoder.ReadString(58144))))
                         Else
-                            _currentChallan.StartDate = ""
+                            ReportLine.StartDate = ""
                         End If
-                        str = str & _currentChallan.StartDate & TextHelper.FieldSeparator()
+                        str = str & ReportLine.StartDate & TextHelper.FieldSeparator()
                     End If
 
-                    _currentChallan.EndDate = ""
-                    str = str & _currentChallan.EndDate & TextHelper.FieldSeparator()
+                    ReportLine.EndDate = ""
+                    str = str & ReportLine.EndDate & TextHelper.FieldSeparator()
 
                     If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
-                        _currentChallan.Category = ""
-                        str = str & _currentChallan.Category & TextHelper.FieldSeparator()
+                        ReportLine.Category = ""
+                        str = str & ReportLine.Category & TextHelper.FieldSeparator()
                     Else
                         ' Four decimals are used here, so 2.5 gives "2.5000".
-                        _currentChallan.Category = FormatNumber("" & AzRw(StringDecoder.ReadString(58011)), 4, TriState.True, TriState.False, TriState.False)
-                        str = str & _currentChallan.Category & TextHelper.FieldSeparator()
+                        ReportLine.Category = FormatNumber("" & AzRw(StringDecoder.ReadString(58011)), 4, TriState.True, TriState.False, TriState.False)
+                        str = str & ReportLine.Category & TextHelper.FieldSeparator()
                     End If
 
-                    _currentChallan.Channel = ""
-                    str = str & _currentChallan.Channel & TextHelper.FieldSeparator()
+                    ReportLine.Channel = ""
+                    str = str & ReportLine.Channel & TextHelper.FieldSeparator()
 
                     ' acess is read as a year, and the columns change with it. After 2012, Region
                     ' is blank and the phone, email and address columns are filled. From 2016 the
                     ' composite Website and related fields are filled, but only for three codes.
                     ' From 2023 Gender is filled. CDbl raises when acess is not numeric.
                     If CDbl(acess) > 2012 Then
-                        _currentChallan.Region = ""
-                        str = str & _currentChallan.Region & TextHelper.FieldSeparator()
+                        ReportLine.Region = ""
+                        str = str & ReportLine.Region & TextHelper.FieldSeparator()
                     ElseIf AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
-                        _currentChallan.Region = ""
-                        str = str & _currentChallan.Region & TextHelper.FieldSeparator()
+                        ReportLine.Region = ""
+                        str = str & ReportLine.Region & TextHelper.FieldSeparator()
                     Else
-                        _currentChallan.Region = "" & AzRw(StringDecoder.ReadString(57978))
-                        str = str & _currentChallan.Region & TextHelper.FieldSeparator()
+                        ReportLine.Region = "" & AzRw(StringDecoder.ReadString(57978))
+                        str = str & ReportLine.Region & TextHelper.FieldSeparator()
                     End If
 
-                    _currentChallan.Prefix = ""
-                    str = str & _currentChallan.Prefix & TextHelper.FieldSeparator()
+                    ReportLine.Prefix = ""
+                    str = str & ReportLine.Prefix & TextHelper.FieldSeparator()
 
-                    If _currentChallan.StatusText = StringDecoder.ReadString(34671) Then
+                    If ReportLine.StatusText = StringDecoder.ReadString(34671) Then
                         ' The late-bound Strings call runs up to three times on the same text.
                         ' Unit is blanked only when StatusText has this one value and the result
                         ' matches one of the three values.
                         If (NewLateBinding.LateGet(Nothing, GetType(Strings), StringDecoder.ReadString(264), New Object() {"" & AzRw(StringDecoder.ReadString(58329))}, Nothing, Nothing, Nothing) = StringDecoder.ReadString(34644)) Or (NewLateBinding.LateGet(Nothing, GetType(Strings), StringDecoder.ReadString(264), New Object() {"" & AzRw(StringDecoder.ReadString(58329))}, Nothing, Nothing, Nothing) = StringDecoder.ReadString(34641)) Or (NewLateBinding.LateGet(Nothing, GetType(Strings), StringDecoder.ReadString(264), New Object() {"" & AzRw(StringDecoder.ReadString(58329))}, Nothing, Nothing, Nothing) = StringDecoder.ReadString(958)) Then
-                            _currentChallan.Unit = ""
+                            ReportLine.Unit = ""
                         Else
-                            _currentChallan.Unit = "" & AzRw(StringDecoder.ReadString(58329))
+                            ReportLine.Unit = "" & AzRw(StringDecoder.ReadString(58329))
                         End If
                     Else
-                        _currentChallan.Unit = "" & AzRw(StringDecoder.ReadString(58329))
+                        ReportLine.Unit = "" & AzRw(StringDecoder.ReadString(58329))
                     End If
-                    str = str & _currentChallan.Unit & TextHelper.FieldSeparator()
+                    str = str & ReportLine.Unit & TextHelper.FieldSeparator()
 
-                    _currentChallan.Suffix = ""
-                    str = str & _currentChallan.Suffix & TextHelper.FieldSeparator()
-                    _currentChallan.Comment = ""
-                    str = str & _currentChallan.Comment & TextHelper.FieldSeparator()
-
-                    If CDbl(acess) > 2012 Then
-                        If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
-                            _currentChallan.Phone = ""
-                            _currentChallan.Email = ""
-                        Else
-                            _currentChallan.Phone = getSectionCode27(Trim(CStr(AzRw(StringDecoder.ReadString(52677)))))
-                            _currentChallan.Email = CStr(AzRw(StringDecoder.ReadString(58709)))
-                        End If
-                    Else
-                        _currentChallan.Phone = ""
-                        _currentChallan.Email = ""
-                    End If
-                    str = str & _currentChallan.Phone & TextHelper.FieldSeparator()
-                    str = str & _currentChallan.Email & TextHelper.FieldSeparator()
+                    ReportLine.Suffix = ""
+                    str = str & ReportLine.Suffix & TextHelper.FieldSeparator()
+                    ReportLine.Comment = ""
+                    str = str & ReportLine.Comment & TextHelper.FieldSeparator()
 
                     If CDbl(acess) > 2012 Then
                         If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
-                            _currentChallan.Street = ""
-                            _currentChallan.City = ""
-                            _currentChallan.Zip = ""
-                            _currentChallan.Country = ""
+                            ReportLine.Phone = ""
+                            ReportLine.Email = ""
                         Else
-                            _currentChallan.Street = Trim("" & AzRw(StringDecoder.ReadString(58775)))
-                            _currentChallan.City = RowCounter.NormalizeCity(Trim("" & AzRw(StringDecoder.ReadString(58790))))
-                            _currentChallan.Zip = Trim("" & AzRw(StringDecoder.ReadString(58819)))
-                            _currentChallan.Country = RowCounter.NormalizeCountry("" & AzRw(StringDecoder.ReadString(58846)))
+                            ReportLine.Phone = getSectionCode27(Trim(CStr(AzRw(StringDecoder.ReadString(52677)))))
+                            ReportLine.Email = CStr(AzRw(StringDecoder.ReadString(58709)))
                         End If
                     Else
-                        _currentChallan.Street = ""
-                        _currentChallan.City = ""
-                        _currentChallan.Zip = ""
-                        _currentChallan.Country = ""
+                        ReportLine.Phone = ""
+                        ReportLine.Email = ""
                     End If
-                    str = str & _currentChallan.Street & TextHelper.FieldSeparator()
-                    str = str & _currentChallan.City & TextHelper.FieldSeparator()
-                    str = str & _currentChallan.Zip & TextHelper.FieldSeparator()
-                    str = str & _currentChallan.Country & TextHelper.FieldSeparator()
+                    str = str & ReportLine.Phone & TextHelper.FieldSeparator()
+                    str = str & ReportLine.Email & TextHelper.FieldSeparator()
+
+                    If CDbl(acess) > 2012 Then
+                        If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
+                            ReportLine.Street = ""
+                            ReportLine.City = ""
+                            ReportLine.Zip = ""
+                            ReportLine.Country = ""
+                        Else
+                            ReportLine.Street = Trim("" & AzRw(StringDecoder.ReadString(58775)))
+                            ReportLine.City = RowCounter.NormalizeCity(Trim("" & AzRw(StringDecoder.ReadString(58790))))
+                            ReportLine.Zip = Trim("" & AzRw(StringDecoder.ReadString(58819)))
+                            ReportLine.Country = RowCounter.NormalizeCountry("" & AzRw(StringDecoder.ReadString(58846)))
+                        End If
+                    Else
+                        ReportLine.Street = ""
+                        ReportLine.City = ""
+                        ReportLine.Zip = ""
+                        ReportLine.Country = ""
+                    End If
+                    str = str & ReportLine.Street & TextHelper.FieldSeparator()
+                    str = str & ReportLine.City & TextHelper.FieldSeparator()
+                    str = str & ReportLine.Zip & TextHelper.FieldSeparator()
+                    str = str & ReportLine.Country & TextHelper.FieldSeparator()
 
                     ' Six parts are joined with the same separator and trimmed after each join. An
                     ' empty part still adds its separator, so the number of parts stays fixed.
@@ -360,142 +360,142 @@ Partial Public Class Frm_ExcelUtility
                         ' codes and are blank for every other code. Landline and Gender are filled
                         ' the same way in both branches.
                         If CDbl(acess) >= 2016 And (Trim(CStr(AzRw(StringDecoder.ReadString(57719)))) = StringDecoder.ReadString(34445) Or Trim(CStr(AzRw(StringDecoder.ReadString(57719)))) = StringDecoder.ReadString(34466) Or Trim(CStr(AzRw(StringDecoder.ReadString(57719)))) = StringDecoder.ReadString(34487)) Then
-                            _currentChallan.Note = Trim(StripDisallowedChars(CStr(AzRw(StringDecoder.ReadString(59003)))) & "")
-                            _currentChallan.Fax = Trim(StripDisallowedChars(CStr(AzRw(StringDecoder.ReadString(59018)))) & "")
-                            _currentChallan.Website = StripDisallowedChars(stri)
-                            _currentChallan.Mobile = Trim("" & AzRw(StringDecoder.ReadString(59037)))
+                            ReportLine.Note = Trim(StripDisallowedChars(CStr(AzRw(StringDecoder.ReadString(59003)))) & "")
+                            ReportLine.Fax = Trim(StripDisallowedChars(CStr(AzRw(StringDecoder.ReadString(59018)))) & "")
+                            ReportLine.Website = StripDisallowedChars(stri)
+                            ReportLine.Mobile = Trim("" & AzRw(StringDecoder.ReadString(59037)))
                             ' Landline is filled only when this cell equals that code. If the
                             ' amount cell is empty, a fixed text is written instead of a number.
                             If AzRw(StringDecoder.ReadString(52677)) = StringDecoder.ReadString(34556) Then
                                 If ("" & AzRw(StringDecoder.ReadString(58398))) <> "" Then
-                                    _currentChallan.Landline = FormatNumber("" & AzRw(StringDecoder.ReadString(58398)), 2, TriState.True, TriState.False, TriState.False)
+                                    ReportLine.Landline = FormatNumber("" & AzRw(StringDecoder.ReadString(58398)), 2, TriState.True, TriState.False, TriState.False)
                                 Else
-                                    _currentChallan.Landline = StringDecoder.ReadString(1013)
+                                    ReportLine.Landline = StringDecoder.ReadString(1013)
                                 End If
                             Else
-                                _currentChallan.Landline = ""
+                                ReportLine.Landline = ""
                             End If
-                            _currentChallan.Department = ""
-                            _currentChallan.Title = ""
-                            _currentChallan.Salutation = ""
-                            _currentChallan.Nickname = ""
-                            _currentChallan.[Alias] = ""
+                            ReportLine.Department = ""
+                            ReportLine.Title = ""
+                            ReportLine.Salutation = ""
+                            ReportLine.Nickname = ""
+                            ReportLine.[Alias] = ""
                             If CDbl(acess) >= 2023 Then
-                                _currentChallan.Gender = Trim("" & AzRw(StringDecoder.ReadString(59263)))
+                                ReportLine.Gender = Trim("" & AzRw(StringDecoder.ReadString(59263)))
                             Else
-                                _currentChallan.Gender = ""
+                                ReportLine.Gender = ""
                             End If
-                            _currentChallan.Nationality = ""
-                            _currentChallan.Occupation = ""
-                            _currentChallan.Employer = ""
-                            _currentChallan.Memo = ""
-                            str = str & _currentChallan.Note & TextHelper.FieldSeparator()
-                            str = str & _currentChallan.Fax & TextHelper.FieldSeparator()
-                            str = str & _currentChallan.Website & TextHelper.FieldSeparator()
-                            str = str & _currentChallan.Mobile & TextHelper.FieldSeparator()
-                            str = str & _currentChallan.Landline & TextHelper.FieldSeparator()
-                            str = str & _currentChallan.Department & TextHelper.FieldSeparator()
-                            str = str & _currentChallan.Title & TextHelper.FieldSeparator()
-                            str = str & _currentChallan.Salutation & TextHelper.FieldSeparator()
-                            str = str & _currentChallan.Nickname & TextHelper.FieldSeparator()
-                            str = str & _currentChallan.[Alias] & TextHelper.FieldSeparator()
-                            str = str & _currentChallan.Gender & TextHelper.FieldSeparator()
-                            str = str & _currentChallan.Nationality & TextHelper.FieldSeparator()
-                            str = str & _currentChallan.Occupation & TextHelper.FieldSeparator()
-                            str = str & _currentChallan.Employer & TextHelper.FieldSeparator()
+                            ReportLine.Nationality = ""
+                            ReportLine.Occupation = ""
+                            ReportLine.Employer = ""
+                            ReportLine.Memo = ""
+                            str = str & ReportLine.Note & TextHelper.FieldSeparator()
+                            str = str & ReportLine.Fax & TextHelper.FieldSeparator()
+                            str = str & ReportLine.Website & TextHelper.FieldSeparator()
+                            str = str & ReportLine.Mobile & TextHelper.FieldSeparator()
+                            str = str & ReportLine.Landline & TextHelper.FieldSeparator()
+                            str = str & ReportLine.Department & TextHelper.FieldSeparator()
+                            str = str & ReportLine.Title & TextHelper.FieldSeparator()
+                            str = str & ReportLine.Salutation & TextHelper.FieldSeparator()
+                            str = str & ReportLine.Nickname & TextHelper.FieldSeparator()
+                            str = str & ReportLine.[Alias] & TextHelper.FieldSeparator()
+                            str = str & ReportLine.Gender & TextHelper.FieldSeparator()
+                            str = str & ReportLine.Nationality & TextHelper.FieldSeparator()
+                            str = str & ReportLine.Occupation & TextHelper.FieldSeparator()
+                            str = str & ReportLine.Employer & TextHelper.FieldSeparator()
                             ' xplaceHidetxt is applied to the whole line, separators included, and
                             ' the newline is added after it.
-                            str = xplaceHidetxt(str & _currentChallan.Memo & TextHelper.FieldSeparator()) & Environment.NewLine
+                            str = xplaceHidetxt(str & ReportLine.Memo & TextHelper.FieldSeparator()) & Environment.NewLine
                         Else
-                            _currentChallan.Note = ""
-                            _currentChallan.Fax = ""
-                            _currentChallan.Website = ""
-                            _currentChallan.Mobile = ""
-                            _currentChallan.Mobile = ""
+                            ReportLine.Note = ""
+                            ReportLine.Fax = ""
+                            ReportLine.Website = ""
+                            ReportLine.Mobile = ""
+                            ReportLine.Mobile = ""
                             If AzRw(StringDecoder.ReadString(52677)) = StringDecoder.ReadString(34556) Then
                                 If ("" & AzRw(StringDecoder.ReadString(58398))) <> "" Then
-                                    _currentChallan.Landline = FormatNumber("" & AzRw(StringDecoder.ReadString(58398)), 2, TriState.True, TriState.False, TriState.False)
+                                    ReportLine.Landline = FormatNumber("" & AzRw(StringDecoder.ReadString(58398)), 2, TriState.True, TriState.False, TriState.False)
                                 Else
-                                    _currentChallan.Landline = StringDecoder.ReadString(1013)
+                                    ReportLine.Landline = StringDecoder.ReadString(1013)
                                 End If
                             Else
-                                _currentChallan.Landline = ""
+                                ReportLine.Landline = ""
                             End If
-                            _currentChallan.Department = ""
-                            _currentChallan.Title = ""
-                            _currentChallan.Salutation = ""
-                            _currentChallan.Nickname = ""
-                            _currentChallan.[Alias] = ""
+                            ReportLine.Department = ""
+                            ReportLine.Title = ""
+                            ReportLine.Salutation = ""
+                            ReportLine.Nickname = ""
+                            ReportLine.[Alias] = ""
                             If CDbl(acess) >= 2023 Then
-                                _currentChallan.Gender = Trim("" & AzRw(StringDecoder.ReadString(59263)))
+                                ReportLine.Gender = Trim("" & AzRw(StringDecoder.ReadString(59263)))
                             Else
-                                _currentChallan.Gender = ""
+                                ReportLine.Gender = ""
                             End If
-                            _currentChallan.Nationality = ""
-                            _currentChallan.Occupation = ""
-                            _currentChallan.Employer = ""
-                            _currentChallan.Memo = ""
-                            str = str & _currentChallan.Note & TextHelper.FieldSeparator()
-                            str = str & _currentChallan.Fax & TextHelper.FieldSeparator()
-                            str = str & _currentChallan.Website & TextHelper.FieldSeparator()
-                            str = str & _currentChallan.Mobile & TextHelper.FieldSeparator()
-                            str = str & _currentChallan.Landline & TextHelper.FieldSeparator()
-                            str = str & _currentChallan.Department & TextHelper.FieldSeparator()
-                            str = str & _currentChallan.Title & TextHelper.FieldSeparator()
-                            str = str & _currentChallan.Salutation & TextHelper.FieldSeparator()
-                            str = str & _currentChallan.Nickname & TextHelper.FieldSeparator()
-                            str = str & _currentChallan.[Alias] & TextHelper.FieldSeparator()
-                            str = str & _currentChallan.Gender & TextHelper.FieldSeparator()
-                            str = str & _currentChallan.Nationality & TextHelper.FieldSeparator()
-                            str = str & _currentChallan.Occupation & TextHelper.FieldSeparator()
-                            str = str & _currentChallan.Employer & TextHelper.FieldSeparator()
-                            str = xplaceHidetxt(str & _currentChallan.Memo & TextHelper.FieldSeparator()) & Environment.NewLine
+                            ReportLine.Nationality = ""
+                            ReportLine.Occupation = ""
+                            ReportLine.Employer = ""
+                            ReportLine.Memo = ""
+                            str = str & ReportLine.Note & TextHelper.FieldSeparator()
+                            str = str & ReportLine.Fax & TextHelper.FieldSeparator()
+                            str = str & ReportLine.Website & TextHelper.FieldSeparator()
+                            str = str & ReportLine.Mobile & TextHelper.FieldSeparator()
+                            str = str & ReportLine.Landline & TextHelper.FieldSeparator()
+                            str = str & ReportLine.Department & TextHelper.FieldSeparator()
+                            str = str & ReportLine.Title & TextHelper.FieldSeparator()
+                            str = str & ReportLine.Salutation & TextHelper.FieldSeparator()
+                            str = str & ReportLine.Nickname & TextHelper.FieldSeparator()
+                            str = str & ReportLine.[Alias] & TextHelper.FieldSeparator()
+                            str = str & ReportLine.Gender & TextHelper.FieldSeparator()
+                            str = str & ReportLine.Nationality & TextHelper.FieldSeparator()
+                            str = str & ReportLine.Occupation & TextHelper.FieldSeparator()
+                            str = str & ReportLine.Employer & TextHelper.FieldSeparator()
+                            str = xplaceHidetxt(str & ReportLine.Memo & TextHelper.FieldSeparator()) & Environment.NewLine
                         End If
                     Else
-                        _currentChallan.Note = ""
-                        _currentChallan.Fax = ""
-                        _currentChallan.Website = ""
-                        _currentChallan.Mobile = ""
-                        _currentChallan.Mobile = ""
+                        ReportLine.Note = ""
+                        ReportLine.Fax = ""
+                        ReportLine.Website = ""
+                        ReportLine.Mobile = ""
+                        ReportLine.Mobile = ""
                         If ("" & AzRw(StringDecoder.ReadString(52677))) = StringDecoder.ReadString(34556) Then
                             If ("" & AzRw(StringDecoder.ReadString(58398))) <> "" Then
-                                _currentChallan.Landline = FormatNumber("" & AzRw(StringDecoder.ReadString(58398)), 2, TriState.True, TriState.False, TriState.False)
+                                ReportLine.Landline = FormatNumber("" & AzRw(StringDecoder.ReadString(58398)), 2, TriState.True, TriState.False, TriState.False)
                             Else
-                                _currentChallan.Landline = StringDecoder.ReadString(1013)
+                                ReportLine.Landline = StringDecoder.ReadString(1013)
                             End If
                         Else
-                            _currentChallan.Landline = ""
+                            ReportLine.Landline = ""
                         End If
-                        _currentChallan.Department = ""
-                        _currentChallan.Title = ""
-                        _currentChallan.Salutation = ""
-                        _currentChallan.Nickname = ""
-                        _currentChallan.[Alias] = ""
+                        ReportLine.Department = ""
+                        ReportLine.Title = ""
+                        ReportLine.Salutation = ""
+                        ReportLine.Nickname = ""
+                        ReportLine.[Alias] = ""
                         If CDbl(acess) >= 2023 Then
-                            _currentChallan.Gender = Trim("" & AzRw(StringDecoder.ReadString(59263)))
+                            ReportLine.Gender = Trim("" & AzRw(StringDecoder.ReadString(59263)))
                         Else
-                            _currentChallan.Gender = ""
+                            ReportLine.Gender = ""
                         End If
-                        _currentChallan.Nationality = ""
-                        _currentChallan.Occupation = ""
-                        _currentChallan.Employer = ""
-                        _currentChallan.Memo = ""
-                        str = str & _currentChallan.Country & TextHelper.FieldSeparator()
-                        str = str & _currentChallan.Note & TextHelper.FieldSeparator()
-                        str = str & _currentChallan.Fax & TextHelper.FieldSeparator()
-                        str = str & _currentChallan.Website & TextHelper.FieldSeparator()
-                        str = str & _currentChallan.Mobile & TextHelper.FieldSeparator()
-                        str = str & _currentChallan.Landline & TextHelper.FieldSeparator()
-                        str = str & _currentChallan.Department & TextHelper.FieldSeparator()
-                        str = str & _currentChallan.Title & TextHelper.FieldSeparator()
-                        str = str & _currentChallan.Salutation & TextHelper.FieldSeparator()
-                        str = str & _currentChallan.Nickname & TextHelper.FieldSeparator()
-                        str = str & _currentChallan.[Alias] & TextHelper.FieldSeparator()
-                        str = str & _currentChallan.Gender & TextHelper.FieldSeparator()
-                        str = str & _currentChallan.Nationality & TextHelper.FieldSeparator()
-                        str = str & _currentChallan.Occupation & TextHelper.FieldSeparator()
-                        str = str & _currentChallan.Employer & TextHelper.FieldSeparator()
-                        str = xplaceHidetxt(str & _currentChallan.Memo & TextHelper.FieldSeparator()) & Environment.NewLine
+                        ReportLine.Nationality = ""
+                        ReportLine.Occupation = ""
+                        ReportLine.Employer = ""
+                        ReportLine.Memo = ""
+                        str = str & ReportLine.Country & TextHelper.FieldSeparator()
+                        str = str & ReportLine.Note & TextHelper.FieldSeparator()
+                        str = str & ReportLine.Fax & TextHelper.FieldSeparator()
+                        str = str & ReportLine.Website & TextHelper.FieldSeparator()
+                        str = str & ReportLine.Mobile & TextHelper.FieldSeparator()
+                        str = str & ReportLine.Landline & TextHelper.FieldSeparator()
+                        str = str & ReportLine.Department & TextHelper.FieldSeparator()
+                        str = str & ReportLine.Title & TextHelper.FieldSeparator()
+                        str = str & ReportLine.Salutation & TextHelper.FieldSeparator()
+                        str = str & ReportLine.Nickname & TextHelper.FieldSeparator()
+                        str = str & ReportLine.[Alias] & TextHelper.FieldSeparator()
+                        str = str & ReportLine.Gender & TextHelper.FieldSeparator()
+                        str = str & ReportLine.Nationality & TextHelper.FieldSeparator()
+                        str = str & ReportLine.Occupation & TextHelper.FieldSeparator()
+                        str = str & ReportLine.Employer & TextHelper.FieldSeparator()
+                        str = xplaceHidetxt(str & ReportLine.Memo & TextHelper.FieldSeparator()) & Environment.NewLine
                     End If
 
                     txtFile1.Append(str)

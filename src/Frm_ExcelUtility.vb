@@ -53,6 +53,7 @@ Partial Public Class Frm_ExcelUtility
     Public IsChallanInterestBlank As Boolean
     Public ExcelRowLmt35 As Double
     Private LastRow As Double
+    Private LastSerial As Double
     Private _currentIndex As Integer
     Private _deducteeCount As Integer
     ''' <summary>
