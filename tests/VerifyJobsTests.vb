@@ -39,22 +39,24 @@ Public Class VerifyJobsTests
     End Function
 
     ' The gate as a user meets it: Verify data and Generate text file stop at RegisterComponent, which
-    ' finds no licence and shows its message S105216; no check runs, nothing is marked or listed, and
-    ' Generate then asks to verify first.
+    ' finds no licence and shows its message S105216 (and the first time a file dialog, cancelled
+    ' here); the refusal S61298 follows. No check runs, nothing is marked or listed, and Generate
+    ' then asks to verify first.
     <Fact>
     Public Sub Gate_RefusesVerifyAndGenerate()
         Dim wb = Workbook(badDate:=True)
         MainWindow.Use(wb, "", TypeExcel, Sub(f, d)
-            Activation.LicenseValidator.ProxyPassword = Nothing ' as on a fresh start (the ADP job sets it)
+            Activation.LicenseValidator.ProxyPassword = "" ' as on a fresh start (the ADP job sets it)
             MainWindow.Click(f.VerifyDataToolStripMenuItem)
             Assert.Equal("ExcelTestVB: " & T(105216), d.Seen.First())
+            Assert.Equal("ExcelTestVB: " & T(61298), d.Seen.Last())
             Assert.Empty(Errors(f))
             Assert.False(Red(f, T(30733), 3, 7))
             Assert.False(f.pnlErrorList.Visible)
             MainWindow.Click(f.btn_GenerateText)
             Assert.Equal("ExcelTestVB: Please verify the file first", d.Seen.Last())
             Assert.Empty(Errors(f))
-        End Sub)
+        End Sub, Function() New Dialogs() With {.Buttons = {"OK", "Cancel"}})
     End Sub
 
     ' Job 4 behind the gate (IsInitialized set, so VerifyData_Brasatia_ETDS asks for no licence): the

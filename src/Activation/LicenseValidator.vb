@@ -38,7 +38,7 @@ Partial Module LicenseValidator
     Public IsDirty As Boolean
     Public IsLocked As Boolean
     Public ProxyUserName As String
-    Public ProxyPassword As String
+    Public ProxyPassword As String = ""
     Public ErrorText As String
     Public AttemptCount As Integer
     Public UseProxyCredentials As Boolean

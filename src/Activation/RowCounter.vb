@@ -11,11 +11,12 @@ Namespace Global.Activation
         Public Shared FormCode As String
         Public Shared ReportYear As Integer
         Public Shared DeductorName As String
-        ' Licence database of a multi-user install (server, database, install folder): points the
-        ' licence checks' connection (LicenseValidator.ProxyUserName) at it and opens it once.
-        ' False when the server does not answer; nothing else lets it pass.
+        ' Licence database of a multi-user install (server, database, install folder). The maker's
+        ' licence database can't be had, so this answers "not licensed": False, without connecting,
+        ' and the licence checks' connection (LicenseValidator.ProxyUserName) is left empty.
         Public Shared Function ValidateCode(ByVal server As String, ByVal dbName As String, ByVal folderPath As String) As Boolean
-            Return UseLicenceConnection(Function() Global.ExcelTestVB.mdlregistrationcheck.openConnection(server, dbName, folderPath))
+            LicenseValidator.ProxyUserName = ""
+            Return False
         End Function
 
         Public Shared Function chkoffice1(ByVal server As String, ByVal dbName As String, ByVal folderPath As String) As Boolean
@@ -23,20 +24,10 @@ Namespace Global.Activation
         End Function
 
         ' Single-user install: the year folder's data file names the licence database on this
-        ' machine. An empty path or no answer gives False.
+        ' machine. As ValidateCode: "not licensed", without connecting.
         Public Shared Function VerifyFile(ByVal dbFilePath As String) As Boolean
-            Return UseLicenceConnection(Function() Global.ExcelTestVB.mdlregistrationcheck.openConnectionSingleuser(dbFilePath))
-        End Function
-
-        ' Opens the connection and hands its string to the licence checks, or "" when it fails.
-        Private Shared Function UseLicenceConnection(ByVal open As Func(Of Boolean)) As Boolean
-            Dim ok As Boolean = False
-            Try
-                ok = open()
-            Catch ex As Exception
-            End Try
-            LicenseValidator.ProxyUserName = If(ok, Global.ExcelTestVB.mdlregistrationcheck.Glb_ConStr, "")
-            Return ok
+            LicenseValidator.ProxyUserName = ""
+            Return False
         End Function
 
         ' A Windows path written with forward slashes, as a file:/// address needs it.

@@ -1,9 +1,9 @@
 ' Stand-in for the program's SOAP client of its licence web service (ExcelTestVB.com.lansavia.www, a web
-' reference). Its address is the appSettings key "LicenceServiceUrl", by default this machine, where nothing
-' answers: every call fails and the caller's own fallback runs.
+' reference). It always refuses, with no address and no network call: LogTdsDetail answers 0 with no error
+' text (its callers take only 1 as licensed, and an error text would send them to their cached answer),
+' and CdkeyBlock answers True (blocked).
 Imports System.Web.Services
 Imports System.Web.Services.Protocols
-Imports System.Xml.Serialization
 
 Namespace ExcelTestVB.com.lansavia.www
 
@@ -29,22 +29,13 @@ Namespace ExcelTestVB.com.lansavia.www
 
         Public AuthHeaderValue As AuthHeader
 
-        Public Sub New()
-            Url = If(Global.System.Configuration.ConfigurationManager.AppSettings("LicenceServiceUrl"), "http://127.0.0.1/Service1.asmx")
-        End Sub
-
-        <SoapHeader("AuthHeaderValue")>
-        <SoapDocumentMethod("http://tempuri.org/LogTdsDetail", RequestNamespace:="http://tempuri.org/", ResponseNamespace:="http://tempuri.org/")>
         Public Function LogTdsDetail(data As TDSData, ByRef errorMsg As String) As Integer
-            Dim results = Invoke("LogTdsDetail", New Object() {data, errorMsg})
-            errorMsg = CStr(results(1))
-            Return CInt(results(0))
+            errorMsg = ""
+            Return 0
         End Function
 
-        <SoapHeader("AuthHeaderValue")>
-        <SoapDocumentMethod("http://tempuri.org/CdkeyBlock", RequestNamespace:="http://tempuri.org/", ResponseNamespace:="http://tempuri.org/")>
         Public Function CdkeyBlock(cdkey As String) As Boolean
-            Return CBool(Invoke("CdkeyBlock", New Object() {cdkey})(0))
+            Return True
         End Function
     End Class
 End Namespace
