@@ -87,13 +87,15 @@ Public Class StartJobsTests
     End Sub
 
     ' Job 3 at start (ImportExcelFile): challans go to the report sheet from row 3, deductees to S30733 from row 2.
+    ' Return dates (ddMMyyyy) are read day first, as on the Indian host the program is made for (LANG=en_IN).
     <Fact>
     Public Sub TextFileArgument_ImportsRecords()
         Dim dir = TestFiles.NewDir()
         Dim wb = TestWorkbook.Create(Path.Combine(dir, "return.xlsm"))
-        Dim txt = ReturnFile.Sample(TypeExcel, 2, 2).Save(Path.Combine(dir, "return.txt"))
+        Dim txt = ReturnFile.Sample(TypeExcel, 2, 2).Deductee(3, "DEDUCTEE 2-3", 300, "14112021").Save(Path.Combine(dir, "return.txt"))
         MainWindow.Use(wb, txt, TypeExcel, Sub(f, d)
             AssertImported(f, d)
+            Assert.Equal({"05-04-2019", "14-11-2021", "14-11-2021"}, {Cell(f, T(30733), 2, 7), Cell(f, T(30733), 6, 7), Cell(f, T(30733), 6, 15)})
         End Sub)
     End Sub
 

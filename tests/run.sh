@@ -10,6 +10,8 @@ fi
 dotnet build tests/ExcelTestVB.Tests.vbproj -nologo -v q -clp:NoSummary
 packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
 export MONO_IOMAP=all
+# The program is made for an Indian host: dates like 14/11/2021 are read day first.
+export LANG=en_IN.UTF-8
 out=$(mktemp)
 xvfb-run -a mono "$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
   tests/bin/Debug/net48/ExcelTestVB.Tests.dll -parallel none -noshadow -noappdomain | tee "$out" || true
