@@ -18,11 +18,46 @@ Partial Public Class Frm_ExcelUtility
     ''' </summary>
     Private Function BuildReport2(ByVal pFinancialYear20 As String) As String
         Dim strString20 As String
-        Dim sRow20, strdeductorsecCode20, strdeductorscBasis20, strdeductorscount20, besectionamt20, strdeductorsechigher20, strsellerpannum20, strobranch20,
-            strDeducteename20, strDeducteebirthinno20, strStateName20, strGstinnum20, strobranch01_20, strobranchcode20, strDeducteedob20, strobranchname20,
-            strResidentialstatus20, strDatededuct20, strAckno20, strRemark20, strdeclflag20, strTDSPaid20, strTDSDeposit20, strDebitfeeamt20, strInterestamt20,
-            strDebitfeeOinstratio20, strOinstdutyamt20, strOthers20, strGrandtotal20, strtotaltds20, strFilteredTotal3_20, strFilteredTotal4_20, strFilteredTotal5_20,
-            strinterestrate20, stramountpayment20, strOtherremarks20, strPANStat20, strSPECRATEindi20, strBalanceAmount20, strdateremitnv20 As String
+        Dim sRow20 As String
+        Dim strdeductorsecCode20 As String
+        Dim strdeductorscBasis20 As String
+        Dim strdeductorscount20 As String
+        Dim besectionamt20 As String
+        Dim strdeductorsechigher20 As String
+        Dim strsellerpannum20 As String
+        Dim strobranch20 As String
+        Dim strDeducteename20 As String
+        Dim strDeducteebirthinno20 As String
+        Dim strStateName20 As String
+        Dim strGstinnum20 As String
+        Dim strobranch01_20 As String
+        Dim strobranchcode20 As String
+        Dim strDeducteedob20 As String
+        Dim strobranchname20 As String
+        Dim strResidentialstatus20 As String
+        Dim strDatededuct20 As String
+        Dim strAckno20 As String
+        Dim strRemark20 As String
+        Dim strdeclflag20 As String
+        Dim strTDSPaid20 As String
+        Dim strTDSDeposit20 As String
+        Dim strDebitfeeamt20 As String
+        Dim strInterestamt20 As String
+        Dim strDebitfeeOinstratio20 As String
+        Dim strOinstdutyamt20 As String
+        Dim strOthers20 As String
+        Dim strGrandtotal20 As String
+        Dim strtotaltds20 As String
+        Dim strFilteredTotal3_20 As String
+        Dim strFilteredTotal4_20 As String
+        Dim strFilteredTotal5_20 As String
+        Dim strinterestrate20 As String
+        Dim stramountpayment20 As String
+        Dim strOtherremarks20 As String
+        Dim strPANStat20 As String
+        Dim strSPECRATEindi20 As String
+        Dim strBalanceAmount20 As String
+        Dim strdateremitnv20 As String
         Try
             Dim objFSO20 As New Scripting.FileSystemObject
             Dim strContents As New System.Text.StringBuilder

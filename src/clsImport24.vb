@@ -20,7 +20,8 @@ Public Class clsImport24
     Dim swFileR As System.IO.StreamWriter
     Dim srFileReader As System.IO.StreamReader
     Dim strFileName, lastRowValue, strLocationF As String
-    Dim trnSplit As String = "/", dtFMT As String = "dd-MM-yyyy"
+    Dim trnSplit As String = "/"
+    Dim dtFMT As String = "dd-MM-yyyy"
     ''' <summary>
     ''' True when the challan number from the last DD line is 15 characters long and starts with
     ''' digit 0. It returns False before any DD line is read.

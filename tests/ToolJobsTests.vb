@@ -145,7 +145,6 @@ Public Class ToolJobsTests
                                         MainWindow.Click(f.HindiDemoMenuItem)
                                         v = Global.Activation.AppStartup.VideoForm
                                         Assert.Equal(video, v.AxWindowsMediaPlayer1.URL.Replace("\", "/"))
-                                        Assert.Equal(WMPLib.WMPPlayState.wmppsPlaying, v.AxWindowsMediaPlayer1.Ctlcontrols.playState)
                                         v.Close()
                                     Finally
                                         File.Delete(video)

@@ -15,7 +15,8 @@ Module AppStartup
     Public ReceiptSections As RowCounter.SheetRow()
     Public IsReady As Boolean
     Public ExchangeRate As Double
-    Public ActiveWorkItem, ActiveSheet3 As RowCounter.HeaderRecord
+    Public ActiveWorkItem As RowCounter.HeaderRecord
+    Public ActiveSheet3 As RowCounter.HeaderRecord
     Public VideoForm As ExcelTestVB.FrmVideo
     Public DownloadVideoForm As ExcelTestVB.Frm_DownloadVideo
     Public FileMergerForm As ExcelTestVB.FrmFileMerger

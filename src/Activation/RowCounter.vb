@@ -99,465 +99,2716 @@ Namespace Global.Activation
             Return NormalizeCode(text)
         End Function
 
-    Public Structure Record
-        Public Address1, Address2, Address3, Address4, Address5, Amount2, AmountOther, ApprovalNo, AreaCode As String
-        Public Areaname, BSR_Code, BsrCode, BuyerPan, CSTDate, CSTNo, CSTRate, CategCode, Category As String
-        Public CertificateNo, CessAmount, CessPer, ChallanCin, ChallanDate, ChallanNo, ChallanRef As String
-        Public ChallanSerialNo, Challan_Mode, City, Code, Column02, Column03, Column04, Column05, Column06 As String
-        Public Column07, Column09, Column1, Column10, Column11, Column12, Column12Text, Column13, Column14 As String
-        Public Column14Text, Column15, Column15Text, Column16, Column16Text, Column17, Column17Text As String
-        Public Column18, Column19, Column19Text, Column2, Column20, Column20Text, Column21, Column21Text As String
-        Public Column22, Column23, Column23Text, Column24, Column24Text, Column24Value, Column25, Column26 As String
-        Public Column27, Column28, Column29, Column3, Column30, Column31, Column4, Column47, Column49Value As String
-        Public Column5, Column6, Column7, Column8, Column9, CustName, Custcode, DPrice2, Date_Deposit As String
-        Public DedDate, DeducteeName, DeducteeType, DeductionDate, DepositDate, Detail1, Detail2, Detail3 As String
-        Public DormantEnable, DormantFlag, Dprice1, DtChallan, DupAmount, EduCess, EducationCess As String
-        Public ExtractInfo, FatherName, FeeAmount, Field03, Field06, Field07, Field08, Field09, Field10 As String
-        Public Field11, Field12, Field13, Field14, Field15, Field16, Field17, Field18, Field19, Field2 As String
-        Public Field20, Field21, Field22, Field23, Field24, Field25, Field26, Field27, Field29, Field3 As String
-        Public Field30, Field31, Field32, Field33, Field4, Field5, Field6, Field7, Field9, Financialyear As String
-        Public FixedText, Flag, FlagText1, FlagText2, FormNo, Fvupchangetype, GRNNo, GodownCode, Godownname As String
-        Public GroupCode, HigherEduCess, Interest, InterestAmount, InterestApportioned, ItemCode, ItemText As String
-        Public Itemname, LSTDate, LSTNo, Last_KeyPayment, LateFee, Location, MRP, Minmt, MinorHead, Month As String
-        Public Narration, Nationality, NatureType, NoBillBillNo, NoBillNo, No_Book_Entries, OHeadId As String
-        Public OldHeadId, OtherAmount, OthersApportioned, Pan, PanNo, PartyName, Pay_CIN, Pay_Online_Cnt As String
-        Public Pay_Reference, PaymentDate, PaymentMode, PinCode, PkSize, Rate, RateClass, RecordNo As String
-        Public RecordType, Rectificationflag, Rectimode, Remarks, Remarks2, ResidentStatus, RevTanno As String
-        Public RowIndex, RowRef, SId, SectionCode, SectionId, SerialNo, Staff_EName, StateName, Status As String
-        Public StatusCode, Surcharge, SurchargeAmount, TAXType, TaxAmount, TaxableAmount, TdsRate As String
-        Public TdsVoucherNo, Tot_TV, Total26Q, TotalDeposited, TransactionCode, UOMCode, Uprice, VATRate As String
-        Public Vrdate, account_no, bank_name, batchno, branch, catcode, date_of_birth, date_of_joining As String
-        Public date_of_leaving, department, designation, email, father_name, grade, ifsc_code, pan_no As String
-        Public phone_no, pin_code, sDODCustGSTIN, sDODFstName, sDODGSTINBuy, sDODLstName, sDODName As String
-        Public sDODPANBuy, sDODPanNo, sDODPanNo_New, sDODPurchDt, sDODQty, sDODRRNDt, sDODRRNNo As String
-        Public sDODServiceCatg, sDODTCSAmtToBill, sDODTCSGSTAmt, sDODTCSGSTCD, sDODTCSGSTCITDetails As String
-        Public sDODTCSGSTRate, sDODTCSSTAmt, sDODTCSSTCD, sDODTCSSTCITDetails, sDODTCSSTRate, sDODTDSCD As String
-        Public sDODTDSDt, sDODUPC, sDODUPC2, sNature_Of_Rmtnce, sOrgnl_Doc_Nm, sProdId, sRNGLICNo As String
-        Public sServiceFor, sSheetName, sTypeOfProduct, sTypeOfProduct_ExpiryDt, sex, staff_Name, staff_id As String
-        Public state, strDeductorSrNo, surRate, tdsExcelAmountDeductedDeclationUnderSection197122 As String
-        Public tdsExcelAmountPaidColumn27, tdsExcelAmtCredited11, tdsExcelAmtDeductedFromSalary As String
-        Public tdsExcelBSRCodeColumn43, tdsExcelDateOfDepositColumn29, tdsExcelDateOfPayColumn26 As String
-        Public tdsExcelDeducteeCodeColumn3, tdsExcelDeductionRateColumn53 As String
-        Public tdsExcelEdlBalanceAtTheEndOfReturnPeriodColumn484950Outstanding, tdsExcelOfPayAllYearColumn54 As String
-        Public tdsExcelOfPayExcessColumn55, tdsExcelPaidBaseColumn31, tdsExcelReviseSection12AmtDeducted As String
-        Public tdsExcelReviseTdsDeducted194b, tdsExcelReviseTdsDeposited194b, tdsExcelReviseTdsFees16 As String
-        Public tdsExcelReviseTdsInterest16, tdsExcelSectionCodeColumn1, tdsExcelTdsDeductedColumn14 As String
-        Public tdsExceldeducteeCategoriesColumn9, vrnopref, AmtOfDeduction, AmtOfPayment, AmtPayCredit As String
-        Public BookIdenNo, CertDate, CertDtAsy, CertNo, CertNoAsy, ClidRef, Column, Commodity_Code As String
-        Public DateOfDeduction, DateOfTDS, DeducteeCountryCode, DeducteePan, DeducteebookCode, DeducterRegNo As String
-        Public Diverse_Coefficient, Document_Type_code, DtPayRetCmpl, DtdBook, Duty_Credit_Amount As String
-        Public Duty_Credit_Indicator, End_Use, End_Use_Item, End_Use_Percentage, Indoc_Index_number As String
-        Public L_Higher14ADetail, Line, MVT, MVT_Field, Measurement_Unit_Code_Additional_Unit, Name As String
-        Public NatOfTransaction, Net_Mass, NilDeclFormNum, Original_Code, Overleaf_Document As String
-        Public PMC_Report_table, Page, Payment_Method_Code, RatDeduction, RefNo, Reserved, SAD_Box_31_Unit As String
-        Public SAD_Box_43, SAD_Box_44, SAD_Box_47_Duty_Tax_Base_Amt, SAD_Box_5, Section, ShortfallDate As String
-        Public Special_Indicator, StatementBookType, TanApplyCertPanList, TdsDepositeClBal, TinCardNo As String
-        Public TinCardNoFinYear, TypeOfPayment, VAT_Measure, Valuation_Indicator, Valuation_Upshift As String
-        Public Value_Information_Index_Number As String
-        Public Amount, Balance, Column46Value, RevRecordNo, StockQty, VFPVrno, sSrno As Double
-        Public sTypeOfProduct_IssueDate, Amount_Paid_Paid_Adjustment, DetailOfTds, IndvdlHufEntinto As Double
-        Public Quantity, SAD_Box_43_Duty_Tax_Measure As Double
-    End Structure
-    Public Structure SheetRow
-        Public AckNo, ActRate, ActionName, ActionType, AddlTcsCollection, Address1, Address2, Address3 As String
-        Public Address4, Address5, Address6, AdminId, AggSuppProv28, Amount, AmountPaid, BillDate, BillNo As String
-        Public Book, BookEntry, BookEntryFlag, BookMonth, BookYear, Branchname, Buyer_Cd, CId, CertAmount As String
-        Public CertificateFlag, CertificateNo, CertificateNumber, Cess, CessAmount, ChallanDate, ChallanNo As String
-        Public Cmnt, Code263, Column03, Column05, Column06, Column07, Column09, Column1, Column10, Column11 As String
-        Public Column12, Column13, Column14, Column15, Column16, Column17, Column18, Column19, Column2 As String
-        Public Column20, Column21, Column22, Column23, Column24, Column25, Column27, Column3, Column30 As String
-        Public Column31, Column32, Column33, Column34, Column35, Column36, Column37, Column38, Column39 As String
-        Public Column4, Column40, Column41, Column42, Column43, Column44, Column45, Column46, Column47 As String
-        Public Column48, Column49, Column5, Column50, Column6, Column7, Column8, Column9, CompanyCode As String
-        Public ConcernedAuthorisedPerson, ConsigneeState, ContactNo, Country, CountryCode, DeductedDate As String
-        Public DeducteeCategory, DeducteeCode, DeducteeEmail, DeducteeName, DeducteePan, DeducteeType As String
-        Public Deductee_AmountTds, Deductee_Amountcess, Deductee_Amountsurcharge, DeductionDate As String
-        Public DeductorName_HSN, DeductorTAN, DeductorTan_HSN, DepositDate, Distributor_Cd, DtaaRate, EC As String
-        Public EduCess, EducationCess, EmailId, EntryMode, EntryType, ExAmt, ExtraValue1, ExtraValue2 As String
-        Public ExtraValue3, FileNumber, FinalTax, Flag, FormNo, Freight, GSTNO_HSN, GainAmount, GrossAmtWt As String
-        Public GroupCode, HE, HSN_Cd, HeId, HigherEduCess, Id, IncomeDesc, IncomeTax, ItemCode, ItemText As String
-        Public LastChallanNo, LastPAN, LastPanRefNo, LastTaxDeposited, LastTotalDeducted, LastTotalDeposited As String
-        Public LastTotalTax, LastTotalTaxDeducted, LastTotalTaxDeposited, LastTotalTds, LedgerName, LinkKey As String
-        Public Mode, Month, NRTDS_GrossingUpStatus_Code, Nature_of_Payment_Description, NoBillBillNo, OHead As String
-        Public OHeadId, OPFlag, OldPan, OldPanNo, OldPanReference, OtherName, OwnAmnt, OwnerName, PAN As String
-        Public PaidAmount, PaidDate, PanNo, PanNumber, PanNumberOld, PanRefNo, PanReference, ParentId As String
-        Public PartyName, PaymentAmount, PaymentDate, PhoneNo, PurchasePartyName, Qty, Quantity, Quarter As String
-        Public RateValue, ReasonCode, Rebate, RecordNo, RefNo, RefText, Remark, RemarkCode, RemittanceNature As String
-        Public RevAmountAsPerBooks_66q, RevAmountPaid_67y, RevAmountofTDSDeposittoGovt, RevAmtpaid_66s As String
-        Public RevChallanNo, RevDate, RevDateofPayment, RevDeducteeCode, RevDeductorBranchPANNo As String
-        Public RevDeductorBranchTanNo, RevDeduteeBranchPANNo, RevDemandraised As String
-        Public RevHigherRateApplicabilityCertiNo, RevINVDate, RevINVNo, RevMinTDS As String
-        Public RevOrigDeductorBranchTanNo, RevPaymentCategory, RevRateDifferential As String
-        Public RevSectionunderwhichPaymentMade, RevTDSdeducted_68z, RevTDSdeducteenonPAN, RevTDSdeposit_66u As String
-        Public RevTDSdeposittoGovt_68x, RevTDSrateminus_68w, RevTDSrateplus, RevTDSreturnQtr As String
-        Public RevTaxdeductedat_66t, Revbranchdivisioncode, Revccode, Revcreditonc, Revincome, Revoldtdsmnt As String
-        Public RowIndex, RowMode, RowRef, RunningTotal, SB, SId, Section, SectionCode, SectionID As String
-        Public SectionInfo, SectionNo, SellerBillingAddress_HSN, SerialNo, SrNo, StaffID, State_HSN, Status As String
-        Public StatusValue, SurType_TaxRate, Surcharge, SurchargeAmount, SurchargePer, TDSAmount, TDSBal As String
-        Public TDSBal_, TDSCal, TDSDate, TDSRate, TId, Tax, Tax1, TaxAfterSurcharge, TaxAmount, TaxDeposited As String
-        Public TaxId, TaxIdNo, TaxRate, Tax_BalCapGain_Int, Tds, TdsVoucherNo, Tds_Surcharge As String
-        Public ThresholdAmount, TinNumber, TotTDS, TotalAmnt, TotalCreditToSupp, TotalDeducted As String
-        Public TotalDeposited, TotalTax, TotalTaxDeducted, TotalTaxDeposited, TotalTds, Total_Tax As String
-        Public TransactionDate, TransporterDeductorName, TypeofFileMovement, Unit, UpdateMode As String
-        Public approvedScheme, assessmentYear_Opt, dateTimeBSR, lowerTaxCert_Rate, lowerTaxCert_Sec As String
-        Public lowerTaxCert_validFrom, lowerTaxCert_validTill, mDeductorMasterID, panValid_invalid As String
-        Public pay_Cr_Acc, res_nonRes_Oth, sec_endDate, sec_startDate, seq, tds_onAmt, totTdsCredited_FCY As String
-        Public totalGrossedPayments_FCY, totalPayOrCredToSupp_FCY, vouType As String
-        Public ReferenceNo, RevMaterialcodeMiscode, RevTanno As Double
-    End Structure
-    Public Structure HeaderRecord
-        Public ACKNO, ADDRESS, AMOUNT_3, ASSESMENTYEAR, ASSISTANTNAME, AccountCode, AccountName, Accounttype As String
-        Public Address1, Address2, Address3, Address4, Address5, AddressChanged, AnnualIncome, Approver As String
-        Public B2BFlag, BANKADD, BANKNAME, BR_ADD1, BR_Ag_Reg_Date, BR_BusType, BR_CST_NO, BR_City As String
-        Public BR_Country, BR_EMAIL, BR_LBT_NO, BR_PAN_No, BR_PHONE, BR_PRE_BR_NAME, BR_PRE_BR_NO, BR_REG_NO As String
-        Public BR_SERVICE_TAX_NO, BR_STARTEGY_DATE, BR_TAN_NO, BR_TYPE, BR_VAT_NO, BR_Zip_Code, Bank_Acccode As String
-        Public BankholderName, Batch, Bene_Name, Bene_code, Blank, CHNO, Carrier, Category, Categoty As String
-        Public ChalanCount, ChallanDate, ChallanMode, ChallanNo, ChallanOf, ChallanRemarks, Channel, City As String
-        Public CityName, Code, Column40, Column42, Column43, Comment, Contact, Counter, Country, Currency As String
-        Public DATEDEPOSIT, DATEJOIN, DESIGNATION, [Date], DateStamp, DateText, DdoAddress2, DdoAddress3 As String
-        Public DdoBranchCode, DdoCellNo, DdoCity, DdoCode, DdoEmail, DdoName, DdoPincode, DdoStateCode As String
-        Public DdoTan, DeductorAddress1, DeductorAddress2, DeductorAddress3, DeductorAddress4 As String
-        Public DeductorBranch, DeductorCellNo, DeductorCity, DeductorName, DeductorPincode As String
-        Public DeductorStateCode, DeductorType, Department, Description, Destination, DetailCategory As String
-        Public DetailCodeText, DetailColumn17, DetailColumn18, DetailColumn19, DetailColumn20 As String
-        Public DetailColumn21, DetailColumn22, DetailColumn23, DetailColumn24, DetailColumn26 As String
-        Public DetailColumn27, DetailColumn28, DetailColumn29, DetailColumn30, DetailColumn32 As String
-        Public DetailColumn33, DetailColumn34, DetailColumn35, DetailColumn36, DetailColumn37 As String
-        Public DetailColumn38, DetailColumn40, DetailColumn41, DetailColumn42, DetailColumn43, DetailEndText As String
-        Public DetailExtraA, DetailField17, DetailField18, DetailField19, DetailField20, DetailField21 As String
-        Public DetailField22, DetailField23, DetailField24, DetailField26, DetailField27, DetailField28 As String
-        Public DetailField29, DetailField30, DetailField32, DetailField33, DetailField34, DetailField35 As String
-        Public DetailField36, DetailField37, DetailField38, DetailField40, DetailField41, DetailField42 As String
-        Public DetailField43, DetailFullPeriod, DetailNote, DetailReference, DetailStartText As String
-        Public DetailStateName, DetailStateNameAlt, EMPLOYEENAME, EMPLOYERREFNO, EMPPANNO, Email, Extra As String
-        Public FATHERNAME, FC_Acc_Block, FC_BR_DESIG, FC_BR_DISTICT, FC_BR_Inst_Acc_No, FC_BR_Inst_IFSC As String
-        Public FC_BR_Inst_Name, FINANCIALYEAR, FINANCIALYEARTEXT, FORMNO, Filename, Group, Heading, IFSCCODE As String
-        Public InterestTax, Length2, Lot, Method, Militaryno, Mode, Name2, NatureOfPayment, NonSerCon As String
-        Public NonSerPur, Note2, Note3, Note4, Note5, Note6, Note7, Notes, Owner, PANCARDNO, PERIOD, Pallet As String
-        Public PanAreacode, PanNo, Passportno, Phone, Pin, PinCode, PortalAckNo, Position, PostalCode As String
-        Public Priority, Quantity, Reason, RecordLen, RecordMode, Reference, Region, Remark, ReportName As String
-        Public ResponsibleAddress1, ResponsibleAddress2, ResponsibleAddress3, ResponsibleAddress4 As String
-        Public ResponsibleAddress5, ResponsibleDesignation, ResponsibleEmail, ResponsibleMobile As String
-        Public ResponsibleName, ResponsiblePin, ResponsibleStdCode, Reviewer, Route, Segment, SerCon, SerPur As String
-        Public Serial, Stamp, State, Status, StdCode, SubCategory2, SubCategory3, SubCategory4, SubCategory6 As String
-        Public Subcategory1, Subcategory5, Summary, TCommafin, TFinan, TOTALCONTR, TRANSFEROTHERPF As String
-        Public TSalcount, TTranCount, Tag, Tccace, Terms, Test, Tgencount, Tgendebit, Tgennoncou, Tier As String
-        Public TipCount, Tmonthcount, TotalChallanBalance, TotalTax, Trecord, Tsupportfile, Ttotaldrawn As String
-        Public UNDERASSESMENT, Website, assesscode, carryforword, checker, chllanNoEari, dateofEarlier As String
-        Public deductionmonth, filler, fillername, fvu, naturecode, otherSoruce, othertax, pcodevalue As String
-        Public pdateonchallan, sname, srcofptax, totalTds, [error] As String
-        Public AMOUNT, AmountValue, Discount, Tax, Total, Volume, Weight As Double
-    End Structure
-    Public Structure SalaryRow
-        Public AG_BR_APPR_DATE, AG_PAN_NO, AadharNo, ActiveDate, AdjustmentAmount, Ag_Co_Status, Ag_Last_tcn As String
-        Public Ag_Member_number, Ag_Next_due_date, Ag_Status_Date, Ag_balance, Ag_borrower_acc_number As String
-        Public Ag_disbursement_date, Ag_fc_last_run, Ag_last_transaction_date, Ag_loan_application_date As String
-        Public Ag_loan_purpose_code, Ag_process_date, Ag_sanction_amt, Ag_sd_acc_number, Ag_sd_acc_type As String
-        Public Ag_sd_adjacc_number, Ag_sd_bank, Ag_ver_from, Ag_ver_to, AlBankCharge, AltField17, AltField18 As String
-        Public AltField23, AltField24, Amount, Amount1, Amount2, Amount3, Ao_ho, Arrear_House_Property As String
-        Public Arrear_Salary, Average, BL_DISTIB_A, BL_DISTRIB_Y, BL_FCIR_PROG, BMS_CO_LAST_CREDIT_TRANS As String
-        Public BR_APPR_STATUS, BR_LAST_TRANSC_AMT, BR_LAST_TRANSC_DATE, BR_LAST_TRANSC_MODE As String
-        Public BalanceTaxPayable, BankChargesFees, BankChargesOthers, BankCode, Bank_ACC_ECS As String
-        Public BankchargeSurcharge, BasicSalary, Basic_Pension, Bonus, BonusAmount, Bonus_Advance As String
-        Public Borrower_name, BrBorr_Demand_mode, BrBorr_change_mode, Branch_FC, Branch_Lender_Code As String
-        Public CALL_PENDENCY_PRESENT, CBankNum, CHALN_Fee_234E_Amo, CHLN_TaxAmo_Ded1, CHQNo As String
-        Public CO_LAST_TRANSC_AMT, CO_LAST_TRANSC_DATE, CO_LAST_TRANSC_MODE, CO_PRESENCE_PENDENCY, CST_DA As String
-        Public CST_IT, Category, CcIDD, ChanHealth, ChanInt, ChanSur, ChanTotal, ChapterVIADeduction As String
-        Public ChapterVIATotal, Children_Education, Code, Col, Col03, Col06, Col07, Col08, Col09, Col10 As String
-        Public Col11, Col12, Col16, Col17, Col17B, Col18, Col18B, Col21, Col22, Col23, Col23B, Col24, Col24B As String
-        Public Col25, Col26, Col27, Col28, Col29, Col31, Col34, Col35, Col36, Col37, Col38, Col39, Col41 As String
-        Public Col42, Col43, Col44, Col45, Col46, Col47, Col48, Col49, Col51, Col52, Col53, Col54, Col55 As String
-        Public Col56, Col57, Col58, Col59, Col60, Col61, Col62, Col63, Col64, Col65, Col66, Col67, Col68 As String
-        Public Col69, Col70, Col71, Col72, Col73, Col74, Col75, Col76, Col77, Col78, ColNo, Commission As String
-        Public Component1, Component2, Component3, Component4, Component5, Component6, Component7 As String
-        Public Component8, Component9, Condclsn, Conveyance, CreditBranch, Cst_AdvTaxPaid, Cst_AmtTaxPay As String
-        Public Cst_AnnualPayAadhaar, Cst_BankITNS, Cst_DefaultAmt, Cst_DiffAmt, Cst_EduCess, Cst_FeesSec As String
-        Public Cst_FromOth, Cst_GrnTotIncome, Cst_INTROthA, Cst_IT1, Cst_IT2, Cst_IT3, Cst_IT4, Cst_IT5 As String
-        Public Cst_IT6, Cst_IT6Amt, Cst_QuaterIncome1, Cst_QuaterIncome2, Cst_QuaterIncome3 As String
-        Public Cst_QuaterIncome4, Cst_RegFees, Cst_Sec16b, Cst_Sec16c, Cst_Sec80C, Cst_Sec80C4, Cst_Sec80CCC As String
-        Public Cst_Sec80CCCC, Cst_Sec80CCD, Cst_Sec80CCD1B, Cst_Sec80CCD2, Cst_Sec80CCDEmployer As String
-        Public Cst_Sec80CCG, Cst_Sec80D, Cst_Sec80DA, Cst_Sec80DDB, Cst_Sec80DDBI, Cst_Sec80E, Cst_Sec80EE As String
-        Public Cst_Sec80EEA, Cst_Sec80EEB, Cst_Sec80G, Cst_Sec80GCS, Cst_Sec80GGA, Cst_Sec80QQB As String
-        Public Cst_Sec80RRB, Cst_Sec80TTA, Cst_Sec80U, Cst_SecAmt, Cst_SecOthDed, Cst_SecOthers, Cst_SecT As String
-        Public Cst_SecTot, Cst_TDSCol, Cst_TDSDed, Cst_TTaxPayable, Cst_TotTaxPaid, Cst_contri As String
-        Public CurrentEmployerTds, CustID, DA, DAY_DIS, DAY_DUE, DIS_BAL_DUE_UP_TO_DATE, DIS_BAL_NO_OF_INNST As String
-        Public DMD_CO_BR_FOUR_TRANSC_MODE, DMD_CO_LDR_RACTN_AMT, DMD_CO_LDR_RACTN_DATE As String
-        Public DMD_FC_LAST_TRANS_AMT, DMD_FC_LAST_TRANS_DATE, DPDayCo, DUE_UP_TO_DATE, DateFrom, DateTo As String
-        Public DearnessAllowance, DeductionA, DeductionB, DeductionC, DeductionTyps, Discount, EDU_CESS_DA As String
-        Public EDU_CESS_IT, EPF_Arrear, EducationCess, Education_Cess_prev_kst, Educational_Expenses, EmpID As String
-        Public Empl_Name, EmployeeName, Employer_PF, EncshmntTyp, EntertainmentAllowance As String
-        Public Excess_Deduc_ofTax_Pt_on_ROS, Excessrebate_of_Incometx_on_Ros, Exemption1, Exemption2 As String
-        Public Exemption3, Exemption4, Exemption5, Exemption6, Exemption7, Exemption8, Exemption9 As String
-        Public FC_LAST_TRANS_MODE, FIELDPARTIAL_CURRENT_MONTH, FIELD_COLLNOTPREPOST_COM As String
-        Public FIELD_COLL_TCN_PENDENCY, FIELD_PARTIAL_LAST_YEAR, FIELD_SINGLE_PAYMENT_PARTIAL, FeesAmount As String
-        Public Field12, Field17, Field18, Field21, Field22, Field23, Field24, Field25, Field26, Field27 As String
-        Public Field28, Field29, Field3, Field31, Field35, Field36, Field37, Field38, Field39, Field40 As String
-        Public Field41, Field42, Field43, Field44, Field45, Field46, Field47, Field48, Field49, Field50 As String
-        Public Field51, Field52, Field53, Field6, Field61, Field62, Field63, Field64, Field65, Field66 As String
-        Public Field7, Field72, Field75, Field76, Field77, Field78, Field8, Field9, FieldName As String
-        Public FieldPartial_Pre_Year, FieldSingle_Pay_Partial_Pending, FillerChalanYr, Fix_Adv_income_loss As String
-        Public Flat_Rebate_Areasoth_Order_OrdDt, Flat_Rebate_Areasoth_Order_OrdNo, Food, Food_Allow As String
-        Public FromDate, FundAverageRate, FundDateFrom, FundDateTo, FundGrossIncome, FundName As String
-        Public FundRepaidAmount, FundTaxDeducted, Gr_Tot_Income, Gratuity, Gross, GrossAmount, GrossSalary As String
-        Public GrossTotalIncome, Gross_Salary_Rule_Cur_Month, HRA, HeadTDSDepoGond, HigherRateAmount As String
-        Public HigherRateFlag, HigherRateTax, HkPrdAdDonationPolGov, HlthFmlyTaxPay, Hostel_Exp As String
-        Public HouseLoanIntType, HouseLoanPrincipalAmt, HouseRent, House_Rent_Advance, House_Tax As String
-        Public HousingLoanInterest, ICCPnsRlf, IFSC_Code, IPFromHP, IdDeprtProvidentFund, InRate As String
-        Public Inc_Capital_Gain_Long_Term, Inc_Capital_Gain_Short_Term, Inc_fm_House_Property As String
-        Public Inc_fm_Other_Sources, Incentive, IncomeTax, Income_Fm_Win_Race_Horse, IntCh As String
-        Public IntInterestPerLitigation, IntUnearnedIncome8A, InterestAmount, InterestFlag, InterestValue As String
-        Public Interest_on_Edu_Loan, Interest_on_HL, Is_SecondHouseProp, LabelAmount, LandlordName1 As String
-        Public LandlordName2, LandlordName3, LandlordName4, LandlordPan1, LandlordPan2, LandlordPan3 As String
-        Public LandlordPan4, LateFeeAmt, Leave_Encash, Leave_with_Salary, LenderName1, LenderName2 As String
-        Public LenderName3, LenderName4, LenderPan1, LenderPan2, LenderPan3, LenderPan4, LoanGroup As String
-        Public Loan_acc_number, Long_Term_15_Tax, Long_Term_with_tenPercentage As String
-        Public Long_Term_with_twentyPercentage, MC_BS_COACT, MC_BS_PCALL, MC_UNIT_IDEN, MONTHLY_DUE As String
-        Public MONTH_DIS, Maintenance_of_Family, Median, MedicalAllowance, Medical_Allow, MinAmount As String
-        Public MonthlyEmerAllowance, NABFID1, NABFID2, NABFID3, NABFID4, NABFIT1, NABFIT2, NABFIT3, NABFIT4 As String
-        Public NABFIT5, NABFIT6, NABFIT7, Net, NetAmtNonSac, NetAmtOthSources, NetAmtSac, NetTaxPayable As String
-        Public Note102, Note103, Note104, Note105, Note106, Note107, Note107Value, Note108, Note109, Note110 As String
-        Public Note111, Note112, Note113, Note114, Note115, Note116, Note117, Note117Value, Note118, Note119 As String
-        Public Note120, Note121, Note122, Note123, Note124, Note125, Note126, Note127, Note128Date As String
-        Public Note129Date, Note130, Note131, Note132, Note133, Note95, Note96, Note96Old, Note97 As String
-        Public ODBranch_CO_FC, OD_BR_PRESENT_PENDENCY, OT_Bonus, OthInt, OthPrtHouseLnIntType, Oth_Ded_1 As String
-        Public Oth_Ded_2, Oth_Ded_3, Oth_Income, Oth_hon_nam3, OtherAMount, OtherAllowance, OtherAmount1 As String
-        Public OtherAmount10, OtherAmount11, OtherAmount12, OtherAmount2, OtherAmount3, OtherAmount4 As String
-        Public OtherAmount5, OtherAmount6, OtherAmount7, OtherAmount8, OtherAmount9, OtherIncome As String
-        Public Other_Benefits, Other_Salaries, Outstanding_Festival_Advance, PF, PF_Interest, PPP_BMS_DSC As String
-        Public PREV_BALANCE, PREV_DISBURSE, PREV_DUE, PREV_PENALTY, PRI_NUMBER, PT, Pan, PanRefNo, Part1 As String
-        Public Part2, Part3, PayMode, Pay_Mode, Perquisites, PhrtText, PreviousEmployerTds, Price As String
-        Public ProfessionalTax, RA_BL_CHILD, RA_Y_CHILD, Rate, RcvdOthEmp, RecordKey, RefNo, Relief89 As String
-        Public Remarks, RentFlag, RentValue, ReportColumn31, ResidentStatus, RunningTotal, SANCTION_CYCle As String
-        Public SH_EDU_CESS_DA, SH_EDU_CESS_IT, SH_Edu_Cess_prev_Kst, SMSPP_A_DSC, SalaryColumn10 As String
-        Public SalaryColumn11, SalaryColumn12, SalaryColumn16, SalaryColumn17, SalaryColumn17B As String
-        Public SalaryColumn18, SalaryColumn18B, SalaryColumn21, SalaryColumn22, SalaryColumn23 As String
-        Public SalaryColumn23B, SalaryColumn24, SalaryColumn24B, SalaryColumn25, SalaryColumn26 As String
-        Public SalaryColumn27, SalaryColumn28, SalaryColumn29, SalaryColumn3, SalaryColumn34, SalaryColumn35 As String
-        Public SalaryColumn36, SalaryColumn37, SalaryColumn38, SalaryColumn39, SalaryColumn41 As String
-        Public SalaryColumn42, SalaryColumn43, SalaryColumn44, SalaryColumn45, SalaryColumn46 As String
-        Public SalaryColumn47, SalaryColumn48, SalaryColumn49, SalaryColumn51, SalaryColumn52 As String
-        Public SalaryColumn53, SalaryColumn54, SalaryColumn55, SalaryColumn56, SalaryColumn57 As String
-        Public SalaryColumn58, SalaryColumn59, SalaryColumn6, SalaryColumn60, SalaryColumn61, SalaryColumn62 As String
-        Public SalaryColumn63, SalaryColumn64, SalaryColumn65, SalaryColumn66, SalaryColumn67 As String
-        Public SalaryColumn68, SalaryColumn69, SalaryColumn7, SalaryColumn70, SalaryColumn71, SalaryColumn72 As String
-        Public SalaryColumn73, SalaryColumn74, SalaryColumn75, SalaryColumn76, SalaryColumn77 As String
-        Public SalaryColumn78, SalaryColumn8, SalaryColumn9, SalaryIncome, SalaryItem1, SalaryItem10 As String
-        Public SalaryItem10B, SalaryItem11, SalaryItem11B, SalaryItem11C, SalaryItem12, SalaryItem12B As String
-        Public SalaryItem12C, SalaryItem2, SalaryItem3, SalaryItem3B, SalaryItem3C, SalaryItem4 As String
-        Public SalaryItem4B, SalaryItem5, SalaryItem5B, SalaryItem6, SalaryItem6B, SalaryItem7, SalaryItem7B As String
-        Public SalaryItem8, SalaryItem8B, SalaryItem9, SalaryItem9B, SalaryRowNumber, SalaryValueA As String
-        Public SalaryValueB, SalaryValueC, Salary_Enhancement_Advance, ScoreAmount, Sec80ETTAP, Sec80GGA As String
-        Public Section16Total, SelfAsstTax, SerialNo, SerialText, SetupFieldName, ShortfallAmount1 As String
-        Public ShortfallAmount2, ShortfallAmount3, Soft_fr_QuestionPaper_Advance, SpacerAmount As String
-        Public SpecialAllowance, SrialNo, SrlNoEmpl, StandardDeduction, Status, SuperannuationFlag As String
-        Public Surcharge, Surcharge_prev_kst, SurchrgeAmnt, TDSDepo, TDSPayMoreThnOnelak, TDS_of_Prev_kst As String
-        Public TaxDeducted, Tax_Exemptempl_House_Property, Tax_Relief_NR_sect89 As String
-        Public Tax_Relief_u_s_89_1_A_iii_ack, Tax_Relief_u_s_89_1_A_iii_arrear As String
-        Public Tax_Relief_u_s_89_1_A_iii_ass_yr, Tax_Relief_u_s_89_1_A_iii_recd_in_adv As String
-        Public Tax_Relief_u_s_89_1_E, Tax_Relief_u_s_89_1_E_ass_yr, Tax_Relief_u_s_89_2_3_4_arrear As String
-        Public Tax_Relief_u_s_89_2_3_4_ass_yr, TaxableIncome, Taxable_Income_Totalamt_Prev, TdsAmount1 As String
-        Public TdsAmount2, TdsAmount3, ToDate, TotAmtTaxPayable, TotIncmUndChapVIA, Tot_Inc_House_Property As String
-        Public TotalDepoAmt, TotalSalary, TotalTds, Total_Income_Assessed, Travelling_Concession, Type1, VPF As String
-        Public Washing_Allow, Washing_Exp, account_no1, account_no2, account_no3, ag_date_rec, amount10 As String
-        Public amount4, amount5, amount6, amount7, amount8, amount9, baseAmount1, baseAmount10, baseAmount2 As String
-        Public baseAmount3, baseAmount4, baseAmount5, baseAmount6, baseAmount7, baseAmount8, baseAmount9 As String
-        Public bnk_branch_nam1, bnk_branch_nam2, bnk_branch_nam3, bnk_brnchcode, bnk_chrg, bnk_chrg2 As String
-        Public bnk_code, bnk_code1, bnk_code2, bnk_code3, bufrdForm, bufrdForm2, ccntNo2, ccntNo3, chanDate As String
-        Public chlnIntrstpayble, chlnnoDC_234E, chlnnoDC_2_K, chlnnoDC_2_M, confirm_dat, confirm_dat2 As String
-        Public dedHOHDOcalc1, deduction_Nam, desig_descrip, desig_descrip2, driver_allo, emp_nam, emp_nam2 As String
-        Public empcontrb_Pfff, empcontrb_nonPFF, employee_id, employee_id2, empntornonempnt, grade As String
-        Public inb_call_chrg_amt, inc_tax_base_amount, incrme_tax_rate, jb_cls, landline_nonPFF As String
-        Public nameOftheBankStatePoTime, name_ofexec, numberPFF, oldAmount1, oldAmount2, oldAmount3 As String
-        Public outb_call_chrg_amt, ppn, prayerdedfrmpay, pymntDat, refundofall_alw1, reimmidbrse, relation As String
-        Public room_rent, sPAN, sanc_amt_dev, sanc_appr_from_dmd, slctdprdDedcn, strAverageAmount As String
-        Public strBonusAmount, strCategory, strDiscountAmount, strFromDate, strGrossAmount, strLabelAmount As String
-        Public strMedianAmount, strMinAmount, strName, strNetAmount, strNote101Amount1, strNote101Amount2 As String
-        Public strNote101Amount3, strNote102Amount, strNote103Amount, strNote104Amount, strNote105Text As String
-        Public strNote106Flag, strNote108Text, strNote109Text, strNote110Text, strNote111Text As String
-        Public strNote112Text, strNote113Text, strNote114Text, strNote115Text, strNote116Flag As String
-        Public strNote118Text, strNote119Text, strNote120Text, strNote121Text, strNote122Text As String
-        Public strNote123Text, strNote124Text, strNote125Text, strNote126Flag, strNote127Text As String
-        Public strNote128Date, strNote129Date, strNote130Amount, strNote131Rate, strNote132Amount As String
-        Public strNote133Amount, strNote137Amount, strNote138Amount, strNote139Amount, strNote140Amount As String
-        Public strNote141Amount, strNote142Amount, strNote143Amount, strNote144Amount, strNote145Amount As String
-        Public strNote95Amount, strNote96Amount, strNote96OldAmount, strNote97Amount, strNote98Amount1 As String
-        Public strNote98Amount2, strNote98Amount3, strOptingFlag, strPan, strPanRefNo, strPriceAmount As String
-        Public strRateAmount, strScoreAmount, strSerialNo, strSpacerAmount, strTDSHead, strToDate, tax1 As String
-        Public tax10, tax9, telco_NO, total_PFFnonPFF, undertaking, vat_bscamount, vat_perc, Column11 As String
-        Public Column12, Column13, Column14, Column15, Column16, Column17, ConsiderAmount, DeducCode As String
-        Public DeductorName, InstitutionName, Interest, Interest1, Interest2, Interest3, LateCutee, PayCode As String
-        Public Period, SalaryAccountNO, Salarynumber, SourceType, TelepayNo, TransactionAmount, totalTP As String
-        Public totalTP1, verification As String
-        Public Col40, Col50, Flat_Rebate_Areasoth_Order, NO_OF_INSTALL, SalaryColumn40, SalaryColumn50 As Double
-        Public Tax_Relief_u_s_89_1_A_iii, Total_Bonus, Total_Fill_4_PF, Total_Oth_Ded, Trancode7 As Double
-        Public bnkAccnt_no, bnkAccnt_no2, total_PFF, TelePayamount As Double
-    End Structure
-    Public Structure ReportRow
-        Public AccountName, AltField4, AltField7, Amount, Amount_Paid, BankCode, BatchNumber, Book_Entry As String
-        Public Category, CertificateNo, Certificate_Date, CessAmount, ChallanExtra, ChallanNo As String
-        Public ChallanSection, ChallanSerial, ChallanTax, Challan_Record_No, Challan_Ref, Challan_SrNo As String
-        Public Correctionnature_of_payment, DDO_Aadhar_no, DDO_Account_no, DDO_code, DDo_Flag_Aadhar_no As String
-        Public DeducteeFlag_Account_no, DeducteeFlag_aadhar, DeducteeKey, DeducteeSerial, Deductee_Aadhar_no As String
-        Public Deductee_Account_no, Deductee_Code, Deductee_Flag_pan, Deductee_Name, Deductee_SrNo As String
-        Public Deductee_Type, Deducteenature_Interest_Pay, DeductionDate, Deduction_Date As String
-        Public Dedutee_Amount_Reason_for_Nondeduction, DepositRef, Deposit_Date, Designation, Drawing_Bank As String
-        Public EntryDate, ErrorCount, ExtraField1, ExtraField2, ExtraField3, ExtraField4, Field10, Field11 As String
-        Public Field16, Field18, Field21, Field26, Field27, Field28, Field29, Field3, Field30, Field31 As String
-        Public Field4, Field5, Field6, Field7, Field8, Field9, Grossing_Up, Instrument_No, InterestAmount As String
-        Public Interest_Section_Codestro, ItemColumn0, ItemColumn1, ItemColumn2, ItemColumn21, ItemColumn22 As String
-        Public ItemColumn23, ItemColumn29, ItemColumn30, ItemColumn4, ItemColumn5, LEDGERCODE, Last_PAN As String
-        Public Last_PAN_Ref, LineNumber, LinkCode, LinkedColumn20, LinkedColumn26, LinkedColumn3 As String
-        Public MINDODQUARTER, MatchCount, NatureOf_Payment, NoOfDee, Notes, ObjectType, Other_Charges As String
-        Public PAN_No, PAN_Ref, PadParty1, PaddressC, PaddressW, PageNo, PaidAmount, PartyId, PartyName As String
-        Public PartyNumber, Payment_Date, Pcode, PicParty1, PipParty1, Pnamemincolm, PpanC, PpanC1 As String
-        Public PpanParty1, PpanW, REMARK, Rate, Reason, RecordType, Record_No, Reference1, Reference2 As String
-        Public Reference3, Reference4, Reference5, Reference6, Reference7, Reference8, Reference9, Remark1 As String
-        Public Remark3, Remark_Code, ReportColumn10, ReportColumn11, ReportColumn12, ReportColumn16 As String
-        Public ReportColumn18, ReportColumn21, ReportColumn22, ReportColumn23, ReportColumn24 As String
-        Public ReportColumn25, ReportColumn26, ReportColumn27, ReportColumn28, ReportColumn3, ReportColumn31 As String
-        Public ReportColumn4, ReportColumn6, ReportColumn7, ReportColumn7B, ReportColumn8, ReportColumn9 As String
-        Public ReportSequence, Section, SerialCode, SheetName, Status, Status_of_Challan, SurchargeAmount As String
-        Public TValue1, TValue10, TValue11, TValue14, TValue16, TValue17, TValue18, TValue19, TValue2 As String
-        Public TValue26, TValue27, TValue3, TValue30, TValue4, TValue5, TValue6, TValue7, TValue8, TValue9 As String
-        Public TaxAmount, Tax_Deposited, TaxableAmount, Total_TDS, c0C1Xseqnummer, c10BTWOpgegevencodes As String
-        Public c11dagdoccdVanBelasting, c12VervoerMiddel, c12btwIngevoerd, c13BezemIdent, c13Sectie16Srl As String
-        Public c14XAangifteSrl2, c16BTWinvoerd, c17PrijsOpdagdoc, c18OorsprFormule, c1AangiftePeriode As String
-        Public c1LoonBelasting, c1PersoonlijkGebruik, c1VoorgangsNummer, c20Sectie2Gegevensind5b As String
-        Public c21Xseqnummer, c22MRNGegevens, c233LankdIncremental, c2HoofdProcedure, c2Sectie1Srl As String
-        Public c2Sectie6Srl, c3PrijsBetaald, c3PrijsIngevoerd, c3rdLandVB, c4InvoiceNRO, c5InvoiceDate As String
-        Public c6NPCountry, c6VansOfVervoerMiddelNM, c7Ind4d7eBedrag, c7Sectie7Srl, c8Ind5aBedrag As String
-        Public c9Ind5bBedrag, challan_No, dcremark, minITtax, minNatureofpayment, minPartyCode As String
-        Public minPartyCodeNormal, minPartyNameOnCertificate, minSHCess, mincomments, mindateofchalan As String
-        Public mindateofdeductbysingl, mindeccertiffromdeduct, mindeductedamount, mindeducteecode As String
-        Public mindtypeduction, mineducationcess, mineducominpaydedu, minpartynameNormal As String
-        Public mintaxchalanserillno, mintaxchalanserillno1, mintaxchalanserillno2, mintaxdepofreason As String
-        Public mintaxic, pchlnCode, pclient, pclient1, pclientconsol, pinNumber, ppanParty1arr, rateoftax As String
-        Public DeductedDate, DepositDate, PaidDate As Date
-        Public Field25 As Double
-    End Structure
-    Public Structure ItemRow
-        Public Ag_State_CO, Ag_bms_id_CO, AltField33, AltField34, AltField37, AmountDeductee, AmountPaid As String
-        Public BSRCode, BatchNumber, BranchName, CHARGECOURSE, Category, CertificateNumber, CessAmount As String
-        Public Challan_Date, Chq_DDNo, DRAWINGBANK, DeductedAmount, DeducteeCode, DeducteeName As String
-        Public Deductee_Amount_Nature_of_Payment, Deductee_ID, Deductee_REFund_Amount, Deductee_Ref_No As String
-        Public Deductee_Section_Code, Deducteenature_Interest_Pay, DeductionDate, Dedutee_Amount_Paid As String
-        Public Dedutee_Amount_Reason_for_Nondeduction, Deno_Denocode, Deno_pmode, Deno_transid, FLAG As String
-        Public FeeAmount, Field25, Field26, Field29, Field30, Field31, Field32, Field33, Field34, Field35 As String
-        Public Field36, Field37, Field38, Field39, Field4, Field40, Field5, Field8, First_month_sch As String
-        Public GrossAmount, InterestAmount, Interest_Section_Codestro, ItemColumn0, ItemColumn1 As String
-        Public ItemColumn11, ItemColumn13, ItemColumn15, ItemColumn17, ItemColumn2, ItemColumn20 As String
-        Public ItemColumn21, ItemColumn22, ItemColumn23, ItemColumn24, ItemColumn25, ItemColumn26 As String
-        Public ItemColumn28, ItemColumn29, ItemColumn30, ItemColumn31, ItemColumn32, ItemColumn33 As String
-        Public ItemColumn33B, ItemColumn34, ItemColumn34B, ItemColumn35, ItemColumn36, ItemColumn37 As String
-        Public ItemColumn38, ItemColumn39, ItemColumn4, ItemColumn40, ItemColumn5, ItemColumn7, ItemColumn8 As String
-        Public ItemColumnExtra, ItemField11, ItemField20, ItemField26, ItemField5, LEDGERCODE As String
-        Public Last_credit_trans, LineNumber, Lower_Upper_Deductee_Code, Month_Flag_sch, NatureOf_Payment As String
-        Public Nature_Of_Int_Payment, NoOfDee, Other_Charges, PCS_SLIP, PageNo, PanNumber, PanReference As String
-        Public PaymentDate, Penlty, REMARK, RNDAMOUNT, RecordKey, RecordType, Record_No, Response, STATE As String
-        Public SerialNumber, Sheetname, State_Code, Status, StatusCode, StatusMessage, Status_of_Challan As String
-        Public Surcharge, SurchargeAmount, TAN_PAN, TPA, TPA_Code, TaxAmount, TotalAmount, TotalTaxDeposited As String
-        Public Total_Challan_Amt, TypeOfInstrumentTransaction, Unique_Sr_No, Version, allocateAmount As String
-        Public amountCredited, challan_No, datepayment, deno_noteno, ollocationbsinumber, process_date As String
-        Public strBillNo, strBillamount, strCrAccountName, strCrAccountNo, strCrAmount, strCrTds As String
-        Public strDrAmount, strExpOtherParty, strExpense, strGSTIN, strGrNumber, strGrossAmount As String
-        Public strIncomeAccountName, strIncometaxrule, strLbrMris, strMaterialMris, strOtherAmt1 As String
-        Public strOtherAmt2, strPartyName, strRefDate1, strState, strVoucherNo, strdeposittonumber As String
-        Public Deno_Cnt, FORMNO, Field28, Field7, GapCount, ItemColumn3, ItemNumber, SNo, strRowNumber As Double
-    End Structure
-    Public Structure EntryRecord
-        Public Achknowledgement, Aknow, BatchNumber, CompanyCode, Currency, DeductorTAN, Deductorpan, FY As String
-        Public HeaderDate, HeaderNote, HeaderStatus, Quarter As String
-    End Structure
-    Public Structure ChallanRecord
-        Public [Alias], Category, Channel, City, Code, Comment, Country, Department, Description, Discount As String
-        Public DueDate, Email, Employer, EndDate, Fax, Gender, Header, Height, Landline, Memo, Mobile, Name2 As String
-        Public Nationality, Nickname, Note, Notes, Occupation, Ordinal, Owner, Phone, Prefix, Quantity, Rate As String
-        Public Reference, Region, Remarks, RowNumber, Salutation, ShortCode, StartDate, StatusText, Street As String
-        Public Subtotal, Suffix, Tag, Tax, Title, Total, Unit, Website, Weight, Width2, Zip As String
-    End Structure
-    Public Structure DeducteeRecord
-        Public Amount, Amount1, Amount2, Amount3, Amount4, Amount5, Amount6, Amount7, AmountFlag As String
-        Public AmountOther, AmountText, ApprovalNo, Balance, Blank01, Blank02, Blank03, Blank04, Blank05 As String
-        Public Blank06, Blank07, Blank08, Blank09, Blank1, Blank10, Blank11, Blank12, Blank13, Blank14 As String
-        Public Blank15, Blank16, Blank17, Blank18, Blank19, Blank2, Blank20, Blank21, Blank22, Blank23 As String
-        Public Blank24, Blank25, Blank3, Blank4, Blank5, Blank6, Blank7, Blank8, Blank9, BookEntryFlag As String
-        Public BsrCode, BsrCodeText, BuyerPan, CertificateNo, CessAmount, CessText, ChallanCinText As String
-        Public ChallanCode, ChallanDate, ChallanDateKey, ChallanNo, ChallanRef, ChallanRefText As String
-        Public ChallanRefText2, ChallanSerialText, ChallanTotal, ChallanValue, ChequeNo, CodeText, DedDate As String
-        Public DeducteeCount, DeducteeRef, DeducteeType, DeductionDate, DeductionMode, DeductorTan As String
-        Public DepositDate, DepositDateKey, DepositDateText, DepositFlag, DepositedAmount, DetailValue As String
-        Public DupAmount, EduCess, EntryFlag, EntryType, ExtraAmount, ExtraCode, FeeAmount, FeeText, Filler1 As String
-        Public Filler10, Filler11, Filler12, Filler13, Filler14, Filler15, Filler16, Filler17, Filler18 As String
-        Public Filler19, Filler2, Filler20, Filler21, Filler22, Filler23, Filler24, Filler25, Filler26 As String
-        Public Filler3, Filler4, Filler5, Filler6, Filler7, Filler8, Filler9, Filtered1Text, Filtered2Text As String
-        Public Filtered3Text, Filtered4Text, Filtered5Text, FirstDetailAmount, Interest, InterestAmount As String
-        Public InterestApportionedText, InterestFlag, InterestText, ItemCode, KeyPayment, LastField As String
-        Public LineType, LookupAmount, LowerRateReason, MatchCount, MatchFlag, MinorHeadText, ModeFlag As String
-        Public NetByCode, NetByRegion, NetTotal, NetTotalByCode, NetTotalByRegion, NetTotalWithDeduction As String
-        Public NetWithDeduction, OtherAmount, OtherAmountTotal, OthersApportionedText, OthersText, PaddedCin As String
-        Public PartyCode, PartyName, PartyRef, PaymentDate, PaymentMode, PaymentReference, Rate, RateClass As String
-        Public RecordType, RefNo, ReferenceText, Remarks, RemarksText, Reserved1, Reserved10, Reserved11 As String
-        Public Reserved12, Reserved2, Reserved3, Reserved4, Reserved5, Reserved6, Reserved7, Reserved8 As String
-        Public Reserved9, ResidentCode, ResidentStatus, RowKey, SectionCode, SectionCodeText, Separator1 As String
-        Public Separator2, SerialNo, SerialValue, SrNo, State, StatusCode, StatusCodeText, StatusText As String
-        Public SubmitValue, Surcharge, SurchargeAmount, SurchargeText, TanNo, TaxAmount, TaxText, TaxValue As String
-        Public TaxableAmount, TotalAmount, TotalDepositedText, TotalTaxAmount, Trailer1, Trailer2 As String
-        Public TransferNo, TransferNo2, TvAmount, tdsEdlBalanceAtTheEndOfReturnPeriodColumn484950Outstanding As String
-        Public tdsExcelSectionCodeColumn1, tdsReviseAggregatoAmtPaidCredited As String
-        Public tdsReviseAggregatoAmtTdsReqDeposited, tdsReviseAmountDeductedDeclationUnderSection197122 As String
-        Public tdsReviseAmountDeductedNilLowerRateCertificates, tdsReviseAmtDeductedFromSalary As String
-        Public tdsReviseBSRCode16, tdsReviseSection12AmtDeducted, tdsReviseSection12DateOfDeduction As String
-        Public tdsReviseSizeS19AmtCredited, tdsReviseSizeS19BalTdsDeducted As String
-        Public tdsReviseSizeS19BalTdsDeductedBase, tdsReviseSizeS19BookentryCredited As String
-        Public tdsReviseSizeS19BookentryDebited, tdsReviseSizeS19ConcessionalCode15 As String
-        Public tdsReviseSizeS19PaidNatureOfPayment, tdsReviseSizeS19PaidTdsDeducted, tdsReviseSizeS19PanNo As String
-        Public tdsReviseSizeS19Row, tdsReviseSizeS19TdsDeductedBase, tdsReviseSizeS19TdsDeposited As String
-        Public tdsReviseSizeS19TdsDeposited27Excess, tdsReviseSizeS19TdsDeposited27pay As String
-        Public tdsReviseSizeS19UtilizedAmt, tdsReviseSizeS19UtilizedCode, tdsReviseSizeS19dateofDeduction As String
-        Public tdsReviseSizeS19dateofDeposit, tdsReviseSizeS19deducteECode1, tdsReviseSizeS19deducteECode2 As String
-        Public tdsReviseTDSDeducted194b, tdsReviseTDSDeposited194b, tdsReviseTDSFees16 As String
-        Public tdsReviseTDSInterest16, tdsReviseTDSOnInterestDedctcertificate As String
-        Public tdsReviseTDSOnOtherSectionLowerDedc, tdsReviseTDSOnOtherSectionRate As String
-        Public tdsReviseTDSdetailsSerialNoOfForm15g15h, tdsReviseaggreTDSDeposited194b As String
-        Public tdsRevisededucteeCategoriesColumn9 As String
-        Public RecordFlag As Double
-    End Structure
-    Public Structure ChallanDetail
-        Public ActualHeadReconAmt As Double
-        Public ActualHeadReconV As String
-    End Structure
-    Public Structure ReportLine
-        Public DefaultSectionName, SalaryNoteFiftyEightText, SalaryNoteFiftyFiveText As String
-        Public SalaryNoteFiftyNineText, SalaryNoteFiftyOneText, SalaryNoteFiftySevenText As String
-        Public SalaryNoteFiftySixText, SalaryNoteFiftyText, SalaryNoteFiftyThreeText, SalaryNoteFiftyTwoText As String
-        Public SalaryNoteFortyEightText, SalaryNoteFortyFiveText, SalaryNoteFortyFourText As String
-        Public SalaryNoteFortyNineText, SalaryNoteFortyOneText, SalaryNoteFortySevenText As String
-        Public SalaryNoteFortySixText, SalaryNoteFortyText, SalaryNoteFortyThreeText, SalaryNoteFortyTwoText As String
-        Public SalaryNoteSixtyOneText, SalaryNoteSixtyText, SalaryNoteSixtyTwoText As String
-        Public SalaryNoteThirtyEightText, SalaryNoteThirtyFiveText, SalaryNoteThirtyFourText As String
-        Public SalaryNoteThirtyNineText, SalaryNoteThirtyOneText, SalaryNoteThirtySevenText As String
-        Public SalaryNoteThirtySixText, SalaryNoteThirtyText, SalaryNoteThirtyThreeText As String
-        Public SalaryNoteThirtyTwoText, SalaryNoteTwentyEightText, SalaryNoteTwentyFiveText As String
-        Public SalaryNoteTwentyFourText, SalaryNoteTwentyNineText, SalaryNoteTwentyOneText As String
-        Public SalaryNoteTwentySevenText, SalaryNoteTwentySixText, SalaryNoteTwentyThreeText As String
-        Public SalaryNoteTwentyTwoText, SectionName, SectionTitle, _salaryNoteFiftyEightText As String
-        Public _salaryNoteFiftyFiveText, _salaryNoteFiftyNineText, _salaryNoteFiftyOneText As String
-        Public _salaryNoteFiftySevenText, _salaryNoteFiftySixText, _salaryNoteFiftyText As String
-        Public _salaryNoteFiftyThreeText, _salaryNoteFiftyTwoText, _salaryNoteFortyEightText As String
-        Public _salaryNoteFortyFiveText, _salaryNoteFortyFourText, _salaryNoteFortyNineText As String
-        Public _salaryNoteFortyOneText, _salaryNoteFortySevenText, _salaryNoteFortySixText As String
-        Public _salaryNoteFortyText, _salaryNoteFortyThreeText, _salaryNoteFortyTwoText As String
-        Public _salaryNoteSixtyOneText, _salaryNoteSixtyText, _salaryNoteSixtyTwoText As String
-        Public _salaryNoteThirtyEightText, _salaryNoteThirtyFiveText, _salaryNoteThirtyFourText As String
-        Public _salaryNoteThirtyNineText, _salaryNoteThirtyOneText, _salaryNoteThirtySevenText As String
-        Public _salaryNoteThirtySixText, _salaryNoteThirtyText, _salaryNoteThirtyThreeText As String
-        Public _salaryNoteThirtyTwoText, _salaryNoteTwentyEightText, _salaryNoteTwentyFiveText As String
-        Public _salaryNoteTwentyFourText, _salaryNoteTwentyNineText, _salaryNoteTwentyOneText As String
-        Public _salaryNoteTwentySevenText, _salaryNoteTwentySixText, _salaryNoteTwentyThreeText As String
-        Public _salaryNoteTwentyTwoText As String
-    End Structure
-    Public Structure ReportOptions
-        Public MatchEntireCellContents As Boolean
-    End Structure
+        Public Structure Record
+            Public Address1 As String
+            Public Address2 As String
+            Public Address3 As String
+            Public Address4 As String
+            Public Address5 As String
+            Public Amount2 As String
+            Public AmountOther As String
+            Public ApprovalNo As String
+            Public AreaCode As String
+            Public Areaname As String
+            Public BSR_Code As String
+            Public BsrCode As String
+            Public BuyerPan As String
+            Public CSTDate As String
+            Public CSTNo As String
+            Public CSTRate As String
+            Public CategCode As String
+            Public Category As String
+            Public CertificateNo As String
+            Public CessAmount As String
+            Public CessPer As String
+            Public ChallanCin As String
+            Public ChallanDate As String
+            Public ChallanNo As String
+            Public ChallanRef As String
+            Public ChallanSerialNo As String
+            Public Challan_Mode As String
+            Public City As String
+            Public Code As String
+            Public Column02 As String
+            Public Column03 As String
+            Public Column04 As String
+            Public Column05 As String
+            Public Column06 As String
+            Public Column07 As String
+            Public Column09 As String
+            Public Column1 As String
+            Public Column10 As String
+            Public Column11 As String
+            Public Column12 As String
+            Public Column12Text As String
+            Public Column13 As String
+            Public Column14 As String
+            Public Column14Text As String
+            Public Column15 As String
+            Public Column15Text As String
+            Public Column16 As String
+            Public Column16Text As String
+            Public Column17 As String
+            Public Column17Text As String
+            Public Column18 As String
+            Public Column19 As String
+            Public Column19Text As String
+            Public Column2 As String
+            Public Column20 As String
+            Public Column20Text As String
+            Public Column21 As String
+            Public Column21Text As String
+            Public Column22 As String
+            Public Column23 As String
+            Public Column23Text As String
+            Public Column24 As String
+            Public Column24Text As String
+            Public Column24Value As String
+            Public Column25 As String
+            Public Column26 As String
+            Public Column27 As String
+            Public Column28 As String
+            Public Column29 As String
+            Public Column3 As String
+            Public Column30 As String
+            Public Column31 As String
+            Public Column4 As String
+            Public Column47 As String
+            Public Column49Value As String
+            Public Column5 As String
+            Public Column6 As String
+            Public Column7 As String
+            Public Column8 As String
+            Public Column9 As String
+            Public CustName As String
+            Public Custcode As String
+            Public DPrice2 As String
+            Public Date_Deposit As String
+            Public DedDate As String
+            Public DeducteeName As String
+            Public DeducteeType As String
+            Public DeductionDate As String
+            Public DepositDate As String
+            Public Detail1 As String
+            Public Detail2 As String
+            Public Detail3 As String
+            Public DormantEnable As String
+            Public DormantFlag As String
+            Public Dprice1 As String
+            Public DtChallan As String
+            Public DupAmount As String
+            Public EduCess As String
+            Public EducationCess As String
+            Public ExtractInfo As String
+            Public FatherName As String
+            Public FeeAmount As String
+            Public Field03 As String
+            Public Field06 As String
+            Public Field07 As String
+            Public Field08 As String
+            Public Field09 As String
+            Public Field10 As String
+            Public Field11 As String
+            Public Field12 As String
+            Public Field13 As String
+            Public Field14 As String
+            Public Field15 As String
+            Public Field16 As String
+            Public Field17 As String
+            Public Field18 As String
+            Public Field19 As String
+            Public Field2 As String
+            Public Field20 As String
+            Public Field21 As String
+            Public Field22 As String
+            Public Field23 As String
+            Public Field24 As String
+            Public Field25 As String
+            Public Field26 As String
+            Public Field27 As String
+            Public Field29 As String
+            Public Field3 As String
+            Public Field30 As String
+            Public Field31 As String
+            Public Field32 As String
+            Public Field33 As String
+            Public Field4 As String
+            Public Field5 As String
+            Public Field6 As String
+            Public Field7 As String
+            Public Field9 As String
+            Public Financialyear As String
+            Public FixedText As String
+            Public Flag As String
+            Public FlagText1 As String
+            Public FlagText2 As String
+            Public FormNo As String
+            Public Fvupchangetype As String
+            Public GRNNo As String
+            Public GodownCode As String
+            Public Godownname As String
+            Public GroupCode As String
+            Public HigherEduCess As String
+            Public Interest As String
+            Public InterestAmount As String
+            Public InterestApportioned As String
+            Public ItemCode As String
+            Public ItemText As String
+            Public Itemname As String
+            Public LSTDate As String
+            Public LSTNo As String
+            Public Last_KeyPayment As String
+            Public LateFee As String
+            Public Location As String
+            Public MRP As String
+            Public Minmt As String
+            Public MinorHead As String
+            Public Month As String
+            Public Narration As String
+            Public Nationality As String
+            Public NatureType As String
+            Public NoBillBillNo As String
+            Public NoBillNo As String
+            Public No_Book_Entries As String
+            Public OHeadId As String
+            Public OldHeadId As String
+            Public OtherAmount As String
+            Public OthersApportioned As String
+            Public Pan As String
+            Public PanNo As String
+            Public PartyName As String
+            Public Pay_CIN As String
+            Public Pay_Online_Cnt As String
+            Public Pay_Reference As String
+            Public PaymentDate As String
+            Public PaymentMode As String
+            Public PinCode As String
+            Public PkSize As String
+            Public Rate As String
+            Public RateClass As String
+            Public RecordNo As String
+            Public RecordType As String
+            Public Rectificationflag As String
+            Public Rectimode As String
+            Public Remarks As String
+            Public Remarks2 As String
+            Public ResidentStatus As String
+            Public RevTanno As String
+            Public RowIndex As String
+            Public RowRef As String
+            Public SId As String
+            Public SectionCode As String
+            Public SectionId As String
+            Public SerialNo As String
+            Public Staff_EName As String
+            Public StateName As String
+            Public Status As String
+            Public StatusCode As String
+            Public Surcharge As String
+            Public SurchargeAmount As String
+            Public TAXType As String
+            Public TaxAmount As String
+            Public TaxableAmount As String
+            Public TdsRate As String
+            Public TdsVoucherNo As String
+            Public Tot_TV As String
+            Public Total26Q As String
+            Public TotalDeposited As String
+            Public TransactionCode As String
+            Public UOMCode As String
+            Public Uprice As String
+            Public VATRate As String
+            Public Vrdate As String
+            Public account_no As String
+            Public bank_name As String
+            Public batchno As String
+            Public branch As String
+            Public catcode As String
+            Public date_of_birth As String
+            Public date_of_joining As String
+            Public date_of_leaving As String
+            Public department As String
+            Public designation As String
+            Public email As String
+            Public father_name As String
+            Public grade As String
+            Public ifsc_code As String
+            Public pan_no As String
+            Public phone_no As String
+            Public pin_code As String
+            Public sDODCustGSTIN As String
+            Public sDODFstName As String
+            Public sDODGSTINBuy As String
+            Public sDODLstName As String
+            Public sDODName As String
+            Public sDODPANBuy As String
+            Public sDODPanNo As String
+            Public sDODPanNo_New As String
+            Public sDODPurchDt As String
+            Public sDODQty As String
+            Public sDODRRNDt As String
+            Public sDODRRNNo As String
+            Public sDODServiceCatg As String
+            Public sDODTCSAmtToBill As String
+            Public sDODTCSGSTAmt As String
+            Public sDODTCSGSTCD As String
+            Public sDODTCSGSTCITDetails As String
+            Public sDODTCSGSTRate As String
+            Public sDODTCSSTAmt As String
+            Public sDODTCSSTCD As String
+            Public sDODTCSSTCITDetails As String
+            Public sDODTCSSTRate As String
+            Public sDODTDSCD As String
+            Public sDODTDSDt As String
+            Public sDODUPC As String
+            Public sDODUPC2 As String
+            Public sNature_Of_Rmtnce As String
+            Public sOrgnl_Doc_Nm As String
+            Public sProdId As String
+            Public sRNGLICNo As String
+            Public sServiceFor As String
+            Public sSheetName As String
+            Public sTypeOfProduct As String
+            Public sTypeOfProduct_ExpiryDt As String
+            Public sex As String
+            Public staff_Name As String
+            Public staff_id As String
+            Public state As String
+            Public strDeductorSrNo As String
+            Public surRate As String
+            Public tdsExcelAmountDeductedDeclationUnderSection197122 As String
+            Public tdsExcelAmountPaidColumn27 As String
+            Public tdsExcelAmtCredited11 As String
+            Public tdsExcelAmtDeductedFromSalary As String
+            Public tdsExcelBSRCodeColumn43 As String
+            Public tdsExcelDateOfDepositColumn29 As String
+            Public tdsExcelDateOfPayColumn26 As String
+            Public tdsExcelDeducteeCodeColumn3 As String
+            Public tdsExcelDeductionRateColumn53 As String
+            Public tdsExcelEdlBalanceAtTheEndOfReturnPeriodColumn484950Outstanding As String
+            Public tdsExcelOfPayAllYearColumn54 As String
+            Public tdsExcelOfPayExcessColumn55 As String
+            Public tdsExcelPaidBaseColumn31 As String
+            Public tdsExcelReviseSection12AmtDeducted As String
+            Public tdsExcelReviseTdsDeducted194b As String
+            Public tdsExcelReviseTdsDeposited194b As String
+            Public tdsExcelReviseTdsFees16 As String
+            Public tdsExcelReviseTdsInterest16 As String
+            Public tdsExcelSectionCodeColumn1 As String
+            Public tdsExcelTdsDeductedColumn14 As String
+            Public tdsExceldeducteeCategoriesColumn9 As String
+            Public vrnopref As String
+            Public AmtOfDeduction As String
+            Public AmtOfPayment As String
+            Public AmtPayCredit As String
+            Public BookIdenNo As String
+            Public CertDate As String
+            Public CertDtAsy As String
+            Public CertNo As String
+            Public CertNoAsy As String
+            Public ClidRef As String
+            Public Column As String
+            Public Commodity_Code As String
+            Public DateOfDeduction As String
+            Public DateOfTDS As String
+            Public DeducteeCountryCode As String
+            Public DeducteePan As String
+            Public DeducteebookCode As String
+            Public DeducterRegNo As String
+            Public Diverse_Coefficient As String
+            Public Document_Type_code As String
+            Public DtPayRetCmpl As String
+            Public DtdBook As String
+            Public Duty_Credit_Amount As String
+            Public Duty_Credit_Indicator As String
+            Public End_Use As String
+            Public End_Use_Item As String
+            Public End_Use_Percentage As String
+            Public Indoc_Index_number As String
+            Public L_Higher14ADetail As String
+            Public Line As String
+            Public MVT As String
+            Public MVT_Field As String
+            Public Measurement_Unit_Code_Additional_Unit As String
+            Public Name As String
+            Public NatOfTransaction As String
+            Public Net_Mass As String
+            Public NilDeclFormNum As String
+            Public Original_Code As String
+            Public Overleaf_Document As String
+            Public PMC_Report_table As String
+            Public Page As String
+            Public Payment_Method_Code As String
+            Public RatDeduction As String
+            Public RefNo As String
+            Public Reserved As String
+            Public SAD_Box_31_Unit As String
+            Public SAD_Box_43 As String
+            Public SAD_Box_44 As String
+            Public SAD_Box_47_Duty_Tax_Base_Amt As String
+            Public SAD_Box_5 As String
+            Public Section As String
+            Public ShortfallDate As String
+            Public Special_Indicator As String
+            Public StatementBookType As String
+            Public TanApplyCertPanList As String
+            Public TdsDepositeClBal As String
+            Public TinCardNo As String
+            Public TinCardNoFinYear As String
+            Public TypeOfPayment As String
+            Public VAT_Measure As String
+            Public Valuation_Indicator As String
+            Public Valuation_Upshift As String
+            Public Value_Information_Index_Number As String
+            Public Amount As Double
+            Public Balance As Double
+            Public Column46Value As Double
+            Public RevRecordNo As Double
+            Public StockQty As Double
+            Public VFPVrno As Double
+            Public sSrno As Double
+            Public sTypeOfProduct_IssueDate As Double
+            Public Amount_Paid_Paid_Adjustment As Double
+            Public DetailOfTds As Double
+            Public IndvdlHufEntinto As Double
+            Public Quantity As Double
+            Public SAD_Box_43_Duty_Tax_Measure As Double
+        End Structure
+
+        Public Structure SheetRow
+            Public AckNo As String
+            Public ActRate As String
+            Public ActionName As String
+            Public ActionType As String
+            Public AddlTcsCollection As String
+            Public Address1 As String
+            Public Address2 As String
+            Public Address3 As String
+            Public Address4 As String
+            Public Address5 As String
+            Public Address6 As String
+            Public AdminId As String
+            Public AggSuppProv28 As String
+            Public Amount As String
+            Public AmountPaid As String
+            Public BillDate As String
+            Public BillNo As String
+            Public Book As String
+            Public BookEntry As String
+            Public BookEntryFlag As String
+            Public BookMonth As String
+            Public BookYear As String
+            Public Branchname As String
+            Public Buyer_Cd As String
+            Public CId As String
+            Public CertAmount As String
+            Public CertificateFlag As String
+            Public CertificateNo As String
+            Public CertificateNumber As String
+            Public Cess As String
+            Public CessAmount As String
+            Public ChallanDate As String
+            Public ChallanNo As String
+            Public Cmnt As String
+            Public Code263 As String
+            Public Column03 As String
+            Public Column05 As String
+            Public Column06 As String
+            Public Column07 As String
+            Public Column09 As String
+            Public Column1 As String
+            Public Column10 As String
+            Public Column11 As String
+            Public Column12 As String
+            Public Column13 As String
+            Public Column14 As String
+            Public Column15 As String
+            Public Column16 As String
+            Public Column17 As String
+            Public Column18 As String
+            Public Column19 As String
+            Public Column2 As String
+            Public Column20 As String
+            Public Column21 As String
+            Public Column22 As String
+            Public Column23 As String
+            Public Column24 As String
+            Public Column25 As String
+            Public Column27 As String
+            Public Column3 As String
+            Public Column30 As String
+            Public Column31 As String
+            Public Column32 As String
+            Public Column33 As String
+            Public Column34 As String
+            Public Column35 As String
+            Public Column36 As String
+            Public Column37 As String
+            Public Column38 As String
+            Public Column39 As String
+            Public Column4 As String
+            Public Column40 As String
+            Public Column41 As String
+            Public Column42 As String
+            Public Column43 As String
+            Public Column44 As String
+            Public Column45 As String
+            Public Column46 As String
+            Public Column47 As String
+            Public Column48 As String
+            Public Column49 As String
+            Public Column5 As String
+            Public Column50 As String
+            Public Column6 As String
+            Public Column7 As String
+            Public Column8 As String
+            Public Column9 As String
+            Public CompanyCode As String
+            Public ConcernedAuthorisedPerson As String
+            Public ConsigneeState As String
+            Public ContactNo As String
+            Public Country As String
+            Public CountryCode As String
+            Public DeductedDate As String
+            Public DeducteeCategory As String
+            Public DeducteeCode As String
+            Public DeducteeEmail As String
+            Public DeducteeName As String
+            Public DeducteePan As String
+            Public DeducteeType As String
+            Public Deductee_AmountTds As String
+            Public Deductee_Amountcess As String
+            Public Deductee_Amountsurcharge As String
+            Public DeductionDate As String
+            Public DeductorName_HSN As String
+            Public DeductorTAN As String
+            Public DeductorTan_HSN As String
+            Public DepositDate As String
+            Public Distributor_Cd As String
+            Public DtaaRate As String
+            Public EC As String
+            Public EduCess As String
+            Public EducationCess As String
+            Public EmailId As String
+            Public EntryMode As String
+            Public EntryType As String
+            Public ExAmt As String
+            Public ExtraValue1 As String
+            Public ExtraValue2 As String
+            Public ExtraValue3 As String
+            Public FileNumber As String
+            Public FinalTax As String
+            Public Flag As String
+            Public FormNo As String
+            Public Freight As String
+            Public GSTNO_HSN As String
+            Public GainAmount As String
+            Public GrossAmtWt As String
+            Public GroupCode As String
+            Public HE As String
+            Public HSN_Cd As String
+            Public HeId As String
+            Public HigherEduCess As String
+            Public Id As String
+            Public IncomeDesc As String
+            Public IncomeTax As String
+            Public ItemCode As String
+            Public ItemText As String
+            Public LastChallanNo As String
+            Public LastPAN As String
+            Public LastPanRefNo As String
+            Public LastTaxDeposited As String
+            Public LastTotalDeducted As String
+            Public LastTotalDeposited As String
+            Public LastTotalTax As String
+            Public LastTotalTaxDeducted As String
+            Public LastTotalTaxDeposited As String
+            Public LastTotalTds As String
+            Public LedgerName As String
+            Public LinkKey As String
+            Public Mode As String
+            Public Month As String
+            Public NRTDS_GrossingUpStatus_Code As String
+            Public Nature_of_Payment_Description As String
+            Public NoBillBillNo As String
+            Public OHead As String
+            Public OHeadId As String
+            Public OPFlag As String
+            Public OldPan As String
+            Public OldPanNo As String
+            Public OldPanReference As String
+            Public OtherName As String
+            Public OwnAmnt As String
+            Public OwnerName As String
+            Public PAN As String
+            Public PaidAmount As String
+            Public PaidDate As String
+            Public PanNo As String
+            Public PanNumber As String
+            Public PanNumberOld As String
+            Public PanRefNo As String
+            Public PanReference As String
+            Public ParentId As String
+            Public PartyName As String
+            Public PaymentAmount As String
+            Public PaymentDate As String
+            Public PhoneNo As String
+            Public PurchasePartyName As String
+            Public Qty As String
+            Public Quantity As String
+            Public Quarter As String
+            Public RateValue As String
+            Public ReasonCode As String
+            Public Rebate As String
+            Public RecordNo As String
+            Public RefNo As String
+            Public RefText As String
+            Public Remark As String
+            Public RemarkCode As String
+            Public RemittanceNature As String
+            Public RevAmountAsPerBooks_66q As String
+            Public RevAmountPaid_67y As String
+            Public RevAmountofTDSDeposittoGovt As String
+            Public RevAmtpaid_66s As String
+            Public RevChallanNo As String
+            Public RevDate As String
+            Public RevDateofPayment As String
+            Public RevDeducteeCode As String
+            Public RevDeductorBranchPANNo As String
+            Public RevDeductorBranchTanNo As String
+            Public RevDeduteeBranchPANNo As String
+            Public RevDemandraised As String
+            Public RevHigherRateApplicabilityCertiNo As String
+            Public RevINVDate As String
+            Public RevINVNo As String
+            Public RevMinTDS As String
+            Public RevOrigDeductorBranchTanNo As String
+            Public RevPaymentCategory As String
+            Public RevRateDifferential As String
+            Public RevSectionunderwhichPaymentMade As String
+            Public RevTDSdeducted_68z As String
+            Public RevTDSdeducteenonPAN As String
+            Public RevTDSdeposit_66u As String
+            Public RevTDSdeposittoGovt_68x As String
+            Public RevTDSrateminus_68w As String
+            Public RevTDSrateplus As String
+            Public RevTDSreturnQtr As String
+            Public RevTaxdeductedat_66t As String
+            Public Revbranchdivisioncode As String
+            Public Revccode As String
+            Public Revcreditonc As String
+            Public Revincome As String
+            Public Revoldtdsmnt As String
+            Public RowIndex As String
+            Public RowMode As String
+            Public RowRef As String
+            Public RunningTotal As String
+            Public SB As String
+            Public SId As String
+            Public Section As String
+            Public SectionCode As String
+            Public SectionID As String
+            Public SectionInfo As String
+            Public SectionNo As String
+            Public SellerBillingAddress_HSN As String
+            Public SerialNo As String
+            Public SrNo As String
+            Public StaffID As String
+            Public State_HSN As String
+            Public Status As String
+            Public StatusValue As String
+            Public SurType_TaxRate As String
+            Public Surcharge As String
+            Public SurchargeAmount As String
+            Public SurchargePer As String
+            Public TDSAmount As String
+            Public TDSBal As String
+            Public TDSBal_ As String
+            Public TDSCal As String
+            Public TDSDate As String
+            Public TDSRate As String
+            Public TId As String
+            Public Tax As String
+            Public Tax1 As String
+            Public TaxAfterSurcharge As String
+            Public TaxAmount As String
+            Public TaxDeposited As String
+            Public TaxId As String
+            Public TaxIdNo As String
+            Public TaxRate As String
+            Public Tax_BalCapGain_Int As String
+            Public Tds As String
+            Public TdsVoucherNo As String
+            Public Tds_Surcharge As String
+            Public ThresholdAmount As String
+            Public TinNumber As String
+            Public TotTDS As String
+            Public TotalAmnt As String
+            Public TotalCreditToSupp As String
+            Public TotalDeducted As String
+            Public TotalDeposited As String
+            Public TotalTax As String
+            Public TotalTaxDeducted As String
+            Public TotalTaxDeposited As String
+            Public TotalTds As String
+            Public Total_Tax As String
+            Public TransactionDate As String
+            Public TransporterDeductorName As String
+            Public TypeofFileMovement As String
+            Public Unit As String
+            Public UpdateMode As String
+            Public approvedScheme As String
+            Public assessmentYear_Opt As String
+            Public dateTimeBSR As String
+            Public lowerTaxCert_Rate As String
+            Public lowerTaxCert_Sec As String
+            Public lowerTaxCert_validFrom As String
+            Public lowerTaxCert_validTill As String
+            Public mDeductorMasterID As String
+            Public panValid_invalid As String
+            Public pay_Cr_Acc As String
+            Public res_nonRes_Oth As String
+            Public sec_endDate As String
+            Public sec_startDate As String
+            Public seq As String
+            Public tds_onAmt As String
+            Public totTdsCredited_FCY As String
+            Public totalGrossedPayments_FCY As String
+            Public totalPayOrCredToSupp_FCY As String
+            Public vouType As String
+            Public ReferenceNo As Double
+            Public RevMaterialcodeMiscode As Double
+            Public RevTanno As Double
+        End Structure
+
+        Public Structure HeaderRecord
+            Public ACKNO As String
+            Public ADDRESS As String
+            Public AMOUNT_3 As String
+            Public ASSESMENTYEAR As String
+            Public ASSISTANTNAME As String
+            Public AccountCode As String
+            Public AccountName As String
+            Public Accounttype As String
+            Public Address1 As String
+            Public Address2 As String
+            Public Address3 As String
+            Public Address4 As String
+            Public Address5 As String
+            Public AddressChanged As String
+            Public AnnualIncome As String
+            Public Approver As String
+            Public B2BFlag As String
+            Public BANKADD As String
+            Public BANKNAME As String
+            Public BR_ADD1 As String
+            Public BR_Ag_Reg_Date As String
+            Public BR_BusType As String
+            Public BR_CST_NO As String
+            Public BR_City As String
+            Public BR_Country As String
+            Public BR_EMAIL As String
+            Public BR_LBT_NO As String
+            Public BR_PAN_No As String
+            Public BR_PHONE As String
+            Public BR_PRE_BR_NAME As String
+            Public BR_PRE_BR_NO As String
+            Public BR_REG_NO As String
+            Public BR_SERVICE_TAX_NO As String
+            Public BR_STARTEGY_DATE As String
+            Public BR_TAN_NO As String
+            Public BR_TYPE As String
+            Public BR_VAT_NO As String
+            Public BR_Zip_Code As String
+            Public Bank_Acccode As String
+            Public BankholderName As String
+            Public Batch As String
+            Public Bene_Name As String
+            Public Bene_code As String
+            Public Blank As String
+            Public CHNO As String
+            Public Carrier As String
+            Public Category As String
+            Public Categoty As String
+            Public ChalanCount As String
+            Public ChallanDate As String
+            Public ChallanMode As String
+            Public ChallanNo As String
+            Public ChallanOf As String
+            Public ChallanRemarks As String
+            Public Channel As String
+            Public City As String
+            Public CityName As String
+            Public Code As String
+            Public Column40 As String
+            Public Column42 As String
+            Public Column43 As String
+            Public Comment As String
+            Public Contact As String
+            Public Counter As String
+            Public Country As String
+            Public Currency As String
+            Public DATEDEPOSIT As String
+            Public DATEJOIN As String
+            Public DESIGNATION As String
+            Public [Date] As String
+            Public DateStamp As String
+            Public DateText As String
+            Public DdoAddress2 As String
+            Public DdoAddress3 As String
+            Public DdoBranchCode As String
+            Public DdoCellNo As String
+            Public DdoCity As String
+            Public DdoCode As String
+            Public DdoEmail As String
+            Public DdoName As String
+            Public DdoPincode As String
+            Public DdoStateCode As String
+            Public DdoTan As String
+            Public DeductorAddress1 As String
+            Public DeductorAddress2 As String
+            Public DeductorAddress3 As String
+            Public DeductorAddress4 As String
+            Public DeductorBranch As String
+            Public DeductorCellNo As String
+            Public DeductorCity As String
+            Public DeductorName As String
+            Public DeductorPincode As String
+            Public DeductorStateCode As String
+            Public DeductorType As String
+            Public Department As String
+            Public Description As String
+            Public Destination As String
+            Public DetailCategory As String
+            Public DetailCodeText As String
+            Public DetailColumn17 As String
+            Public DetailColumn18 As String
+            Public DetailColumn19 As String
+            Public DetailColumn20 As String
+            Public DetailColumn21 As String
+            Public DetailColumn22 As String
+            Public DetailColumn23 As String
+            Public DetailColumn24 As String
+            Public DetailColumn26 As String
+            Public DetailColumn27 As String
+            Public DetailColumn28 As String
+            Public DetailColumn29 As String
+            Public DetailColumn30 As String
+            Public DetailColumn32 As String
+            Public DetailColumn33 As String
+            Public DetailColumn34 As String
+            Public DetailColumn35 As String
+            Public DetailColumn36 As String
+            Public DetailColumn37 As String
+            Public DetailColumn38 As String
+            Public DetailColumn40 As String
+            Public DetailColumn41 As String
+            Public DetailColumn42 As String
+            Public DetailColumn43 As String
+            Public DetailEndText As String
+            Public DetailExtraA As String
+            Public DetailField17 As String
+            Public DetailField18 As String
+            Public DetailField19 As String
+            Public DetailField20 As String
+            Public DetailField21 As String
+            Public DetailField22 As String
+            Public DetailField23 As String
+            Public DetailField24 As String
+            Public DetailField26 As String
+            Public DetailField27 As String
+            Public DetailField28 As String
+            Public DetailField29 As String
+            Public DetailField30 As String
+            Public DetailField32 As String
+            Public DetailField33 As String
+            Public DetailField34 As String
+            Public DetailField35 As String
+            Public DetailField36 As String
+            Public DetailField37 As String
+            Public DetailField38 As String
+            Public DetailField40 As String
+            Public DetailField41 As String
+            Public DetailField42 As String
+            Public DetailField43 As String
+            Public DetailFullPeriod As String
+            Public DetailNote As String
+            Public DetailReference As String
+            Public DetailStartText As String
+            Public DetailStateName As String
+            Public DetailStateNameAlt As String
+            Public EMPLOYEENAME As String
+            Public EMPLOYERREFNO As String
+            Public EMPPANNO As String
+            Public Email As String
+            Public Extra As String
+            Public FATHERNAME As String
+            Public FC_Acc_Block As String
+            Public FC_BR_DESIG As String
+            Public FC_BR_DISTICT As String
+            Public FC_BR_Inst_Acc_No As String
+            Public FC_BR_Inst_IFSC As String
+            Public FC_BR_Inst_Name As String
+            Public FINANCIALYEAR As String
+            Public FINANCIALYEARTEXT As String
+            Public FORMNO As String
+            Public Filename As String
+            Public Group As String
+            Public Heading As String
+            Public IFSCCODE As String
+            Public InterestTax As String
+            Public Length2 As String
+            Public Lot As String
+            Public Method As String
+            Public Militaryno As String
+            Public Mode As String
+            Public Name2 As String
+            Public NatureOfPayment As String
+            Public NonSerCon As String
+            Public NonSerPur As String
+            Public Note2 As String
+            Public Note3 As String
+            Public Note4 As String
+            Public Note5 As String
+            Public Note6 As String
+            Public Note7 As String
+            Public Notes As String
+            Public Owner As String
+            Public PANCARDNO As String
+            Public PERIOD As String
+            Public Pallet As String
+            Public PanAreacode As String
+            Public PanNo As String
+            Public Passportno As String
+            Public Phone As String
+            Public Pin As String
+            Public PinCode As String
+            Public PortalAckNo As String
+            Public Position As String
+            Public PostalCode As String
+            Public Priority As String
+            Public Quantity As String
+            Public Reason As String
+            Public RecordLen As String
+            Public RecordMode As String
+            Public Reference As String
+            Public Region As String
+            Public Remark As String
+            Public ReportName As String
+            Public ResponsibleAddress1 As String
+            Public ResponsibleAddress2 As String
+            Public ResponsibleAddress3 As String
+            Public ResponsibleAddress4 As String
+            Public ResponsibleAddress5 As String
+            Public ResponsibleDesignation As String
+            Public ResponsibleEmail As String
+            Public ResponsibleMobile As String
+            Public ResponsibleName As String
+            Public ResponsiblePin As String
+            Public ResponsibleStdCode As String
+            Public Reviewer As String
+            Public Route As String
+            Public Segment As String
+            Public SerCon As String
+            Public SerPur As String
+            Public Serial As String
+            Public Stamp As String
+            Public State As String
+            Public Status As String
+            Public StdCode As String
+            Public SubCategory2 As String
+            Public SubCategory3 As String
+            Public SubCategory4 As String
+            Public SubCategory6 As String
+            Public Subcategory1 As String
+            Public Subcategory5 As String
+            Public Summary As String
+            Public TCommafin As String
+            Public TFinan As String
+            Public TOTALCONTR As String
+            Public TRANSFEROTHERPF As String
+            Public TSalcount As String
+            Public TTranCount As String
+            Public Tag As String
+            Public Tccace As String
+            Public Terms As String
+            Public Test As String
+            Public Tgencount As String
+            Public Tgendebit As String
+            Public Tgennoncou As String
+            Public Tier As String
+            Public TipCount As String
+            Public Tmonthcount As String
+            Public TotalChallanBalance As String
+            Public TotalTax As String
+            Public Trecord As String
+            Public Tsupportfile As String
+            Public Ttotaldrawn As String
+            Public UNDERASSESMENT As String
+            Public Website As String
+            Public assesscode As String
+            Public carryforword As String
+            Public checker As String
+            Public chllanNoEari As String
+            Public dateofEarlier As String
+            Public deductionmonth As String
+            Public filler As String
+            Public fillername As String
+            Public fvu As String
+            Public naturecode As String
+            Public otherSoruce As String
+            Public othertax As String
+            Public pcodevalue As String
+            Public pdateonchallan As String
+            Public sname As String
+            Public srcofptax As String
+            Public totalTds As String
+            Public [error] As String
+            Public AMOUNT As Double
+            Public AmountValue As Double
+            Public Discount As Double
+            Public Tax As Double
+            Public Total As Double
+            Public Volume As Double
+            Public Weight As Double
+        End Structure
+
+        Public Structure SalaryRow
+            Public AG_BR_APPR_DATE As String
+            Public AG_PAN_NO As String
+            Public AadharNo As String
+            Public ActiveDate As String
+            Public AdjustmentAmount As String
+            Public Ag_Co_Status As String
+            Public Ag_Last_tcn As String
+            Public Ag_Member_number As String
+            Public Ag_Next_due_date As String
+            Public Ag_Status_Date As String
+            Public Ag_balance As String
+            Public Ag_borrower_acc_number As String
+            Public Ag_disbursement_date As String
+            Public Ag_fc_last_run As String
+            Public Ag_last_transaction_date As String
+            Public Ag_loan_application_date As String
+            Public Ag_loan_purpose_code As String
+            Public Ag_process_date As String
+            Public Ag_sanction_amt As String
+            Public Ag_sd_acc_number As String
+            Public Ag_sd_acc_type As String
+            Public Ag_sd_adjacc_number As String
+            Public Ag_sd_bank As String
+            Public Ag_ver_from As String
+            Public Ag_ver_to As String
+            Public AlBankCharge As String
+            Public AltField17 As String
+            Public AltField18 As String
+            Public AltField23 As String
+            Public AltField24 As String
+            Public Amount As String
+            Public Amount1 As String
+            Public Amount2 As String
+            Public Amount3 As String
+            Public Ao_ho As String
+            Public Arrear_House_Property As String
+            Public Arrear_Salary As String
+            Public Average As String
+            Public BL_DISTIB_A As String
+            Public BL_DISTRIB_Y As String
+            Public BL_FCIR_PROG As String
+            Public BMS_CO_LAST_CREDIT_TRANS As String
+            Public BR_APPR_STATUS As String
+            Public BR_LAST_TRANSC_AMT As String
+            Public BR_LAST_TRANSC_DATE As String
+            Public BR_LAST_TRANSC_MODE As String
+            Public BalanceTaxPayable As String
+            Public BankChargesFees As String
+            Public BankChargesOthers As String
+            Public BankCode As String
+            Public Bank_ACC_ECS As String
+            Public BankchargeSurcharge As String
+            Public BasicSalary As String
+            Public Basic_Pension As String
+            Public Bonus As String
+            Public BonusAmount As String
+            Public Bonus_Advance As String
+            Public Borrower_name As String
+            Public BrBorr_Demand_mode As String
+            Public BrBorr_change_mode As String
+            Public Branch_FC As String
+            Public Branch_Lender_Code As String
+            Public CALL_PENDENCY_PRESENT As String
+            Public CBankNum As String
+            Public CHALN_Fee_234E_Amo As String
+            Public CHLN_TaxAmo_Ded1 As String
+            Public CHQNo As String
+            Public CO_LAST_TRANSC_AMT As String
+            Public CO_LAST_TRANSC_DATE As String
+            Public CO_LAST_TRANSC_MODE As String
+            Public CO_PRESENCE_PENDENCY As String
+            Public CST_DA As String
+            Public CST_IT As String
+            Public Category As String
+            Public CcIDD As String
+            Public ChanHealth As String
+            Public ChanInt As String
+            Public ChanSur As String
+            Public ChanTotal As String
+            Public ChapterVIADeduction As String
+            Public ChapterVIATotal As String
+            Public Children_Education As String
+            Public Code As String
+            Public Col As String
+            Public Col03 As String
+            Public Col06 As String
+            Public Col07 As String
+            Public Col08 As String
+            Public Col09 As String
+            Public Col10 As String
+            Public Col11 As String
+            Public Col12 As String
+            Public Col16 As String
+            Public Col17 As String
+            Public Col17B As String
+            Public Col18 As String
+            Public Col18B As String
+            Public Col21 As String
+            Public Col22 As String
+            Public Col23 As String
+            Public Col23B As String
+            Public Col24 As String
+            Public Col24B As String
+            Public Col25 As String
+            Public Col26 As String
+            Public Col27 As String
+            Public Col28 As String
+            Public Col29 As String
+            Public Col31 As String
+            Public Col34 As String
+            Public Col35 As String
+            Public Col36 As String
+            Public Col37 As String
+            Public Col38 As String
+            Public Col39 As String
+            Public Col41 As String
+            Public Col42 As String
+            Public Col43 As String
+            Public Col44 As String
+            Public Col45 As String
+            Public Col46 As String
+            Public Col47 As String
+            Public Col48 As String
+            Public Col49 As String
+            Public Col51 As String
+            Public Col52 As String
+            Public Col53 As String
+            Public Col54 As String
+            Public Col55 As String
+            Public Col56 As String
+            Public Col57 As String
+            Public Col58 As String
+            Public Col59 As String
+            Public Col60 As String
+            Public Col61 As String
+            Public Col62 As String
+            Public Col63 As String
+            Public Col64 As String
+            Public Col65 As String
+            Public Col66 As String
+            Public Col67 As String
+            Public Col68 As String
+            Public Col69 As String
+            Public Col70 As String
+            Public Col71 As String
+            Public Col72 As String
+            Public Col73 As String
+            Public Col74 As String
+            Public Col75 As String
+            Public Col76 As String
+            Public Col77 As String
+            Public Col78 As String
+            Public ColNo As String
+            Public Commission As String
+            Public Component1 As String
+            Public Component2 As String
+            Public Component3 As String
+            Public Component4 As String
+            Public Component5 As String
+            Public Component6 As String
+            Public Component7 As String
+            Public Component8 As String
+            Public Component9 As String
+            Public Condclsn As String
+            Public Conveyance As String
+            Public CreditBranch As String
+            Public Cst_AdvTaxPaid As String
+            Public Cst_AmtTaxPay As String
+            Public Cst_AnnualPayAadhaar As String
+            Public Cst_BankITNS As String
+            Public Cst_DefaultAmt As String
+            Public Cst_DiffAmt As String
+            Public Cst_EduCess As String
+            Public Cst_FeesSec As String
+            Public Cst_FromOth As String
+            Public Cst_GrnTotIncome As String
+            Public Cst_INTROthA As String
+            Public Cst_IT1 As String
+            Public Cst_IT2 As String
+            Public Cst_IT3 As String
+            Public Cst_IT4 As String
+            Public Cst_IT5 As String
+            Public Cst_IT6 As String
+            Public Cst_IT6Amt As String
+            Public Cst_QuaterIncome1 As String
+            Public Cst_QuaterIncome2 As String
+            Public Cst_QuaterIncome3 As String
+            Public Cst_QuaterIncome4 As String
+            Public Cst_RegFees As String
+            Public Cst_Sec16b As String
+            Public Cst_Sec16c As String
+            Public Cst_Sec80C As String
+            Public Cst_Sec80C4 As String
+            Public Cst_Sec80CCC As String
+            Public Cst_Sec80CCCC As String
+            Public Cst_Sec80CCD As String
+            Public Cst_Sec80CCD1B As String
+            Public Cst_Sec80CCD2 As String
+            Public Cst_Sec80CCDEmployer As String
+            Public Cst_Sec80CCG As String
+            Public Cst_Sec80D As String
+            Public Cst_Sec80DA As String
+            Public Cst_Sec80DDB As String
+            Public Cst_Sec80DDBI As String
+            Public Cst_Sec80E As String
+            Public Cst_Sec80EE As String
+            Public Cst_Sec80EEA As String
+            Public Cst_Sec80EEB As String
+            Public Cst_Sec80G As String
+            Public Cst_Sec80GCS As String
+            Public Cst_Sec80GGA As String
+            Public Cst_Sec80QQB As String
+            Public Cst_Sec80RRB As String
+            Public Cst_Sec80TTA As String
+            Public Cst_Sec80U As String
+            Public Cst_SecAmt As String
+            Public Cst_SecOthDed As String
+            Public Cst_SecOthers As String
+            Public Cst_SecT As String
+            Public Cst_SecTot As String
+            Public Cst_TDSCol As String
+            Public Cst_TDSDed As String
+            Public Cst_TTaxPayable As String
+            Public Cst_TotTaxPaid As String
+            Public Cst_contri As String
+            Public CurrentEmployerTds As String
+            Public CustID As String
+            Public DA As String
+            Public DAY_DIS As String
+            Public DAY_DUE As String
+            Public DIS_BAL_DUE_UP_TO_DATE As String
+            Public DIS_BAL_NO_OF_INNST As String
+            Public DMD_CO_BR_FOUR_TRANSC_MODE As String
+            Public DMD_CO_LDR_RACTN_AMT As String
+            Public DMD_CO_LDR_RACTN_DATE As String
+            Public DMD_FC_LAST_TRANS_AMT As String
+            Public DMD_FC_LAST_TRANS_DATE As String
+            Public DPDayCo As String
+            Public DUE_UP_TO_DATE As String
+            Public DateFrom As String
+            Public DateTo As String
+            Public DearnessAllowance As String
+            Public DeductionA As String
+            Public DeductionB As String
+            Public DeductionC As String
+            Public DeductionTyps As String
+            Public Discount As String
+            Public EDU_CESS_DA As String
+            Public EDU_CESS_IT As String
+            Public EPF_Arrear As String
+            Public EducationCess As String
+            Public Education_Cess_prev_kst As String
+            Public Educational_Expenses As String
+            Public EmpID As String
+            Public Empl_Name As String
+            Public EmployeeName As String
+            Public Employer_PF As String
+            Public EncshmntTyp As String
+            Public EntertainmentAllowance As String
+            Public Excess_Deduc_ofTax_Pt_on_ROS As String
+            Public Excessrebate_of_Incometx_on_Ros As String
+            Public Exemption1 As String
+            Public Exemption2 As String
+            Public Exemption3 As String
+            Public Exemption4 As String
+            Public Exemption5 As String
+            Public Exemption6 As String
+            Public Exemption7 As String
+            Public Exemption8 As String
+            Public Exemption9 As String
+            Public FC_LAST_TRANS_MODE As String
+            Public FIELDPARTIAL_CURRENT_MONTH As String
+            Public FIELD_COLLNOTPREPOST_COM As String
+            Public FIELD_COLL_TCN_PENDENCY As String
+            Public FIELD_PARTIAL_LAST_YEAR As String
+            Public FIELD_SINGLE_PAYMENT_PARTIAL As String
+            Public FeesAmount As String
+            Public Field12 As String
+            Public Field17 As String
+            Public Field18 As String
+            Public Field21 As String
+            Public Field22 As String
+            Public Field23 As String
+            Public Field24 As String
+            Public Field25 As String
+            Public Field26 As String
+            Public Field27 As String
+            Public Field28 As String
+            Public Field29 As String
+            Public Field3 As String
+            Public Field31 As String
+            Public Field35 As String
+            Public Field36 As String
+            Public Field37 As String
+            Public Field38 As String
+            Public Field39 As String
+            Public Field40 As String
+            Public Field41 As String
+            Public Field42 As String
+            Public Field43 As String
+            Public Field44 As String
+            Public Field45 As String
+            Public Field46 As String
+            Public Field47 As String
+            Public Field48 As String
+            Public Field49 As String
+            Public Field50 As String
+            Public Field51 As String
+            Public Field52 As String
+            Public Field53 As String
+            Public Field6 As String
+            Public Field61 As String
+            Public Field62 As String
+            Public Field63 As String
+            Public Field64 As String
+            Public Field65 As String
+            Public Field66 As String
+            Public Field7 As String
+            Public Field72 As String
+            Public Field75 As String
+            Public Field76 As String
+            Public Field77 As String
+            Public Field78 As String
+            Public Field8 As String
+            Public Field9 As String
+            Public FieldName As String
+            Public FieldPartial_Pre_Year As String
+            Public FieldSingle_Pay_Partial_Pending As String
+            Public FillerChalanYr As String
+            Public Fix_Adv_income_loss As String
+            Public Flat_Rebate_Areasoth_Order_OrdDt As String
+            Public Flat_Rebate_Areasoth_Order_OrdNo As String
+            Public Food As String
+            Public Food_Allow As String
+            Public FromDate As String
+            Public FundAverageRate As String
+            Public FundDateFrom As String
+            Public FundDateTo As String
+            Public FundGrossIncome As String
+            Public FundName As String
+            Public FundRepaidAmount As String
+            Public FundTaxDeducted As String
+            Public Gr_Tot_Income As String
+            Public Gratuity As String
+            Public Gross As String
+            Public GrossAmount As String
+            Public GrossSalary As String
+            Public GrossTotalIncome As String
+            Public Gross_Salary_Rule_Cur_Month As String
+            Public HRA As String
+            Public HeadTDSDepoGond As String
+            Public HigherRateAmount As String
+            Public HigherRateFlag As String
+            Public HigherRateTax As String
+            Public HkPrdAdDonationPolGov As String
+            Public HlthFmlyTaxPay As String
+            Public Hostel_Exp As String
+            Public HouseLoanIntType As String
+            Public HouseLoanPrincipalAmt As String
+            Public HouseRent As String
+            Public House_Rent_Advance As String
+            Public House_Tax As String
+            Public HousingLoanInterest As String
+            Public ICCPnsRlf As String
+            Public IFSC_Code As String
+            Public IPFromHP As String
+            Public IdDeprtProvidentFund As String
+            Public InRate As String
+            Public Inc_Capital_Gain_Long_Term As String
+            Public Inc_Capital_Gain_Short_Term As String
+            Public Inc_fm_House_Property As String
+            Public Inc_fm_Other_Sources As String
+            Public Incentive As String
+            Public IncomeTax As String
+            Public Income_Fm_Win_Race_Horse As String
+            Public IntCh As String
+            Public IntInterestPerLitigation As String
+            Public IntUnearnedIncome8A As String
+            Public InterestAmount As String
+            Public InterestFlag As String
+            Public InterestValue As String
+            Public Interest_on_Edu_Loan As String
+            Public Interest_on_HL As String
+            Public Is_SecondHouseProp As String
+            Public LabelAmount As String
+            Public LandlordName1 As String
+            Public LandlordName2 As String
+            Public LandlordName3 As String
+            Public LandlordName4 As String
+            Public LandlordPan1 As String
+            Public LandlordPan2 As String
+            Public LandlordPan3 As String
+            Public LandlordPan4 As String
+            Public LateFeeAmt As String
+            Public Leave_Encash As String
+            Public Leave_with_Salary As String
+            Public LenderName1 As String
+            Public LenderName2 As String
+            Public LenderName3 As String
+            Public LenderName4 As String
+            Public LenderPan1 As String
+            Public LenderPan2 As String
+            Public LenderPan3 As String
+            Public LenderPan4 As String
+            Public LoanGroup As String
+            Public Loan_acc_number As String
+            Public Long_Term_15_Tax As String
+            Public Long_Term_with_tenPercentage As String
+            Public Long_Term_with_twentyPercentage As String
+            Public MC_BS_COACT As String
+            Public MC_BS_PCALL As String
+            Public MC_UNIT_IDEN As String
+            Public MONTHLY_DUE As String
+            Public MONTH_DIS As String
+            Public Maintenance_of_Family As String
+            Public Median As String
+            Public MedicalAllowance As String
+            Public Medical_Allow As String
+            Public MinAmount As String
+            Public MonthlyEmerAllowance As String
+            Public NABFID1 As String
+            Public NABFID2 As String
+            Public NABFID3 As String
+            Public NABFID4 As String
+            Public NABFIT1 As String
+            Public NABFIT2 As String
+            Public NABFIT3 As String
+            Public NABFIT4 As String
+            Public NABFIT5 As String
+            Public NABFIT6 As String
+            Public NABFIT7 As String
+            Public Net As String
+            Public NetAmtNonSac As String
+            Public NetAmtOthSources As String
+            Public NetAmtSac As String
+            Public NetTaxPayable As String
+            Public Note102 As String
+            Public Note103 As String
+            Public Note104 As String
+            Public Note105 As String
+            Public Note106 As String
+            Public Note107 As String
+            Public Note107Value As String
+            Public Note108 As String
+            Public Note109 As String
+            Public Note110 As String
+            Public Note111 As String
+            Public Note112 As String
+            Public Note113 As String
+            Public Note114 As String
+            Public Note115 As String
+            Public Note116 As String
+            Public Note117 As String
+            Public Note117Value As String
+            Public Note118 As String
+            Public Note119 As String
+            Public Note120 As String
+            Public Note121 As String
+            Public Note122 As String
+            Public Note123 As String
+            Public Note124 As String
+            Public Note125 As String
+            Public Note126 As String
+            Public Note127 As String
+            Public Note128Date As String
+            Public Note129Date As String
+            Public Note130 As String
+            Public Note131 As String
+            Public Note132 As String
+            Public Note133 As String
+            Public Note95 As String
+            Public Note96 As String
+            Public Note96Old As String
+            Public Note97 As String
+            Public ODBranch_CO_FC As String
+            Public OD_BR_PRESENT_PENDENCY As String
+            Public OT_Bonus As String
+            Public OthInt As String
+            Public OthPrtHouseLnIntType As String
+            Public Oth_Ded_1 As String
+            Public Oth_Ded_2 As String
+            Public Oth_Ded_3 As String
+            Public Oth_Income As String
+            Public Oth_hon_nam3 As String
+            Public OtherAMount As String
+            Public OtherAllowance As String
+            Public OtherAmount1 As String
+            Public OtherAmount10 As String
+            Public OtherAmount11 As String
+            Public OtherAmount12 As String
+            Public OtherAmount2 As String
+            Public OtherAmount3 As String
+            Public OtherAmount4 As String
+            Public OtherAmount5 As String
+            Public OtherAmount6 As String
+            Public OtherAmount7 As String
+            Public OtherAmount8 As String
+            Public OtherAmount9 As String
+            Public OtherIncome As String
+            Public Other_Benefits As String
+            Public Other_Salaries As String
+            Public Outstanding_Festival_Advance As String
+            Public PF As String
+            Public PF_Interest As String
+            Public PPP_BMS_DSC As String
+            Public PREV_BALANCE As String
+            Public PREV_DISBURSE As String
+            Public PREV_DUE As String
+            Public PREV_PENALTY As String
+            Public PRI_NUMBER As String
+            Public PT As String
+            Public Pan As String
+            Public PanRefNo As String
+            Public Part1 As String
+            Public Part2 As String
+            Public Part3 As String
+            Public PayMode As String
+            Public Pay_Mode As String
+            Public Perquisites As String
+            Public PhrtText As String
+            Public PreviousEmployerTds As String
+            Public Price As String
+            Public ProfessionalTax As String
+            Public RA_BL_CHILD As String
+            Public RA_Y_CHILD As String
+            Public Rate As String
+            Public RcvdOthEmp As String
+            Public RecordKey As String
+            Public RefNo As String
+            Public Relief89 As String
+            Public Remarks As String
+            Public RentFlag As String
+            Public RentValue As String
+            Public ReportColumn31 As String
+            Public ResidentStatus As String
+            Public RunningTotal As String
+            Public SANCTION_CYCle As String
+            Public SH_EDU_CESS_DA As String
+            Public SH_EDU_CESS_IT As String
+            Public SH_Edu_Cess_prev_Kst As String
+            Public SMSPP_A_DSC As String
+            Public SalaryColumn10 As String
+            Public SalaryColumn11 As String
+            Public SalaryColumn12 As String
+            Public SalaryColumn16 As String
+            Public SalaryColumn17 As String
+            Public SalaryColumn17B As String
+            Public SalaryColumn18 As String
+            Public SalaryColumn18B As String
+            Public SalaryColumn21 As String
+            Public SalaryColumn22 As String
+            Public SalaryColumn23 As String
+            Public SalaryColumn23B As String
+            Public SalaryColumn24 As String
+            Public SalaryColumn24B As String
+            Public SalaryColumn25 As String
+            Public SalaryColumn26 As String
+            Public SalaryColumn27 As String
+            Public SalaryColumn28 As String
+            Public SalaryColumn29 As String
+            Public SalaryColumn3 As String
+            Public SalaryColumn34 As String
+            Public SalaryColumn35 As String
+            Public SalaryColumn36 As String
+            Public SalaryColumn37 As String
+            Public SalaryColumn38 As String
+            Public SalaryColumn39 As String
+            Public SalaryColumn41 As String
+            Public SalaryColumn42 As String
+            Public SalaryColumn43 As String
+            Public SalaryColumn44 As String
+            Public SalaryColumn45 As String
+            Public SalaryColumn46 As String
+            Public SalaryColumn47 As String
+            Public SalaryColumn48 As String
+            Public SalaryColumn49 As String
+            Public SalaryColumn51 As String
+            Public SalaryColumn52 As String
+            Public SalaryColumn53 As String
+            Public SalaryColumn54 As String
+            Public SalaryColumn55 As String
+            Public SalaryColumn56 As String
+            Public SalaryColumn57 As String
+            Public SalaryColumn58 As String
+            Public SalaryColumn59 As String
+            Public SalaryColumn6 As String
+            Public SalaryColumn60 As String
+            Public SalaryColumn61 As String
+            Public SalaryColumn62 As String
+            Public SalaryColumn63 As String
+            Public SalaryColumn64 As String
+            Public SalaryColumn65 As String
+            Public SalaryColumn66 As String
+            Public SalaryColumn67 As String
+            Public SalaryColumn68 As String
+            Public SalaryColumn69 As String
+            Public SalaryColumn7 As String
+            Public SalaryColumn70 As String
+            Public SalaryColumn71 As String
+            Public SalaryColumn72 As String
+            Public SalaryColumn73 As String
+            Public SalaryColumn74 As String
+            Public SalaryColumn75 As String
+            Public SalaryColumn76 As String
+            Public SalaryColumn77 As String
+            Public SalaryColumn78 As String
+            Public SalaryColumn8 As String
+            Public SalaryColumn9 As String
+            Public SalaryIncome As String
+            Public SalaryItem1 As String
+            Public SalaryItem10 As String
+            Public SalaryItem10B As String
+            Public SalaryItem11 As String
+            Public SalaryItem11B As String
+            Public SalaryItem11C As String
+            Public SalaryItem12 As String
+            Public SalaryItem12B As String
+            Public SalaryItem12C As String
+            Public SalaryItem2 As String
+            Public SalaryItem3 As String
+            Public SalaryItem3B As String
+            Public SalaryItem3C As String
+            Public SalaryItem4 As String
+            Public SalaryItem4B As String
+            Public SalaryItem5 As String
+            Public SalaryItem5B As String
+            Public SalaryItem6 As String
+            Public SalaryItem6B As String
+            Public SalaryItem7 As String
+            Public SalaryItem7B As String
+            Public SalaryItem8 As String
+            Public SalaryItem8B As String
+            Public SalaryItem9 As String
+            Public SalaryItem9B As String
+            Public SalaryRowNumber As String
+            Public SalaryValueA As String
+            Public SalaryValueB As String
+            Public SalaryValueC As String
+            Public Salary_Enhancement_Advance As String
+            Public ScoreAmount As String
+            Public Sec80ETTAP As String
+            Public Sec80GGA As String
+            Public Section16Total As String
+            Public SelfAsstTax As String
+            Public SerialNo As String
+            Public SerialText As String
+            Public SetupFieldName As String
+            Public ShortfallAmount1 As String
+            Public ShortfallAmount2 As String
+            Public ShortfallAmount3 As String
+            Public Soft_fr_QuestionPaper_Advance As String
+            Public SpacerAmount As String
+            Public SpecialAllowance As String
+            Public SrialNo As String
+            Public SrlNoEmpl As String
+            Public StandardDeduction As String
+            Public Status As String
+            Public SuperannuationFlag As String
+            Public Surcharge As String
+            Public Surcharge_prev_kst As String
+            Public SurchrgeAmnt As String
+            Public TDSDepo As String
+            Public TDSPayMoreThnOnelak As String
+            Public TDS_of_Prev_kst As String
+            Public TaxDeducted As String
+            Public Tax_Exemptempl_House_Property As String
+            Public Tax_Relief_NR_sect89 As String
+            Public Tax_Relief_u_s_89_1_A_iii_ack As String
+            Public Tax_Relief_u_s_89_1_A_iii_arrear As String
+            Public Tax_Relief_u_s_89_1_A_iii_ass_yr As String
+            Public Tax_Relief_u_s_89_1_A_iii_recd_in_adv As String
+            Public Tax_Relief_u_s_89_1_E As String
+            Public Tax_Relief_u_s_89_1_E_ass_yr As String
+            Public Tax_Relief_u_s_89_2_3_4_arrear As String
+            Public Tax_Relief_u_s_89_2_3_4_ass_yr As String
+            Public TaxableIncome As String
+            Public Taxable_Income_Totalamt_Prev As String
+            Public TdsAmount1 As String
+            Public TdsAmount2 As String
+            Public TdsAmount3 As String
+            Public ToDate As String
+            Public TotAmtTaxPayable As String
+            Public TotIncmUndChapVIA As String
+            Public Tot_Inc_House_Property As String
+            Public TotalDepoAmt As String
+            Public TotalSalary As String
+            Public TotalTds As String
+            Public Total_Income_Assessed As String
+            Public Travelling_Concession As String
+            Public Type1 As String
+            Public VPF As String
+            Public Washing_Allow As String
+            Public Washing_Exp As String
+            Public account_no1 As String
+            Public account_no2 As String
+            Public account_no3 As String
+            Public ag_date_rec As String
+            Public amount10 As String
+            Public amount4 As String
+            Public amount5 As String
+            Public amount6 As String
+            Public amount7 As String
+            Public amount8 As String
+            Public amount9 As String
+            Public baseAmount1 As String
+            Public baseAmount10 As String
+            Public baseAmount2 As String
+            Public baseAmount3 As String
+            Public baseAmount4 As String
+            Public baseAmount5 As String
+            Public baseAmount6 As String
+            Public baseAmount7 As String
+            Public baseAmount8 As String
+            Public baseAmount9 As String
+            Public bnk_branch_nam1 As String
+            Public bnk_branch_nam2 As String
+            Public bnk_branch_nam3 As String
+            Public bnk_brnchcode As String
+            Public bnk_chrg As String
+            Public bnk_chrg2 As String
+            Public bnk_code As String
+            Public bnk_code1 As String
+            Public bnk_code2 As String
+            Public bnk_code3 As String
+            Public bufrdForm As String
+            Public bufrdForm2 As String
+            Public ccntNo2 As String
+            Public ccntNo3 As String
+            Public chanDate As String
+            Public chlnIntrstpayble As String
+            Public chlnnoDC_234E As String
+            Public chlnnoDC_2_K As String
+            Public chlnnoDC_2_M As String
+            Public confirm_dat As String
+            Public confirm_dat2 As String
+            Public dedHOHDOcalc1 As String
+            Public deduction_Nam As String
+            Public desig_descrip As String
+            Public desig_descrip2 As String
+            Public driver_allo As String
+            Public emp_nam As String
+            Public emp_nam2 As String
+            Public empcontrb_Pfff As String
+            Public empcontrb_nonPFF As String
+            Public employee_id As String
+            Public employee_id2 As String
+            Public empntornonempnt As String
+            Public grade As String
+            Public inb_call_chrg_amt As String
+            Public inc_tax_base_amount As String
+            Public incrme_tax_rate As String
+            Public jb_cls As String
+            Public landline_nonPFF As String
+            Public nameOftheBankStatePoTime As String
+            Public name_ofexec As String
+            Public numberPFF As String
+            Public oldAmount1 As String
+            Public oldAmount2 As String
+            Public oldAmount3 As String
+            Public outb_call_chrg_amt As String
+            Public ppn As String
+            Public prayerdedfrmpay As String
+            Public pymntDat As String
+            Public refundofall_alw1 As String
+            Public reimmidbrse As String
+            Public relation As String
+            Public room_rent As String
+            Public sPAN As String
+            Public sanc_amt_dev As String
+            Public sanc_appr_from_dmd As String
+            Public slctdprdDedcn As String
+            Public strAverageAmount As String
+            Public strBonusAmount As String
+            Public strCategory As String
+            Public strDiscountAmount As String
+            Public strFromDate As String
+            Public strGrossAmount As String
+            Public strLabelAmount As String
+            Public strMedianAmount As String
+            Public strMinAmount As String
+            Public strName As String
+            Public strNetAmount As String
+            Public strNote101Amount1 As String
+            Public strNote101Amount2 As String
+            Public strNote101Amount3 As String
+            Public strNote102Amount As String
+            Public strNote103Amount As String
+            Public strNote104Amount As String
+            Public strNote105Text As String
+            Public strNote106Flag As String
+            Public strNote108Text As String
+            Public strNote109Text As String
+            Public strNote110Text As String
+            Public strNote111Text As String
+            Public strNote112Text As String
+            Public strNote113Text As String
+            Public strNote114Text As String
+            Public strNote115Text As String
+            Public strNote116Flag As String
+            Public strNote118Text As String
+            Public strNote119Text As String
+            Public strNote120Text As String
+            Public strNote121Text As String
+            Public strNote122Text As String
+            Public strNote123Text As String
+            Public strNote124Text As String
+            Public strNote125Text As String
+            Public strNote126Flag As String
+            Public strNote127Text As String
+            Public strNote128Date As String
+            Public strNote129Date As String
+            Public strNote130Amount As String
+            Public strNote131Rate As String
+            Public strNote132Amount As String
+            Public strNote133Amount As String
+            Public strNote137Amount As String
+            Public strNote138Amount As String
+            Public strNote139Amount As String
+            Public strNote140Amount As String
+            Public strNote141Amount As String
+            Public strNote142Amount As String
+            Public strNote143Amount As String
+            Public strNote144Amount As String
+            Public strNote145Amount As String
+            Public strNote95Amount As String
+            Public strNote96Amount As String
+            Public strNote96OldAmount As String
+            Public strNote97Amount As String
+            Public strNote98Amount1 As String
+            Public strNote98Amount2 As String
+            Public strNote98Amount3 As String
+            Public strOptingFlag As String
+            Public strPan As String
+            Public strPanRefNo As String
+            Public strPriceAmount As String
+            Public strRateAmount As String
+            Public strScoreAmount As String
+            Public strSerialNo As String
+            Public strSpacerAmount As String
+            Public strTDSHead As String
+            Public strToDate As String
+            Public tax1 As String
+            Public tax10 As String
+            Public tax9 As String
+            Public telco_NO As String
+            Public total_PFFnonPFF As String
+            Public undertaking As String
+            Public vat_bscamount As String
+            Public vat_perc As String
+            Public Column11 As String
+            Public Column12 As String
+            Public Column13 As String
+            Public Column14 As String
+            Public Column15 As String
+            Public Column16 As String
+            Public Column17 As String
+            Public ConsiderAmount As String
+            Public DeducCode As String
+            Public DeductorName As String
+            Public InstitutionName As String
+            Public Interest As String
+            Public Interest1 As String
+            Public Interest2 As String
+            Public Interest3 As String
+            Public LateCutee As String
+            Public PayCode As String
+            Public Period As String
+            Public SalaryAccountNO As String
+            Public Salarynumber As String
+            Public SourceType As String
+            Public TelepayNo As String
+            Public TransactionAmount As String
+            Public totalTP As String
+            Public totalTP1 As String
+            Public verification As String
+            Public Col40 As Double
+            Public Col50 As Double
+            Public Flat_Rebate_Areasoth_Order As Double
+            Public NO_OF_INSTALL As Double
+            Public SalaryColumn40 As Double
+            Public SalaryColumn50 As Double
+            Public Tax_Relief_u_s_89_1_A_iii As Double
+            Public Total_Bonus As Double
+            Public Total_Fill_4_PF As Double
+            Public Total_Oth_Ded As Double
+            Public Trancode7 As Double
+            Public bnkAccnt_no As Double
+            Public bnkAccnt_no2 As Double
+            Public total_PFF As Double
+            Public TelePayamount As Double
+        End Structure
+
+        Public Structure ReportRow
+            Public AccountName As String
+            Public AltField4 As String
+            Public AltField7 As String
+            Public Amount As String
+            Public Amount_Paid As String
+            Public BankCode As String
+            Public BatchNumber As String
+            Public Book_Entry As String
+            Public Category As String
+            Public CertificateNo As String
+            Public Certificate_Date As String
+            Public CessAmount As String
+            Public ChallanExtra As String
+            Public ChallanNo As String
+            Public ChallanSection As String
+            Public ChallanSerial As String
+            Public ChallanTax As String
+            Public Challan_Record_No As String
+            Public Challan_Ref As String
+            Public Challan_SrNo As String
+            Public Correctionnature_of_payment As String
+            Public DDO_Aadhar_no As String
+            Public DDO_Account_no As String
+            Public DDO_code As String
+            Public DDo_Flag_Aadhar_no As String
+            Public DeducteeFlag_Account_no As String
+            Public DeducteeFlag_aadhar As String
+            Public DeducteeKey As String
+            Public DeducteeSerial As String
+            Public Deductee_Aadhar_no As String
+            Public Deductee_Account_no As String
+            Public Deductee_Code As String
+            Public Deductee_Flag_pan As String
+            Public Deductee_Name As String
+            Public Deductee_SrNo As String
+            Public Deductee_Type As String
+            Public Deducteenature_Interest_Pay As String
+            Public DeductionDate As String
+            Public Deduction_Date As String
+            Public Dedutee_Amount_Reason_for_Nondeduction As String
+            Public DepositRef As String
+            Public Deposit_Date As String
+            Public Designation As String
+            Public Drawing_Bank As String
+            Public EntryDate As String
+            Public ErrorCount As String
+            Public ExtraField1 As String
+            Public ExtraField2 As String
+            Public ExtraField3 As String
+            Public ExtraField4 As String
+            Public Field10 As String
+            Public Field11 As String
+            Public Field16 As String
+            Public Field18 As String
+            Public Field21 As String
+            Public Field26 As String
+            Public Field27 As String
+            Public Field28 As String
+            Public Field29 As String
+            Public Field3 As String
+            Public Field30 As String
+            Public Field31 As String
+            Public Field4 As String
+            Public Field5 As String
+            Public Field6 As String
+            Public Field7 As String
+            Public Field8 As String
+            Public Field9 As String
+            Public Grossing_Up As String
+            Public Instrument_No As String
+            Public InterestAmount As String
+            Public Interest_Section_Codestro As String
+            Public ItemColumn0 As String
+            Public ItemColumn1 As String
+            Public ItemColumn2 As String
+            Public ItemColumn21 As String
+            Public ItemColumn22 As String
+            Public ItemColumn23 As String
+            Public ItemColumn29 As String
+            Public ItemColumn30 As String
+            Public ItemColumn4 As String
+            Public ItemColumn5 As String
+            Public LEDGERCODE As String
+            Public Last_PAN As String
+            Public Last_PAN_Ref As String
+            Public LineNumber As String
+            Public LinkCode As String
+            Public LinkedColumn20 As String
+            Public LinkedColumn26 As String
+            Public LinkedColumn3 As String
+            Public MINDODQUARTER As String
+            Public MatchCount As String
+            Public NatureOf_Payment As String
+            Public NoOfDee As String
+            Public Notes As String
+            Public ObjectType As String
+            Public Other_Charges As String
+            Public PAN_No As String
+            Public PAN_Ref As String
+            Public PadParty1 As String
+            Public PaddressC As String
+            Public PaddressW As String
+            Public PageNo As String
+            Public PaidAmount As String
+            Public PartyId As String
+            Public PartyName As String
+            Public PartyNumber As String
+            Public Payment_Date As String
+            Public Pcode As String
+            Public PicParty1 As String
+            Public PipParty1 As String
+            Public Pnamemincolm As String
+            Public PpanC As String
+            Public PpanC1 As String
+            Public PpanParty1 As String
+            Public PpanW As String
+            Public REMARK As String
+            Public Rate As String
+            Public Reason As String
+            Public RecordType As String
+            Public Record_No As String
+            Public Reference1 As String
+            Public Reference2 As String
+            Public Reference3 As String
+            Public Reference4 As String
+            Public Reference5 As String
+            Public Reference6 As String
+            Public Reference7 As String
+            Public Reference8 As String
+            Public Reference9 As String
+            Public Remark1 As String
+            Public Remark3 As String
+            Public Remark_Code As String
+            Public ReportColumn10 As String
+            Public ReportColumn11 As String
+            Public ReportColumn12 As String
+            Public ReportColumn16 As String
+            Public ReportColumn18 As String
+            Public ReportColumn21 As String
+            Public ReportColumn22 As String
+            Public ReportColumn23 As String
+            Public ReportColumn24 As String
+            Public ReportColumn25 As String
+            Public ReportColumn26 As String
+            Public ReportColumn27 As String
+            Public ReportColumn28 As String
+            Public ReportColumn3 As String
+            Public ReportColumn31 As String
+            Public ReportColumn4 As String
+            Public ReportColumn6 As String
+            Public ReportColumn7 As String
+            Public ReportColumn7B As String
+            Public ReportColumn8 As String
+            Public ReportColumn9 As String
+            Public ReportSequence As String
+            Public Section As String
+            Public SerialCode As String
+            Public SheetName As String
+            Public Status As String
+            Public Status_of_Challan As String
+            Public SurchargeAmount As String
+            Public TValue1 As String
+            Public TValue10 As String
+            Public TValue11 As String
+            Public TValue14 As String
+            Public TValue16 As String
+            Public TValue17 As String
+            Public TValue18 As String
+            Public TValue19 As String
+            Public TValue2 As String
+            Public TValue26 As String
+            Public TValue27 As String
+            Public TValue3 As String
+            Public TValue30 As String
+            Public TValue4 As String
+            Public TValue5 As String
+            Public TValue6 As String
+            Public TValue7 As String
+            Public TValue8 As String
+            Public TValue9 As String
+            Public TaxAmount As String
+            Public Tax_Deposited As String
+            Public TaxableAmount As String
+            Public Total_TDS As String
+            Public c0C1Xseqnummer As String
+            Public c10BTWOpgegevencodes As String
+            Public c11dagdoccdVanBelasting As String
+            Public c12VervoerMiddel As String
+            Public c12btwIngevoerd As String
+            Public c13BezemIdent As String
+            Public c13Sectie16Srl As String
+            Public c14XAangifteSrl2 As String
+            Public c16BTWinvoerd As String
+            Public c17PrijsOpdagdoc As String
+            Public c18OorsprFormule As String
+            Public c1AangiftePeriode As String
+            Public c1LoonBelasting As String
+            Public c1PersoonlijkGebruik As String
+            Public c1VoorgangsNummer As String
+            Public c20Sectie2Gegevensind5b As String
+            Public c21Xseqnummer As String
+            Public c22MRNGegevens As String
+            Public c233LankdIncremental As String
+            Public c2HoofdProcedure As String
+            Public c2Sectie1Srl As String
+            Public c2Sectie6Srl As String
+            Public c3PrijsBetaald As String
+            Public c3PrijsIngevoerd As String
+            Public c3rdLandVB As String
+            Public c4InvoiceNRO As String
+            Public c5InvoiceDate As String
+            Public c6NPCountry As String
+            Public c6VansOfVervoerMiddelNM As String
+            Public c7Ind4d7eBedrag As String
+            Public c7Sectie7Srl As String
+            Public c8Ind5aBedrag As String
+            Public c9Ind5bBedrag As String
+            Public challan_No As String
+            Public dcremark As String
+            Public minITtax As String
+            Public minNatureofpayment As String
+            Public minPartyCode As String
+            Public minPartyCodeNormal As String
+            Public minPartyNameOnCertificate As String
+            Public minSHCess As String
+            Public mincomments As String
+            Public mindateofchalan As String
+            Public mindateofdeductbysingl As String
+            Public mindeccertiffromdeduct As String
+            Public mindeductedamount As String
+            Public mindeducteecode As String
+            Public mindtypeduction As String
+            Public mineducationcess As String
+            Public mineducominpaydedu As String
+            Public minpartynameNormal As String
+            Public mintaxchalanserillno As String
+            Public mintaxchalanserillno1 As String
+            Public mintaxchalanserillno2 As String
+            Public mintaxdepofreason As String
+            Public mintaxic As String
+            Public pchlnCode As String
+            Public pclient As String
+            Public pclient1 As String
+            Public pclientconsol As String
+            Public pinNumber As String
+            Public ppanParty1arr As String
+            Public rateoftax As String
+            Public DeductedDate As Date
+            Public DepositDate As Date
+            Public PaidDate As Date
+            Public Field25 As Double
+        End Structure
+
+        Public Structure ItemRow
+            Public Ag_State_CO As String
+            Public Ag_bms_id_CO As String
+            Public AltField33 As String
+            Public AltField34 As String
+            Public AltField37 As String
+            Public AmountDeductee As String
+            Public AmountPaid As String
+            Public BSRCode As String
+            Public BatchNumber As String
+            Public BranchName As String
+            Public CHARGECOURSE As String
+            Public Category As String
+            Public CertificateNumber As String
+            Public CessAmount As String
+            Public Challan_Date As String
+            Public Chq_DDNo As String
+            Public DRAWINGBANK As String
+            Public DeductedAmount As String
+            Public DeducteeCode As String
+            Public DeducteeName As String
+            Public Deductee_Amount_Nature_of_Payment As String
+            Public Deductee_ID As String
+            Public Deductee_REFund_Amount As String
+            Public Deductee_Ref_No As String
+            Public Deductee_Section_Code As String
+            Public Deducteenature_Interest_Pay As String
+            Public DeductionDate As String
+            Public Dedutee_Amount_Paid As String
+            Public Dedutee_Amount_Reason_for_Nondeduction As String
+            Public Deno_Denocode As String
+            Public Deno_pmode As String
+            Public Deno_transid As String
+            Public FLAG As String
+            Public FeeAmount As String
+            Public Field25 As String
+            Public Field26 As String
+            Public Field29 As String
+            Public Field30 As String
+            Public Field31 As String
+            Public Field32 As String
+            Public Field33 As String
+            Public Field34 As String
+            Public Field35 As String
+            Public Field36 As String
+            Public Field37 As String
+            Public Field38 As String
+            Public Field39 As String
+            Public Field4 As String
+            Public Field40 As String
+            Public Field5 As String
+            Public Field8 As String
+            Public First_month_sch As String
+            Public GrossAmount As String
+            Public InterestAmount As String
+            Public Interest_Section_Codestro As String
+            Public ItemColumn0 As String
+            Public ItemColumn1 As String
+            Public ItemColumn11 As String
+            Public ItemColumn13 As String
+            Public ItemColumn15 As String
+            Public ItemColumn17 As String
+            Public ItemColumn2 As String
+            Public ItemColumn20 As String
+            Public ItemColumn21 As String
+            Public ItemColumn22 As String
+            Public ItemColumn23 As String
+            Public ItemColumn24 As String
+            Public ItemColumn25 As String
+            Public ItemColumn26 As String
+            Public ItemColumn28 As String
+            Public ItemColumn29 As String
+            Public ItemColumn30 As String
+            Public ItemColumn31 As String
+            Public ItemColumn32 As String
+            Public ItemColumn33 As String
+            Public ItemColumn33B As String
+            Public ItemColumn34 As String
+            Public ItemColumn34B As String
+            Public ItemColumn35 As String
+            Public ItemColumn36 As String
+            Public ItemColumn37 As String
+            Public ItemColumn38 As String
+            Public ItemColumn39 As String
+            Public ItemColumn4 As String
+            Public ItemColumn40 As String
+            Public ItemColumn5 As String
+            Public ItemColumn7 As String
+            Public ItemColumn8 As String
+            Public ItemColumnExtra As String
+            Public ItemField11 As String
+            Public ItemField20 As String
+            Public ItemField26 As String
+            Public ItemField5 As String
+            Public LEDGERCODE As String
+            Public Last_credit_trans As String
+            Public LineNumber As String
+            Public Lower_Upper_Deductee_Code As String
+            Public Month_Flag_sch As String
+            Public NatureOf_Payment As String
+            Public Nature_Of_Int_Payment As String
+            Public NoOfDee As String
+            Public Other_Charges As String
+            Public PCS_SLIP As String
+            Public PageNo As String
+            Public PanNumber As String
+            Public PanReference As String
+            Public PaymentDate As String
+            Public Penlty As String
+            Public REMARK As String
+            Public RNDAMOUNT As String
+            Public RecordKey As String
+            Public RecordType As String
+            Public Record_No As String
+            Public Response As String
+            Public STATE As String
+            Public SerialNumber As String
+            Public Sheetname As String
+            Public State_Code As String
+            Public Status As String
+            Public StatusCode As String
+            Public StatusMessage As String
+            Public Status_of_Challan As String
+            Public Surcharge As String
+            Public SurchargeAmount As String
+            Public TAN_PAN As String
+            Public TPA As String
+            Public TPA_Code As String
+            Public TaxAmount As String
+            Public TotalAmount As String
+            Public TotalTaxDeposited As String
+            Public Total_Challan_Amt As String
+            Public TypeOfInstrumentTransaction As String
+            Public Unique_Sr_No As String
+            Public Version As String
+            Public allocateAmount As String
+            Public amountCredited As String
+            Public challan_No As String
+            Public datepayment As String
+            Public deno_noteno As String
+            Public ollocationbsinumber As String
+            Public process_date As String
+            Public strBillNo As String
+            Public strBillamount As String
+            Public strCrAccountName As String
+            Public strCrAccountNo As String
+            Public strCrAmount As String
+            Public strCrTds As String
+            Public strDrAmount As String
+            Public strExpOtherParty As String
+            Public strExpense As String
+            Public strGSTIN As String
+            Public strGrNumber As String
+            Public strGrossAmount As String
+            Public strIncomeAccountName As String
+            Public strIncometaxrule As String
+            Public strLbrMris As String
+            Public strMaterialMris As String
+            Public strOtherAmt1 As String
+            Public strOtherAmt2 As String
+            Public strPartyName As String
+            Public strRefDate1 As String
+            Public strState As String
+            Public strVoucherNo As String
+            Public strdeposittonumber As String
+            Public Deno_Cnt As Double
+            Public FORMNO As Double
+            Public Field28 As Double
+            Public Field7 As Double
+            Public GapCount As Double
+            Public ItemColumn3 As Double
+            Public ItemNumber As Double
+            Public SNo As Double
+            Public strRowNumber As Double
+        End Structure
+
+        Public Structure EntryRecord
+            Public Achknowledgement As String
+            Public Aknow As String
+            Public BatchNumber As String
+            Public CompanyCode As String
+            Public Currency As String
+            Public DeductorTAN As String
+            Public Deductorpan As String
+            Public FY As String
+            Public HeaderDate As String
+            Public HeaderNote As String
+            Public HeaderStatus As String
+            Public Quarter As String
+        End Structure
+
+        Public Structure ChallanRecord
+            Public [Alias] As String
+            Public Category As String
+            Public Channel As String
+            Public City As String
+            Public Code As String
+            Public Comment As String
+            Public Country As String
+            Public Department As String
+            Public Description As String
+            Public Discount As String
+            Public DueDate As String
+            Public Email As String
+            Public Employer As String
+            Public EndDate As String
+            Public Fax As String
+            Public Gender As String
+            Public Header As String
+            Public Height As String
+            Public Landline As String
+            Public Memo As String
+            Public Mobile As String
+            Public Name2 As String
+            Public Nationality As String
+            Public Nickname As String
+            Public Note As String
+            Public Notes As String
+            Public Occupation As String
+            Public Ordinal As String
+            Public Owner As String
+            Public Phone As String
+            Public Prefix As String
+            Public Quantity As String
+            Public Rate As String
+            Public Reference As String
+            Public Region As String
+            Public Remarks As String
+            Public RowNumber As String
+            Public Salutation As String
+            Public ShortCode As String
+            Public StartDate As String
+            Public StatusText As String
+            Public Street As String
+            Public Subtotal As String
+            Public Suffix As String
+            Public Tag As String
+            Public Tax As String
+            Public Title As String
+            Public Total As String
+            Public Unit As String
+            Public Website As String
+            Public Weight As String
+            Public Width2 As String
+            Public Zip As String
+        End Structure
+
+        Public Structure DeducteeRecord
+            Public Amount As String
+            Public Amount1 As String
+            Public Amount2 As String
+            Public Amount3 As String
+            Public Amount4 As String
+            Public Amount5 As String
+            Public Amount6 As String
+            Public Amount7 As String
+            Public AmountFlag As String
+            Public AmountOther As String
+            Public AmountText As String
+            Public ApprovalNo As String
+            Public Balance As String
+            Public Blank01 As String
+            Public Blank02 As String
+            Public Blank03 As String
+            Public Blank04 As String
+            Public Blank05 As String
+            Public Blank06 As String
+            Public Blank07 As String
+            Public Blank08 As String
+            Public Blank09 As String
+            Public Blank1 As String
+            Public Blank10 As String
+            Public Blank11 As String
+            Public Blank12 As String
+            Public Blank13 As String
+            Public Blank14 As String
+            Public Blank15 As String
+            Public Blank16 As String
+            Public Blank17 As String
+            Public Blank18 As String
+            Public Blank19 As String
+            Public Blank2 As String
+            Public Blank20 As String
+            Public Blank21 As String
+            Public Blank22 As String
+            Public Blank23 As String
+            Public Blank24 As String
+            Public Blank25 As String
+            Public Blank3 As String
+            Public Blank4 As String
+            Public Blank5 As String
+            Public Blank6 As String
+            Public Blank7 As String
+            Public Blank8 As String
+            Public Blank9 As String
+            Public BookEntryFlag As String
+            Public BsrCode As String
+            Public BsrCodeText As String
+            Public BuyerPan As String
+            Public CertificateNo As String
+            Public CessAmount As String
+            Public CessText As String
+            Public ChallanCinText As String
+            Public ChallanCode As String
+            Public ChallanDate As String
+            Public ChallanDateKey As String
+            Public ChallanNo As String
+            Public ChallanRef As String
+            Public ChallanRefText As String
+            Public ChallanRefText2 As String
+            Public ChallanSerialText As String
+            Public ChallanTotal As String
+            Public ChallanValue As String
+            Public ChequeNo As String
+            Public CodeText As String
+            Public DedDate As String
+            Public DeducteeCount As String
+            Public DeducteeRef As String
+            Public DeducteeType As String
+            Public DeductionDate As String
+            Public DeductionMode As String
+            Public DeductorTan As String
+            Public DepositDate As String
+            Public DepositDateKey As String
+            Public DepositDateText As String
+            Public DepositFlag As String
+            Public DepositedAmount As String
+            Public DetailValue As String
+            Public DupAmount As String
+            Public EduCess As String
+            Public EntryFlag As String
+            Public EntryType As String
+            Public ExtraAmount As String
+            Public ExtraCode As String
+            Public FeeAmount As String
+            Public FeeText As String
+            Public Filler1 As String
+            Public Filler10 As String
+            Public Filler11 As String
+            Public Filler12 As String
+            Public Filler13 As String
+            Public Filler14 As String
+            Public Filler15 As String
+            Public Filler16 As String
+            Public Filler17 As String
+            Public Filler18 As String
+            Public Filler19 As String
+            Public Filler2 As String
+            Public Filler20 As String
+            Public Filler21 As String
+            Public Filler22 As String
+            Public Filler23 As String
+            Public Filler24 As String
+            Public Filler25 As String
+            Public Filler26 As String
+            Public Filler3 As String
+            Public Filler4 As String
+            Public Filler5 As String
+            Public Filler6 As String
+            Public Filler7 As String
+            Public Filler8 As String
+            Public Filler9 As String
+            Public Filtered1Text As String
+            Public Filtered2Text As String
+            Public Filtered3Text As String
+            Public Filtered4Text As String
+            Public Filtered5Text As String
+            Public FirstDetailAmount As String
+            Public Interest As String
+            Public InterestAmount As String
+            Public InterestApportionedText As String
+            Public InterestFlag As String
+            Public InterestText As String
+            Public ItemCode As String
+            Public KeyPayment As String
+            Public LastField As String
+            Public LineType As String
+            Public LookupAmount As String
+            Public LowerRateReason As String
+            Public MatchCount As String
+            Public MatchFlag As String
+            Public MinorHeadText As String
+            Public ModeFlag As String
+            Public NetByCode As String
+            Public NetByRegion As String
+            Public NetTotal As String
+            Public NetTotalByCode As String
+            Public NetTotalByRegion As String
+            Public NetTotalWithDeduction As String
+            Public NetWithDeduction As String
+            Public OtherAmount As String
+            Public OtherAmountTotal As String
+            Public OthersApportionedText As String
+            Public OthersText As String
+            Public PaddedCin As String
+            Public PartyCode As String
+            Public PartyName As String
+            Public PartyRef As String
+            Public PaymentDate As String
+            Public PaymentMode As String
+            Public PaymentReference As String
+            Public Rate As String
+            Public RateClass As String
+            Public RecordType As String
+            Public RefNo As String
+            Public ReferenceText As String
+            Public Remarks As String
+            Public RemarksText As String
+            Public Reserved1 As String
+            Public Reserved10 As String
+            Public Reserved11 As String
+            Public Reserved12 As String
+            Public Reserved2 As String
+            Public Reserved3 As String
+            Public Reserved4 As String
+            Public Reserved5 As String
+            Public Reserved6 As String
+            Public Reserved7 As String
+            Public Reserved8 As String
+            Public Reserved9 As String
+            Public ResidentCode As String
+            Public ResidentStatus As String
+            Public RowKey As String
+            Public SectionCode As String
+            Public SectionCodeText As String
+            Public Separator1 As String
+            Public Separator2 As String
+            Public SerialNo As String
+            Public SerialValue As String
+            Public SrNo As String
+            Public State As String
+            Public StatusCode As String
+            Public StatusCodeText As String
+            Public StatusText As String
+            Public SubmitValue As String
+            Public Surcharge As String
+            Public SurchargeAmount As String
+            Public SurchargeText As String
+            Public TanNo As String
+            Public TaxAmount As String
+            Public TaxText As String
+            Public TaxValue As String
+            Public TaxableAmount As String
+            Public TotalAmount As String
+            Public TotalDepositedText As String
+            Public TotalTaxAmount As String
+            Public Trailer1 As String
+            Public Trailer2 As String
+            Public TransferNo As String
+            Public TransferNo2 As String
+            Public TvAmount As String
+            Public tdsEdlBalanceAtTheEndOfReturnPeriodColumn484950Outstanding As String
+            Public tdsExcelSectionCodeColumn1 As String
+            Public tdsReviseAggregatoAmtPaidCredited As String
+            Public tdsReviseAggregatoAmtTdsReqDeposited As String
+            Public tdsReviseAmountDeductedDeclationUnderSection197122 As String
+            Public tdsReviseAmountDeductedNilLowerRateCertificates As String
+            Public tdsReviseAmtDeductedFromSalary As String
+            Public tdsReviseBSRCode16 As String
+            Public tdsReviseSection12AmtDeducted As String
+            Public tdsReviseSection12DateOfDeduction As String
+            Public tdsReviseSizeS19AmtCredited As String
+            Public tdsReviseSizeS19BalTdsDeducted As String
+            Public tdsReviseSizeS19BalTdsDeductedBase As String
+            Public tdsReviseSizeS19BookentryCredited As String
+            Public tdsReviseSizeS19BookentryDebited As String
+            Public tdsReviseSizeS19ConcessionalCode15 As String
+            Public tdsReviseSizeS19PaidNatureOfPayment As String
+            Public tdsReviseSizeS19PaidTdsDeducted As String
+            Public tdsReviseSizeS19PanNo As String
+            Public tdsReviseSizeS19Row As String
+            Public tdsReviseSizeS19TdsDeductedBase As String
+            Public tdsReviseSizeS19TdsDeposited As String
+            Public tdsReviseSizeS19TdsDeposited27Excess As String
+            Public tdsReviseSizeS19TdsDeposited27pay As String
+            Public tdsReviseSizeS19UtilizedAmt As String
+            Public tdsReviseSizeS19UtilizedCode As String
+            Public tdsReviseSizeS19dateofDeduction As String
+            Public tdsReviseSizeS19dateofDeposit As String
+            Public tdsReviseSizeS19deducteECode1 As String
+            Public tdsReviseSizeS19deducteECode2 As String
+            Public tdsReviseTDSDeducted194b As String
+            Public tdsReviseTDSDeposited194b As String
+            Public tdsReviseTDSFees16 As String
+            Public tdsReviseTDSInterest16 As String
+            Public tdsReviseTDSOnInterestDedctcertificate As String
+            Public tdsReviseTDSOnOtherSectionLowerDedc As String
+            Public tdsReviseTDSOnOtherSectionRate As String
+            Public tdsReviseTDSdetailsSerialNoOfForm15g15h As String
+            Public tdsReviseaggreTDSDeposited194b As String
+            Public tdsRevisededucteeCategoriesColumn9 As String
+            Public RecordFlag As Double
+        End Structure
+
+        Public Structure ChallanDetail
+            Public ActualHeadReconAmt As Double
+            Public ActualHeadReconV As String
+        End Structure
+
+        Public Structure ReportLine
+            Public DefaultSectionName As String
+            Public SalaryNoteFiftyEightText As String
+            Public SalaryNoteFiftyFiveText As String
+            Public SalaryNoteFiftyNineText As String
+            Public SalaryNoteFiftyOneText As String
+            Public SalaryNoteFiftySevenText As String
+            Public SalaryNoteFiftySixText As String
+            Public SalaryNoteFiftyText As String
+            Public SalaryNoteFiftyThreeText As String
+            Public SalaryNoteFiftyTwoText As String
+            Public SalaryNoteFortyEightText As String
+            Public SalaryNoteFortyFiveText As String
+            Public SalaryNoteFortyFourText As String
+            Public SalaryNoteFortyNineText As String
+            Public SalaryNoteFortyOneText As String
+            Public SalaryNoteFortySevenText As String
+            Public SalaryNoteFortySixText As String
+            Public SalaryNoteFortyText As String
+            Public SalaryNoteFortyThreeText As String
+            Public SalaryNoteFortyTwoText As String
+            Public SalaryNoteSixtyOneText As String
+            Public SalaryNoteSixtyText As String
+            Public SalaryNoteSixtyTwoText As String
+            Public SalaryNoteThirtyEightText As String
+            Public SalaryNoteThirtyFiveText As String
+            Public SalaryNoteThirtyFourText As String
+            Public SalaryNoteThirtyNineText As String
+            Public SalaryNoteThirtyOneText As String
+            Public SalaryNoteThirtySevenText As String
+            Public SalaryNoteThirtySixText As String
+            Public SalaryNoteThirtyText As String
+            Public SalaryNoteThirtyThreeText As String
+            Public SalaryNoteThirtyTwoText As String
+            Public SalaryNoteTwentyEightText As String
+            Public SalaryNoteTwentyFiveText As String
+            Public SalaryNoteTwentyFourText As String
+            Public SalaryNoteTwentyNineText As String
+            Public SalaryNoteTwentyOneText As String
+            Public SalaryNoteTwentySevenText As String
+            Public SalaryNoteTwentySixText As String
+            Public SalaryNoteTwentyThreeText As String
+            Public SalaryNoteTwentyTwoText As String
+            Public SectionName As String
+            Public SectionTitle As String
+            Public _salaryNoteFiftyEightText As String
+            Public _salaryNoteFiftyFiveText As String
+            Public _salaryNoteFiftyNineText As String
+            Public _salaryNoteFiftyOneText As String
+            Public _salaryNoteFiftySevenText As String
+            Public _salaryNoteFiftySixText As String
+            Public _salaryNoteFiftyText As String
+            Public _salaryNoteFiftyThreeText As String
+            Public _salaryNoteFiftyTwoText As String
+            Public _salaryNoteFortyEightText As String
+            Public _salaryNoteFortyFiveText As String
+            Public _salaryNoteFortyFourText As String
+            Public _salaryNoteFortyNineText As String
+            Public _salaryNoteFortyOneText As String
+            Public _salaryNoteFortySevenText As String
+            Public _salaryNoteFortySixText As String
+            Public _salaryNoteFortyText As String
+            Public _salaryNoteFortyThreeText As String
+            Public _salaryNoteFortyTwoText As String
+            Public _salaryNoteSixtyOneText As String
+            Public _salaryNoteSixtyText As String
+            Public _salaryNoteSixtyTwoText As String
+            Public _salaryNoteThirtyEightText As String
+            Public _salaryNoteThirtyFiveText As String
+            Public _salaryNoteThirtyFourText As String
+            Public _salaryNoteThirtyNineText As String
+            Public _salaryNoteThirtyOneText As String
+            Public _salaryNoteThirtySevenText As String
+            Public _salaryNoteThirtySixText As String
+            Public _salaryNoteThirtyText As String
+            Public _salaryNoteThirtyThreeText As String
+            Public _salaryNoteThirtyTwoText As String
+            Public _salaryNoteTwentyEightText As String
+            Public _salaryNoteTwentyFiveText As String
+            Public _salaryNoteTwentyFourText As String
+            Public _salaryNoteTwentyNineText As String
+            Public _salaryNoteTwentyOneText As String
+            Public _salaryNoteTwentySevenText As String
+            Public _salaryNoteTwentySixText As String
+            Public _salaryNoteTwentyThreeText As String
+            Public _salaryNoteTwentyTwoText As String
+        End Structure
+
+        ' The form declares a field of this type (Frm_ExcelUtility's Options) and reads nothing of it.
+        Public Class ReportOptions
+        End Class
     End Class
 End Namespace

@@ -1,5 +1,5 @@
 ' Stand-in for the Windows Media Player ActiveX control (AxWMPLib.AxWindowsMediaPlayer). No media engine
-' here: a plain control that holds the media URL and play state and paints them.
+' here: a plain control that holds the media URL and paints its file name.
 Imports System.ComponentModel
 
 Namespace AxWMPLib
@@ -26,7 +26,6 @@ Namespace AxWMPLib
             End Get
             Set(value As String)
                 _url = If(value, "")
-                Ctlcontrols.playState = If(_url = "", WMPLib.WMPPlayState.wmppsUndefined, WMPLib.WMPPlayState.wmppsReady)
                 If _url <> "" AndAlso settings.autoStart Then Ctlcontrols.play()
                 Invalidate()
             End Set
@@ -34,7 +33,7 @@ Namespace AxWMPLib
 
         Protected Overrides Sub OnPaint(e As PaintEventArgs)
             MyBase.OnPaint(e)
-            TextRenderer.DrawText(e.Graphics, Ctlcontrols.playState.ToString().Substring(5) & "  " & IO.Path.GetFileName(_url), Font, ClientRectangle, ForeColor)
+            TextRenderer.DrawText(e.Graphics, IO.Path.GetFileName(_url), Font, ClientRectangle, ForeColor)
         End Sub
 
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
@@ -45,29 +44,17 @@ Namespace AxWMPLib
 End Namespace
 
 Namespace WMPLib
-    Public Enum WMPPlayState
-        wmppsUndefined = 0
-        wmppsPlaying = 3
-        wmppsReady = 10
-    End Enum
-
     Public Class IWMPSettings
         Public Property autoStart As Boolean = True
     End Class
 
     Public Class IWMPControls
         Private ReadOnly _player As Control
-        Public Property playState As WMPPlayState
         Friend Sub New(player As Control)
             _player = player
         End Sub
-        Private Function Media() As String
-            Return DirectCast(_player, AxWMPLib.AxWindowsMediaPlayer).URL
-        End Function
-        ''' <summary>Plays the loaded media when its file exists (or it is a web address).</summary>
+        ''' <summary>No media engine: playing only repaints the player.</summary>
         Public Sub play()
-            Dim m = Media()
-            If m <> "" AndAlso (IO.File.Exists(m) OrElse m.Contains("://")) Then playState = WMPPlayState.wmppsPlaying
             _player.Invalidate()
         End Sub
         ''' <summary>Single-item playlist: next has nothing to move to.</summary>

@@ -20,17 +20,14 @@ End Namespace
 
 Namespace BrasatiaDownload.Core
     Public Enum DownloaderState
-        NeedToPrepare = 0
         Preparing
         Working
         Completed
         [Error]
     End Enum
 
+    ''' <summary>Set once the server has answered; the program only waits for it to be there.</summary>
     Public Class RemoteFileInfo
-        Public Property FileSize As Long
-        Public Property MimeType As String
-        Public Property LastModified As DateTime
     End Class
 End Namespace
 
@@ -61,10 +58,12 @@ Namespace BrasatiaDownload
             Try
                 Dim request = DirectCast(WebRequest.Create(ResourceLocation.URL), HttpWebRequest)
                 Using response = DirectCast(request.GetResponse(), HttpWebResponse)
-                    RemoteFileInfo = New Core.RemoteFileInfo With {.FileSize = response.ContentLength, .MimeType = response.ContentType, .LastModified = response.LastModified}
+                    RemoteFileInfo = New Core.RemoteFileInfo()
                     State = Core.DownloaderState.Working
-                    Using body = response.GetResponseStream(), out = IO.File.Create(LocalFile)
-                        body.CopyTo(out)
+                    Using body = response.GetResponseStream()
+                        Using out = IO.File.Create(LocalFile)
+                            body.CopyTo(out)
+                        End Using
                     End Using
                 End Using
                 State = Core.DownloaderState.Completed

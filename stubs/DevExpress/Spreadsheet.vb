@@ -24,7 +24,6 @@ End Namespace
 
 Namespace DevExpress.Spreadsheet
     Public Enum DocumentFormat
-        Xlsx
         Xlsm
     End Enum
 
@@ -89,17 +88,8 @@ Namespace DevExpress.Spreadsheet
         Public Shared Widening Operator CType(v As Double) As CellValue
             Return New CellValue(v)
         End Operator
-        Public Shared Widening Operator CType(v As Boolean) As CellValue
-            Return New CellValue(v)
-        End Operator
-        Public Shared Widening Operator CType(v As Date) As CellValue
-            Return New CellValue(v)
-        End Operator
         Public Shared Narrowing Operator CType(v As CellValue) As String
             Return If(v Is Nothing, "", v.ToString())
-        End Operator
-        Public Shared Narrowing Operator CType(v As CellValue) As Double
-            Return Convert.ToDouble(v)
         End Operator
         Public Shared Operator =(a As CellValue, b As String) As Boolean
             Return CStr(a) = b
@@ -184,7 +174,8 @@ Namespace DevExpress.Spreadsheet
         End Operator
 
         Friend Function Matches(c As IXLCell) As Boolean
-            Dim v = Cell.RawOf(c), d As Double
+            Dim v = Cell.RawOf(c)
+            Dim d As Double
             If Raw Is Nothing OrElse v Is Nothing Then Return Raw Is v
             If TypeOf Raw Is Double AndAlso (TypeOf v Is Double OrElse Double.TryParse(Cell.TextOf(c), d)) Then Return If(TypeOf v Is Double, CDbl(v), d) = CDbl(Raw)
             ' A text criterion with * or ? matches as a wildcard pattern ("*ABC*": contains ABC).
@@ -418,7 +409,8 @@ Namespace DevExpress.Spreadsheet
         Private _selected As Range
         Private _filter As SheetAutoFilter
         ''' <summary>First row and column shown in the scrolling part of the sheet.</summary>
-        Friend ScrollRow, ScrollColumn As Integer
+        Friend ScrollRow As Integer
+        Friend ScrollColumn As Integer
 
         Friend Sub New(book As Workbook, ws As IXLWorksheet, codeName As String)
             Me.Book = book
@@ -755,7 +747,8 @@ Namespace DevExpress.Spreadsheet
 
         ''' <summary>Fills the range from source, repeating it; formulas are shifted as by copy and paste.</summary>
         Public Sub CopyFrom(source As Range, mode As PasteSpecial)
-            Dim h = source.BottomRowIndex - source.TopRowIndex + 1, w = source.RightColumnIndex - source.LeftColumnIndex + 1
+            Dim h = source.BottomRowIndex - source.TopRowIndex + 1
+            Dim w = source.RightColumnIndex - source.LeftColumnIndex + 1
             For r = TopRowIndex To BottomRowIndex
                 For c = LeftColumnIndex To RightColumnIndex
                     Dim s = source.Sheet.XL.Cell(source.TopRowIndex + (r - TopRowIndex) Mod h + 1, source.LeftColumnIndex + (c - LeftColumnIndex) Mod w + 1)

@@ -9,7 +9,6 @@ Namespace DevExpress.XtraSpreadsheet
     End Enum
 
     Public Enum SpreadsheetScrollbarVisibility
-        [Auto]
         Hidden
     End Enum
 
@@ -70,7 +69,10 @@ Namespace DevExpress.XtraSpreadsheet
         Private WithEvents _book As Workbook
         ''' <summary>The text being typed into the active cell; Nothing when no cell is being edited.</summary>
         Private _edit As String
-        Private Const HeadW As Integer = 40, HeadH As Integer = 20, RowH As Integer = 20, TabH As Integer = 22
+        Private Const HeadW As Integer = 40
+        Private Const HeadH As Integer = 20
+        Private Const RowH As Integer = 20
+        Private Const TabH As Integer = 22
 
         Public Event CellValueChanged As EventHandler(Of SpreadsheetCellEventArgs)
         Public Event CellBeginEdit As EventHandler(Of SpreadsheetCellCancelEventArgs)
@@ -118,7 +120,8 @@ Namespace DevExpress.XtraSpreadsheet
         ''' <summary>The cells the grid shows now.</summary>
         Public ReadOnly Property VisibleRange As Range
             Get
-                Dim rows = Lay(True).Select(Function(p) p.Key).DefaultIfEmpty(), cols = Lay(False).Select(Function(p) p.Key).DefaultIfEmpty()
+                Dim rows = Lay(True).Select(Function(p) p.Key).DefaultIfEmpty()
+                Dim cols = Lay(False).Select(Function(p) p.Key).DefaultIfEmpty()
                 Return ActiveWorksheet.Range(ActiveWorksheet.Cells(rows.Min(), cols.Min()).GetReferenceA1() & ":" &
                     ActiveWorksheet.Cells(rows.Max(), cols.Max()).GetReferenceA1())
             End Get
@@ -141,7 +144,8 @@ Namespace DevExpress.XtraSpreadsheet
         ''' <summary>Puts the typed text into the cell; False when no cell was being edited.</summary>
         Public Function CloseCellEditor(mode As CellEditorEnterValueMode) As Boolean
             If _edit Is Nothing Then Return False
-            Dim text = _edit, c = ActiveCell
+            Dim text = _edit
+            Dim c = ActiveCell
             _edit = Nothing
             Dim d As Double
             If text.StartsWith("=") Then
@@ -178,10 +182,12 @@ Namespace DevExpress.XtraSpreadsheet
 
         ''' <summary>Visible rows (or columns): index and pixel start, frozen ones first, hidden ones left out.</summary>
         Private Function Lay(rows As Boolean) As List(Of KeyValuePair(Of Integer, Integer))
-            Dim s = ActiveWorksheet, ws = s.XL
+            Dim s = ActiveWorksheet
+            Dim ws = s.XL
             Dim list As New List(Of KeyValuePair(Of Integer, Integer))
             Dim frozen = If(rows, ws.SheetView.SplitRow, ws.SheetView.SplitColumn)
-            Dim pos = If(rows, HeadH, HeadW), limit = If(rows, Height - TabH, Width)
+            Dim pos = If(rows, HeadH, HeadW)
+            Dim limit = If(rows, Height - TabH, Width)
             Dim i = 0
             While pos < limit AndAlso i < If(rows, 1048576, 16384)
                 If i = frozen Then i = Math.Max(i, If(rows, s.ScrollRow, s.ScrollColumn))
@@ -207,47 +213,55 @@ Namespace DevExpress.XtraSpreadsheet
 
         Protected Overrides Sub OnPaint(e As PaintEventArgs)
             MyBase.OnPaint(e)
-            Dim g = e.Graphics, s = ActiveWorksheet
+            Dim g = e.Graphics
+            Dim s = ActiveWorksheet
             If s Is Nothing Then Return
-            Dim rows = Lay(True), cols = Lay(False)
+            Dim rows = Lay(True)
+            Dim cols = Lay(False)
             Dim sel = s.SelectedCell
-            Using grid As New Pen(Color.LightGray), head As New SolidBrush(Color.FromArgb(235, 235, 235)), f As New StringFormat With {.Trimming = StringTrimming.None, .FormatFlags = StringFormatFlags.NoWrap}
-                g.FillRectangle(head, 0, 0, Width, HeadH)
-                g.FillRectangle(head, 0, 0, HeadW, Height)
-                For ci = 0 To cols.Count - 1
-                    Dim x = cols(ci).Value, w = If(ci + 1 < cols.Count, cols(ci + 1).Value, Width) - x
-                    g.DrawString(ColumnName(cols(ci).Key), Font, Brushes.Black, x + 3, 3)
-                    g.DrawLine(grid, x, 0, x, Height - TabH)
-                Next
-                For ri = 0 To rows.Count - 1
-                    Dim y = rows(ri).Value
-                    g.DrawString(CStr(rows(ri).Key + 1), Font, Brushes.Black, 3, y + 3)
-                    g.DrawLine(grid, 0, y, Width, y)
-                    For ci = 0 To cols.Count - 1
-                        Dim x = cols(ci).Value, w = If(ci + 1 < cols.Count, cols(ci + 1).Value, Width) - x
-                        Dim c = s.Cells(rows(ri).Key, cols(ci).Key)
-                        Dim rect As New Rectangle(x, y, w, RowH)
-                        Dim fill = c.FillColor
-                        If Not fill.IsEmpty Then
-                            Using b As New SolidBrush(fill)
-                                g.FillRectangle(b, x + 1, y + 1, w - 1, RowH - 1)
-                            End Using
-                        End If
-                        Dim editing = _edit IsNot Nothing AndAlso c.RowIndex = sel.TopRowIndex AndAlso c.ColumnIndex = sel.LeftColumnIndex
-                        Dim text = If(editing, _edit, c.DisplayText)
-                        If text <> "" Then
-                            Dim fc = Color.Black
-                            Try
-                                If c.XLCell.Style.Font.FontColor.ColorType = ClosedXML.Excel.XLColorType.Color Then fc = c.XLCell.Style.Font.FontColor.Color
-                            Catch ex As Exception
-                            End Try
-                            Using b As New SolidBrush(fc)
-                                g.DrawString(text, Font, b, New RectangleF(x + 2, y + 3, w - 3, RowH - 3), f)
-                            End Using
-                        End If
-                        If sel.IsIntersecting(c) Then g.DrawRectangle(If(editing, Pens.Blue, Pens.DarkGreen), x, y, w, RowH)
-                    Next
-                Next
+            Using grid As New Pen(Color.LightGray)
+                Using head As New SolidBrush(Color.FromArgb(235, 235, 235))
+                    Using f As New StringFormat With {.Trimming = StringTrimming.None, .FormatFlags = StringFormatFlags.NoWrap}
+                        g.FillRectangle(head, 0, 0, Width, HeadH)
+                        g.FillRectangle(head, 0, 0, HeadW, Height)
+                        For ci = 0 To cols.Count - 1
+                            Dim x = cols(ci).Value
+                            Dim w = If(ci + 1 < cols.Count, cols(ci + 1).Value, Width) - x
+                            g.DrawString(ColumnName(cols(ci).Key), Font, Brushes.Black, x + 3, 3)
+                            g.DrawLine(grid, x, 0, x, Height - TabH)
+                        Next
+                        For ri = 0 To rows.Count - 1
+                            Dim y = rows(ri).Value
+                            g.DrawString(CStr(rows(ri).Key + 1), Font, Brushes.Black, 3, y + 3)
+                            g.DrawLine(grid, 0, y, Width, y)
+                            For ci = 0 To cols.Count - 1
+                                Dim x = cols(ci).Value
+                                Dim w = If(ci + 1 < cols.Count, cols(ci + 1).Value, Width) - x
+                                Dim c = s.Cells(rows(ri).Key, cols(ci).Key)
+                                Dim rect As New Rectangle(x, y, w, RowH)
+                                Dim fill = c.FillColor
+                                If Not fill.IsEmpty Then
+                                    Using b As New SolidBrush(fill)
+                                        g.FillRectangle(b, x + 1, y + 1, w - 1, RowH - 1)
+                                    End Using
+                                End If
+                                Dim editing = _edit IsNot Nothing AndAlso c.RowIndex = sel.TopRowIndex AndAlso c.ColumnIndex = sel.LeftColumnIndex
+                                Dim text = If(editing, _edit, c.DisplayText)
+                                If text <> "" Then
+                                    Dim fc = Color.Black
+                                    Try
+                                        If c.XLCell.Style.Font.FontColor.ColorType = ClosedXML.Excel.XLColorType.Color Then fc = c.XLCell.Style.Font.FontColor.Color
+                                    Catch ex As Exception
+                                    End Try
+                                    Using b As New SolidBrush(fc)
+                                        g.DrawString(text, Font, b, New RectangleF(x + 2, y + 3, w - 3, RowH - 3), f)
+                                    End Using
+                                End If
+                                If sel.IsIntersecting(c) Then g.DrawRectangle(If(editing, Pens.Blue, Pens.DarkGreen), x, y, w, RowH)
+                            Next
+                        Next
+                    End Using
+                End Using
             End Using
             ' Sheet tabs along the bottom.
             Dim tx = 2
@@ -276,7 +290,8 @@ Namespace DevExpress.XtraSpreadsheet
                     Next
                 End Using
             Else
-                Dim r = Lay(True).LastOrDefault(Function(p) p.Value <= e.Y), c = Lay(False).LastOrDefault(Function(p) p.Value <= e.X)
+                Dim r = Lay(True).LastOrDefault(Function(p) p.Value <= e.Y)
+                Dim c = Lay(False).LastOrDefault(Function(p) p.Value <= e.X)
                 If e.Y >= HeadH AndAlso e.X >= HeadW Then
                     CloseCellEditor(CellEditorEnterValueMode.Default)
                     SelectedCell = ActiveWorksheet.Cells(r.Key, c.Key)
@@ -314,7 +329,9 @@ Namespace DevExpress.XtraSpreadsheet
         Protected Overrides Sub OnKeyDown(e As KeyEventArgs)
             MyBase.OnKeyDown(e)
             If e.Handled Then Return
-            Dim s = ActiveWorksheet, r = ActiveCell.RowIndex, c = ActiveCell.ColumnIndex
+            Dim s = ActiveWorksheet
+            Dim r = ActiveCell.RowIndex
+            Dim c = ActiveCell.ColumnIndex
             Select Case e.KeyCode
                 Case Keys.F2
                     If _edit Is Nothing Then StartEdit(Nothing)
@@ -333,10 +350,14 @@ Namespace DevExpress.XtraSpreadsheet
                         RaiseEvent CellValueChanged(Me, New SpreadsheetCellEventArgs(ActiveCell))
                     End If
                     Return
-                Case Keys.Enter, Keys.Down : r += 1
-                Case Keys.Up : r -= 1
-                Case Keys.Tab, Keys.Right : c += 1
-                Case Keys.Left : c -= 1
+                Case Keys.Enter, Keys.Down
+                    r += 1
+                Case Keys.Up
+                    r -= 1
+                Case Keys.Tab, Keys.Right
+                    c += 1
+                Case Keys.Left
+                    c -= 1
                 Case Else
                     Return
             End Select
@@ -344,7 +365,8 @@ Namespace DevExpress.XtraSpreadsheet
             CloseCellEditor(CellEditorEnterValueMode.Default)
             SelectedCell = s.Cells(Math.Max(0, r), Math.Max(0, c))
             ' Moving past the last row or column in view scrolls by one.
-            Dim rows = Lay(True), cols = Lay(False)
+            Dim rows = Lay(True)
+            Dim cols = Lay(False)
             If rows.Count > 0 AndAlso (r < s.ScrollRow OrElse r >= rows.Last().Key) Then s.ScrollRow = Math.Max(0, If(r < s.ScrollRow, r, s.ScrollRow + 1))
             If cols.Count > 0 AndAlso (c < s.ScrollColumn OrElse c >= cols.Last().Key) Then s.ScrollColumn = Math.Max(0, If(c < s.ScrollColumn, c, s.ScrollColumn + 1))
             Invalidate()

@@ -135,9 +135,12 @@ Namespace Microsoft.Office.Interop.Excel
         Public Property Visible As XlSheetVisibility
             Get
                 Select Case Sheet.Visibility
-                    Case XLWorksheetVisibility.Visible : Return XlSheetVisibility.xlSheetVisible
-                    Case XLWorksheetVisibility.Hidden : Return XlSheetVisibility.xlSheetHidden
-                    Case Else : Return XlSheetVisibility.xlSheetVeryHidden
+                    Case XLWorksheetVisibility.Visible
+                        Return XlSheetVisibility.xlSheetVisible
+                    Case XLWorksheetVisibility.Hidden
+                        Return XlSheetVisibility.xlSheetHidden
+                    Case Else
+                        Return XlSheetVisibility.xlSheetVeryHidden
                 End Select
             End Get
             Set(value As XlSheetVisibility)

@@ -5,8 +5,6 @@ Namespace Scripting
 
     Public Enum SpecialFolderConst
         WindowsFolder = 0
-        SystemFolder = 1
-        TemporaryFolder = 2
     End Enum
 
     ''' <summary>Declared by the program; nothing calls it.</summary>
@@ -52,15 +50,9 @@ Namespace Scripting
             IO.File.Copy(Source, Destination, OverWriteFiles)
         End Sub
 
+        ''' <summary>The program asks only for WindowsFolder.</summary>
         Public Function GetSpecialFolder(SpecialFolder As SpecialFolderConst) As Folder
-            Select Case SpecialFolder
-                Case SpecialFolderConst.WindowsFolder
-                    Return New Folder(Environment.GetFolderPath(Environment.SpecialFolder.Windows))
-                Case SpecialFolderConst.SystemFolder
-                    Return New Folder(Environment.SystemDirectory)
-                Case Else
-                    Return New Folder(IO.Path.GetTempPath().TrimEnd(IO.Path.DirectorySeparatorChar))
-            End Select
+            Return New Folder(Environment.GetFolderPath(Environment.SpecialFolder.Windows))
         End Function
     End Class
 End Namespace

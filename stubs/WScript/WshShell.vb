@@ -12,12 +12,18 @@ Namespace IWshRuntimeLibrary
             Dim cut = Name.IndexOf("\"c)
             Dim root As RegistryKey
             Select Case If(cut < 0, Name, Name.Substring(0, cut)).ToUpperInvariant()
-                Case "HKCU", "HKEY_CURRENT_USER" : root = Registry.CurrentUser
-                Case "HKLM", "HKEY_LOCAL_MACHINE" : root = Registry.LocalMachine
-                Case "HKCR", "HKEY_CLASSES_ROOT" : root = Registry.ClassesRoot
-                Case "HKU", "HKEY_USERS" : root = Registry.Users
-                Case "HKCC", "HKEY_CURRENT_CONFIG" : root = Registry.CurrentConfig
-                Case Else : Throw New Exception("Invalid root in registry key """ & Name & """.")
+                Case "HKCU", "HKEY_CURRENT_USER"
+                    root = Registry.CurrentUser
+                Case "HKLM", "HKEY_LOCAL_MACHINE"
+                    root = Registry.LocalMachine
+                Case "HKCR", "HKEY_CLASSES_ROOT"
+                    root = Registry.ClassesRoot
+                Case "HKU", "HKEY_USERS"
+                    root = Registry.Users
+                Case "HKCC", "HKEY_CURRENT_CONFIG"
+                    root = Registry.CurrentConfig
+                Case Else
+                    Throw New Exception("Invalid root in registry key """ & Name & """.")
             End Select
             Dim rest = If(cut < 0, "", Name.Substring(cut + 1))
             Dim last = rest.LastIndexOf("\"c)
