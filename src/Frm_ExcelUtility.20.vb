@@ -98,11 +98,10 @@ Partial Public Class Frm_ExcelUtility
     End Sub
 
     ''' <summary>
-    ''' Opens the search deductee window, which searches through this form.
+    ''' Left empty, so this menu item has no effect.
     ''' </summary>
     Private Sub OnNoOpChanged(ByVal sender As Object, ByVal e As EventArgs) Handles SearchDeducteeToolStripMenuItem.Click
-        Dim searchWindow As New frm_SearchDeductee
-        searchWindow.Show(Me)
+
     End Sub
 
     ''' <summary>

@@ -91,7 +91,7 @@ Partial Public Class Frm_ExcelUtility
             Dim maxRangeColumn As String = "ED" & myRowAfter & ":BZ" & myRowAfter
             ' This is a whole-column reference, so the entire column is unlocked, not just the new
             ' row.
-            Dim TotalAmount As String = "FY"
+            Dim TotalAmount As String = "FY:FY"
             ' The serial continues from column A of the last data row. If that cell holds 12, the
             ' new row gets 13. A non-numeric cell restarts at 1.
             Dim SrNo As Double = Val(AppStartup.ArchiveSheet.Cells(range1.BottomRowIndex, 0).DisplayText) + 1
@@ -133,7 +133,7 @@ Partial Public Class Frm_ExcelUtility
 
             Dim myRowAfter As String = lastRow + 1
             Dim maxRangeColumn As String = "ED" & myRowAfter & ":BH" & myRowAfter
-            Dim TotalAmount As String = "FW"
+            Dim TotalAmount As String = "FW:FW"
             Dim SrNo As Double = Val(AppStartup.ArchiveSheet.Cells(range1.BottomRowIndex, 0).DisplayText) + 1
 
             AppStartup.SourceWorkbook.BeginUpdate()
@@ -169,7 +169,7 @@ Partial Public Class Frm_ExcelUtility
 
             Dim myRowAfter As String = lastRow + 1
             Dim maxRangeColumn As String = "ED" & myRowAfter & ":AD" & myRowAfter
-            Dim TotalAmount As String = "GX"
+            Dim TotalAmount As String = "GX:GX"
             Dim SrNo As Double = Val(AppStartup.ArchiveSheet.Cells(range1.BottomRowIndex, 0).DisplayText) + 1
 
             AppStartup.SourceWorkbook.BeginUpdate()

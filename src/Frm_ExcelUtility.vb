@@ -399,12 +399,13 @@ Partial Public Class Frm_ExcelUtility
     End Function
 
     ''' <summary>
-    ''' In a single-threaded apartment this wait keeps dispatching COM calls and window messages, so
-    ''' the form can still repaint while it blocks. dwTimeout is in milliseconds. lpdwindex receives
-    ''' the index of the handle that was signalled. The return value is an HRESULT, not a Boolean.
+    ''' Replaces the Windows call of the same name. The callers wait with a zero timeout so that the
+    ''' form's messages are handled during a long loop: this lets pending messages run
+    ''' (Application.DoEvents) and returns 0 at once. The handles are not waited on.
     ''' </summary>
-    <DllImport("ole32.dll", EntryPoint:="CoWaitForMultipleHandles", ExactSpelling:=False)> _
     Public Shared Function CoWaitForMultipleHandles(ByVal dwFlags As Integer, ByVal dwTimeout As Integer, ByVal cHandles As Integer, ByVal pHandles() As IntPtr, ByRef lpdwindex As Integer) As Integer
+        Application.DoEvents()
+        Return 0
     End Function
     ''' <summary>
     ''' CharSet.Unicode binds the wide-character entry point. Either argument may be Nothing to

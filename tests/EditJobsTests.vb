@@ -17,13 +17,11 @@ Public Class EditJobsTests
                     wb.Worksheet(n).Cell(r, 1).SetValue(r - 1) : wb.Worksheet(n).Cell(r, 2).SetValue("EMPLOYEE " & (r - 1))
                 Next
             Next
-            ' UpdateWorksheetByYear unlocks the range named FY on the 2018 salary sheet.
-            wb.Worksheet(T(29630)).NamedRanges.Add("FY", wb.Worksheet(T(29630)).Range("FY1:FY50"))
-            ' PAN in column D, name in column E (LoadDeducteeList); rows 3 and 5 share a PAN.
+            ' PAN in column C, name in column E, as ImportExcelFile writes them; rows 3 and 5 share a PAN.
             Dim ds = wb.Worksheet(T(30733))
             ds.Cell(1, 5).SetValue("Deductees")
             For Each r In {3, 4, 5}
-                ds.Cell(r, 4).SetValue(If(r = 4, "BBBPB2222B", "AAAPA1111A"))
+                ds.Cell(r, 3).SetValue(If(r = 4, "BBBPB2222B", "AAAPA1111A"))
             Next
             wb.Save()
         End Using
@@ -184,13 +182,13 @@ Public Class EditJobsTests
             f.txtNewPAN.Text = "CCCPC3333C"
             MainWindow.Click(f.BtnOK)
             Assert.False(f.GroupBox5.Visible)
-            Assert.Equal({"CCCPC3333C", "BBBPB2222B", "CCCPC3333C"}, Enumerable.Range(2, 3).Select(Function(r) Cell(f, T(30733), r, 3)).ToArray())
+            Assert.Equal({"CCCPC3333C", "BBBPB2222B", "CCCPC3333C"}, Enumerable.Range(2, 3).Select(Function(r) Cell(f, T(30733), r, 2)).ToArray())
             Key(f, Keys.F6)
             Assert.True(f.GroupBox5.Visible)
             f.txtNewPAN.Text = "DDDPD4444D"
             MainWindow.Click(f.BtnPanClose)
             Assert.False(f.GroupBox5.Visible)
-            Assert.Equal("CCCPC3333C", Cell(f, T(30733), 4, 3))
+            Assert.Equal("CCCPC3333C", Cell(f, T(30733), 4, 2))
 
             f.SpreadsheetControl1.Document.Worksheets("Deductee List").Cells(1, 92).SetValue("TRUE")
             Go(f, T(29630), 1, 1)

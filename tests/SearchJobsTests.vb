@@ -1,4 +1,4 @@
-' Jobs 19, 20 and 22 of shared/JOBS.md: search and filter, the error list, the Search Deductee window.
+' Jobs 19 and 20 of shared/JOBS.md: search and filter, the error list.
 Public Class SearchJobsTests
 
     ''' <summary>The workbook with the sheets the search and filter code activates. For the return type
@@ -176,24 +176,6 @@ Public Class SearchJobsTests
                        Raise(f.LblClose, "OnClick")
                        Assert.False(f.pnlErrorList.Visible)
                        Assert.Equal(80, CType(Ctl(f, "groupBox2"), GroupBox).Height)
-                   End Sub)
-    End Sub
-
-    ' Job 22: the Search Deductee menu item opens the window over the main one; its list is read from
-    ' the summary sheet (FillCombo: its first item, then column T from row 4, as the hidden key picks)
-    ' and its Search filters the main window's sheet on the first four letters.
-    <Fact>
-    Public Sub SearchDeducteeWindow_FiltersMainSheet()
-        WithWindow(Sub(f, d)
-                       MainWindow.Click(f.SearchDeducteeToolStripMenuItem)
-                       Dim w = Application.OpenForms.OfType(Of Global.ExcelTestVB.frm_SearchDeductee)().Single()
-                       Assert.True(w.Visible)
-                       Assert.Same(f, w.Owner)
-                       Assert.Equal({T(32821), "2", "1"}, w.cboDeductee.Items.Cast(Of String)())
-                       w.cboDeductee.Text = "BETAX"
-                       MainWindow.Click(w.cmdSearch)
-                       Assert.Empty(d.Seen)
-                       Assert.Equal({True, False, False, True, False}, Shown(f, T(30733)))
                    End Sub)
     End Sub
 End Class

@@ -77,8 +77,10 @@ Public Class VerifyJobsTests
     End Sub
 
     ' Job 5 behind the gate (a year tier set): the steps BtnVerify_Click runs after a clean
-    ' verification and a Yes to its offer. ExportAssessmentData stops before the save dialog opens,
-    ' on its hidden filter S62947, so no path is chosen and frmcsidate is not reached. GetTextdata,
+    ' verification and a Yes to its offer. New1DataPinFy reads the deductee rows to the end with no
+    ' message (its message pump, CoWaitForMultipleHandles, runs here). ExportAssessmentData stops
+    ' before the save dialog opens, on its hidden filter S62947, so no path is chosen and frmcsidate
+    ' is not reached. GetTextdata,
     ' given the chosen path, writes the file header (the deductor's TAN in field 7) and stops on the
     ' hidden row filter S83166.
     <Fact>
@@ -99,6 +101,7 @@ Public Class VerifyJobsTests
                                Dim m = f.GetType().GetMethod(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
                                m.Invoke(f, If(m.GetParameters().Length = 0, Nothing, {f.btn_GenerateText, EventArgs.Empty}))
                            Next
+                           Assert.Empty(d.Seen)
                            Assert.Equal("", Activation.AppStartup.StatusText)
                            Assert.Contains("filter", File.ReadAllText(exLog).Substring(mark))
                            Activation.AppStartup.StatusText = txt

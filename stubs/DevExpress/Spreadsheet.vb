@@ -580,9 +580,15 @@ Namespace DevExpress.Spreadsheet
             _r = r
         End Sub
 
+        ''' <summary>A whole-column range ("FY:FY") sets the columns' own format, not one on each of its
+        ''' million cells (which made that step and every later save take tens of seconds).</summary>
         Public WriteOnly Property Locked As Boolean
             Set(value As Boolean)
-                _r.XLRange.Style.Protection.Locked = value
+                If _r.TopRowIndex = 0 AndAlso _r.BottomRowIndex = 1048575 Then
+                    _r.Sheet.XL.Columns(_r.LeftColumnIndex + 1, _r.RightColumnIndex + 1).Style.Protection.Locked = value
+                Else
+                    _r.XLRange.Style.Protection.Locked = value
+                End If
             End Set
         End Property
     End Class
