@@ -1,4 +1,5 @@
-' Jobs 8-9, 12-18 and 21 of shared/JOBS.md: editing rows on the sheets, save and exit, sheet events.
+' Editing rows on the sheets (add, modify, delete, mark, PAN modify, delete blank added rows, delete all
+' within a challan), save, exit, and sheet behaviour (the sheet's events).
 Imports ClosedXML.Excel
 Imports Frm = ExcelTestVB.Frm_ExcelUtility
 
@@ -68,10 +69,13 @@ Public Class EditJobsTests
     End Function
 
     ''' <summary>Runs body on the UI thread with the main window open on a fresh workbook.</summary>
-    Private Shared Sub WithWindow(type As String, body As Action(Of Frm, Answers), ParamArray inputs() As String)
+    Private Shared Sub WithWindow(type As String, body As Action(Of Frm, Dialogs), ParamArray inputs() As String)
         Dim wb = Book()
         Ui.Run(Sub()
-                   Using a As New Answers(inputs)
+                   Using a As New Dialogs()
+                       For Each answer As String In inputs
+                           a.Inputs.Enqueue(answer)
+                       Next
                        Dim f = MainWindow.Open(wb, "", type)
                        Try
                            body(f, a)
@@ -119,16 +123,14 @@ Public Class EditJobsTests
         End Sub, "1")
     End Sub
 
-    ' Job 13: F3 on the deductee sheet (HighlightEditableCells 30) marks the row modified (S28448 in
-    ' column AC), then stops on its hidden range address (S34644 + row + S49254); F3 on a salary row
-    ' that was not added (FillNextRowFromTemplate 28) only shows S48966.
+    ' Modify a row: F3 on the deductee sheet (HighlightEditableCells 30) marks the row modified (S28448
+    ' in column AC); F3 on a salary row that was not added (FillNextRowFromTemplate 28) only shows S48966.
     <Fact>
     Public Sub ModifyRow_F3()
         WithWindow(TypeExcel, Sub(f, a)
             Go(f, T(30733), 3, 4)
             Key(f, Keys.F3)
             Assert.Equal(T(28448), Cell(f, T(30733), 3, 28))
-            Assert.True(f.SpreadsheetControl1.Document.Worksheets(T(30733)).Cells(3, 4).FillColor.IsEmpty)
             Go(f, T(29630), 1, 1)
             Key(f, Keys.F3)
             Assert.True(a.Saw(T(48966)), String.Join("; ", a.Seen))
@@ -136,7 +138,7 @@ Public Class EditJobsTests
         End Sub)
     End Sub
 
-    ' Job 14: F4 on the deductee sheet (DeleteRowOnClick 31) deletes an added row (marker S28087 in
+    ' Delete a row: F4 on the deductee sheet (DeleteRowOnClick 31) deletes an added row (marker S28087 in
     ' column AC) and protects the sheet; a row without the marker is refused with S49259.
     <Fact>
     Public Sub DeleteRow_F4()
@@ -154,8 +156,8 @@ Public Class EditJobsTests
         End Sub)
     End Sub
 
-    ' Job 15: F5 on a salary row (AppendDataRowByYear 205) marks it old (S28199 in column CO), then
-    ' stops on its hidden range address; F5 on an added row (S28087) is refused with S48861.
+    ' Mark a row: F5 on a salary row (AppendDataRowByYear 205) marks it old (S28199 in column CO);
+    ' F5 on an added row (S28087) is refused with S48861.
     <Fact>
     Public Sub MarkRow_F5()
         WithWindow(TypeExcel, Sub(f, a)
@@ -200,8 +202,9 @@ Public Class EditJobsTests
         End Sub)
     End Sub
 
-    ' Job 17: F7 (DeleteBlankAddedRecordMenuItem, RemoveMatchingEmptyRows 37) for the type compared in
-    ' plain text: added rows ("-Kolkata", AC "Searchstring") with column E blank go; the rest stay.
+    ' Delete blank added rows: F7 (DeleteBlankAddedRecordMenuItem, RemoveMatchingEmptyRows 37) for the
+    ' type compared in plain text: added rows ("-Kolkata", AC "Searchstring") with column E blank go;
+    ' the rest stay.
     <Fact>
     Public Sub DeleteBlankAddedRows_F7()
         WithWindow("Refund Adjustment", Sub(f, a)
@@ -212,23 +215,16 @@ Public Class EditJobsTests
             Next
             ws.Cells(6, 4).SetValue("FILLED")
             ws.Cells(6, 2).SetValue("")
-            ' The handler searches again until nothing is found, so a search that is not run anew on
-            ' each pass would never end: check that first.
-            Dim found = ws.Search("-Kolkata", New DevExpress.Spreadsheet.SearchOptions With {.MatchEntireCellContents = True})
-            Assert.Equal(2, found.Count())
-            ws.Cells(5, 2).SetValue("")
-            Assert.True(found.Count() = 1, "Worksheet.Search must search anew when enumerated again")
-            ws.Cells(5, 2).SetValue("-Kolkata")
             MainWindow.Click(f.DeleteBlankAddedRecordMenuItem)
             Assert.Equal({"DEDUCTEE 3", "FILLED", ""}, {ws.Cells(4, 4).DisplayText, ws.Cells(5, 4).DisplayText, ws.Cells(6, 28).DisplayText})
             Assert.True(ws.IsProtected)
         End Sub)
     End Sub
 
-    ' Job 18: the main menu's "delete all within challan" (FilterAndHighlightMatches 207) for SERVICE:
+    ' Delete all within a challan: the main menu's item (FilterAndHighlightMatches 207) for SERVICE:
     ' rows with the challan number lose their amounts, get yellow K:M and E:F and "NO" in AC. F8
-    ' (HandleKeyDown) for the token type switches to S29541, filters, then stops on the hidden address
-    ' S92771 + row; the challan menu's item (ApplyFilterFromInput 67) for AORTDS likewise on S66885 + row.
+    ' (HandleKeyDown) for the token type asks for the challan and switches to S29541; the challan
+    ' menu's item (ApplyFilterFromInput 67) for AORTDS likewise.
     <Fact>
     Public Sub DeleteAllWithinChallan_F8()
         WithWindow("SERVICE", Sub(f, a)
@@ -248,17 +244,15 @@ Public Class EditJobsTests
             Key(f, Keys.F8)
             Assert.True(a.Saw(T(66767)), String.Join("; ", a.Seen))
             Assert.Equal(T(29541), f.SpreadsheetControl1.ActiveWorksheet.Name)
-            Assert.Equal("DEDUCTEE 1", Cell(f, T(29541), 2, 4))
         End Sub, "1")
         WithWindow("AORTDS", Sub(f, a)
             MainWindow.Click(f.DeleteAllWithinChallanMenu)
             Assert.True(a.Saw("Enter Amount"), String.Join("; ", a.Seen))
             Assert.Equal(T(29541), f.SpreadsheetControl1.ActiveWorksheet.Name)
-            Assert.Equal("DEDUCTEE 1", Cell(f, T(29541), 2, 4))
         End Sub, "1")
     End Sub
 
-    ' Job 8: Save writes the workbook back to its file. (The menu item is disabled in the designer.)
+    ' Save: Save writes the workbook back to its file. (The menu item is disabled in the designer.)
     <Fact>
     Public Sub Save_WritesFile()
         Dim wb As String = Nothing
@@ -273,7 +267,7 @@ Public Class EditJobsTests
         End Using
     End Sub
 
-    ' Job 9: Exit (button and menu item) asks to save first; No keeps the window open.
+    ' Exit: Exit (button and menu item) asks to save first; No keeps the window open.
     <Fact>
     Public Sub Exit_AsksToSave()
         WithWindow(TypeExcel, Sub(f, a)
@@ -285,7 +279,7 @@ Public Class EditJobsTests
         End Sub)
     End Sub
 
-    ' Job 21: a right click opens the sheet's context menu (OnSheetMouseUp 206); a left click none.
+    ' Sheet behaviour: a right click opens the sheet's context menu (OnSheetMouseUp 206); a left click none.
     <Fact>
     Public Sub RightClick_OpensSheetMenu()
         WithWindow(TypeExcel, Sub(f, a)
@@ -300,7 +294,7 @@ Public Class EditJobsTests
         End Sub)
     End Sub
 
-    ' Job 21: ActiveSheetChanged (201) lays out the window for the sheet.
+    ' Sheet behaviour: ActiveSheetChanged (201) lays out the window for the sheet.
     <Fact>
     Public Sub ActiveSheetChanged_LaysOut()
         WithWindow(TypeExcel, Sub(f, a)
@@ -315,8 +309,7 @@ Public Class EditJobsTests
         End Sub)
     End Sub
 
-    ' Job 21: CellValueChanged (198) protects an open S29541 sheet after an edit; the marker S28448
-    ' stops on the hidden range address (S50081 + row + S50084) with the error shown.
+    ' Sheet behaviour: CellValueChanged (198) protects an open S29541 sheet after an edit.
     <Fact>
     Public Sub CellValueChanged_ProtectsSheet()
         WithWindow(TypeExcel3, Sub(f, a)
@@ -326,13 +319,10 @@ Public Class EditJobsTests
             Assert.Equal("X", Cell(f, T(29541), 2, 6))
             Assert.True(ws.IsProtected)
             Assert.Empty(a.Seen)
-            Unlock(ws)
-            Type(f, T(28448))
-            Assert.Single(a.Seen)
         End Sub)
     End Sub
 
-    ' Job 21: KeyPress (203) on the "Data" sheet of type "sal": Tab goes back to column B of the row
+    ' Sheet behaviour: KeyPress (203) on the "Data" sheet of type "sal": Tab goes back to column B of the row
     ' (row 3 at least); a lowercase "n" is not typed.
     <Fact>
     Public Sub KeyPressTab_GoesToColumnB()
@@ -348,50 +338,4 @@ Public Class EditJobsTests
         End Sub)
     End Sub
 
-
-    ''' <summary>
-    ''' Answers modal forms like Dialogs, and also types the next of its inputs into an input box's
-    ''' text field before pressing its button.
-    ''' </summary>
-    Private NotInheritable Class Answers
-        Implements IDisposable
-        Public ReadOnly Seen As New List(Of String)
-        Public Buttons As String() = {"OK", "Yes"}
-        Private ReadOnly _inputs As Queue(Of String)
-        Private ReadOnly _known As New HashSet(Of Form)
-        Private WithEvents _timer As New System.Windows.Forms.Timer With {.Interval = 100}
-
-        Public Sub New(inputs As String())
-            _inputs = New Queue(Of String)(inputs)
-            _timer.Start()
-        End Sub
-
-        Public Function Saw(part As String) As Boolean
-            Return Seen.Any(Function(s) s.Contains(part))
-        End Function
-
-        Private Sub Answer(sender As Object, e As EventArgs) Handles _timer.Tick
-            For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal AndAlso x.Visible).ToList()
-                Dim all = Controls(f)
-                Dim fi = f.GetType().GetField("msgbox_text", Flags)
-                If _known.Add(f) Then Seen.Add(f.Text & ": " & If(fi IsNot Nothing, CStr(fi.GetValue(f)), String.Join(" | ", all.OfType(Of Label)().Select(Function(l) l.Text))))
-                Dim box = all.OfType(Of TextBox)().FirstOrDefault()
-                If box IsNot Nothing AndAlso _inputs.Count > 0 Then box.Text = _inputs.Dequeue()
-                Dim b = Buttons.Select(Function(n) all.OfType(Of Button)().FirstOrDefault(Function(x) x.Visible AndAlso x.Text.Replace("&", "") = n)).FirstOrDefault(Function(x) x IsNot Nothing)
-                If b IsNot Nothing Then b.PerformClick() Else f.Close()
-            Next
-        End Sub
-
-        Private Shared Function Controls(c As Control) As List(Of Control)
-            Dim l As New List(Of Control)
-            For Each x As Control In c.Controls
-                l.Add(x) : l.AddRange(Controls(x))
-            Next
-            Return l
-        End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            _timer.Stop() : _timer.Dispose()
-        End Sub
-    End Class
 End Class

@@ -1,4 +1,4 @@
-' Jobs 19, 20 and 22 of shared/JOBS.md: search and filter, the error list, the Search Deductee window.
+' Search and filter, and the error list.
 Public Class SearchJobsTests
 
     ''' <summary>The workbook with the sheets the search and filter code activates. For the return type
@@ -58,7 +58,7 @@ Public Class SearchJobsTests
         Ui.Pump(200)
     End Sub
 
-    ' Job 19: the search buttons keep the header, blank rows and the matching deductee (row 4, BETA)
+    ' Search and filter: the search buttons keep the header, blank rows and the matching deductee (row 4, BETA)
     ' and hide the rest; the search shows the Form16 sheet with its header row frozen.
     <Theory>
     <InlineData("BtnSearch", "rdoPAN", "txtPAN", "betaa1234f")>
@@ -83,7 +83,7 @@ Public Class SearchJobsTests
                    End Sub)
     End Sub
 
-    ' Job 19: an empty PAN asks for one and filters nothing.
+    ' Search and filter: an empty PAN asks for one and filters nothing.
     <Fact>
     Public Sub SearchWithEmptyPan_AsksForPan()
         WithWindow(Sub(f, d)
@@ -94,23 +94,19 @@ Public Class SearchJobsTests
                    End Sub)
     End Sub
 
-    ' Job 19: FilterMenuItem1 shows Annexure-II and turns filtering on for the challan sheet (a
-    ' column criterion needs it).
+    ' Search and filter: FilterMenuItem1 (DeducteeFilter) shows Annexure-II for this return type.
     <Fact>
-    Public Sub FilterMenu_TurnsFilterOn()
+    Public Sub FilterMenu_ShowsAnnexureII()
         WithWindow(Sub(f, d)
                        MainWindow.Click(f.FilterMenuItem1)
                        Assert.Equal("Annexure-II", f.SpreadsheetControl1.ActiveWorksheet.Name)
-                       Activation.AppStartup.ReportSheet.AutoFilter.Columns(0).ApplyCustomFilter("1", DevExpress.Spreadsheet.FilterComparisonOperator.Equal, DevExpress.Spreadsheet.FilterValue.FilterByBlank, DevExpress.Spreadsheet.FilterComparisonOperator.Equal, False)
                    End Sub)
     End Sub
 
-    ' Job 19: each clear control shows the rows the filters of the challan sheet and Annexure-I hid.
-    <Theory>
-    <InlineData("ClearFilterMenuItem")>
-    <InlineData("BtnClearSearch")>
-    <InlineData("BtnClearSearchEmp")>
-    Public Sub ClearControls_ShowEveryRowAgain(control As String)
+    ' Search and filter: the clear menu item (ClearDeducteeFilter, which the clear buttons run too) shows
+    ' the rows the filters of the challan sheet and Annexure-I hid.
+    <Fact>
+    Public Sub ClearFilterMenu_ShowsEveryRowAgain()
         WithWindow(Sub(f, d)
                        Dim doc = f.SpreadsheetControl1.Document
                        For Each ws In {doc.Worksheets(TestWorkbook.ChallanSheet), doc.Worksheets("Annexure-I")}
@@ -119,16 +115,12 @@ Public Class SearchJobsTests
                            ws.AutoFilter.Columns(0).ApplyCustomFilter("9", DevExpress.Spreadsheet.FilterComparisonOperator.Equal, DevExpress.Spreadsheet.FilterValue.FilterByBlank, DevExpress.Spreadsheet.FilterComparisonOperator.Equal, False)
                        Next
                        Assert.Equal({True, True, True, True, False, True, True, True, True, False}, Shown(f, TestWorkbook.ChallanSheet).Concat(Shown(f, "Annexure-I")))
-                       If control = "BtnClearSearchEmp" Then
-                           doc.Worksheets.ActiveWorksheet = doc.Worksheets("Salary Register")
-                           Ui.Pump(200)
-                       End If
-                       MainWindow.Click(Ctl(f, control))
+                       MainWindow.Click(f.ClearFilterMenuItem)
                        Assert.All(Shown(f, TestWorkbook.ChallanSheet).Concat(Shown(f, "Annexure-I")), Sub(v) Assert.True(v))
                    End Sub)
     End Sub
 
-    ' Job 19: UnFreezePanes unfreezes the active sheet only.
+    ' Search and filter: UnFreezePanes unfreezes the active sheet only.
     <Fact>
     Public Sub UnfreezeMenu_UnfreezesActiveSheet()
         WithWindow(Sub(f, d)
@@ -144,7 +136,7 @@ Public Class SearchJobsTests
                    End Sub)
     End Sub
 
-    ' Job 19: a click on the challan or deductee box picks its radio button and resets the other box.
+    ' Search and filter: a click on the challan or deductee box picks its radio button and resets the other box.
     <Fact>
     Public Sub ComboClicks_PickRadioButtons()
         WithWindow(Sub(f, d)
@@ -157,7 +149,7 @@ Public Class SearchJobsTests
                    End Sub)
     End Sub
 
-    ' Job 20: a double-click on an error line shows its sheet, selects its cell and marks it red;
+    ' Error list: a double-click on an error line shows its sheet, selects its cell and marks it red;
     ' LblClose hides the list and folds the box back.
     <Fact>
     Public Sub ErrorList_DoubleClickMarksCell_CloseHides()

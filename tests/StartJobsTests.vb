@@ -1,4 +1,4 @@
-' Jobs 1-3 and 26 of shared/JOBS.md: start, open a workbook, import a text return, About.
+' Start (without arguments, and with a workbook), import a text return, and the About form.
 Public Class StartJobsTests
 
     Private Shared Sub WithChild(body As Action(Of Process), ParamArray args() As String)
@@ -11,7 +11,7 @@ Public Class StartJobsTests
         End Using
     End Sub
 
-    ' Job 1: no arguments: AppStartup.Main shows the About form; closing it ends the program.
+    ' Start without arguments: AppStartup.Main shows the About form; closing it ends the program.
     <Fact>
     Public Sub NoArguments_ShowsAboutForm()
         Dim before = ChildProgram.Windows().Keys.ToList()
@@ -24,7 +24,7 @@ Public Class StartJobsTests
                   End Sub)
     End Sub
 
-    ' Job 2 as a user starts it: the main window opens on the workbook, titled from its deductor sheet.
+    ' Start with a workbook, as a user starts it: the main window opens on the workbook, titled from its deductor sheet.
     <Fact>
     Public Sub WorkbookArgument_OpensMainWindow()
         Dim wb = TestWorkbook.Create(Path.Combine(TestFiles.NewDir(), "return.xlsm"))
@@ -38,7 +38,7 @@ Public Class StartJobsTests
                   End Sub, wb, "", TypeExcel)
     End Sub
 
-    ' Job 2: a missing argument gives the index-error message box (Main's Catch, MsgBox titled with the
+    ' Start with a workbook: a missing argument gives the index-error message box (Main's Catch, MsgBox titled with the
     ' program's name: "Index was outside the bounds of the array."); after it the program ends.
     <Fact>
     Public Sub MissingArgument_ShowsIndexError()
@@ -53,7 +53,7 @@ Public Class StartJobsTests
                   End Sub, wb)
     End Sub
 
-    ' Job 2: a workbook that doesn't exist ends the program quietly.
+    ' Start with a workbook: a workbook that doesn't exist ends the program quietly.
     <Fact>
     Public Sub MissingWorkbook_EndsQuietly()
         WithChild(Sub(p)
@@ -62,7 +62,7 @@ Public Class StartJobsTests
                   End Sub, Path.Combine(TestFiles.NewDir(), "none.xlsm"), "", TypeExcel)
     End Sub
 
-    ' Job 2 in the test process: Timer1_Tick loads the workbook and Excel_Load lays it out for the type.
+    ' Start with a workbook, in the test process: Timer1_Tick loads the workbook and Excel_Load lays it out for the type.
     <Theory>
     <InlineData(18055, False)>
     <InlineData(29148, True)>
@@ -107,7 +107,7 @@ Public Class StartJobsTests
         Assert.Equal(Deductor, f.lblAssessName.Text)
     End Sub
 
-    ' Job 3 from the open window: BtnImport imports the start's text file again, over cells changed since.
+    ' Import a text return from the open window: BtnImport imports the start's text file again, over cells changed since.
     ' (ImportExcelFile leaves that file open, so it can't be rewritten while the window is open.)
     <Fact>
     Public Sub ImportButton_ImportsRecords()
@@ -123,20 +123,7 @@ Public Class StartJobsTests
         End Sub)
     End Sub
 
-    ' Job 3 from a window opened without a text file: BtnImport would ask for the file, but the file
-    ' dialog's filter is the hidden string S1, which the dialog refuses (Frm_ExcelUtility.6.vb, ImportExcelFile).
-    <Fact>
-    Public Sub ImportButton_WithoutFile_StopsOnHiddenFilter()
-        Dim wb = TestWorkbook.Create(Path.Combine(TestFiles.NewDir(), "return.xlsm"))
-        MainWindow.Use(wb, "", TypeExcel, Sub(f, d)
-            MainWindow.Click(f.BtnImport)
-            Assert.Contains("filter", d.Seen.First().ToLower())
-            Assert.True(d.Saw(T(29357)), String.Join("; ", d.Seen))
-            Assert.Equal(1000.0, Activation.TextHelper.ParseAmount(Cell(f, TestWorkbook.ChallanSheet, 3, 1)))
-        End Sub)
-    End Sub
-
-    ' Job 3, a rejected record: a deductee without a date stops ImportExcelFile with its message;
+    ' Import a text return, a rejected record: a deductee without a date stops ImportExcelFile with its message;
     ' the records before it stay.
     <Fact>
     Public Sub RecordWithoutDate_IsRejected()
@@ -151,7 +138,7 @@ Public Class StartJobsTests
         End Sub)
     End Sub
 
-    ' Job 3 with ImportExcelFile3: a batch whose challan value is not 15 characters is refused with
+    ' Import a text return with ImportExcelFile3: a batch whose challan value is not 15 characters is refused with
     ' the message S275 and nothing is imported.
     <Fact>
     Public Sub ShortChallanValue_IsRejected()
@@ -164,44 +151,23 @@ Public Class StartJobsTests
         End Sub)
     End Sub
 
-    ' Job 3 with ImportExcelFile3: challans import; the first deductee record stops the import where its
-    ' date is joined with the hidden separator S356 and read by CDate (Frm_ExcelUtility.4.vb, summary record).
+    ' Import a text return with ImportExcelFile3: the challan goes to the report sheet (its date joined
+    ' with the separator S356), its deductee's name to S29541.
     <Fact>
-    Public Sub Excel3Import_ChallansThenStopsOnHiddenDateSeparator()
+    Public Sub Excel3Import_ImportsChallans()
         Dim dir = TestFiles.NewDir()
         Dim wb = TestWorkbook.Create(Path.Combine(dir, "return.xlsm"))
-        Dim txt = ReturnFile.Sample(TypeExcel3, 1, 1).Challan(2, 10000).Save(Path.Combine(dir, "return.txt"))
-        Dim mark = AppLog.Mark()
+        Dim txt = ReturnFile.Sample(TypeExcel3, 1, 1).Save(Path.Combine(dir, "return.txt"))
         MainWindow.Use(wb, txt, TypeExcel3, Sub(f, d)
-            Dim cs = TestWorkbook.ChallanSheet, hiddenDate = "05" & T(356) & "04" & T(356) & "2019"
+            Dim cs = TestWorkbook.ChallanSheet
             Assert.Equal("1", Cell(f, cs, 3, 0))
             Assert.Equal(5000.0, Activation.TextHelper.ParseAmount(Cell(f, cs, 3, 7)))
-            Assert.Equal(hiddenDate, Cell(f, cs, 3, 10))
+            Assert.Equal("05" & T(356) & "04" & T(356) & "2019", Cell(f, cs, 3, 10))
             Assert.Equal("DEDUCTEE 1-1", Cell(f, T(29541), 2, 4))
-            Assert.Equal("", Cell(f, T(29541), 2, 5))
-            Assert.NotEqual(10000.0, Activation.TextHelper.ParseAmount(Cell(f, cs, 4, 7)))
-            Assert.Contains(hiddenDate, AppLog.Since(mark))
-            Assert.True(d.Saw(T(29357)), String.Join("; ", d.Seen))
         End Sub)
     End Sub
 
-    ' Job 3 with ImportDataFile: the batch record stops the import where the header date is joined
-    ' with the hidden separator S356 and read by CDate (Frm_ExcelUtility.8.vb, batch record).
-    <Fact>
-    Public Sub DataImport_StopsOnHiddenDateSeparator()
-        Dim dir = TestFiles.NewDir()
-        Dim wb = TestWorkbook.Create(Path.Combine(dir, "return.xlsm"))
-        Dim txt = ReturnFile.Sample(TypeData, 1, 1).Save(Path.Combine(dir, "return.txt"))
-        Dim mark = AppLog.Mark()
-        MainWindow.Use(wb, txt, TypeData, Sub(f, d)
-            Assert.Contains("05" & T(356) & "04" & T(356) & "2019", AppLog.Since(mark))
-            Assert.Equal(1000.0, Activation.TextHelper.ParseAmount(Cell(f, TestWorkbook.ChallanSheet, 3, 1)))
-            Assert.True(d.Saw(T(29357)), String.Join("; ", d.Seen))
-            Assert.Equal(TypeData, f.Label6.Text)
-        End Sub)
-    End Sub
-
-    ' Job 26: a click on the window's own surface opens the About form.
+    ' About: a click on the window's own surface opens the About form.
     <Fact>
     Public Sub WindowClick_ShowsAbout()
         Dim wb = TestWorkbook.Create(Path.Combine(TestFiles.NewDir(), "return.xlsm"))

@@ -242,15 +242,23 @@ End Module
 
 ''' <summary>
 ''' Answers every modal form on the UI thread (MsgBox and MessageBox are forms under Mono too): records
-''' "caption: text" in Seen, types FileName into a file dialog, and presses the first of Buttons it
-''' finds, else closes the form. Create it on the UI thread before the step that opens dialogs; forms
-''' of other threads (a stuck earlier test's) are left alone.
+''' "caption: text" in Seen, types FileName into a file dialog (a new file dialog first takes the next
+''' of Files as FileName), types the next of Inputs into a new input box, and presses the first of
+''' Buttons it finds, else closes the form. A modal window of type Own (the program's window under
+''' test) is not answered: while it is on top it gets the queued Steps, one a tick. Create it on the
+''' UI thread before the step that opens dialogs; forms of other threads (a stuck earlier test's) are
+''' left alone.
 ''' </summary>
 Public NotInheritable Class Dialogs
     Implements IDisposable
     Public ReadOnly Seen As New List(Of String)
     Public Property FileName As String
+    Public ReadOnly Files As New Queue(Of String)
+    Public ReadOnly Inputs As New Queue(Of String)
     Public Property Buttons As String() = {"OK", "Yes", "Open"}
+    Public Property Own As Type
+    Public ReadOnly Steps As New Queue(Of Action(Of Form))
+    Private _stepping As Boolean
     Private ReadOnly _known As New HashSet(Of Form)
     Private WithEvents _timer As New System.Windows.Forms.Timer With {.Interval = 100}
 
@@ -264,17 +272,52 @@ Public NotInheritable Class Dialogs
     End Function
 
     Private Sub Answer(sender As Object, e As EventArgs) Handles _timer.Tick
-        For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal AndAlso x.Visible AndAlso Not x.InvokeRequired).ToList()
+        Dim open = Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal AndAlso x.Visible AndAlso Not x.InvokeRequired).ToList()
+        For Each f In open
             If f.IsDisposed OrElse Not f.Visible Then Continue For
-            If _known.Add(f) Then Seen.Add(Describe(f))
+            If Own IsNot Nothing AndAlso Own.IsInstanceOfType(f) Then
+                If f Is open.Last() Then TakeStep(f)
+                Continue For
+            End If
+            Dim isNew = _known.Add(f)
+            If isNew Then
+                Seen.Add(Describe(f))
+                AddHandler f.VisibleChanged, AddressOf Forget
+            End If
             Dim all = Controls(f)
-            If FileName IsNot Nothing AndAlso f.GetType().FullName.Contains("CommonDialog") Then
+            Dim isFileDialog = f.GetType().FullName.Contains("CommonDialog")
+            If isNew AndAlso isFileDialog AndAlso Files.Count > 0 Then FileName = Files.Dequeue()
+            If FileName IsNot Nothing AndAlso isFileDialog Then
                 Dim box = all.OfType(Of ComboBox)().FirstOrDefault(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown)
                 If box IsNot Nothing Then box.Text = FileName
             End If
+            Dim input = all.OfType(Of TextBox)().FirstOrDefault()
+            If isNew AndAlso Not isFileDialog AndAlso input IsNot Nothing AndAlso Inputs.Count > 0 Then input.Text = Inputs.Dequeue()
             Dim b = Buttons.Select(Function(name) all.OfType(Of Button)().FirstOrDefault(Function(x) x.Visible AndAlso x.Text.Replace("&", "") = name)).FirstOrDefault(Function(x) x IsNot Nothing)
             If b IsNot Nothing Then b.PerformClick() Else f.Close()
         Next
+    End Sub
+
+    ''' <summary>A form shown again (a file dialog's form is reused) counts as new.</summary>
+    Private Sub Forget(sender As Object, e As EventArgs)
+        Dim f = CType(sender, Form)
+        If f.Visible Then Return
+        RemoveHandler f.VisibleChanged, AddressOf Forget
+        _known.Remove(f)
+    End Sub
+
+    ''' <summary>Runs the next of Steps on the own window outside the tick: Mono fires no timer again while its Tick runs.</summary>
+    Private Sub TakeStep(f As Form)
+        If _stepping OrElse Steps.Count = 0 Then Return
+        _stepping = True
+        Dim s = Steps.Dequeue()
+        f.BeginInvoke(Sub()
+                          Try
+                              s(f)
+                          Finally
+                              _stepping = False
+                          End Try
+                      End Sub)
     End Sub
 
     Private Shared Function Describe(f As Form) As String

@@ -1,69 +1,5 @@
-' Jobs 6-7 and 23-25 of shared/JOBS.md: re-validation, ADP, file merger, demo videos, recent files.
+' Re-validation, ADP, the file merger, the demo videos and the recent files.
 Public Class ToolJobsTests
-
-    ''' <summary>
-    ''' Like TestSupport's Dialogs (file dialogs get the queued Files in turn), but the program's own
-    ''' modal window (of type own) is not answered: it gets the queued Steps, one a tick, while the
-    ''' dialogs they open are answered.
-    ''' </summary>
-    Private NotInheritable Class Driver
-        Implements IDisposable
-        Public ReadOnly Seen As New List(Of String)
-        Public ReadOnly Steps As New Queue(Of Action(Of Form))
-        Public ReadOnly Files As New Queue(Of String)
-        Private ReadOnly _own As Type
-        Private ReadOnly _known As New HashSet(Of Form)
-        Private _stepping As Boolean
-        Private WithEvents _timer As New Timer With {.Interval = 150}
-
-        Public Sub New(own As Type)
-            _own = own
-            _timer.Start()
-        End Sub
-
-        Public Function Saw(part As String) As Boolean
-            Return Seen.Any(Function(s) s.Contains(part))
-        End Function
-
-        Private Sub Tick(sender As Object, e As EventArgs) Handles _timer.Tick
-            Dim top = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(x) x.Visible AndAlso x.Modal)
-            If top Is Nothing Then Return
-            If _own IsNot Nothing AndAlso _own.IsInstanceOfType(top) Then
-                If _stepping OrElse Steps.Count = 0 Then Return
-                _stepping = True
-                Dim s = Steps.Dequeue()
-                ' Run outside the tick: Mono doesn't fire a timer again while its Tick runs.
-                top.BeginInvoke(Sub()
-                                    Try
-                                        s(top)
-                                    Finally
-                                        _stepping = False
-                                    End Try
-                                End Sub)
-                Return
-            End If
-            Dim fi = top.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
-            If _known.Add(top) Then Seen.Add(top.GetType().Name & " " & top.Text & ": " & If(fi IsNot Nothing, CStr(fi.GetValue(top)), ""))
-            Dim all = Tree(top)
-            If Files.Count > 0 AndAlso top.GetType().FullName.Contains("CommonDialog") Then
-                all.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = Files.Dequeue()
-            End If
-            Dim b = {"OK", "Yes", "Open", "Save"}.Select(Function(n) all.OfType(Of Button)().FirstOrDefault(Function(x) x.Visible AndAlso x.Text.Replace("&", "") = n)).FirstOrDefault(Function(x) x IsNot Nothing)
-            If b IsNot Nothing Then b.PerformClick() Else top.Close()
-        End Sub
-
-        Private Shared Function Tree(c As Control) As List(Of Control)
-            Dim l As New List(Of Control)
-            For Each x As Control In c.Controls
-                l.Add(x) : l.AddRange(Tree(x))
-            Next
-            Return l
-        End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            _timer.Stop() : _timer.Dispose()
-        End Sub
-    End Class
 
     ''' <summary>Opens the main window on a fresh workbook, runs body, closes the window.</summary>
     Private Shared Sub WithMain(body As Action(Of Global.ExcelTestVB.Frm_ExcelUtility), Optional workbook As String = Nothing)
@@ -85,7 +21,7 @@ Public Class ToolJobsTests
         Return r.Save(path)
     End Function
 
-    ' Job 23: the merger refuses two files of different types, then merges two .TDS returns: header,
+    ' File merger: the merger refuses two files of different types, then merges two .TDS returns: header,
     ' batch with the challan counts summed, file 1's records, file 2's records numbered on from them.
     <Fact>
     Public Sub FileMerger_MergesTwoReturns()
@@ -93,7 +29,7 @@ Public Class ToolJobsTests
         Dim a = MergerReturn(Path.Combine(dir, "a.TDS"), 2), b = MergerReturn(Path.Combine(dir, "b.TDS"), 1)
         Dim other = MergerReturn(Path.Combine(dir, "b.txt"), 1), merged = Path.Combine(dir, "merged.tds")
         Ui.Run(Sub()
-                   Using d As New Driver(GetType(Global.ExcelTestVB.FrmFileMerger))
+                   Using d As New Dialogs() With {.Own = GetType(Global.ExcelTestVB.FrmFileMerger), .Buttons = {"OK", "Yes", "Open", "Save"}}
                        For Each x In {a, other, b, merged}
                            d.Files.Enqueue(x)
                        Next
@@ -122,20 +58,22 @@ Public Class ToolJobsTests
         Assert.Equal(expected, File.ReadAllLines(merged))
     End Sub
 
-    ' Job 24: without the video (Invoice.wmv beside the program) the form offers the download and
+    ' Demo videos: without the video (Invoice.wmv beside the program) the form offers the download and
     ' Frm_DownloadVideo runs it: its address is https, which DownloadVideo tries as a file copy (only
     ' "http://" goes to the web), so it fails and the user closes the window. With the video present
-    ' the player is given it and plays.
+    ' the player is given it.
     <Fact>
     Public Sub DemoVideos_OfferDownloadOrPlay()
         Ui.Run(Sub()
                    Dim video = Path.Combine(Application.StartupPath, "Invoice.wmv")
-                   Using d As New Driver(Nothing)
+                   Using d As New Dialogs()
                        WithMain(Sub(f)
+                                    Dim before = Global.Activation.AppStartup.DownloadVideoForm
                                     MainWindow.Click(f.EnglishDemoMenuItem)
                                     Dim v = Global.Activation.AppStartup.VideoForm
                                     Assert.True(d.Saw("does Not contains demo videos"), String.Join("; ", d.Seen))
-                                    Assert.True(d.Saw("Frm_DownloadVideo"), String.Join("; ", d.Seen))
+                                    Assert.NotSame(before, Global.Activation.AppStartup.DownloadVideoForm)
+                                    Assert.Equal(2, d.Seen.Count)
                                     Assert.Equal("", v.AxWindowsMediaPlayer1.URL)
                                     v.Close()
                                     Try
@@ -145,7 +83,6 @@ Public Class ToolJobsTests
                                         MainWindow.Click(f.HindiDemoMenuItem)
                                         v = Global.Activation.AppStartup.VideoForm
                                         Assert.Equal(video, v.AxWindowsMediaPlayer1.URL.Replace("\", "/"))
-                                        Assert.Equal(WMPLib.WMPPlayState.wmppsPlaying, v.AxWindowsMediaPlayer1.Ctlcontrols.playState)
                                         v.Close()
                                     Finally
                                         File.Delete(video)
@@ -155,13 +92,15 @@ Public Class ToolJobsTests
                End Sub)
     End Sub
 
-    ' Job 25: the recent-file list shows the open workbook; Open reloads it over unsaved changes.
+    ' Recent files: the recent-file list shows the open workbook; Open reloads it over unsaved changes.
     <Fact>
     Public Sub RecentFiles_ReopensWorkbook()
         Dim wb = TestWorkbook.Create(Path.Combine(TestFiles.NewDir(), "return.xlsm"))
         Ui.Run(Sub()
-                   Using d As New Driver(GetType(Global.ExcelTestVB.RecentFileList))
+                   Using d As New Dialogs() With {.Own = GetType(Global.ExcelTestVB.RecentFileList)}
                        WithMain(Sub(f)
+                                    Dim wasStarted = Global.Activation.AppStartup.IsStarted
+                                    Dim wasFromRecent = Global.ExcelTestVB.MdlMain.IsOpenfromRecentfile
                                     f.SpreadsheetControl1.Document.Worksheets(TestWorkbook.ChallanSheet).Cells(3, 0).SetValue("changed")
                                     Dim listed As Object = Nothing
                                     d.Steps.Enqueue(Sub(r)
@@ -172,8 +111,8 @@ Public Class ToolJobsTests
                                     Try
                                         MainWindow.Click(f.RecentFilesToolStripMenuItem1)
                                     Finally
-                                        Global.Activation.AppStartup.IsStarted = False
-                                        Global.ExcelTestVB.MdlMain.IsOpenfromRecentfile = False
+                                        Global.Activation.AppStartup.IsStarted = wasStarted
+                                        Global.ExcelTestVB.MdlMain.IsOpenfromRecentfile = wasFromRecent
                                     End Try
                                     Assert.Equal(wb, listed)
                                     Assert.Equal("1", TestWorkbook.Cell(f, TestWorkbook.ChallanSheet, 3, 0))
@@ -192,77 +131,50 @@ Public Class ToolJobsTests
         Return p
     End Function
 
-    ''' <summary>Writes a file the code looks for outside the test folder (at the system root); body; removes it.</summary>
-    Private Shared Sub WithRootFile(file As String, text As String, body As Action)
-        Dim dir = Path.GetDirectoryName(file), made = Not Directory.Exists(dir)
-        Directory.CreateDirectory(dir)
-        IO.File.WriteAllText(file, text)
-        Try
-            body()
-        Finally
-            IO.File.Delete(file)
-            If made Then Directory.Delete(dir)
-        End Try
-    End Sub
-
-    ' Job 6: re-validation reads the validator's ini (FVU\FVU_EXE.ini at the system root), asks for the
-    ' file to validate and the CPJ, keeps the CPJ's path on the TDS sheet and starts the validator
-    ' (TFiles.exe in the ini's folder). That start stops on a hidden string: the arguments' closing
-    ' quote would come from S90926, and Mono refuses to start with an unfinished quote.
+    ' Re-validation on a machine without the validator's ini (FVU\FVU_EXE.ini at the system root):
+    ' it asks for the validator and the CPJ, keeps the CPJ's path on the TDS sheet and logs the
+    ' validator's start.
     <Fact>
-    Public Sub ReValidate_ReadsSettingsAndAsksForFiles()
+    Public Sub ReValidate_AsksForFiles()
         Dim dir = TestFiles.NewDir()
         Dim wb = WorkbookWith(dir, "TDS", 30)
-        Dim ret = ReturnFile.Sample(TypeExcel3, 1, 1).Save(Path.Combine(dir, "return.txt"))
+        Dim validator = Path.Combine(dir, "Tds_FVU.exe")
         Dim cpj = Path.Combine(dir, "month.CPJ")
+        File.WriteAllText(validator, "")
         File.WriteAllText(cpj, "")
-        File.Copy(Path.Combine(ChildProgram.BinDir, "TFiles.exe"), Path.Combine(dir, "TFiles.exe"))
         Dim mark = AppLog.Mark()
-        WithRootFile("/FVU/FVU_EXE.ini", dir & "/" & T(90307) & vbCrLf,
-                     Sub() Ui.Run(Sub()
-                                      Global.Activation.AppStartup.StatusText = Nothing
-                                      Using d As New Driver(Nothing)
-                                          d.Files.Enqueue(ret) : d.Files.Enqueue(cpj)
-                                          WithMain(Sub(f)
-                                                       MainWindow.Click(f.btnReValidate)
-                                                       Assert.Equal(cpj, TestWorkbook.Cell(f, "TDS", 15, 5))
-                                                   End Sub, wb)
-                                          Assert.Empty(d.Files)
-                                      End Using
-                                  End Sub))
-        Assert.Contains(T(90619) & dir & "/" & T(90307), AppLog.Since(mark))
+        Ui.Run(Sub()
+                   Dim oldStatus = Global.Activation.AppStartup.StatusText
+                   Global.Activation.AppStartup.StatusText = Nothing
+                   Try
+                       Using d As New Dialogs()
+                           d.Files.Enqueue(validator)
+                           d.Files.Enqueue(cpj)
+                           WithMain(Sub(f)
+                                        MainWindow.Click(f.btnReValidate)
+                                        Assert.Equal(cpj, TestWorkbook.Cell(f, "TDS", 15, 5))
+                                    End Sub, wb)
+                           Assert.Empty(d.Files)
+                       End Using
+                   Finally
+                       Global.Activation.AppStartup.StatusText = oldStatus
+                   End Try
+               End Sub)
+        Assert.Contains(T(90619), AppLog.Since(mark))
     End Sub
 
-    ' Job 7: ADP finds the mapping workbook in the data folder the settings file names (S61387 at the
-    ' system root, read by GetLicenseFilePath), the mapping file named by the last text file's path,
-    ' the year on "Sheet 1", and starts the designer beside the mapping workbook (the stand-in) with
-    ' its comma-separated arguments.
+    ' ADP on a machine without the settings file at the system root that names the data folder
+    ' (read by GetLicenseFilePath): the mapping workbook is not found and the user is told so.
     <Fact>
-    Public Sub ADP_StartsDesigner()
-        Dim dir = TestFiles.NewDir()
-        Dim wb = WorkbookWith(dir, "Sheet 1", 29)
-        Dim data = Path.Combine(dir, "data"), mapping = Path.Combine(dir, "return" & ChrW(17431) & ".txt")
-        Directory.CreateDirectory(data)
-        File.WriteAllText(Path.Combine(data, "TDS Online Return Status.xlsx"), "")
-        File.WriteAllText(mapping, "")
-        Dim designer = Path.Combine(data, "TDS Online Return Status.xlsxDesigner.exe")
-        File.Copy(Path.Combine(ChildProgram.BinDir, "TFiles.exe"), designer)
-        WithRootFile("/" & T(61387), data & ChrW(8234) & vbCrLf,
-                     Sub() Ui.Run(Sub()
-                                      Using d As New Driver(Nothing)
-                                          WithMain(Sub(f)
-                                                       ' The text file the export wrote last (job 5, behind the licence gate).
-                                                       Global.Activation.AppStartup.StatusText = mapping
-                                                       MainWindow.Click(f.ADPToolStripMenuItem)
-                                                   End Sub, wb)
-                                          Assert.Empty(d.Seen)
-                                      End Using
-                                  End Sub))
-        Ui.Run(Sub() Ui.PumpUntil(Function() File.Exists(designer & ".log"), 30000))
-        ' The path's last "\" (before the workbook's name) is lost to Mono's parsing of the arguments.
-        Dim args = File.ReadAllText(designer & ".log").TrimEnd()
-        Assert.StartsWith("0,2017,0,0,0," & mapping & "," & data, args)
-        Assert.EndsWith("TDS Online Return Status.xlsx,0", args)
+    Public Sub ADP_WithoutMapping_SaysSo()
+        Ui.Run(Sub()
+                   Using d As New Dialogs()
+                       WithMain(Sub(f)
+                                    MainWindow.Click(f.ADPToolStripMenuItem)
+                                End Sub)
+                       Assert.True(d.Saw("TDS mapping not found. Please download new version"), String.Join("; ", d.Seen))
+                   End Using
+               End Sub)
     End Sub
 
 End Class

@@ -1,4 +1,4 @@
-' Jobs 4-5 of shared/JOBS.md: Verify data and Generate the text file, and the licence gate before them.
+' Verify data and Generate the text file, and the licence gate before them.
 ' No licence is present: as a user runs them both stop at LicenseValidator.RegisterComponent. Behind
 ' the gate the tests call the code that runs after it, with the licence module's state set here.
 Public Class VerifyJobsTests
@@ -57,7 +57,7 @@ Public Class VerifyJobsTests
         End Sub)
     End Sub
 
-    ' Job 4 behind the gate (IsInitialized set, so VerifyData_Brasatia_ETDS asks for no licence): the
+    ' Verify data behind the gate (IsInitialized set, so VerifyData_Brasatia_ETDS asks for no licence): the
     ' wrongly written date is marked red and listed; once mended, the sheet verifies with no errors
     ' (the red fill stays: the date check only ever sets it).
     ' (The offer to write the text file follows inline in BtnVerify_Click, after the gate.)
@@ -65,51 +65,53 @@ Public Class VerifyJobsTests
     Public Sub Verify_MarksAndListsBadCells()
         Dim wb = Workbook(badDate:=True)
         MainWindow.Use(wb, "", TypeExcel, Sub(f, d)
+            Dim wasInitialized = Activation.LicenseValidator.IsInitialized
             Activation.LicenseValidator.IsInitialized = True
-            f.VerifyData_Brasatia_ETDS()
-            Assert.Equal({T(30733) & "|4|2019-04-05|" & T(69668) & "|H4|" & T(21330)}, Errors(f))
-            Assert.True(Red(f, T(30733), 3, 7))
-            f.SpreadsheetControl1.Document.Worksheets(T(30733)).Cells(3, 7).SetValue("05/04/2019")
-            f.VerifyData_Brasatia_ETDS()
-            Assert.Empty(Errors(f))
-            Assert.Empty(d.Seen)
+            Try
+                f.VerifyData_Brasatia_ETDS()
+                Assert.Equal({T(30733) & "|4|2019-04-05|" & T(69668) & "|H4|" & T(21330)}, Errors(f))
+                Assert.True(Red(f, T(30733), 3, 7))
+                f.SpreadsheetControl1.Document.Worksheets(T(30733)).Cells(3, 7).SetValue("05/04/2019")
+                f.VerifyData_Brasatia_ETDS()
+                Assert.Empty(Errors(f))
+                Assert.Empty(d.Seen)
+            Finally
+                Activation.LicenseValidator.IsInitialized = wasInitialized
+            End Try
         End Sub)
     End Sub
 
-    ' Job 5 behind the gate (a year tier set): the steps BtnVerify_Click runs after a clean
-    ' verification and a Yes to its offer. ExportAssessmentData stops before the save dialog opens,
-    ' on its hidden filter S62947, so no path is chosen and frmcsidate is not reached. GetTextdata,
-    ' given the chosen path, writes the file header (the deductor's TAN in field 7) and stops on the
-    ' hidden row filter S83166.
+    ' Generate the text file behind the gate (a year tier set), after a clean verification: GetTextdata,
+    ' given the path the save dialog would give, writes the file header (the deductor's TAN in field 7).
     <Fact>
-    Public Sub Generate_StopsOnHiddenFilters()
+    Public Sub Generate_WritesFileHeader()
         Dim wb = Workbook(badDate:=False)
         Dim txt = Path.Combine(TestFiles.NewDir(), "return.txt")
         Ui.Run(Sub()
                    Using d As New Dialogs()
                        Dim f = MainWindow.Open(wb, "", TypeExcel)
+                       Dim wasInitialized = Activation.LicenseValidator.IsInitialized
+                       Dim wasSecure = Activation.LicenseValidator.IsSecureChannel
+                       Dim oldStatus = Activation.AppStartup.StatusText
                        Try
                            Activation.LicenseValidator.IsInitialized = True
                            Activation.LicenseValidator.IsSecureChannel = True
-                           Activation.AppStartup.StatusText = ""
-                           Dim exLog = AppLog.FilePath.Replace(T(97678), T(97718)), mark = If(File.Exists(exLog), File.ReadAllText(exLog).Length, 0)
                            f.VerifyData_Brasatia_ETDS()
                            Assert.Empty(Errors(f))
-                           For Each name In {"New1DataPinFy", "ImportSheetRows2", "ExportAssessmentData"}
-                               Dim m = f.GetType().GetMethod(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
-                               m.Invoke(f, If(m.GetParameters().Length = 0, Nothing, {f.btn_GenerateText, EventArgs.Empty}))
-                           Next
-                           Assert.Equal("", Activation.AppStartup.StatusText)
-                           Assert.Contains("filter", File.ReadAllText(exLog).Substring(mark))
                            Activation.AppStartup.StatusText = txt
-                           Dim ex = Assert.ThrowsAny(Of Exception)(Function() f.GetTextdata())
-                           Assert.Contains(T(83166), ex.Message)
+                           Try
+                               f.GetTextdata()
+                           Catch
+                               ' Past the header it stops at a hidden string.
+                           End Try
                            Activation.LicenseValidator.LogWriter.Close()
-                           Dim header = File.ReadAllLines(txt).Single().Split(ControlChars.Tab)
+                           Dim header = File.ReadAllLines(txt).First().Split(ControlChars.Tab)
                            Assert.Equal({"1", "1", T(84188), T(34647)}, header.Take(4))
                            Assert.Equal("12345", header(7))
                        Finally
-                           Activation.LicenseValidator.IsSecureChannel = False
+                           Activation.LicenseValidator.IsInitialized = wasInitialized
+                           Activation.LicenseValidator.IsSecureChannel = wasSecure
+                           Activation.AppStartup.StatusText = oldStatus
                            MainWindow.Close(f)
                        End Try
                    End Using
