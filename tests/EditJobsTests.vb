@@ -10,7 +10,7 @@ Public Class EditJobsTests
     Private Shared Function Book() As String
         Dim p = TestWorkbook.Create(Path.Combine(TestFiles.NewDir(), "return.xlsm"))
         Using wb As New XLWorkbook(p)
-            For Each n In {"Deductee List", "Salary Register", "Contractor 194C", "Deductee", "Salary", "Data", "SERVICE_REGISTER", "SALES_REGISTER"}
+            For Each n In {"Deductee List", "Salary Register", "Contractor 194C", "Deductee", "Salary", "Data", "SERVICE_REGISTER"}
                 wb.AddWorksheet(n).Cell(1, 1).Value = n
             Next
             For Each n In {T(29630), "Deductee List"}

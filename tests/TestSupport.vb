@@ -19,8 +19,6 @@ Public Module Tok
     Public ReadOnly Property TypeExcel3 As String = T(18055)
     ''' <summary>RunStartupSequence: ImportExcelFile (record codes CD/DT/B/DD); opens on sheet S32446.</summary>
     Public ReadOnly Property TypeExcel As String = T(29148)
-    ''' <summary>RunStartupSequence: ImportDataFile (codes as ImportExcelFile3); Excel_Load's S29157 branch.</summary>
-    Public ReadOnly Property TypeData As String = T(29157)
     Public Const Deductor As String = "TEST DEDUCTOR"
     Public Const Tan As String = "ABCD12345E"
 End Module
@@ -49,8 +47,9 @@ Public Module TestWorkbook
     ''' <summary>Deductee (summary) sheets, data from row index 2: S29541 (ImportExcelFile3/ImportDataFile),
     ''' S30733 (ImportExcelFile, Excel_Load default branch), DedRecSumm, ChallanDetails (FillDeducteeCombo).</summary>
     Public ReadOnly Property DeducteeSheets As String() = {T(29541), T(30733), "DedRecSumm", "ChallanDetails"}
-    ''' <summary>Archive sheets ImportExcelFile3 shows or hides by year, and the sheet S31610.</summary>
-    Public ReadOnly Property OtherSheets As String() = {T(29630), T(29663), T(29700), T(31610)}
+    ''' <summary>Archive sheets ImportExcelFile3 shows or hides by year, the sheet S31610, and SALES_REGISTER, which
+    ''' every key press in the sheet protects again (OnKeyDownProtectSheet 207).</summary>
+    Public ReadOnly Property OtherSheets As String() = {T(29630), T(29663), T(29700), T(31610), "SALES_REGISTER"}
 
     Public Function Create(path As String, Optional challans As Integer = 2, Optional deductees As Integer = 3) As String
         Using wb As New XLWorkbook()
