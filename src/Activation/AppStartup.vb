@@ -186,7 +186,7 @@ Module AppStartup
             Dim value As Integer = 0
             systemPath = Environment.GetFolderPath(Environment.SpecialFolder.System)
             If IsOffice64Bit() Then
-                If File.Exists(Left(CStr(systemPath(0)), 2) + StringDecoder.ReadString(95340)) Then
+                If File.Exists(Left(systemPath, 2) + StringDecoder.ReadString(95340)) Then
                     value = 12
                 Else
                     Dim installPath As Object = CallByName(CreateObject(StringDecoder.ReadString(13661)), StringDecoder.ReadString(13688), CallType.Get, StringDecoder.ReadString(95393))
@@ -352,7 +352,7 @@ Module AppStartup
                     host = ""
                 End Try
                 Try
-                    port = Convert.ToInt16(settings.SelectSingleNode(StringDecoder.ReadString(9143)).InnerXml)
+                    port = Convert.ToInt32(settings.SelectSingleNode(StringDecoder.ReadString(9143)).InnerXml)
                 Catch ex As Exception
                     port = 0
                 End Try
