@@ -95,9 +95,11 @@ Partial Public Class Frm_ExcelUtility
 
             ElseIf e.KeyCode = Keys.F8 Then
                 Dim strFilterPDCode As String
-                ' Cancel or an empty entry returns an empty string, which Val turns into 0, so the
-                ' filter and search below then run for 0.
+                ' Cancel or an empty entry returns an empty string, and then nothing below runs.
                 strFilterPDCode = InputBox(StringDecoder.ReadString(66767), StringDecoder.ReadString(66836), "")
+                If strFilterPDCode.Trim = "" Then
+                    Exit Sub
+                End If
 
                 ' DownloadUrl selects the sheet layout. Each branch uses its own filter column,
                 ' its own set of overwritten columns and its own flag column.
@@ -354,10 +356,11 @@ Partial Public Class Frm_ExcelUtility
 
                         Dim search As IEnumerable(Of Cell) = AppStartup.SummarySheet.Search(strPDNumber, searchOpts)
 
-                        ' Every search hit marks its row without checking the filter column, so a
-                        ' number found in any column marks that row.
+                        ' Only search hits whose filter column (index 19) shows the number mark
+                        ' their row.
                         For Each cell In search
                             row = cell.RowIndex
+                            If AppStartup.SummarySheet.Cells(row, 19).DisplayText.Trim = Val(strFilterPDCode).ToString() Then
 
                             AppStartup.SummarySheet.Cells(row, 5).SetValue(StringDecoder.ReadString(1013))
                             AppStartup.SummarySheet.Cells(row, 6).SetValue(StringDecoder.ReadString(1013))
@@ -374,6 +377,7 @@ Partial Public Class Frm_ExcelUtility
 
                             ' Index 28 is column AC, the flag column for this layout.
                             AppStartup.SummarySheet.Cells(row, 28).SetValue(StringDecoder.ReadString(28448))
+                            End If
 
                         Next
 
@@ -381,6 +385,8 @@ Partial Public Class Frm_ExcelUtility
 
                         Dim dr As MsgBoxResult = MsgBox(StringDecoder.ReadString(66903), , )
 
+                    Else
+                        AppStartup.SourceWorkbook.EndUpdate()
                     End If
 
 
@@ -389,13 +395,14 @@ Partial Public Class Frm_ExcelUtility
                 ' F9 runs on any sheet and has no one-shot flag.
                 ImportSpreadsheetData()
             End If
-            ' Skipped when an exception is thrown. The empty Catch ends the handler without a
-            ' message, so a failed action leaves no closing log entry.
+            ' Skipped when an exception is thrown. The Catch then shows the error message and
+            ' writes the closing log entry.
             AppStartup.WriteLog(StringDecoder.ReadString(31538), StringDecoder.ReadString(92710), StringDecoder.ReadString(30708))
 
 
         Catch ex As Exception
-
+            MsgBox(ex.Message)
+            AppStartup.WriteLog(StringDecoder.ReadString(31538), StringDecoder.ReadString(92710), StringDecoder.ReadString(30708))
         End Try
     End Sub
 
