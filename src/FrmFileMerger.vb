@@ -169,7 +169,9 @@ Public Class FrmFileMerger
             If Not strmwrite Is Nothing Then strmwrite.Close()
             If Not strmread2 Is Nothing Then strmread2.Close()
             If Not strmread1 Is Nothing Then strmread1.Close()
+            AppStartup.CloseWaitMessage()
             AppStartup.WriteLog(exc, Me.Name, " Error In File Merge Data ")
+            MsgBox("Error In File Merge Data", MsgBoxStyle.Information)
 
         End Try
     End Sub
@@ -212,7 +214,7 @@ Public Class FrmFileMerger
     ''' <summary>
     ''' Rewrites strChallan into strOUTPUT with the totals placed in its AmendmentNum records. The
     ''' output is deleted first and then opened for append, so it ends up holding only this copy.
-    ''' Blank lines are dropped and errors are swallowed.
+    ''' Blank lines are dropped and errors are logged.
     ''' </summary>
     Private Sub AddBCRecordToFile(ByVal strChallan As String, ByVal totalChallan_Bc As Double, _
                               ByVal totalSis_bc As Double)
@@ -265,7 +267,9 @@ Public Class FrmFileMerger
 
 
         Catch exc As Exception
-
+            If Not strmread3 Is Nothing Then strmread3.Close()
+            If Not strmwrite Is Nothing Then strmwrite.Close()
+            AppStartup.WriteLog(exc, Me.Name, " Error In File Merge Data ")
         End Try
     End Sub
 
@@ -376,6 +380,7 @@ Public Class FrmFileMerger
 
                         iLine = iLine + 1
                         strNewLine = Replace_NoSplit(tmpStr, CStr(chTotal), 3)
+                        strNewLine = Replace_NoSplit(strNewLine, CStr(totalChallan), 46)
 
                         If Len(strNewLine) > 0 Then
                             sbData.AppendLine(strNewLine)
@@ -420,6 +425,9 @@ Public Class FrmFileMerger
             ' Reset so the second-code record carries only second-code amounts.
             totalChallan = 0
             chTotal = 0
+
+            strmread1.Close()
+            strmread2.Close()
 
             strmread1 = New IO.StreamReader(Fn1)
             strmread2 = New IO.StreamReader(Fn2)
@@ -528,6 +536,9 @@ Public Class FrmFileMerger
 
             End While
 
+            strmread1.Close()
+            strmread2.Close()
+
             ' Must be built exactly as KeyFile1 in cmdMerge_Click, which copies this file to the
             ' output and then deletes it.
             KeyFile = Microsoft.VisualBasic.Left(Fn1, Microsoft.VisualBasic.Len(Fn1) - InStr(1, StrReverse(Fn1), "\")) & "toCopy.Key"
@@ -574,6 +585,8 @@ Public Class FrmFileMerger
                         "Would you like to proceed ? " & vbCrLf & "System Entered Amount will Match." & vbCrLf &
                         "Later Please Add all Entry for particular Missing Deductee ",
                         vbYesNo) = MsgBoxResult.No Then
+                    strmread1.Close()
+                    strmread2.Close()
                     Compare2Files = False
                     Exit Function
                 End If
@@ -641,7 +654,10 @@ Public Class FrmFileMerger
 
         Catch exc As Exception
             Compare2Files = False
-
+            If Not strmread1 Is Nothing Then strmread1.Close()
+            If Not strmread2 Is Nothing Then strmread2.Close()
+            AppStartup.WriteLog(exc, Me.Name, " Error In File Merge  ")
+            MsgBox("Error In File Merge Data", MsgBoxStyle.Information)
         End Try
     End Function
 
@@ -718,7 +734,7 @@ Public Class FrmFileMerger
 
                     If TDSAmount > intSr Then
 
-                        tmpInstr1 = Replace_Except_48_49(strmread1.ReadLine, gResDouble)
+                        tmpInstr1 = Replace_Except_48_49(tmpInstr, gResDouble)
                         If Len(Trim(tmpInstr1)) > 0 Then
                             strmwrite.WriteLine(tmpInstr1)
                         End If
@@ -726,7 +742,7 @@ Public Class FrmFileMerger
 
                 ElseIf tmpSplit(1) = BD AndAlso TDSAmount > intSr Then
 
-                    tmpInstr1 = Replace_Except_48_49(strmread1.ReadLine, gResDouble)
+                    tmpInstr1 = Replace_Except_48_49(tmpInstr, gResDouble)
                     If Len(Trim(tmpInstr1)) > 0 Then
                         strmwrite.WriteLine(tmpInstr1)
                     End If
@@ -798,12 +814,13 @@ Public Class FrmFileMerger
 
             While strmread2.EndOfStream = False
                 Application.DoEvents()
-                tmpSplit1 = Split(strmread2.ReadLine, DC, , CompareMethod.Text)
+                Dim tmpInstr2 As String = strmread2.ReadLine
+                tmpSplit1 = Split(tmpInstr2, DC, , CompareMethod.Text)
 
                 If tmpSplit1(1) = AmendmentNum Then strVoucherNo = CStr(tmpSplit1(5))
 
                 If strVoucherNo = strOptionSelected Or tmpSplit1(1) = CON Then
-                    strNewInput = Replace_Except_48_49(strmread2.ReadLine, gResDouble)
+                    strNewInput = Replace_Except_48_49(tmpInstr2, gResDouble)
 
                     If Len(Trim(strNewInput)) > 0 Then
                         strmwrite.WriteLine(strNewInput)
@@ -897,10 +914,10 @@ Public Class FrmFileMerger
 
         If Val(AppStartup.VersionText) > 2009 Then
             strScript = My.Application.Info.DirectoryPath & "\showexcel.vbs"
-            TDSFileName_Step2 = Chr(34) & "file:///" & Chr(34) & RowCounter.ReplaceStr(strScript)
+            TDSFileName_Step2 = "wscript.exe " & Chr(34) & RowCounter.ReplaceStr(strScript) & Chr(34)
         Else
             strScript = My.Application.Info.DirectoryPath & "\ShowExcel_2009.vbs"
-            TDSFileName_Step2 = Chr(34) & "file:///" & Chr(34) & RowCounter.ReplaceStr(strScript)
+            TDSFileName_Step2 = "wscript.exe " & Chr(34) & RowCounter.ReplaceStr(strScript) & Chr(34)
         End If
 
         Dim Z As Integer = Shell(TDSFileName_Step2, AppWinStyle.NormalFocus)

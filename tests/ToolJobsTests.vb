@@ -22,7 +22,7 @@ Public Class ToolJobsTests
     End Function
 
     ' File merger: the merger refuses two files of different types, then merges two .TDS returns: header,
-    ' batch with the challan counts summed, file 1's records, file 2's records numbered on from them.
+    ' batch with the challan counts and amounts summed, file 1's records, file 2's records numbered on from them.
     <Fact>
     Public Sub FileMerger_MergesTwoReturns()
         Dim dir = TestFiles.NewDir()
@@ -52,7 +52,7 @@ Public Class ToolJobsTests
                         x(i) = v
                         Return String.Join(sep, x)
                        End Function
-        Dim expected = {setField(la(0), 8, "1"), setField(la(1), 3, "3")}.ToList()
+        Dim expected = {setField(la(0), 8, "1"), setField(setField(la(1), 3, "3"), 46, "15000")}.ToList()
         expected.AddRange(la.Skip(2))
         expected.AddRange(lb.Skip(2).Select(Function(l, i) CStr(7 + i) & l.Substring(l.IndexOf(sep))))
         Assert.Equal(expected, File.ReadAllLines(merged))
