@@ -41,7 +41,7 @@ Public Class Frm_DownloadVideo
     Private Sub DownloadVideo(url As String, destinationFile As String)
         Dim netGet As New CNetGet()
 
-        If Not (url.ToLower().Contains("http://")) Then
+        If Not (url.ToLower().Contains("http://") Or url.ToLower().Contains("https://")) Then
 
             Try
 
@@ -88,10 +88,13 @@ Public Class Frm_DownloadVideo
             netGet.Init(Nothing)
             netGet.ReadUrl(url, destinationFile)
             Activation.AppStartup.CloseWaitMessage()
-            ' Reached only when ReadUrl returns without throwing. On failure the wait message and
-            ' this form stay open.
+            ' Reached only when ReadUrl returns without throwing. On failure the Catch closes the
+            ' wait message and this form.
             Me.Close()
         Catch ex As Exception
+            Activation.AppStartup.CloseWaitMessage()
+            MessageBox.Show(ex.Message)
+            Me.Close()
         End Try
 
     End Sub
@@ -287,12 +290,12 @@ Public Class Frm_DownloadVideo
                 End Try
 
                 Try
-                    uname = xmlDoc.SelectSingleNode("Proxy/Uname").InnerXml
+                    uname = xmlDoc.SelectSingleNode("Proxy/Uname").InnerText
                 Catch ex As Exception
                     uname = ""
                 End Try
                 Try
-                    pwd = xmlDoc.SelectSingleNode("Proxy/Pwd").InnerXml
+                    pwd = xmlDoc.SelectSingleNode("Proxy/Pwd").InnerText
                 Catch ex As Exception
                     pwd = ""
                 End Try

@@ -59,9 +59,8 @@ Public Class ToolJobsTests
     End Sub
 
     ' Demo videos: without the video (Invoice.wmv beside the program) the form offers the download and
-    ' Frm_DownloadVideo runs it: its address is https, which DownloadVideo tries as a file copy (only
-    ' "http://" goes to the web), so it fails and the user closes the window. With the video present
-    ' the player is given it.
+    ' Frm_DownloadVideo runs it: its https address goes to the web, which fails offline, so the error is
+    ' shown and the window closes. With the video present the player is given it.
     <Fact>
     Public Sub DemoVideos_OfferDownloadOrPlay()
         Ui.Run(Sub()
@@ -73,7 +72,7 @@ Public Class ToolJobsTests
                                     Dim v = Global.Activation.AppStartup.VideoForm
                                     Assert.True(d.Saw("does Not contains demo videos"), String.Join("; ", d.Seen))
                                     Assert.NotSame(before, Global.Activation.AppStartup.DownloadVideoForm)
-                                    Assert.Equal(2, d.Seen.Count)
+                                    Assert.Equal(3, d.Seen.Count)
                                     Assert.Equal("", v.AxWindowsMediaPlayer1.URL)
                                     v.Close()
                                     Try
