@@ -73,22 +73,22 @@ Partial Public Class Frm_ExcelUtility
                 ' with their earlier contents.
                 If _reportSettings.FINANCIALYEAR = "1-STAPRIL" Then
                     .Cells(31, intR).Value = "01/04/" & yrst
-                    .Cells(5, 5).Value = "01/04/" & yrst & "-31/03/"
+                    .Cells(5, 5).Value = "01/04/" & yrst & "-31/03/" & Val(yrst) + 1
                     .Cells(5, 6).Value = "01/04/" & yrst
                 ElseIf _reportSettings.FINANCIALYEAR = "2-STJULY" Then
                     .Cells(31, intR).Value = "01/07/" & yrst
-                    .Cells(5, 5).Value = "01/07/" & yrst & "-31/03/"
+                    .Cells(5, 5).Value = "01/07/" & yrst & "-31/03/" & Val(yrst) + 1
                     .Cells(5, 6).Value = "01/07/" & yrst
                 ElseIf _reportSettings.FINANCIALYEAR = "3-STOCT" Then
                     .Cells(31, intR).Value = "01/10/" & yrst
-                    .Cells(5, 5).Value = "01/10/" & yrst & "-31/03/"
+                    .Cells(5, 5).Value = "01/10/" & yrst & "-31/03/" & Val(yrst) + 1
                     .Cells(5, 6).Value = "01/10/" & yrst
                 ElseIf _reportSettings.FINANCIALYEAR = "4-STJAN" Then
                     ' A January start falls in the year after yrst. Here + binds tighter than &,
                     ' so yrst is converted to a number and a non-numeric yrst throws before E5 and
                     ' F5 are written. Val on the next two lines would turn the same text into 0.
                     .Cells(31, intR).Value = "01/01/" & yrst + 1
-                    .Cells(5, 5).Value = "01/01/" & Val(yrst) + 1 & "-31/03/"
+                    .Cells(5, 5).Value = "01/01/" & Val(yrst) + 1 & "-31/03/" & Val(yrst) + 1
                     .Cells(5, 6).Value = "01/01/" & Val(yrst) + 1
                 End If
 
@@ -150,7 +150,7 @@ Partial Public Class Frm_ExcelUtility
             ' Copy with a destination pastes straight into A44 without using the clipboard.
             wSheet1.Range("A1:BP" & LastIndx).Copy(excelWS.Range("A44"))
             ' Colours column A at sheet row LastIndx pink (RGB 255, 153, 204).
-            excelWS.Range("A" & LastIndx).Interior.Color = System.Drawing.Color.FromArgb(255, 153, 204)
+            excelWS.Range("A" & LastIndx).Interior.Color = System.Drawing.ColorTranslator.ToOle(System.Drawing.Color.FromArgb(255, 153, 204))
             excelWS.Protect("WORKBOOK_PASSWORD")
 
             destfilename = Application.StartupPath & "\Blank files.xlsm"
@@ -173,9 +173,9 @@ Partial Public Class Frm_ExcelUtility
             LastIndx = wSheet2.UsedRange.Rows.Count
 
             ' The first block has rows 44 to 69, which is 26 rows, before this paste starts at
-            ' A70. A longer first block is overwritten from row 70 on.
-            wSheet2.Range("A1:BP" & LastIndx).Copy(excelWS.Range("A70"))
-            excelWS.Range("A" & LastIndx).Interior.Color = System.Drawing.Color.FromArgb(255, 153, 204)
+            ' A70. A longer first block moves this paste down to the row after it.
+            wSheet2.Range("A1:BP" & LastIndx).Copy(excelWS.Range("A" & Math.Max(70, 44 + LastIndx)))
+            excelWS.Range("A" & LastIndx).Interior.Color = System.Drawing.ColorTranslator.ToOle(System.Drawing.Color.FromArgb(255, 153, 204))
             excelWS.Protect("WORKBOOK_PASSWORD")
 
             wb3.Close()
