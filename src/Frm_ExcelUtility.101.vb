@@ -53,8 +53,8 @@ Partial Public Class Frm_ExcelUtility
                 AppStartup.ActiveWorkItem.Description = .Cells(24, 2).DisplayText
                 AppStartup.ActiveWorkItem.Notes = .Cells(25, 2).DisplayText
                 AppStartup.ActiveWorkItem.Remark = .Cells(26, 2).DisplayText
-                AppStartup.ActiveWorkItem.Extra = .Cells(25, 2).DisplayText
-                AppStartup.ActiveWorkItem.Tag = .Cells(26, 1).DisplayText
+                AppStartup.ActiveWorkItem.Extra = .Cells(26, 3).DisplayText
+                AppStartup.ActiveWorkItem.Tag = .Cells(27, 2).DisplayText
                 AppStartup.ActiveWorkItem.Period = .Cells(28, 2).DisplayText
                 ' Keeps the first four and last two characters, so "1234-56" becomes "123456".
                 ' Text shorter than six characters overlaps, so "12345" gives "123445".
@@ -103,9 +103,9 @@ Partial Public Class Frm_ExcelUtility
                     If Len(Trim(.Cells(22, 5).DisplayText)) = 20 Then
                         GetHashValueConsolidated = Trim(.Cells(22, 5).DisplayText)
                     ElseIf Len(Trim(.Cells(22, 5).DisplayText)) < 20 Then
-                        ' The loop runs 20 - length - 1 times, so a 15-character value gets 4 pad
+                        ' The loop runs 20 - length times, so a 15-character value gets 5 pad
                         ' strings in front of it.
-                        For i = 1 To 20 - Len(Trim(.Cells(22, 5).DisplayText)) - 1
+                        For i = 1 To 20 - Len(Trim(.Cells(22, 5).DisplayText))
                             GetHashValueConsolidated = StringDecoder.ReadString(21330) & GetHashValueConsolidated
                         Next
                         ' The length test above reads DisplayText but this line appends the raw
@@ -135,7 +135,7 @@ Partial Public Class Frm_ExcelUtility
                 AppStartup.ActiveWorkItem.Country = .Cells(6, 1).DisplayText
                 AppStartup.ActiveWorkItem.Phone = .Cells(7, 1).DisplayText
                 AppStartup.ActiveWorkItem.Email = .Cells(8, 1).DisplayText
-                AppStartup.ActiveWorkItem.Website = .Cells(11, 1).DisplayText
+                AppStartup.ActiveWorkItem.Website = .Cells(9, 1).DisplayText
                 AppStartup.ActiveWorkItem.Contact = .Cells(10, 1).DisplayText
                 AppStartup.ActiveWorkItem.Department = .Cells(11, 1).DisplayText
                 AppStartup.ActiveWorkItem.Position = .Cells(12, 1).DisplayText
@@ -216,7 +216,7 @@ Partial Public Class Frm_ExcelUtility
                         Next
                         GetHashValueConsolidated &= Trim(.Cells(21, 4).Value.ToString())
                         If GetHashValueConsolidated.Length > 20 Then
-                            Dim excess As Integer = CInt(CDbl(GetHashValueConsolidated) - 20)
+                            Dim excess As Integer = GetHashValueConsolidated.Length - 20
                         End If
                     End If
                 Else
