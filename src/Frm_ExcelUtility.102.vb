@@ -67,8 +67,8 @@ Partial Public Class Frm_ExcelUtility
                 AppStartup.ActiveWorkItem.Description = .Cells(24, 2).DisplayText
                 AppStartup.ActiveWorkItem.Notes = .Cells(25, 2).DisplayText
                 AppStartup.ActiveWorkItem.Remark = .Cells(26, 2).DisplayText
-                AppStartup.ActiveWorkItem.Extra = .Cells(25, 2).DisplayText
-                AppStartup.ActiveWorkItem.Tag = .Cells(26, 1).DisplayText
+                AppStartup.ActiveWorkItem.Extra = .Cells(26, 3).DisplayText
+                AppStartup.ActiveWorkItem.Tag = .Cells(27, 2).DisplayText
                 AppStartup.ActiveWorkItem.Period = .Cells(28, 2).DisplayText
                 ' Takes the first 4 and last 2 characters, so "1234-56" becomes "123456". With
                 ' fewer than 4 characters the two parts overlap: "123" gives "12323".
@@ -115,6 +115,7 @@ Partial Public Class Frm_ExcelUtility
 
                 ' Pads the hash with leading zeros to 20 characters, so "1234567" gets 13 zeros. A
                 ' value of exactly 20 characters is taken as shown.
+                GetHashValueConsolidated = ""
                 If Trim(.Cells(22, 5).DisplayText) <> "" Then
                     If Len(Trim(.Cells(22, 5).DisplayText)) = 20 Then
                         GetHashValueConsolidated = .Cells(22, 5).DisplayText
