@@ -116,6 +116,7 @@ Partial Public Class Frm_ExcelUtility
                         ' Each pass prepends one zero, and the trimmed code is appended after the
                         ' loop. A 7-character code takes 13 passes, giving 13 zeros followed by
                         ' the 7 characters.
+                        GetHashValueConsolidated = ""
                         For d = 1 To (20 - Len(Trim(.Cells(22, 5).DisplayText)))
                             GetHashValueConsolidated = "0" + GetHashValueConsolidated
                         Next
@@ -213,6 +214,7 @@ Partial Public Class Frm_ExcelUtility
                     If Len(Trim(.Cells(14, 5).DisplayText)) = 20 Then
                         GetHashValueConsolidated = .Cells(14, 5).DisplayText
                     ElseIf Len(Trim(.Cells(14, 5).DisplayText)) < 20 Then
+                        GetHashValueConsolidated = ""
                         For d = 1 To (20 - Len(Trim(.Cells(14, 5).DisplayText)))
                             GetHashValueConsolidated = "0" + GetHashValueConsolidated
                         Next
