@@ -150,7 +150,7 @@ Partial Public Class Frm_ExcelUtility
             For i As Double = 3 To dataRange.BottomRowIndex
                 If .Cells(i, 0).DisplayText = "" Then Exit For
                 ReDim Preserve AppStartup.BatchItems(_recordIndex)
-                If .Cells(i, 29).DisplayText.Trim().ToUpper = UCase(StringDecoder.ReadString(28448)) Or .Cells(i, 29).DisplayText.Trim().ToUpper = UCase(StringDecoder.ReadString(28199)) Or .Cells(i, 29).DisplayText.Trim().ToUpper = UCase(StringDecoder.ReadString(28087)) Then
+                If .Cells(i, 30).DisplayText.Trim().ToUpper = UCase(StringDecoder.ReadString(28448)) Or .Cells(i, 30).DisplayText.Trim().ToUpper = UCase(StringDecoder.ReadString(28199)) Or .Cells(i, 30).DisplayText.Trim().ToUpper = UCase(StringDecoder.ReadString(28087)) Then
                             AppStartup.BatchItems(_recordIndex).VFPVrno = Val(.Cells(i, 0).DisplayText)
                             AppStartup.BatchItems(_recordIndex).Vrdate = CStr(.Cells(i, 25).DisplayText)
                             AppStartup.BatchItems(_recordIndex).GRNNo = CStr(.Cells(i, 2).DisplayText)
