@@ -100,8 +100,8 @@ Partial Public Class Frm_ExcelUtility
             ReDim Preserve ReceiptSections(0)
             ' Exchange sort ascending by the numeric value of Month. A blank or non-numeric month
             ' counts as 0 and sorts first. Rows with equal months may change their relative order.
-            For j = 0 To UBound(TaxSections) - 1
-                For k = j + 1 To UBound(TaxSections) - 1
+            For j = 0 To _grossSalaryAmount - 1
+                For k = j + 1 To _grossSalaryAmount - 1
                     If Val(TaxSections(j).Month) > Val(TaxSections(k).Month) Then
 
                         ' The swap copies j into the holding slot, then k into j, then the holding
@@ -239,7 +239,7 @@ Partial Public Class Frm_ExcelUtility
                         TaxSections(_grossSalaryAmount).TotalCreditToSupp = ""
                         TaxSections(_grossSalaryAmount).Tds_Surcharge = ""
                         TaxSections(_grossSalaryAmount).Total_Tax = ""
-                        TaxSections(_grossSalaryAmount).pay_Cr_Acc = Val(SummarySheet.Cells(row, 7).DisplayText)
+                        TaxSections(_grossSalaryAmount).pay_Cr_Acc = SummarySheet.Cells(row, 7).DisplayText
                         TaxSections(_grossSalaryAmount).tds_onAmt = SummarySheet.Cells(row, 8).DisplayText
                         TaxSections(_grossSalaryAmount).sec_startDate = SummarySheet.Cells(row, 9).DisplayText
                         TaxSections(_grossSalaryAmount).sec_endDate = SummarySheet.Cells(row, 10).DisplayText
