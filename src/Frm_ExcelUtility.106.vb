@@ -44,10 +44,12 @@ Partial Public Class Frm_ExcelUtility
         ElseIf AppStartup.DownloadUrl = StringDecoder.ReadString(29164) Or AppStartup.DownloadUrl = StringDecoder.ReadString(29157) Then
             aApplicTDS = 27
         End If
-        ' Any exception in this block goes to an empty Catch. The method ends with no message, and
-        ' records already written to TaxSections stay as they are.
+        ' Any exception in this block goes to the Catch, which shows its message. Records already
+        ' written to TaxSections stay as they are.
+        Dim aUpdating As Boolean = False
         Try
             AppStartup.SourceWorkbook.BeginUpdate()
+            aUpdating = True
             Dim aIndex As Double
             Dim aReturnTrue As Boolean
             Dim aFirst, aSecond As Integer
@@ -159,7 +161,7 @@ Partial Public Class Frm_ExcelUtility
                         End If
                         ' A blank column 70 stores -1. Any other text goes through CDbl.
                         ' Non-numeric text raises an exception, which ends the whole import
-                        ' through the empty Catch.
+                        ' through the Catch.
                         If Trim(.Cells(CInt(aRow), 70).DisplayText) = "" Then
                             AppStartup.TaxSections(CInt(_grossSalaryAmount)).ReferenceNo = -1
                         Else
@@ -180,8 +182,8 @@ Partial Public Class Frm_ExcelUtility
                 ' This is an exchange sort, ascending by the numeric value of RowIndex. Records
                 ' with equal keys are not swapped. The cost grows with the square of the record
                 ' count.
-                For aFirst = 0 To UBound(AppStartup.TaxSections) - 1
-                    For aSecond = aFirst + 1 To UBound(AppStartup.TaxSections) - 1
+                For aFirst = 0 To CInt(_grossSalaryAmount) - 2
+                    For aSecond = aFirst + 1 To CInt(_grossSalaryAmount) - 1
                         ' The comparison uses Val, so RowIndex "9" sorts before "10" rather than
                         ' after it, as text order would place it.
                         If Val(AppStartup.TaxSections(aFirst).RowIndex) > Val(AppStartup.TaxSections(aSecond).RowIndex) Then
@@ -221,6 +223,7 @@ Partial Public Class Frm_ExcelUtility
                             AppStartup.ReceiptSections(0).ExtraValue3 = AppStartup.TaxSections(aFirst).ExtraValue3
                             AppStartup.ReceiptSections(0).Cmnt = AppStartup.TaxSections(aFirst).Cmnt
                             AppStartup.ReceiptSections(0).ConcernedAuthorisedPerson = AppStartup.TaxSections(aFirst).ConcernedAuthorisedPerson
+                            Dim aReferenceNo As Double = AppStartup.TaxSections(aFirst).ReferenceNo
                             ' Fields specific to this mode are swapped only in this mode, which
                             ' matches the only mode in which they were filled.
                             If AppStartup.DownloadUrl = StringDecoder.ReadString(29157) Then
@@ -273,6 +276,7 @@ Partial Public Class Frm_ExcelUtility
                             AppStartup.TaxSections(aFirst).ExtraValue3 = AppStartup.TaxSections(aSecond).ExtraValue3
                             AppStartup.TaxSections(aFirst).Cmnt = AppStartup.TaxSections(aSecond).Cmnt
                             AppStartup.TaxSections(aFirst).ConcernedAuthorisedPerson = AppStartup.TaxSections(aSecond).ConcernedAuthorisedPerson
+                            AppStartup.TaxSections(aFirst).ReferenceNo = AppStartup.TaxSections(aSecond).ReferenceNo
                             If AppStartup.DownloadUrl = StringDecoder.ReadString(29157) Then
                                 AppStartup.TaxSections(aFirst).DeductorName_HSN = AppStartup.TaxSections(aSecond).DeductorName_HSN
                                 AppStartup.TaxSections(aFirst).DeductorTan_HSN = AppStartup.TaxSections(aSecond).DeductorTan_HSN
@@ -323,6 +327,7 @@ Partial Public Class Frm_ExcelUtility
                             AppStartup.TaxSections(aSecond).ExtraValue3 = AppStartup.ReceiptSections(0).ExtraValue3
                             AppStartup.TaxSections(aSecond).Cmnt = AppStartup.ReceiptSections(0).Cmnt
                             AppStartup.TaxSections(aSecond).ConcernedAuthorisedPerson = AppStartup.ReceiptSections(0).ConcernedAuthorisedPerson
+                            AppStartup.TaxSections(aSecond).ReferenceNo = aReferenceNo
                             If AppStartup.DownloadUrl = StringDecoder.ReadString(29157) Then
                                 AppStartup.TaxSections(aSecond).DeductorName_HSN = AppStartup.ReceiptSections(0).DeductorName_HSN
                                 AppStartup.TaxSections(aSecond).DeductorTan_HSN = AppStartup.ReceiptSections(0).DeductorTan_HSN
@@ -439,6 +444,7 @@ Partial Public Class Frm_ExcelUtility
             End With
             ' Reached only when both passes and the sort finish without an exception.
             AppStartup.SourceWorkbook.EndUpdate()
+            aUpdating = False
             ' With zero records read, no import is attempted and LoadRecords2 is not called.
             If _grossSalaryAmount > 0 Then
                 For aRow = 0 To _grossSalaryAmount - 1
@@ -477,7 +483,10 @@ Partial Public Class Frm_ExcelUtility
                 LoadRecords2()
             End If
         Catch ex As Exception
+            If aUpdating Then AppStartup.SourceWorkbook.EndUpdate()
+            System.Windows.Forms.MessageBox.Show(ex.Message)
         End Try
+        aReadDone.Dispose()
     End Sub
 
 End Class
