@@ -24,7 +24,7 @@ Partial Public Class Frm_ExcelUtility
         ' Column 28 holds the section code read by the first pass and the "Y" flag read by the
         ' second.
         ColDeductee = 28
-        ' Any exception in this block is caught and dropped with no message, and every later step
+        ' Any exception in this block is caught and shown in a message, and every later step
         ' is skipped.
         Try
             Dim AllTDS As Worksheet = SummarySheet
@@ -43,9 +43,9 @@ Partial Public Class Frm_ExcelUtility
                     Application.DoEvents()
                     ShowWaitMessage("Validating Revision TDS statement Row No " + CStr(y))
                     ' The array is resized to the current count before the section check, so it
-                    ' always holds one spare slot past the last collected row. The sort below
-                    ' stops at UBound - 1 to leave that slot out, and the second pass starts
-                    ' filling at it.
+                    ' holds one spare slot past the last collected row unless the last row is
+                    ' collected. The sort below stops at the collected count to leave any spare
+                    ' slot out, and the second pass starts filling at it.
                     ReDim Preserve TaxSections(_grossSalaryAmount)
                     ' Only sections 192I, 192B and 195I are taken in this pass. The match ignores
                     ' case and surrounding spaces.
@@ -128,8 +128,8 @@ Partial Public Class Frm_ExcelUtility
             ' Exchange sort of the first-pass rows, ascending by Val(RevTanno) from column 49. A
             ' blank cell, or text that Val cannot read, sorts as 0, and equal keys are never
             ' swapped. Example: keys 30, 10, 20 end as 10, 20, 30.
-            For i = 0 To UBound(TaxSections) - 1
-                For y1 = i + 1 To UBound(TaxSections) - 1
+            For i = 0 To _grossSalaryAmount - 1
+                For y1 = i + 1 To _grossSalaryAmount - 1
                     If Val(TaxSections(i).RevTanno) > Val(TaxSections(y1).RevTanno) Then
                         ' ReceiptSections(0) is the swap buffer. Every field of the record is
                         ' copied out, over and back in three matching blocks. A field added to the
@@ -347,6 +347,8 @@ Partial Public Class Frm_ExcelUtility
                 ImportSheet2()
             End If
         Catch ex As Exception
+            ShowWaitMessage("")
+            MsgBox(ex.Message)
         End Try
 
     End Sub
