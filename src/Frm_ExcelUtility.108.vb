@@ -70,15 +70,15 @@ Partial Public Class Frm_ExcelUtility
                     AppStartup.BatchItems(_recordIndex).sDODName = CType(W1.Cells(I, 21), Range).DisplayText
                     AppStartup.BatchItems(_recordIndex).sDODServiceCatg = CType(W1.Cells(I, 22), Range).DisplayText
                     AppStartup.BatchItems(_recordIndex).sDODPANBuy = CType(W1.Cells(I, 23), Range).DisplayText
-                    ' Val returns 0 for text that is not a number, so this field never throws.
-                    AppStartup.BatchItems(_recordIndex).sDODGSTINBuy = Val(CType(W1.Cells(I, 24), Range).DisplayText & "")
+                    ' The identifier is kept as the cell shows it, letters included.
+                    AppStartup.BatchItems(_recordIndex).sDODGSTINBuy = CType(W1.Cells(I, 24), Range).DisplayText & ""
                     AppStartup.BatchItems(_recordIndex).sDODRRNNo = CType(W1.Cells(I, 25), Range).DisplayText
                     AppStartup.BatchItems(_recordIndex).sDODRRNDt = CType(W1.Cells(I, 26), Range).DisplayText
                     AppStartup.BatchItems(_recordIndex).sServiceFor = CType(W1.Cells(I, 27), Range).DisplayText
                     AppStartup.BatchItems(_recordIndex).sOrgnl_Doc_Nm = StringDecoder.ReadString(28448)
                     ' Columns 49, 46 and 47 are read out of order and past column 27.
                     AppStartup.BatchItems(_recordIndex).sTypeOfProduct = Val(CType(W1.Cells(I, 49), Range).DisplayText & "")
-                    AppStartup.BatchItems(_recordIndex).sTypeOfProduct_IssueDate = Val(CType(W1.Cells(I, 46), Range).DisplayText)
+                    AppStartup.BatchItems(_recordIndex).sTypeOfProduct_IssueDate = CType(W1.Cells(I, 46), Range).DisplayText
                     AppStartup.BatchItems(_recordIndex).sTypeOfProduct_ExpiryDt = CType(W1.Cells(I, 47), Range).DisplayText
                     '***32882-------
                     AppStartup.BatchItems(_recordIndex).sNature_Of_Rmtnce = CType(W1.Cells(I, 20), Range).DisplayText

@@ -458,7 +458,7 @@ Namespace Global.Activation
             Public StockQty As Double
             Public VFPVrno As Double
             Public sSrno As Double
-            Public sTypeOfProduct_IssueDate As Double
+            Public sTypeOfProduct_IssueDate As String
             Public Amount_Paid_Paid_Adjustment As Double
             Public DetailOfTds As Double
             Public IndvdlHufEntinto As Double
