@@ -26,7 +26,7 @@ Partial Public Class Frm_ExcelUtility
                     ReDim Preserve BatchItems(_recordIndex)
 
                     ' The match is numeric, so display texts "12" and "12.00" both match ArcNo 12.
-                    If CDbl(.Cells(r, 0).DisplayText) = ArcNo Then
+                    If IsNumeric(.Cells(r, 0).DisplayText) AndAlso CDbl(.Cells(r, 0).DisplayText) = ArcNo Then
                         '--AD_aay_NO--------------
                         BatchItems(_recordIndex).SerialNo = Val(.Cells(r, 0).DisplayText)
 
