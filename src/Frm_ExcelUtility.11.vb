@@ -63,7 +63,10 @@ Partial Public Class Frm_ExcelUtility
         stradhar = _consolCode
         ' The first character is converted to a number, so the zero test below passes only when
         ' the code starts with the digit 0.
-        Dim first As Long = Strings.Left(stradhar, 1)
+        Dim first As Long
+        If Not Long.TryParse(Strings.Left(stradhar, 1), first) Then
+            Return False
+        End If
         ' A code such as "0" followed by 14 more characters returns True; any other length or
         ' leading digit returns False.
         If Len(stradhar) = 15 And first = 0 Then
