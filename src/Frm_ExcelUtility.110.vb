@@ -13,12 +13,18 @@ Partial Public Class Frm_ExcelUtility
         ' column 1 matches the marker text, or at the last used row.
         For rowIndex = 3 To range.BottomRowIndex
             If Trim(AppStartup.ReportSheet.Cells.Item(rowIndex, 0).DisplayText) = "" Or Trim(AppStartup.ReportSheet.Cells.Item(rowIndex, 1).DisplayText) = StringDecoder.ReadString(51556) Or rowIndex = range.BottomRowIndex Then
-                ' When the row above has the column 31 marker, that row's serial is taken.
+                ' A last used row that is neither blank nor marked belongs to the block, so the
+                ' stop is taken as the row below it.
+                Dim stopRow As Double = rowIndex
+                If rowIndex = range.BottomRowIndex AndAlso Trim(AppStartup.ReportSheet.Cells.Item(rowIndex, 0).DisplayText) <> "" AndAlso Trim(AppStartup.ReportSheet.Cells.Item(rowIndex, 1).DisplayText) <> StringDecoder.ReadString(51556) Then
+                    stopRow = rowIndex + 1
+                End If
+                ' When the row above the stop has the column 31 marker, that row's serial is taken.
                 ' Otherwise the serial from two rows up is used.
-                If Trim(AppStartup.ReportSheet.Cells.Item(rowIndex - 1, 31).DisplayText) = StringDecoder.ReadString(29800) Then
-                    AppStartup.ErrorCount = Val(AppStartup.ReportSheet.Cells.Item(rowIndex - 1, 0).DisplayText)
+                If Trim(AppStartup.ReportSheet.Cells.Item(stopRow - 1, 31).DisplayText) = StringDecoder.ReadString(29800) Then
+                    AppStartup.ErrorCount = Val(AppStartup.ReportSheet.Cells.Item(stopRow - 1, 0).DisplayText)
                 Else
-                    AppStartup.ErrorCount = Val(AppStartup.ReportSheet.Cells.Item(rowIndex - 2, 0).DisplayText)
+                    AppStartup.ErrorCount = Val(AppStartup.ReportSheet.Cells.Item(stopRow - 2, 0).DisplayText)
                 End If
                 Exit For
             End If
