@@ -32,16 +32,22 @@ Partial Public Class Frm_ExcelUtility
                 ' VB's Or evaluates all three tests. The scan stops at the first blank serial
                 ' cell, at a marker in column 1, or at the last data row, whichever comes first.
                 If Trim(.Cells(CInt(rowIndex), 0).DisplayText) = "" Or Trim(.Cells(CInt(rowIndex), 1).DisplayText) = Activation.StringDecoder.ReadString(51556) Or rowIndex = dataRange.BottomRowIndex Then
+                    ' A last data row that is neither blank nor marked belongs to the block, so
+                    ' the stop is taken as the row below it.
+                    Dim stopRow As Double = rowIndex
+                    If rowIndex = dataRange.BottomRowIndex AndAlso Trim(.Cells(CInt(rowIndex), 0).DisplayText) <> "" AndAlso Trim(.Cells(CInt(rowIndex), 1).DisplayText) <> Activation.StringDecoder.ReadString(51556) Then
+                        stopRow = rowIndex + 1
+                    End If
                     ' If the row above the stop carries the marker in column 31, its serial is
                     ' used. Otherwise the serial comes from two rows above. For example, stopping
                     ' at row 10 without the marker on row 9 reads the serial from row 8.
-                    If Trim(.Cells(CInt(rowIndex - 1), 31).DisplayText) = Activation.StringDecoder.ReadString(29800) Then
+                    If Trim(.Cells(CInt(stopRow - 1), 31).DisplayText) = Activation.StringDecoder.ReadString(29800) Then
                         ' Val takes only the leading number, so non-numeric text gives 0, and a
                         ' zero serial skips the copy below.
-                        Activation.AppStartup.ErrorCount = CInt(Val(.Cells(CInt(rowIndex - 1), 0).DisplayText))
+                        Activation.AppStartup.ErrorCount = CInt(Val(.Cells(CInt(stopRow - 1), 0).DisplayText))
                         Exit For
                     End If
-                    Activation.AppStartup.ErrorCount = CInt(Val(.Cells(CInt(rowIndex - 2), 0).DisplayText))
+                    Activation.AppStartup.ErrorCount = CInt(Val(.Cells(CInt(stopRow - 2), 0).DisplayText))
                     Exit For
                 End If
             Next
