@@ -80,7 +80,7 @@ Partial Public Class Frm_ExcelUtility
                         .Net_Mass = AppStartup.ReportSheet.Cells(iIndocCount, 28).DisplayText
                         .Diverse_Coefficient = AppStartup.ReportSheet.Cells(iIndocCount, 29).DisplayText
                         .Duty_Credit_Amount = StringDecoder.ReadString(82885)
-                        .SAD_Box_43_Duty_Tax_Measure = CDbl(AppStartup.ReportSheet.Cells(iIndocCount, 49).DisplayText)
+                        .SAD_Box_43_Duty_Tax_Measure = Val(AppStartup.ReportSheet.Cells(iIndocCount, 49).DisplayText)
 
                         .Amount_Paid_Paid_Adjustment = Val(AppStartup.ReportSheet.Cells(iIndocCount, 46).DisplayText)
                         .SAD_Box_47_Duty_Tax_Base_Amt = AppStartup.ReportSheet.Cells(iIndocCount, 47).DisplayText
