@@ -39,10 +39,9 @@ Partial Public Class Frm_ExcelUtility
 
       For i = 0 To UBound(AppStartup.TaxSections)
         If AppStartup.TaxSections(i).SectionCode = StringDecoder.ReadString(28448) Or AppStartup.TaxSections(i).SectionCode = StringDecoder.ReadString(28199) Or AppStartup.TaxSections(i).SectionCode = StringDecoder.ReadString(28087) Then
-          ' CDbl throws on an empty or non-numeric LinkKey, while Val would give 0. That exception
-          ' ends the whole run through the Catch. Rows copied before it stay in HistorySections,
-          ' and their amounts stay in the totals.
-          If Not HasMatchingEntry(CDbl(AppStartup.TaxSections(i).LinkKey)) Then
+          ' Val gives 0 for an empty or non-numeric LinkKey, where CDbl would throw. Such a row
+          ' is checked with key 0 and does not end the run.
+          If Not HasMatchingEntry(Val(AppStartup.TaxSections(i).LinkKey)) Then
             ' ReDim Preserve resizes the array to exactly destIndex + 1 elements and copies it
             ' each time. On the first accepted row it cuts HistorySections to one element,
             ' dropping entries left from an earlier call. When no row is accepted, the array keeps
@@ -125,9 +124,9 @@ Partial Public Class Frm_ExcelUtility
             If Val(AppStartup.HistorySections(destIndex).LinkKey) > 0 Then
               hasKey = True
             End If
-            ' This LinkKey was already converted by the HasMatchingEntry call, so this CDbl cannot
-            ' fail for a row that got here.
-            CopyRecordByKey(CDbl(AppStartup.HistorySections(destIndex).LinkKey))
+            ' This LinkKey is read with Val, as in the HasMatchingEntry call, so a blank or
+            ' non-numeric key gives 0.
+            CopyRecordByKey(Val(AppStartup.HistorySections(destIndex).LinkKey))
             ' This block changes SectionCode on the source row in TaxSections, and it runs after
             ' the copy. The HistorySections entry and the QuantityTotal test above still see the
             ' original code. Len tests the untrimmed OtherName, so an OtherName made only of
@@ -158,8 +157,8 @@ Partial Public Class Frm_ExcelUtility
         CopyRecordByKey(AppStartup.ErrorCount)
         destIndex = 0
         ' i and destIndex both start at 0 and advance together, so each row is copied onto itself
-        ' and only LinkKey changes. The DownloadUrl branch runs Column50 through Val and CStr
-        ' again, which leaves an already normalised number unchanged.
+        ' and only LinkKey changes. The DownloadUrl branch copies Column50 as it stands, since it
+        ' was already normalised when first copied.
         For i = 0 To UBound(AppStartup.HistorySections)
           AppStartup.HistorySections(destIndex).SerialNo = AppStartup.HistorySections(i).SerialNo
           AppStartup.HistorySections(destIndex).RowRef = AppStartup.HistorySections(i).RowRef
@@ -212,7 +211,7 @@ Partial Public Class Frm_ExcelUtility
           ElseIf AppStartup.DownloadUrl = StringDecoder.ReadString(29148) Then
             AppStartup.HistorySections(destIndex).Column48 = AppStartup.HistorySections(i).Column48
             AppStartup.HistorySections(destIndex).Column49 = AppStartup.HistorySections(i).Column49
-            AppStartup.HistorySections(destIndex).Column50 = CStr(Val(AppStartup.HistorySections(i).Column50))
+            AppStartup.HistorySections(destIndex).Column50 = AppStartup.HistorySections(i).Column50
           End If
           destIndex += 1
           Dim waitResult As Integer = CoWaitForMultipleHandles(0, 0, waitHandles.Length, waitHandles, handleIndex)
@@ -458,6 +457,8 @@ Partial Public Class Frm_ExcelUtility
       Next
 
     Catch ex As Exception
+    Finally
+      waitEvent.Close()
     End Try
   End Sub
 
