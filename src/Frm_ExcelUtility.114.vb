@@ -6,7 +6,7 @@ Partial Public Class Frm_ExcelUtility
     ''' <summary>
     ''' Copies the BatchItems rows that match either code and pass IsValueAbsent into HistoryItems,
     ''' adds their Amount to _runningTotal, and then sorts HistoryItems by the numeric value of
-    ''' SerialNo. Any exception is caught and ignored, so a failure part-way leaves HistoryItems,
+    ''' SerialNo. Any exception is passed on to the caller, and a failure part-way leaves HistoryItems,
     ''' _runningTotal and BatchRows as far as they had got.
     ''' </summary>
     Private Sub SortAndSummarize()
@@ -329,7 +329,7 @@ Partial Public Class Frm_ExcelUtility
                 Next
             Next
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
