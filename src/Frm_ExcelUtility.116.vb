@@ -6,7 +6,7 @@ Partial Public Class Frm_ExcelUtility
     ''' <summary>
     ''' This copies the TaxSections rows whose NoBillBillNo matches a fixed value into
     ''' AuditSections. It then sorts AuditItems in place by voucher number. Any exception is
-    ''' swallowed, which can leave both arrays partly updated.
+    ''' passed on to the caller, which may find both arrays partly updated.
     ''' </summary>
     Private Sub ReorderRowsByValue()
         ' recNo is a Double but is used as an array index, so each use converts it to an integer
@@ -208,7 +208,7 @@ Partial Public Class Frm_ExcelUtility
                 Next
 
             Catch ex As Exception
-
+                Throw
             End Try
         End If
 
