@@ -26,7 +26,7 @@ Partial Public Class Frm_ExcelUtility
     Private Sub AppendMatchingRows(ByVal sectionId As Double)
         Dim c, e, g As Double
         If IsSourceEmpty() Then
-            g = 0
+            g = -1
         ElseIf UBound(Activation.AppStartup.TaxSections, 1) = 0 Then
             g = 0
         Else
@@ -245,10 +245,12 @@ Partial Public Class Frm_ExcelUtility
             End If
         Next
         ' When DownloadUrl matches, a fixed decoded text replaces firstValue, but only if no
-        ' non-blank value was found. Otherwise parts(0) stays Nothing.
+        ' non-blank value was found. Otherwise parts(0) takes firstValue.
         If Activation.AppStartup.DownloadUrl = Activation.StringDecoder.ReadString(18055) Then
             If firstValue = "" Then
                 parts(CInt(index)) = Activation.StringDecoder.ReadString(82900)
+            Else
+                parts(CInt(index)) = firstValue
             End If
             index += 1
             ' Both branches pass a count of 1, so BuildSectionReport always receives one part.
