@@ -36,6 +36,7 @@ Partial Public Class Frm_ExcelUtility
                 ' Batches every cell write so the control does not refresh after each SetValue. It
                 ' must be paired with the EndUpdate call after the three layout branches.
                 .BeginUpdate()
+                Try
 
                 ' Only the sheet for the report year is left visible, and ss keeps its name. The
                 ' year thresholds here must stay the same as the ones in the layout branches
@@ -349,7 +350,7 @@ Partial Public Class Frm_ExcelUtility
                             .Cells(K, 24).SetValue(Val(_salaryRecordsBackup(t).Cst_Sec80EEB))
                             .Cells(K, 25).SetValue(Val(_salaryRecordsBackup(t).Cst_SecOthDed))
                             .Cells(K, 26).SetValue(Val(_salaryRecordsBackup(t).Cst_Sec80DA))
-                            .Cells(K, 49).SetValue(Val(_salaryRecordsBackup(t).sPAN))
+                            .Cells(K, 49).SetValue(_salaryRecordsBackup(t).sPAN)
                             .Cells(K, 50).SetValue(_salaryRecordsBackup(t).Is_SecondHouseProp)
 
                             ' Here the marker text and the red font share column 29. When there is
@@ -366,12 +367,14 @@ Partial Public Class Frm_ExcelUtility
                 End If
                 ' Closes the batch opened by BeginUpdate so the control shows all the rows written
                 ' above.
+                Finally
                 .EndUpdate()
+                End Try
 
             End With
 
         Catch ex As Exception
-
+            System.Windows.Forms.MessageBox.Show(ex.Message)
         End Try
     End Sub
 
