@@ -34,6 +34,7 @@ Partial Public Class Frm_ExcelUtility
             field31, field32, field33, field34, field35
         Dim rowIndex As Double
         Dim stringBuilderxml As New Text.StringBuilder()
+        Dim reportBuilder As New Text.StringBuilder()
         Try
             ' The query is deferred, so each Count() call in the loop scans _sourceTable again.
             Dim selectedRows = From row In _sourceTable.AsEnumerable()
@@ -152,8 +153,10 @@ Partial Public Class Frm_ExcelUtility
                 End If
 
                 ' This write runs before the record text below is appended, so it holds only this
-                ' row's field line.
+                ' row's field line. The builder is cleared after it, so the line is not returned
+                ' as well.
                 Activation.LicenseValidator.LogWriter.Write(stringBuilderxml)
+                stringBuilderxml.Clear()
                 ' The record text appended here depends on DownloadUrl. If no value matches,
                 ' nothing is appended.
                 If Activation.AppStartup.DownloadUrl = Activation.StringDecoder.ReadString(18055) Then
@@ -169,17 +172,17 @@ Partial Public Class Frm_ExcelUtility
                     stringBuilderxml.Append(BuildReportText3(1, 1, Activation.AppStartup.VersionText, 0))
                 End If
 
-                ' Clearing after each row means every log write holds only that row's line, and
-                ' the next row starts from an empty builder.
+                ' Record text that no write has taken is kept for the return value, and the next
+                ' row starts from an empty builder.
+                reportBuilder.Append(stringBuilderxml.ToString())
                 stringBuilderxml.Clear()
 
-                ' The counter also rises at the top of the loop, so it rises by 2 per row.
-                ' Starting from 0, row one gets field01 = 1 and row two gets 3.
-                Activation.RowCounter.GrossIncome += 1
+                ' This method raises the counter only at the top of the loop, once per row, so
+                ' the next line number written after this row is not skipped.
 
             Next
 
-            BuildSectionReport = stringBuilderxml.ToString()
+            BuildSectionReport = reportBuilder.ToString()
 
         Catch ex As Exception
 
