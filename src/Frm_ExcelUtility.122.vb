@@ -93,10 +93,12 @@ Partial Public Class Frm_ExcelUtility
                         TitleValue = "" & Activation.TextHelper.Separator()
                     ElseIf rRow(Activation.StringDecoder.ReadString(53621)).ToString().ToUpper() = Activation.StringDecoder.ReadString(34644) Then
                         If UCase(Trim("" & rRow(Activation.StringDecoder.ReadString(53779)))) = Activation.StringDecoder.ReadString(34445) _
-                            And UCase(Trim("" & rRow(Activation.StringDecoder.ReadString(53779)))) = Activation.StringDecoder.ReadString(34487) _
-                            And UCase(Trim("" & rRow(Activation.StringDecoder.ReadString(53779)))) = Activation.StringDecoder.ReadString(34466) Then
+                            Or UCase(Trim("" & rRow(Activation.StringDecoder.ReadString(53779)))) = Activation.StringDecoder.ReadString(34487) _
+                            Or UCase(Trim("" & rRow(Activation.StringDecoder.ReadString(53779)))) = Activation.StringDecoder.ReadString(34466) Then
                             If Val(Trim("" & rRow(Activation.StringDecoder.ReadString(53792)))) > 0 Then
                                 TitleValue = Activation.AppStartup.FormatAmountToWidth(UCase(Trim("" & rRow(Activation.StringDecoder.ReadString(53792)))) & "", 10) & Activation.TextHelper.Separator()
+                            Else
+                                TitleValue = "" & Activation.TextHelper.Separator()
                             End If
                         Else
                             TitleValue = "" & Activation.TextHelper.Separator()
@@ -120,10 +122,11 @@ Partial Public Class Frm_ExcelUtility
                         AmountValue = "" & Activation.TextHelper.Separator()
                     End If
 
-                    ' Both date cells are parsed for every matched row, including the
-                    ' ReadString(34671) kind whose date fields are emptied a few lines later. An
-                    ' empty or unparsable date cell therefore makes CDate throw for either kind.
+                    ' Both date cells are parsed here only for the ReadString(34644) kind. The
+                    ' ReadString(34671) kind's date fields are emptied a few lines later. An
+                    ' empty or unparsable date cell therefore makes CDate throw for that kind.
                     ' CDate reads the text with the current culture's date rules.
+                    If rRow(Activation.StringDecoder.ReadString(53621)).ToString().ToUpper() = Activation.StringDecoder.ReadString(34644) Then
                     striDate = CDate(Trim("" & rRow(Activation.StringDecoder.ReadString(53843)))).ToString(Activation.StringDecoder.ReadString(83842))
                     ' The date is formatted with ReadString(83842), and the three nested
                     ' ReplaceText calls then remove the substrings ReadString(356),
@@ -133,6 +136,7 @@ Partial Public Class Frm_ExcelUtility
 
                     striDate = CDate(Trim("" & rRow(Activation.StringDecoder.ReadString(53858)))).ToString(Activation.StringDecoder.ReadString(83842))
                     QuantityValue = Activation.AppStartup.ReplaceText(Activation.AppStartup.ReplaceText(Activation.AppStartup.ReplaceText(striDate, Activation.StringDecoder.ReadString(356), ""), Activation.StringDecoder.ReadString(17030), ""), Activation.StringDecoder.ReadString(21327), "") & Activation.TextHelper.Separator()
+                    End If
 
                     If rRow(Activation.StringDecoder.ReadString(53621)).ToString().ToUpper() = Activation.StringDecoder.ReadString(34644) Then
                         striDate = CDate(Trim("" & rRow(Activation.StringDecoder.ReadString(53843)))).ToString(Activation.StringDecoder.ReadString(83842))
