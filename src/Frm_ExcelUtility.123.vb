@@ -79,9 +79,11 @@ Partial Public Class Frm_ExcelUtility
                     If _rows(i).Type1 = StringDecoder.ReadString(34671) Then
                         TitleValue = "" & TextHelper.Delimiter()
                     ElseIf _rows(i).Type1 = StringDecoder.ReadString(34644) Then
-                        If UCase(Trim(_rows(i).Code)) = StringDecoder.ReadString(34445) And UCase(Trim(_rows(i).Code)) = StringDecoder.ReadString(34487) And UCase(Trim(_rows(i).Code)) = StringDecoder.ReadString(34466) Then
+                        If UCase(Trim(_rows(i).Code)) = StringDecoder.ReadString(34445) Or UCase(Trim(_rows(i).Code)) = StringDecoder.ReadString(34487) Or UCase(Trim(_rows(i).Code)) = StringDecoder.ReadString(34466) Then
                             If Val(Trim(_rows(i).RefNo)) > 0 Then
                                 TitleValue = AppStartup.FormatAmountToWidth(UCase(Trim(_rows(i).RefNo)) & "", 10) & TextHelper.Delimiter()
+                            Else
+                                TitleValue = "" & TextHelper.Delimiter()
                             End If
                         Else
                             TitleValue = "" & TextHelper.Delimiter()
@@ -99,17 +101,18 @@ Partial Public Class Frm_ExcelUtility
                     ElseIf _rows(i).Type1 = StringDecoder.ReadString(34671) Then
                         AmountValue = "" & TextHelper.Delimiter()
                     End If
-                    ' These dates are parsed for both admitted types, before the type check below.
-                    ' A 34671 row whose FromDate or ToDate is empty or not a date therefore throws
-                    ' and ends the build, even though those fields are blanked afterwards. CDate
+                    ' These dates are parsed only for 34644 rows; 34671 rows get blank fields
+                    ' below, so their FromDate and ToDate are not converted. CDate
                     ' follows the current culture, so the same text can parse differently under
                     ' other date settings.
-                    strFileNM = CDate(Trim(_rows(i).FromDate)).ToString(StringDecoder.ReadString(83842))
-                    ' After formatting with the ReadString(83842) pattern, three strings are
-                    ' stripped from the result in turn, and the field keeps only what is left.
-                    CountValue = AppStartup.ReplaceText(AppStartup.ReplaceText(AppStartup.ReplaceText(strFileNM, StringDecoder.ReadString(356), ""), StringDecoder.ReadString(17030), ""), StringDecoder.ReadString(21327), "") & TextHelper.Delimiter()
-                    strFileNM = CDate(Trim(_rows(i).ToDate)).ToString(StringDecoder.ReadString(83842))
-                    QuantityValue = AppStartup.ReplaceText(AppStartup.ReplaceText(AppStartup.ReplaceText(strFileNM, StringDecoder.ReadString(356), ""), StringDecoder.ReadString(17030), ""), StringDecoder.ReadString(21327), "") & TextHelper.Delimiter()
+                    If _rows(i).Type1 = StringDecoder.ReadString(34644) Then
+                        strFileNM = CDate(Trim(_rows(i).FromDate)).ToString(StringDecoder.ReadString(83842))
+                        ' After formatting with the ReadString(83842) pattern, three strings are
+                        ' stripped from the result in turn, and the field keeps only what is left.
+                        CountValue = AppStartup.ReplaceText(AppStartup.ReplaceText(AppStartup.ReplaceText(strFileNM, StringDecoder.ReadString(356), ""), StringDecoder.ReadString(17030), ""), StringDecoder.ReadString(21327), "") & TextHelper.Delimiter()
+                        strFileNM = CDate(Trim(_rows(i).ToDate)).ToString(StringDecoder.ReadString(83842))
+                        QuantityValue = AppStartup.ReplaceText(AppStartup.ReplaceText(AppStartup.ReplaceText(strFileNM, StringDecoder.ReadString(356), ""), StringDecoder.ReadString(17030), ""), StringDecoder.ReadString(21327), "") & TextHelper.Delimiter()
+                    End If
                     If _rows(i).Type1 = StringDecoder.ReadString(34644) Then
                         strFileNM = CDate(Trim(_rows(i).FromDate)).ToString(StringDecoder.ReadString(83842))
                         CountValue = AppStartup.ReplaceText(AppStartup.ReplaceText(AppStartup.ReplaceText(strFileNM, StringDecoder.ReadString(356), ""), StringDecoder.ReadString(17030), ""), StringDecoder.ReadString(21327), "") & TextHelper.Delimiter()
