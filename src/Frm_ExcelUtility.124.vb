@@ -83,7 +83,7 @@ Partial Public Class Frm_ExcelUtility
                 Dim sAmount As String
                 ' For Q1 or Q1TCS, with the numeric VersionText at 2020 or above, the amount field
                 ' is written empty, leaving only its closing quote.
-                If ("" & drRow("cbFilingFor").SelectedItem.Value = "Q1" Or "" & drRow("cbFilingFor").SelectedItem.Value = "Q1TCS") And CDbl(Activation.AppStartup.VersionText) >= 2020 Then
+                If ("" & drRow("cbFilingFor") = "Q1" Or "" & drRow("cbFilingFor") = "Q1TCS") And CDbl(Activation.AppStartup.VersionText) >= 2020 Then
                     sAmount = "" & Chr(34)
                 Else
                     ' Two decimals with a leading zero, no parentheses and no digit grouping, so
@@ -108,7 +108,7 @@ Partial Public Class Frm_ExcelUtility
                 Dim sCode = "21" & Chr(34)
                 Dim sAmount As String
 
-                If ("" & drRow("cbFilingFor").SelectedItem.Value = "Q1" Or "" & drRow("cbFilingFor").SelectedItem.Value = "Q1TCS") And CDbl(Activation.AppStartup.VersionText) >= 2020 Then
+                If ("" & drRow("cbFilingFor") = "Q1" Or "" & drRow("cbFilingFor") = "Q1TCS") And CDbl(Activation.AppStartup.VersionText) >= 2020 Then
                     sAmount = "" & Chr(34)
                 Else
                     sAmount = FormatNumber(Val("" & drRow("chrDirectorChq")), 2, TriState.True, TriState.False, TriState.False) & Chr(34)
