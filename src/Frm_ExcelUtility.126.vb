@@ -36,16 +36,16 @@ Partial Public Class Frm_ExcelUtility
                 ThirdValue = StringDecoder.ReadString(45674) & TextHelper.Delim()
                 ReportTag = dblRowNo & TextHelper.Delim()
                 FourthValue = StringDecoder.ReadString(34644) & TextHelper.Delim()
-                ' CStr of a DBNull cell throws, so an empty database value ends the whole export.
+                ' A DBNull cell is read as empty text, so it is treated like a blank value.
                 ' A blank or whitespace-only value gets a fixed substitute name.
-                If UCase(Trim(CStr(mydataRowlocal(StringDecoder.ReadString(53779))))) = "" Then
+                If UCase(Trim("" & mydataRowlocal(StringDecoder.ReadString(53779)))) = "" Then
                     NameValue = StringDecoder.ReadString(34445) & TextHelper.Delim()
                 Else
                     NameValue = StripDisallowedChars(CStr(CallByName(mydataRowlocal(StringDecoder.ReadString(53779)), StringDecoder.ReadString(83881), CallType.Get))) & TextHelper.Delim()
                 End If
                 ' The error message shows this value. If the row fails before this line, the
                 ' message shows the previous row's value.
-                strFileName = CStr(mydataRowlocal(StringDecoder.ReadString(53779)))
+                strFileName = "" & mydataRowlocal(StringDecoder.ReadString(53779))
                 CodeValue = StripDisallowedChars(CStr(mydataRowlocal(StringDecoder.ReadString(53805)))) & TextHelper.Delim()
                 TitleValue = mydataRowlocal(StringDecoder.ReadString(53820)) & TextHelper.Delim()
                 ' Status is filled only when dblYr is 2020 or later. Each pair of accepted values
