@@ -81,14 +81,15 @@ Partial Public Class Frm_ExcelUtility
                     If oRow("codeOf").ToString.ToUpper = "C" Then
                         TitleValue = TextHelper.FieldSeparator() & ""
                     ElseIf oRow("codeOf").ToString.ToUpper = "E" Then
-                        ' When the PAN is NA, TitleValue is set only if the date text starts with
-                        ' a positive number. Otherwise it is not assigned on this path and keeps
-                        ' the value it held from an earlier row.
+                        ' When the PAN is NA, TitleValue holds the date only if the date text
+                        ' starts with a positive number. Otherwise the field is left empty.
                         If UCase(Trim("" & oRow("panOfDeductee"))) = "NA" And UCase(Trim("" & oRow("panOfDeductee"))) = "NA" And UCase(Trim("" & oRow("panOfDeductee"))) = "NA" Then
                             ' Val reads only the leading number and stops at the first character
                             ' it cannot parse, so "12/05/1980" gives 12 and "" gives 0.
                             If Val(Trim("" & oRow("dedDOB"))) > 0 Then
                                 TitleValue = AppStartup.FormatAmountToWidth(UCase(Trim("" & oRow("dedDOB"))) & "", 10) & TextHelper.FieldSeparator()
+                            Else
+                                TitleValue = TextHelper.FieldSeparator() & ""
                             End If
                         Else
                             TitleValue = TextHelper.FieldSeparator() & ""
@@ -109,19 +110,21 @@ Partial Public Class Frm_ExcelUtility
 
                     strDate = ""
                     ' CDate parses with the current culture and throws on blank or unparseable
-                    ' text, which ends the whole report through the Catch. C rows go through this
-                    ' parse too, even though their two date fields are set to empty below. A C row
-                    ' therefore still needs a readable date in both columns.
-                    Dim u As DateTime = CDate(Trim("" & oRow("BTDateOfReceipt")))
-                    ' "yyyyMMdd" yields eight digits; for example, 31 March 2019 becomes
-                    ' "20190331". The three ReplaceText calls then remove their strings from that
-                    ' result.
-                    strDate = u.ToString("yyyyMMdd").ToString
-                    CountValue = AppStartup.ReplaceText(AppStartup.ReplaceText(AppStartup.ReplaceText(strDate, StringDecoder.ReadString(356), ""), StringDecoder.ReadString(17030), ""), StringDecoder.ReadString(21327), "") & TextHelper.FieldSeparator()
-                    strDate = ""
-                    u = CDate(Trim("" & oRow("ordrefdate")))
-                    strDate = u.ToString("yyyyMMdd")
-                    QuantityValue = AppStartup.ReplaceText(AppStartup.ReplaceText(AppStartup.ReplaceText(strDate, StringDecoder.ReadString(356), ""), StringDecoder.ReadString(17030), ""), StringDecoder.ReadString(21327), "") & TextHelper.FieldSeparator()
+                    ' text, which ends the whole report through the Catch. Only E rows go through
+                    ' this parse; C rows get their two date fields set to empty below.
+                    Dim u As DateTime
+                    If oRow("codeOf").ToString.ToUpper = "E" Then
+                        u = CDate(Trim("" & oRow("BTDateOfReceipt")))
+                        ' "yyyyMMdd" yields eight digits; for example, 31 March 2019 becomes
+                        ' "20190331". The three ReplaceText calls then remove their strings from that
+                        ' result.
+                        strDate = u.ToString("yyyyMMdd").ToString
+                        CountValue = AppStartup.ReplaceText(AppStartup.ReplaceText(AppStartup.ReplaceText(strDate, StringDecoder.ReadString(356), ""), StringDecoder.ReadString(17030), ""), StringDecoder.ReadString(21327), "") & TextHelper.FieldSeparator()
+                        strDate = ""
+                        u = CDate(Trim("" & oRow("ordrefdate")))
+                        strDate = u.ToString("yyyyMMdd")
+                        QuantityValue = AppStartup.ReplaceText(AppStartup.ReplaceText(AppStartup.ReplaceText(strDate, StringDecoder.ReadString(356), ""), StringDecoder.ReadString(17030), ""), StringDecoder.ReadString(21327), "") & TextHelper.FieldSeparator()
+                    End If
                     If oRow("codeOf").ToString.ToUpper = "E" Then
                         u = CDate(Trim("" & oRow("BTDateOfReceipt")))
                         strDate = u.ToString("yyyyMMdd")
@@ -596,9 +599,8 @@ Partial Public Class Frm_ExcelUtility
                         _salaryNoteHundredThirtyThreeText = TextHelper.FieldSeparator() & ""
                         _salaryNoteHundredThirtyFourText = ""
                         ' _salaryNoteHundredThirtyFourText is empty here and adds nothing, so the
-                        ' record ends with the separator of the field before it. No line break is
-                        ' appended after this record, so the detail text that follows is joined
-                        ' directly to it.
+                        ' record ends with the separator of the field before it. A line break ends
+                        ' the record, so the detail text that follows starts on its own line.
                         sb.Append(AppStartup.ReplaceText(AppStartup.ReplaceText(FirstValue & SecondValue & ThirdValue & ReportTag & FourthValue & NameValue & CodeValue & TitleValue & StatusValue & AmountValue &
                             CountValue & QuantityValue & PriceValue & TotalValue & TaxValue & SpacerValue & ScoreValue & LabelValue & BonusValue & MinValue & MaxValue &
                             AverageValue & MedianValue & RateValue & DiscountValue & NetValue & GrossValue &
@@ -609,7 +611,7 @@ Partial Public Class Frm_ExcelUtility
                             _salaryNoteHundredFifteenText & _salaryNoteHundredSixteenText & _salaryNoteHundredSeventeenText & _salaryNoteHundredEighteenText & _salaryNoteHundredNineteenText &
                             _salaryNoteHundredTwentyText & _salaryNoteHundredTwentyOneText & _salaryNoteHundredTwentyTwoText & _salaryNoteHundredTwentyThreeText & _salaryNoteHundredTwentyFourText &
                             _salaryNoteHundredTwentyFiveText & _salaryNoteHundredTwentySixText & _salaryNoteHundredTwentySevenText & _salaryNoteHundredTwentyEightText & _salaryNoteHundredTwentyNineText &
-                            _salaryNoteHundredThirtyText & _salaryNoteHundredThirtyOneText & _salaryNoteHundredThirtyTwoText & _salaryNoteHundredThirtyThreeText & _salaryNoteHundredThirtyFourText, StringDecoder.ReadString(83859), ""), StringDecoder.ReadString(83862), ""))
+                            _salaryNoteHundredThirtyText & _salaryNoteHundredThirtyOneText & _salaryNoteHundredThirtyTwoText & _salaryNoteHundredThirtyThreeText & _salaryNoteHundredThirtyFourText, StringDecoder.ReadString(83859), ""), StringDecoder.ReadString(83862), "") & Environment.NewLine)
                         ' In this branch both C and E rows get detail lines, unlike the branch
                         ' above.
                         sb.Append(BuildReportLine(intSrNo, Header, ReportTag, AppStartup.StatusText, oRow))
