@@ -71,9 +71,11 @@ Partial Public Class Frm_ExcelUtility
                     If _rows(i).strTDSHead = StringDecoder.ReadString(34671) Then
                         TitleValue = "" & TextHelper.Separator()
                     ElseIf _rows(i).strTDSHead = StringDecoder.ReadString(34644) Then
-                        If UCase(Trim(_rows(i).strPan)) = StringDecoder.ReadString(34445) And UCase(Trim(_rows(i).strPan)) = StringDecoder.ReadString(34487) And UCase(Trim(_rows(i).strPan)) = StringDecoder.ReadString(34466) Then
+                        If UCase(Trim(_rows(i).strPan)) = StringDecoder.ReadString(34445) Or UCase(Trim(_rows(i).strPan)) = StringDecoder.ReadString(34487) Or UCase(Trim(_rows(i).strPan)) = StringDecoder.ReadString(34466) Then
                             If Val(Trim(_rows(i).strPanRefNo)) > 0 Then
                                 TitleValue = AppStartup.FormatAmountToWidth(UCase(Trim(_rows(i).strPanRefNo)) & "", 10) & TextHelper.Separator()
+                            Else
+                                TitleValue = "" & TextHelper.Separator()
                             End If
                         Else
                             TitleValue = "" & TextHelper.Separator()
@@ -93,15 +95,17 @@ Partial Public Class Frm_ExcelUtility
                     End If
 
                     strSource = ""
-                    ' This runs for both heads before the head-specific branch below. Every
-                    ' processed row therefore needs From and To dates that CDate can parse. A
-                    ' blank or bad date throws, and the Catch then discards the whole text built
-                    ' so far.
-                    strSource = CDate(Trim(_rows(i).strFromDate)).ToString(StringDecoder.ReadString(83842)).ToString
-                    CountValue = AppStartup.ReplaceText(AppStartup.ReplaceText(AppStartup.ReplaceText(strSource, StringDecoder.ReadString(356), ""), StringDecoder.ReadString(17030), ""), StringDecoder.ReadString(21327), "") & TextHelper.Separator()
-                    strSource = ""
-                    strSource = CDate(Trim(_rows(i).strToDate)).ToString(StringDecoder.ReadString(83842))
-                    QuantityValue = AppStartup.ReplaceText(AppStartup.ReplaceText(AppStartup.ReplaceText(strSource, StringDecoder.ReadString(356), ""), StringDecoder.ReadString(17030), ""), StringDecoder.ReadString(21327), "") & TextHelper.Separator()
+                    ' This runs before the head-specific branch below and is skipped for head
+                    ' 34671, whose dates are not used. Rows of head 34644 need From and To dates
+                    ' that CDate can parse. A blank or bad date throws, and the Catch then
+                    ' discards the whole text built so far.
+                    If _rows(i).strTDSHead <> StringDecoder.ReadString(34671) Then
+                        strSource = CDate(Trim(_rows(i).strFromDate)).ToString(StringDecoder.ReadString(83842)).ToString
+                        CountValue = AppStartup.ReplaceText(AppStartup.ReplaceText(AppStartup.ReplaceText(strSource, StringDecoder.ReadString(356), ""), StringDecoder.ReadString(17030), ""), StringDecoder.ReadString(21327), "") & TextHelper.Separator()
+                        strSource = ""
+                        strSource = CDate(Trim(_rows(i).strToDate)).ToString(StringDecoder.ReadString(83842))
+                        QuantityValue = AppStartup.ReplaceText(AppStartup.ReplaceText(AppStartup.ReplaceText(strSource, StringDecoder.ReadString(356), ""), StringDecoder.ReadString(17030), ""), StringDecoder.ReadString(21327), "") & TextHelper.Separator()
+                    End If
 
                     If _rows(i).strTDSHead = StringDecoder.ReadString(34644) Then
                         strSource = CDate(Trim(_rows(i).strFromDate)).ToString(StringDecoder.ReadString(83842))
@@ -109,8 +113,7 @@ Partial Public Class Frm_ExcelUtility
                         strSource = CDate(Trim(_rows(i).strToDate)).ToString(StringDecoder.ReadString(83842))
                         QuantityValue = AppStartup.ReplaceText(AppStartup.ReplaceText(AppStartup.ReplaceText(strSource, StringDecoder.ReadString(356), ""), StringDecoder.ReadString(17030), ""), StringDecoder.ReadString(21327), "") & TextHelper.Separator()
                     ElseIf _rows(i).strTDSHead = StringDecoder.ReadString(34671) Then
-                        ' For head 34671 the dates parsed above are replaced by empty fields. The
-                        ' parse still has to succeed first.
+                        ' For head 34671 the date fields are left empty.
                         CountValue = "" & TextHelper.Separator()
                         QuantityValue = "" & TextHelper.Separator()
                     End If
