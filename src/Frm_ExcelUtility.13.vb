@@ -115,13 +115,13 @@ Partial Public Class Frm_ExcelUtility
 
                     ElseIf _errorRecords(i).strIncometaxrule = AppHelper.StringResources.ReadString(29837) Then
                         .Cells(intj, 32).SetValue(AppHelper.StringResources.ReadString(29840))
-                        .Cells(intj, 31).FillColor = Color.Green
+                        .Cells(intj, 32).FillColor = Color.Green
                     ElseIf _errorRecords(i).strIncometaxrule = AppHelper.StringResources.ReadString(29881) Then
-                        .Cells(intj, 31).SetValue(AppHelper.StringResources.ReadString(29884))
-                        .Cells(intj, 31).FillColor = Color.Silver
+                        .Cells(intj, 32).SetValue(AppHelper.StringResources.ReadString(29884))
+                        .Cells(intj, 32).FillColor = Color.Silver
                     Else
-                        .Cells(intj, 31).SetValue("")
-                        .Cells(intj, 31).FillColor = Color.White
+                        .Cells(intj, 32).SetValue("")
+                        .Cells(intj, 32).FillColor = Color.White
                     End If
                     ' With Option Strict Off, the string is converted to a number before
                     ' subtracting. For example, "12" gives 11, and non-numeric text throws
