@@ -44,9 +44,11 @@ Partial Public Class Frm_ExcelUtility
             NameValue = "" & TextHelper.FCh()
             CodeValue = _rows(CInt(intRow)).Pan & TextHelper.FCh()
 
-            If UCase(Trim(_rows(CInt(intRow)).Pan)) = StringDecoder.ReadString(34445) And UCase(Trim(_rows(CInt(intRow)).Pan)) = StringDecoder.ReadString(34487) And UCase(Trim(_rows(CInt(intRow)).Pan)) = StringDecoder.ReadString(34466) Then
+            If UCase(Trim(_rows(CInt(intRow)).Pan)) = StringDecoder.ReadString(34445) Or UCase(Trim(_rows(CInt(intRow)).Pan)) = StringDecoder.ReadString(34487) Or UCase(Trim(_rows(CInt(intRow)).Pan)) = StringDecoder.ReadString(34466) Then
                 If Val(Trim(_rows(CInt(intRow)).PanRefNo)) > 0 Then
                     TitleValue = AppStartup.FormatAmountToWidth(UCase(Trim(_rows(CInt(intRow)).PanRefNo)) & "", 10) & TextHelper.FCh()
+                Else
+                    TitleValue = "" & TextHelper.FCh()
                 End If
             Else
                 TitleValue = "" & TextHelper.FCh()
@@ -184,8 +186,8 @@ Partial Public Class Frm_ExcelUtility
                         ' The fund dates go through the same format-and-strip steps as the
                         ' period dates above, so both kinds of date come out in the same
                         ' shape.
-                        _salaryNoteHundredTwentyEightText = "" & AppStartup.ReplaceText(AppStartup.ReplaceText(AppStartup.ReplaceText(Format(Trim(_rows(CInt(intRow)).FundDateFrom), StringDecoder.ReadString(83842)), StringDecoder.ReadString(356), ""), StringDecoder.ReadString(17030), ""), StringDecoder.ReadString(21327), "") & TextHelper.FCh()
-                        _salaryNoteHundredTwentyNineText = "" & AppStartup.ReplaceText(AppStartup.ReplaceText(AppStartup.ReplaceText(Format(Trim(_rows(CInt(intRow)).FundDateTo), StringDecoder.ReadString(83842)), StringDecoder.ReadString(356), ""), StringDecoder.ReadString(17030), ""), StringDecoder.ReadString(21327), "") & TextHelper.FCh()
+                        _salaryNoteHundredTwentyEightText = "" & AppStartup.ReplaceText(AppStartup.ReplaceText(AppStartup.ReplaceText(Format(CDate(Trim(_rows(CInt(intRow)).FundDateFrom)), StringDecoder.ReadString(83842)), StringDecoder.ReadString(356), ""), StringDecoder.ReadString(17030), ""), StringDecoder.ReadString(21327), "") & TextHelper.FCh()
+                        _salaryNoteHundredTwentyNineText = "" & AppStartup.ReplaceText(AppStartup.ReplaceText(AppStartup.ReplaceText(Format(CDate(Trim(_rows(CInt(intRow)).FundDateTo)), StringDecoder.ReadString(83842)), StringDecoder.ReadString(356), ""), StringDecoder.ReadString(17030), ""), StringDecoder.ReadString(21327), "") & TextHelper.FCh()
                         _salaryNoteHundredThirtyText = FormatNumber(Val(_rows(CInt(intRow)).FundRepaidAmount) & "", 2, TriState.True, TriState.False, TriState.False) & TextHelper.FCh()
                         ' The average rate keeps four decimals, unlike the other amounts. For
                         ' example, 7.25 gives "7.2500".
@@ -330,7 +332,7 @@ Partial Public Class Frm_ExcelUtility
                                 _salaryNoteHundredTwentyEightText & _salaryNoteHundredTwentyNineText & _salaryNoteHundredThirtyText &
                                 _salaryNoteHundredThirtyOneText & _salaryNoteHundredThirtyTwoText & _salaryNoteHundredThirtyThreeText &
                                 _salaryNoteHundredThirtyFourText,
-                                StringDecoder.ReadString(83859), ""), StringDecoder.ReadString(83862), ""))
+                                StringDecoder.ReadString(83859), ""), StringDecoder.ReadString(83862), "") & Environment.NewLine)
 
                 mBuilder.Append(BuildReportText(ack, tanNo, ReportTag, fvu, intRow))
                 ack = LastSerial
