@@ -23,6 +23,8 @@ Partial Public Class Frm_ExcelUtility
         Dim ret_str3 As Object
         Dim ret_str4 As Object
         Dim ret_str5 As Object
+        Dim pan_blank As Boolean = False
+        pan_blank = ("" & CallByName(CallByName(row_Detail!CommPan, Activation.StringDecoder.ReadString(83865), CallType.Get), Activation.StringDecoder.ReadString(83881), CallType.Get) = "No")
 
 
         ' Line index within this voucher. It starts at 1 for whichever amount comes first, so CGST
@@ -42,7 +44,7 @@ Partial Public Class Frm_ExcelUtility
             If CDbl(Activation.AppStartup.VersionText) >= 2020 Then
                 ' From version 2020 on, a CommPan entry reading exactly "No" blanks the amount.
                 ' The separator is still written so later columns keep their positions.
-                If ("" & CallByName(CallByName(row_Detail!CommPan, Activation.StringDecoder.ReadString(83865), CallType.Get), Activation.StringDecoder.ReadString(83881), CallType.Get) = "No") And CDbl(Activation.AppStartup.VersionText) >= 2020 Then
+                If pan_blank And CDbl(Activation.AppStartup.VersionText) >= 2020 Then
                     status_array = "" & Activation.TextHelper.Seperator()
                 Else
                     ' Two decimals, a leading zero, no parentheses and no digit grouping. For
@@ -74,7 +76,7 @@ Partial Public Class Frm_ExcelUtility
             ret_str4 = i & Activation.TextHelper.Seperator()
             ret_str5 = Activation.StringDecoder.ReadString(1042) & Activation.TextHelper.Seperator()
             If CDbl(Activation.AppStartup.VersionText) >= 2020 Then
-                If ("" & CallByName(CallByName(row_Detail!CommPan, Activation.StringDecoder.ReadString(83865), CallType.Get), Activation.StringDecoder.ReadString(83881), CallType.Get) = "No") And CDbl(Activation.AppStartup.VersionText) >= 2020 Then
+                If pan_blank And CDbl(Activation.AppStartup.VersionText) >= 2020 Then
                     status_array = "" & Activation.TextHelper.Seperator()
                 Else
                     status_array = FormatNumber(Val("" & row_Detail!CGST), 2, TriState.True, TriState.False, TriState.False) & Activation.TextHelper.Seperator()
@@ -99,7 +101,7 @@ Partial Public Class Frm_ExcelUtility
             ret_str4 = i & Activation.TextHelper.Seperator()
             ret_str5 = Activation.StringDecoder.ReadString(1057) & Activation.TextHelper.Seperator()
             If CDbl(Activation.AppStartup.VersionText) >= 2020 Then
-                If ("" & CallByName(CallByName(row_Detail!CommPan, Activation.StringDecoder.ReadString(83865), CallType.Get), Activation.StringDecoder.ReadString(83881), CallType.Get) = "No") And CDbl(Activation.AppStartup.VersionText) >= 2020 Then
+                If pan_blank And CDbl(Activation.AppStartup.VersionText) >= 2020 Then
                     status_array = "" & Activation.TextHelper.Seperator()
                 Else
                     status_array = FormatNumber(Val("" & row_Detail!IGST), 2, TriState.True, TriState.False, TriState.False) & Activation.TextHelper.Seperator()
