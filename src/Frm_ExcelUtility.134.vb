@@ -8,9 +8,9 @@ Partial Public Class Frm_ExcelUtility
     Private Function BuildReportText(ByVal serialNo As Double, ByVal panNo As String, ByVal deducteeName As String,
                                     ByVal narration As String,
                                     Optional ByVal rowIndex As Double = 0) As String
-        ' Runtime errors do not propagate here: execution continues with the next statement. This
-        ' covers a rowIndex outside _rows or a non-numeric VersionText.
-        On Error Resume Next
+        ' Runtime errors propagate to the caller. This covers a rowIndex outside _rows or a
+        ' non-numeric VersionText.
+        On Error GoTo 0
         Dim FsO As New Scripting.FileSystemObject
         Dim sltype, slSplit, slPan, slDeducteeName, Deducteecode, sSection, sTDSAmt, sDeduDate As Object
         Dim sb As New Text.StringBuilder
@@ -34,7 +34,7 @@ Partial Public Class Frm_ExcelUtility
             ' kept so later fields stay aligned.
             If CDbl(Activation.AppStartup.VersionText) >= 2020 Then
                 ' Trimmed and upper-cased, so values such as " nri " also match.
-                If Me._rows(CInt(rowIndex)).ResidentStatus.Trim.ToUpper = "NRI" And CDbl(Activation.AppStartup.VersionText) >= 2020 Then
+                If ("" & Me._rows(CInt(rowIndex)).ResidentStatus).Trim.ToUpper = "NRI" And CDbl(Activation.AppStartup.VersionText) >= 2020 Then
                     sTDSAmt = "" & ChrW(9)
                 Else
                     ' Two decimals, leading zero, no grouping and no parentheses, e.g. 1234.5
@@ -62,7 +62,7 @@ Partial Public Class Frm_ExcelUtility
             Deducteecode = SLNO & ChrW(9)
             sSection = "192J" & ChrW(9)
             If CDbl(Activation.AppStartup.VersionText) >= 2020 Then
-                If Me._rows(CInt(rowIndex)).ResidentStatus.Trim.ToUpper = "NRI" And CDbl(Activation.AppStartup.VersionText) >= 2020 Then
+                If ("" & Me._rows(CInt(rowIndex)).ResidentStatus).Trim.ToUpper = "NRI" And CDbl(Activation.AppStartup.VersionText) >= 2020 Then
                     sTDSAmt = "" & ChrW(9)
                 Else
                     sTDSAmt = FormatNumber(Val(_rows(CInt(rowIndex)).Amount2), 2, True, False, False) & ChrW(9)
@@ -89,7 +89,7 @@ Partial Public Class Frm_ExcelUtility
             Deducteecode = SLNO & ChrW(9)
             sSection = "194C" & ChrW(9)
             If CDbl(Activation.AppStartup.VersionText) >= 2020 Then
-                If Me._rows(CInt(rowIndex)).ResidentStatus.Trim.ToUpper = "NRI" And CDbl(Activation.AppStartup.VersionText) >= 2020 Then
+                If ("" & Me._rows(CInt(rowIndex)).ResidentStatus).Trim.ToUpper = "NRI" And CDbl(Activation.AppStartup.VersionText) >= 2020 Then
                     sTDSAmt = "" & ChrW(9)
                 Else
                     sTDSAmt = FormatNumber(Val(_rows(CInt(rowIndex)).Amount3), 2, True, False, False) & ChrW(9)
