@@ -130,6 +130,7 @@ Partial Public Class Frm_ExcelUtility
 
             Return str.ToString
         Catch Excep As Exception
+            MsgBox(Excep.Message.ToString, MsgBoxStyle.OkOnly)
 
         End Try
     End Function
