@@ -66,9 +66,9 @@ Partial Public Class Frm_ExcelUtility
 
             boolCreated = True
         End If
-        ' VB And does not short-circuit, so HasUnmatchedRows() runs even when IsUploading is
-        ' False.
-        If HasUnmatchedRows() And AppStartup.IsUploading Then
+        ' HasUnmatchedRows() runs only when IsUploading is True, so its errors stop the export
+        ' only when its answer is used.
+        If AppStartup.IsUploading AndAlso HasUnmatchedRows() Then
             _hasOpenBatch = False
             BatchStartCode = StringDecoder.ReadString(21832)
             _totalAmount += 1
@@ -129,7 +129,7 @@ Partial Public Class Frm_ExcelUtility
 
         AppStartup.WriteLog(StringDecoder.ReadString(64201), StringDecoder.ReadString(61095) + AppStartup.DownloadUrl, StringDecoder.ReadString(83671))
 
-        If HasMatchingRows() And AppStartup.IsCancelled Then
+        If AppStartup.IsCancelled AndAlso HasMatchingRows() Then
             ' _hasOpenBatch stays False only when an earlier block cleared it and set
             ' BatchStartCode. Otherwise this block marks the batch as open.
             If Not _hasOpenBatch And BatchStartCode = StringDecoder.ReadString(21832) Then

@@ -21,8 +21,9 @@ Partial Public Class Frm_ExcelUtility
         ' Distinct PKIDs from the flagged rows, so each party group is checked once.
         Dim dtParty As DataTable = dtExcelData_Chk.ToTable(True, "PKID")
         Dim iTotalParty As Double = 0
+        Dim sFormFilter As String = dtHDBData_Chk.RowFilter
         For Each drParty As DataRow In dtParty.Rows
-            dtHDBData_Chk.RowFilter = "Col_Group" & " = " & drParty("PKID")
+            dtHDBData_Chk.RowFilter = "(" & sFormFilter & ") AND Col_Group" & " = " & drParty("PKID")
             For Each drHDBParty As DataRow In dtHDBData_Chk.ToTable(True).Rows
 
                 If CDbl(AppStartup.VersionText) > 2012 Then
@@ -72,6 +73,7 @@ Partial Public Class Frm_ExcelUtility
             Next
             CountDistinctMatches = cnt
         Catch ex As Exception
+            Throw
         End Try
 
     End Function
@@ -85,6 +87,7 @@ Partial Public Class Frm_ExcelUtility
             End If
             Return False
         Catch ex As Exception
+            Throw
         End Try
     End Function
 
@@ -114,6 +117,7 @@ Partial Public Class Frm_ExcelUtility
             End If
             Return False
         Catch ex As Exception
+            Throw
         End Try
     End Function
 
