@@ -42,8 +42,8 @@ Partial Public Class Frm_ExcelUtility
         ' field's position.
         bh.Append(totalCount & TextHelper.NewLine())
 
-        ' If DownloadUrl matches none of the four values, no line is written here. The field count
-        ' then drops by one.
+        ' If DownloadUrl matches none of the four values, a blank line is written here so the
+        ' field count stays the same.
         If AppStartup.DownloadUrl = StringDecoder.ReadString(18055) Then
             bh.Append(StringDecoder.ReadString(18055) & TextHelper.NewLine())
         ElseIf AppStartup.DownloadUrl = StringDecoder.ReadString(29164) Then
@@ -52,6 +52,8 @@ Partial Public Class Frm_ExcelUtility
             bh.Append(StringDecoder.ReadString(29157) & TextHelper.NewLine())
         ElseIf AppStartup.DownloadUrl = StringDecoder.ReadString(29148) Then
             bh.Append(StringDecoder.ReadString(29148) & TextHelper.NewLine())
+        Else
+            bh.Append("" & TextHelper.NewLine())
         End If
         bh.Append(strType & TextHelper.NewLine())
         Dim correctionBatch As String = ""
