@@ -126,9 +126,10 @@ Partial Public Class Frm_ExcelUtility
                 matchCount = 1
             End If
 
-            ' If an exception occurs, it is swallowed and the function returns 0.
+            ' If an exception occurs, it is passed on to the caller.
             CountDistinctMatches2 = matchCount
         Catch ex As Exception
+            Throw
         End Try
     End Function
 End Class
