@@ -6,9 +6,9 @@ Partial Public Class Frm_ExcelUtility
 
     Private Function CountMatchingRows(ByVal CDR As Double) As Double
         Dim DV As DataView = New DataView(_sourceTable)
-        ' CDR becomes text in the current culture's number format, which the filter expression
-        ' must still parse.
-        DV.RowFilter = "Challan" & " = " & CDR & Activation.StringDecoder.ReadString(50406)
+        ' CDR becomes text in the invariant number format, which the filter expression
+        ' can parse.
+        DV.RowFilter = "Challan" & " = " & CDR.ToString(System.Globalization.CultureInfo.InvariantCulture) & Activation.StringDecoder.ReadString(50406)
         Dim ErrorCount As Integer = DV.Count
         Dim TempcountError As Double = Val(ErrorCount)
         Return TempcountError
