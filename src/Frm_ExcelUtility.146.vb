@@ -224,9 +224,10 @@ Partial Public Class Frm_ExcelUtility
                     StrRecord = StrRecord & _currentDeductee.BuyerPan & TextHelper.FieldSeparator()
 
                     ' _currentDeductee is a single field reused for every row, so a column not
-                    ' assigned on this row's path keeps the previous row's value. State is cleared
-                    ' up front for that reason.
+                    ' assigned on this row's path keeps the previous row's value. State and Remarks
+                    ' are cleared up front for that reason.
                     _currentDeductee.State = ""
+                    _currentDeductee.Remarks = ""
 
                     If AppStartup.HistoryRows(i).StatusCode = StringDecoder.ReadString(958) Then
 
