@@ -51,7 +51,9 @@ Partial Public Class Frm_ExcelUtility
         ' Lookup errors are skipped rather than raised; no match returns False.
         On Error Resume Next
         For Each dr As DataRow In _c5Rows
-            If dr("Col1") = ColName Then
+            Dim matched As Boolean = False
+            matched = (dr("Col1") = ColName)
+            If matched Then
                 Return True
             End If
         Next
