@@ -66,9 +66,9 @@ Partial Public Class Frm_ExcelUtility
 
                     _currentChallan.Ordinal = CStr(recordCount)
                     sWrite = sWrite & _currentChallan.Ordinal & TextHelper.FieldSeparator()
-                    ' This comparison does not use ToUpper, so a lowercase "o" takes the
-                    ' DeducteeRefNum branch.
-                    If row("Utype") = "O" Then
+                    ' This comparison uses ToUpper, so a lowercase "o" takes the same branch as
+                    ' "O".
+                    If row("Utype").ToString.ToUpper = "O" Then
                         _currentChallan.Quantity = IncrementRowCounter(CDbl(row("DeducteeCode")))
                     Else
                         _currentChallan.Quantity = row("DeducteeRefNum")
@@ -163,7 +163,7 @@ Partial Public Class Frm_ExcelUtility
                                 _currentChallan.Tag = ""
                             End If
                         ElseIf Len(Trim(CStr("" & row("CompanyTelNo")))) > 0 Then
-                            _currentChallan.Tag = AppStartup.FormatAmountToWidth(CStr("" & row("PANNo")), 10)
+                            _currentChallan.Tag = AppStartup.FormatAmountToWidth(CStr("" & row("CompanyTelNo")), 10)
                         Else
                             _currentChallan.Tag = ""
                         End If
@@ -200,7 +200,7 @@ Partial Public Class Frm_ExcelUtility
                     _currentChallan.Total = FormatNumber(Val("" & row("EmployerPF")), 2, TriState.True, TriState.False, TriState.False)
                     sWrite = sWrite & _currentChallan.Total & TextHelper.FieldSeparator()
 
-                    If row("Utype") = "O" Then
+                    If row("Utype").ToString.ToUpper = "O" Then
                         _currentChallan.Discount = ""
                         sWrite = sWrite & _currentChallan.Discount & TextHelper.FieldSeparator()
                     Else
@@ -215,7 +215,7 @@ Partial Public Class Frm_ExcelUtility
                         sWrite = sWrite & _currentChallan.Tax & TextHelper.FieldSeparator()
                     End If
 
-                    If row("Utype") = "O" Then
+                    If row("Utype").ToString.ToUpper = "O" Then
                         _currentChallan.Subtotal = ""
                         sWrite = sWrite & _currentChallan.Subtotal & TextHelper.FieldSeparator()
                     Else
