@@ -151,6 +151,8 @@ Partial Public Class Frm_ExcelUtility
                         Else
                             ReportLine.ShortCode = ""
                         End If
+                    Else
+                        ReportLine.ShortCode = ""
                     End If
                     StrVal = StrVal & ReportLine.ShortCode & TextHelper.FieldSeparator()
 
@@ -439,7 +441,11 @@ Partial Public Class Frm_ExcelUtility
             AppStartup.CloseWaitMessage()
             ' The message reports the running line counter and the name and PAN of the entry at
             ' index i, to locate the entry being processed.
-            MsgBox("Sheet : " & CStr(RowCounter.GrossIncome) & " == " & AppStartup.HistorySections(i).DeducteeName & " CP OR CH  == " & AppStartup.HistorySections(i).PAN & vbCrLf & ex.Message)
+            If i <= UBound(AppStartup.HistorySections) Then
+                MsgBox("Sheet : " & CStr(RowCounter.GrossIncome) & " == " & AppStartup.HistorySections(i).DeducteeName & " CP OR CH  == " & AppStartup.HistorySections(i).PAN & vbCrLf & ex.Message)
+            Else
+                MsgBox("Sheet : " & CStr(RowCounter.GrossIncome) & vbCrLf & ex.Message)
+            End If
 
         End Try
 
