@@ -111,6 +111,9 @@ Partial Public Class Frm_ExcelUtility
                     ElseIf row(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
                         _currentChallan.StatusText = StringDecoder.ReadString(34644)
                         str5 = str5 & _currentChallan.StatusText & TextHelper.Separator()
+                    Else
+                        _currentChallan.StatusText = ""
+                        str5 = str5 & _currentChallan.StatusText & TextHelper.Separator()
                     End If
 
                     _currentChallan.ShortCode = ""
