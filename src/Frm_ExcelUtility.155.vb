@@ -358,11 +358,11 @@ Partial Public Class Frm_ExcelUtility
                 End If
             Next
 
-            ' VB's And does not short-circuit, so all four tests run every time. FinYr_str
-            ' must parse as a number, and HistoryRows must have at least one element, even
-            ' when _isTemplateLoaded is False. Otherwise the exception goes to the Catch
-            ' below.
-            If _isTemplateLoaded And CDbl(FinYr_str) > 2012 And CDbl(AppStartup.HistoryRows(UBound(AppStartup.HistoryRows)).RecordNo) = ChallanRecNo Then
+            ' AndAlso stops at the first False test, so FinYr_str and HistoryRows are read
+            ' only when _isTemplateLoaded is True. Then FinYr_str must parse as a number, and
+            ' HistoryRows must have at least one element. Otherwise the exception goes to the
+            ' Catch below.
+            If _isTemplateLoaded AndAlso CDbl(FinYr_str) > 2012 AndAlso CDbl(AppStartup.HistoryRows(UBound(AppStartup.HistoryRows)).RecordNo) = ChallanRecNo Then
                 ' _excessAmount is set only when no error was flagged. Otherwise its earlier
                 ' value is kept.
                 If RowCounter.ErrorFlag = 0 Then
@@ -377,7 +377,7 @@ Partial Public Class Frm_ExcelUtility
             ' shown and the message is logged. Result_str is never assigned on this path, so
             ' the caller gets Nothing and all lines built so far are dropped.
             AppStartup.CloseWaitMessage()
-            MsgBox(StringDecoder.ReadString(85633) & CStr(RowCounter.GrossIncome) & StringDecoder.ReadString(76794) & AppStartup.HistorySections(I).DeducteeName & StringDecoder.ReadString(76829) & AppStartup.HistorySections(I).Pan & StringDecoder.ReadString(76854) & ex.Message)
+            MsgBox(StringDecoder.ReadString(85633) & CStr(RowCounter.GrossIncome) & StringDecoder.ReadString(76794) & If(I >= 0 AndAlso I <= UBound(AppStartup.HistorySections), AppStartup.HistorySections(I).DeducteeName, "") & StringDecoder.ReadString(76829) & If(I >= 0 AndAlso I <= UBound(AppStartup.HistorySections), AppStartup.HistorySections(I).Pan, "") & StringDecoder.ReadString(76854) & ex.Message)
             AppStartup.WriteLog(ex.Message.ToString(), StringDecoder.ReadString(85437) & AppStartup.DownloadUrl, StringDecoder.ReadString(85706))
         End Try
 
