@@ -301,7 +301,7 @@ Partial Public Class Frm_ExcelUtility
                             ReportLine.Email = ""
                         Else
                             ReportLine.Phone = getSectionCode27(Trim(CStr(AzRw(StringDecoder.ReadString(52677)))))
-                            ReportLine.Email = CStr(AzRw(StringDecoder.ReadString(58709)))
+                            ReportLine.Email = "" & AzRw(StringDecoder.ReadString(58709))
                         End If
                     Else
                         ReportLine.Phone = ""
@@ -360,8 +360,8 @@ Partial Public Class Frm_ExcelUtility
                         ' codes and are blank for every other code. Landline and Gender are filled
                         ' the same way in both branches.
                         If CDbl(acess) >= 2016 And (Trim(CStr(AzRw(StringDecoder.ReadString(57719)))) = StringDecoder.ReadString(34445) Or Trim(CStr(AzRw(StringDecoder.ReadString(57719)))) = StringDecoder.ReadString(34466) Or Trim(CStr(AzRw(StringDecoder.ReadString(57719)))) = StringDecoder.ReadString(34487)) Then
-                            ReportLine.Note = Trim(StripDisallowedChars(CStr(AzRw(StringDecoder.ReadString(59003)))) & "")
-                            ReportLine.Fax = Trim(StripDisallowedChars(CStr(AzRw(StringDecoder.ReadString(59018)))) & "")
+                            ReportLine.Note = Trim(StripDisallowedChars("" & AzRw(StringDecoder.ReadString(59003))) & "")
+                            ReportLine.Fax = Trim(StripDisallowedChars("" & AzRw(StringDecoder.ReadString(59018))) & "")
                             ReportLine.Website = StripDisallowedChars(stri)
                             ReportLine.Mobile = Trim("" & AzRw(StringDecoder.ReadString(59037)))
                             ' Landline is filled only when this cell equals that code. If the
@@ -480,7 +480,6 @@ Partial Public Class Frm_ExcelUtility
                         ReportLine.Occupation = ""
                         ReportLine.Employer = ""
                         ReportLine.Memo = ""
-                        str = str & ReportLine.Country & TextHelper.FieldSeparator()
                         str = str & ReportLine.Note & TextHelper.FieldSeparator()
                         str = str & ReportLine.Fax & TextHelper.FieldSeparator()
                         str = str & ReportLine.Website & TextHelper.FieldSeparator()
@@ -545,7 +544,7 @@ Partial Public Class Frm_ExcelUtility
             ' Batches written before the error stay written. The method then returns Nothing,
             ' because strResult is never assigned on this path.
             AppStartup.CloseWaitMessage()
-            MsgBox(StringDecoder.ReadString(85633) & CStr(RowCounter.GrossIncome) & StringDecoder.ReadString(76794) & AzRw(StringDecoder.ReadString(57820)) & StringDecoder.ReadString(85753) & AzRw(StringDecoder.ReadString(57719)) & StringDecoder.ReadString(76854) & ex.Message, MsgBoxStyle.OkOnly)
+            MsgBox(StringDecoder.ReadString(85633) & CStr(RowCounter.GrossIncome) & StringDecoder.ReadString(76794) & If(AzRw Is Nothing, "", AzRw(StringDecoder.ReadString(57820))) & StringDecoder.ReadString(85753) & If(AzRw Is Nothing, "", AzRw(StringDecoder.ReadString(57719))) & StringDecoder.ReadString(76854) & ex.Message, MsgBoxStyle.OkOnly)
         End Try
 
         Return strResult
