@@ -388,8 +388,10 @@ Partial Public Class Frm_ExcelUtility
         Catch ex As Exception
             AppStartup.CloseWaitMessage()
             ' The message names the line counter, party name and PAN of the section being
-            ' processed when the error occurred.
-            MsgBox(StringDecoder.ReadString(85633) & CStr(RowCounter.GrossIncome) & StringDecoder.ReadString(76794) & AppStartup.HistorySections(i).PartyName & StringDecoder.ReadString(76829) & AppStartup.HistorySections(i).PanNumber & StringDecoder.ReadString(76854) & ex.Message, MsgBoxStyle.OkOnly)
+            ' processed when the error occurred, or of the last section after the loop; none
+            ' when there are no sections.
+            i = Math.Min(i, UBound(AppStartup.HistorySections))
+            MsgBox(StringDecoder.ReadString(85633) & CStr(RowCounter.GrossIncome) & StringDecoder.ReadString(76794) & If(i >= 0, AppStartup.HistorySections(i).PartyName, "") & StringDecoder.ReadString(76829) & If(i >= 0, AppStartup.HistorySections(i).PanNumber, "") & StringDecoder.ReadString(76854) & ex.Message, MsgBoxStyle.OkOnly)
         End Try
         Return result
     End Function
