@@ -105,7 +105,7 @@ Partial Public Class Frm_ExcelUtility
                             _currentChallan.Name2 = SpaceReplace(CStr(datRow.Item(40))).Trim.ToUpper
                             tdsRule = tdsRule & _currentChallan.Name2 & TextHelper.Separator()
                         Else
-                            _currentChallan.Name2 = "" & datRow.Item(43).Value.FirstName
+                            _currentChallan.Name2 = "" & datRow.Item(43)
                             tdsRule = tdsRule & _currentChallan.Name2 & TextHelper.Separator()
                         End If
                     End If
@@ -252,7 +252,7 @@ Partial Public Class Frm_ExcelUtility
                     tdsRule = tdsRule & _currentChallan.Prefix & TextHelper.Separator()
 
                     If _currentChallan.StatusText = "Mrs." Then
-                        If UCase("" & datRow.Item(58)) = "M/s" Or UCase("" & datRow.Item(58)) = "NA" Or UCase("" & datRow.Item(58)) = "N" Then
+                        If UCase("" & datRow.Item(58)) = "M/S" Or UCase("" & datRow.Item(58)) = "NA" Or UCase("" & datRow.Item(58)) = "N" Then
                             _currentChallan.Unit = ""
                         Else
                             _currentChallan.Unit = "" & datRow.Item(58)
@@ -424,7 +424,16 @@ Partial Public Class Frm_ExcelUtility
             ' The wait message is closed before the message box is shown. Lines already
             ' written to LogWriter before the error stay written.
             AppStartup.CloseWaitMessage()
-            MsgBox("Error in format" & RowCounter.GrossIncome & " of " & AppStartup.HistorySections(CInt(TempPath)).CompanyCode & " Company   ---- " & datRow.Item(40) & " ---- " & ex.Message)
+            Dim strCompany As String = ""
+            Dim strRowKey As String = ""
+            Try
+                strCompany = "" & AppStartup.HistorySections(CInt(TempPath)).CompanyCode
+            Catch
+            End Try
+            If datRow IsNot Nothing Then
+                strRowKey = "" & datRow.Item(40)
+            End If
+            MsgBox("Error in format" & RowCounter.GrossIncome & " of " & strCompany & " Company   ---- " & strRowKey & " ---- " & ex.Message)
         End Try
 
         Return BuildReport4
