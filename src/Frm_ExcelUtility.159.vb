@@ -382,7 +382,11 @@ Partial Public Class Frm_ExcelUtility
             ' The wait message is closed first so it does not stay open over the error box. result
             ' is never assigned on this path.
             AppStartup.CloseWaitMessage()
-            MsgBox(StringDecoder.ReadString(85781) & CStr(RowCounter.GrossIncome) & StringDecoder.ReadString(85856) & AppStartup.HistorySections(r).DeducteeName & StringDecoder.ReadString(76829) & AppStartup.HistorySections(r).Deducteepan & StringDecoder.ReadString(76854) & ex.Message)
+            If AppStartup.HistorySections IsNot Nothing AndAlso r <= UBound(AppStartup.HistorySections) Then
+                MsgBox(StringDecoder.ReadString(85781) & CStr(RowCounter.GrossIncome) & StringDecoder.ReadString(85856) & AppStartup.HistorySections(r).DeducteeName & StringDecoder.ReadString(76829) & AppStartup.HistorySections(r).Deducteepan & StringDecoder.ReadString(76854) & ex.Message)
+            Else
+                MsgBox(StringDecoder.ReadString(85781) & CStr(RowCounter.GrossIncome) & StringDecoder.ReadString(76854) & ex.Message)
+            End If
         End Try
         Return result
     End Function
