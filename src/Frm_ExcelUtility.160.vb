@@ -22,7 +22,7 @@ Partial Public Class Frm_ExcelUtility
         sequence = startSequence
         ' A single row whose ReadString(15639) column equals zero is enough to set
         ' _isTemplateLoaded, so the loop stops at the first match.
-        Dim zeroRows = From zeroRow In _sourceTable Where zeroRow(StringDecoder.ReadString(15639)) = 0 Select zeroRow
+        Dim zeroRows = From zeroRow In _sourceTable Where zeroRow.RowState <> DataRowState.Deleted AndAlso Not zeroRow.IsNull(StringDecoder.ReadString(15639)) AndAlso zeroRow(StringDecoder.ReadString(15639)) = 0 Select zeroRow
         For Each foundRow As DataRow In zeroRows
             If foundRow(StringDecoder.ReadString(15639)) = 0 Then
                 _isTemplateLoaded = True
@@ -327,8 +327,8 @@ Partial Public Class Frm_ExcelUtility
                             .Phone = ""
                             .Email = ""
                         Else
-                            .Phone = Trim(r(StringDecoder.ReadString(52677)))
-                            .Email = r(StringDecoder.ReadString(58709))
+                            .Phone = Trim("" & r(StringDecoder.ReadString(52677)))
+                            .Email = "" & r(StringDecoder.ReadString(58709))
                         End If
                     Else
                         .Phone = ""
