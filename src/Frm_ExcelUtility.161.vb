@@ -61,9 +61,9 @@ Partial Public Class Frm_ExcelUtility
                 _currentChallan.Quantity = CStr(serialNo)
                 lineStr += _currentChallan.Quantity & TextHelper.Separator()
 
-                ' If the type cell matches none of the three values, no field is appended for this
-                ' position. StatusText then keeps the previous row's value, and the Unit check
-                ' below reads that value.
+                ' If the type cell matches none of the three values, an empty field is appended for
+                ' this position. StatusText is then empty, and the Unit check below reads that
+                ' value.
                 If row.Item(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(52093) Then
                     _currentChallan.StatusText = StringDecoder.ReadString(29815)
                     lineStr += _currentChallan.StatusText & TextHelper.Separator()
@@ -72,6 +72,9 @@ Partial Public Class Frm_ExcelUtility
                     lineStr += _currentChallan.StatusText & TextHelper.Separator()
                 ElseIf row.Item(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
                     _currentChallan.StatusText = StringDecoder.ReadString(34644)
+                    lineStr += _currentChallan.StatusText & TextHelper.Separator()
+                Else
+                    _currentChallan.StatusText = ""
                     lineStr += _currentChallan.StatusText & TextHelper.Separator()
                 End If
 
