@@ -56,16 +56,17 @@ Partial Public Class Frm_ExcelUtility
                 SerialNoS = SerialNoS & _currentChallan.Ordinal & TextHelper.LineBreak()
                 i = i + 1
                 _currentChallan.Quantity = CStr(i)
-                ' Exit For ends the whole loop, not just this row, so later rows are never read.
+                ' Continue For skips only this row, and later rows are still read.
                 ' RowCounter.GrossIncome and i have already been advanced for this row, but
                 ' nothing of it is appended.
                 If currentDataRow.Item(StringDecoder.ReadString(57719)) = "" And currentDataRow.Item(StringDecoder.ReadString(57820)) = "" Then
-                    Exit For
+                    Continue For
                 End If
                 SerialNoS = SerialNoS & _currentChallan.Quantity & TextHelper.LineBreak()
                 ' Only the exact texts "No", "YES" and "BLANK" add a status line. Any other
-                ' RECTIFY value adds no line here and leaves StatusText as it was for the previous
-                ' record, since _currentChallan is reused across rows.
+                ' RECTIFY value adds no line here and leaves StatusText empty, since it is
+                ' cleared first for each record.
+                _currentChallan.StatusText = ""
                 If currentDataRow.Item("RECTIFY") = "No" Then
                     _currentChallan.StatusText = "DDO/TO has not applied to Tin NSDL Portal for the concerned period"   ' If DDO/TO not applied for concerned period rectification
                     SerialNoS = SerialNoS & _currentChallan.StatusText & TextHelper.LineBreak()
