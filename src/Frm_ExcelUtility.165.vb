@@ -10,10 +10,10 @@ Partial Public Class Frm_ExcelUtility
     ''' </summary>
     Private Function ResolveReportLabel(ByVal formName As String) As String
         Dim TaxDeputesData As String
-        ' Read before any name is tested, so every call needs the cell at row 30, column B (the
-        ' indexes are zero-based) to show at least four characters, or Substring throws. Only the
+        ' Read before any name is tested, from the cell at row 30, column B (the indexes are
+        ' zero-based), taking at most its first four characters. Only the
         ' two year-dependent entries use it.
-        Dim YearTo As String = Activation.AppStartup.DataSheet.Cells(29, 1).DisplayText.ToString.Substring(0, 4)
+        Dim YearTo As String = Microsoft.VisualBasic.Left(Activation.AppStartup.DataSheet.Cells(29, 1).DisplayText.ToString, 4)
         ' These early entries compare without Trim, so leading or trailing spaces in formName stop
         ' them matching.
         If UCase(formName) = Activation.StringDecoder.ReadString(34745) Then
