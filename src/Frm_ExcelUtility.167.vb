@@ -31,7 +31,7 @@ Partial Public Class Frm_ExcelUtility
         ' The running count starts at vWhat and is raised before each use, so the first record
         ' gets vWhat + 1. For example, vWhat = 5 gives 6, 7, 8 and so on.
         vctr = vWhat
-        For Each row9 As DataRow In _sourceTable.AsEnumerable.Where(Function(rr9 As DataRow) IsNothing(rr9.Item(My.MySettings.Default.dbc367) = "") = False).Select(Function(rr9 As DataRow) rr9)
+        For Each row9 As DataRow In _sourceTable.AsEnumerable.Where(Function(rr9 As DataRow) ("" & rr9.Item(My.MySettings.Default.dbc367)) <> "").Select(Function(rr9 As DataRow) rr9)
             ' Only rows whose amount is zero, negative or blank are written. Val returns 0 for
             ' blank or non-numeric text, so those rows are included.
             If Val("" & row9.Item(StringDecoder.ReadString(15639))) <= 0 Then
@@ -67,9 +67,8 @@ Partial Public Class Frm_ExcelUtility
                 End If
 
                 ' vyear must parse as a number, or CDbl throws. From 2010 on, this field is set
-                ' for every row type. For earlier years it is set only for the two types tested
-                ' below. Other types leave it unassigned, so it keeps the value from the previous
-                ' row.
+                ' for every row type. For earlier years it is filled only for the two types tested
+                ' below. Other types get an empty field.
                 If CDbl(vyear) > 2009 Then
                     ' If the code matches any of the three values, or the amount cell is not
                     ' blank, the amount is formatted to width 9. Otherwise the field is empty.
@@ -88,6 +87,8 @@ Partial Public Class Frm_ExcelUtility
                     Else
                         _currentChallan.ShortCode = ""
                     End If
+                Else
+                    _currentChallan.ShortCode = ""
                 End If
                 str2 = str2 & _currentChallan.ShortCode & TextHelper.FieldSeparator()
 
@@ -158,9 +159,8 @@ Partial Public Class Frm_ExcelUtility
                     _currentChallan.Reference = ""
                     str2 = str2 & _currentChallan.Reference & TextHelper.FieldSeparator()
                 Else
-                    ' This read has no leading "" &, so a DBNull cell makes CStr throw
-                    ' InvalidCastException.
-                    _currentChallan.Reference = StripDisallowedChars(CStr(row9.Item(StringDecoder.ReadString(57820))))
+                    ' The leading "" & turns a DBNull cell into empty text before CStr.
+                    _currentChallan.Reference = StripDisallowedChars(CStr("" & row9.Item(StringDecoder.ReadString(57820))))
                     str2 = str2 & _currentChallan.Reference & TextHelper.FieldSeparator()
                 End If
 
@@ -188,9 +188,9 @@ Partial Public Class Frm_ExcelUtility
                     _currentChallan.Tax = FormatNumber(Val("" & row9.Item(StringDecoder.ReadString(23811))), 2, TriState.True, TriState.False, TriState.False)
                     str2 = str2 & _currentChallan.Tax & TextHelper.FieldSeparator()
                 Else
-                    ' This value goes to FormatNumber as text, not through Val. A blank or
-                    ' non-numeric cell throws InvalidCastException instead of giving 0.
-                    _currentChallan.Tax = FormatNumber("" & row9.Item(StringDecoder.ReadString(23811)), 2, TriState.True, TriState.False, TriState.False)
+                    ' This value goes to FormatNumber as text, not through Val. A blank cell gives
+                    ' 0, but a non-numeric cell throws InvalidCastException.
+                    _currentChallan.Tax = FormatNumber(If(Trim("" & row9.Item(StringDecoder.ReadString(23811))) = "", "0", "" & row9.Item(StringDecoder.ReadString(23811))), 2, TriState.True, TriState.False, TriState.False)
                     str2 = str2 & _currentChallan.Tax & TextHelper.FieldSeparator()
                 End If
 
@@ -198,8 +198,8 @@ Partial Public Class Frm_ExcelUtility
                     _currentChallan.Subtotal = ""
                     str2 = str2 & _currentChallan.Subtotal & TextHelper.FieldSeparator()
                 Else
-                    ' Same rule as the tax field: a blank or non-numeric cell throws.
-                    _currentChallan.Subtotal = FormatNumber("" & row9.Item(StringDecoder.ReadString(53457)), 2, TriState.True, TriState.False, TriState.False)
+                    ' Same rule as the tax field: a blank cell gives 0 and a non-numeric cell throws.
+                    _currentChallan.Subtotal = FormatNumber(If(Trim("" & row9.Item(StringDecoder.ReadString(53457))) = "", "0", "" & row9.Item(StringDecoder.ReadString(53457))), 2, TriState.True, TriState.False, TriState.False)
                     str2 = str2 & _currentChallan.Subtotal & TextHelper.FieldSeparator()
                 End If
 
@@ -210,8 +210,8 @@ Partial Public Class Frm_ExcelUtility
                     _currentChallan.Rate = ""
                     str2 = str2 & _currentChallan.Rate & TextHelper.FieldSeparator()
                 Else
-                    ' Same rule as the tax field: a blank or non-numeric cell throws.
-                    _currentChallan.Rate = FormatNumber("" & row9.Item(StringDecoder.ReadString(57849)), 2, TriState.True, TriState.False, TriState.False)
+                    ' Same rule as the tax field: a blank cell gives 0 and a non-numeric cell throws.
+                    _currentChallan.Rate = FormatNumber(If(Trim("" & row9.Item(StringDecoder.ReadString(57849))) = "", "0", "" & row9.Item(StringDecoder.ReadString(57849))), 2, TriState.True, TriState.False, TriState.False)
                     str2 = str2 & _currentChallan.Rate & TextHelper.FieldSeparator()
                 End If
 
@@ -381,7 +381,7 @@ Partial Public Class Frm_ExcelUtility
 
         ' After the loop, vfnumber is 0 only when no row qualified. In that case the write
         ' receives an empty buffer.
-        If vfnumber < 10000 Then
+        If vfnumber <= 10000 Then
             vfnumber = 0
 
             LicenseValidator.LogWriter.Write(vstr)
