@@ -81,6 +81,8 @@ Partial Public Class Frm_ExcelUtility
                     Else
                         _currentChallan.ShortCode = ""
                     End If
+                Else
+                    _currentChallan.ShortCode = ""
                 End If
                 stline = stline + _currentChallan.ShortCode + TextHelper.Separator()
                 ' Rows in the 28199 mode leave many fields blank below, so only the shared fields
@@ -175,9 +177,9 @@ Partial Public Class Frm_ExcelUtility
                     _currentChallan.Tax = FormatNumber(Val(AppStartup.TaxSections(CInt(i)).TaxDeposited), 2, TriState.True, TriState.False, TriState.False)
                     stline = stline + _currentChallan.Tax + TextHelper.Separator()
                 Else
-                    ' Unlike the mode above, the text goes to FormatNumber without Val. A blank or
-                    ' non-numeric TaxDeposited raises an exception here instead of becoming 0.00.
-                    _currentChallan.Tax = FormatNumber(AppStartup.TaxSections(CInt(i)).TaxDeposited, 2, TriState.True, TriState.False, TriState.False)
+                    ' Unlike the mode above, the text goes to FormatNumber without Val. A blank
+                    ' TaxDeposited becomes 0.00, while non-numeric text raises an exception here.
+                    _currentChallan.Tax = FormatNumber(If(Trim(AppStartup.TaxSections(CInt(i)).TaxDeposited) = "", "0", AppStartup.TaxSections(CInt(i)).TaxDeposited), 2, TriState.True, TriState.False, TriState.False)
                     stline = stline + _currentChallan.Tax + TextHelper.Separator()
                 End If
                 If AppStartup.TaxSections(CInt(i)).RowMode = StringDecoder.ReadString(28087) Then
