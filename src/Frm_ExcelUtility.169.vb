@@ -315,9 +315,9 @@ Partial Public Class Frm_ExcelUtility
             Return strCompanyViewLog.ToString
 
         Catch ex As Exception
-            ' Shows the serial counter at the point of failure. It already counts the failing
-            ' row if the increment had run.
-            MsgBox(RowCounter.GrossIncome)
+            ' Shows the serial counter at the point of failure, with the error message. It
+            ' already counts the failing row if the increment had run.
+            MsgBox(RowCounter.GrossIncome & Environment.NewLine & ex.Message)
 
         End Try
         Return Nothing
