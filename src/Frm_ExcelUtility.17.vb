@@ -13,6 +13,7 @@ Partial Public Class Frm_ExcelUtility
         ' Every cell write up to EndUpdate is batched, and each BeginUpdate must be matched by one
         ' EndUpdate.
         AppStartup.SourceWorkbook.BeginUpdate()
+        Try
         With AppStartup.SummarySheet
             ' _records must hold at least _rowCount entries. When _rowCount is 0, no row is
             ' written.
@@ -116,7 +117,9 @@ Partial Public Class Frm_ExcelUtility
                 i = i + 1
             Next
         End With
+        Finally
         AppStartup.SourceWorkbook.EndUpdate()
+        End Try
     End Sub
 
 End Class
