@@ -69,9 +69,9 @@ Partial Public Class Frm_ExcelUtility
                         _currentDeductee.tdsReviseSizeS19PaidTdsDeducted = AppStartup.FormatAmountToWidth(AppStartup.HistoryItems(i).tdsExcelTdsDeductedColumn14, 5)
                     End If
                 Else
-                    ' Whether column 14 is empty decides if the field is filled, but the amount
-                    ' written comes from column 11.
-                    _currentDeductee.tdsReviseSizeS19PaidTdsDeducted = IIf(Len(AppStartup.HistoryItems(i).tdsExcelTdsDeductedColumn14) > 0, AppStartup.FormatAmountToWidth(AppStartup.HistoryItems(i).tdsExcelAmtCredited11, 5), "")
+                    ' Whether column 14 is empty decides if the field is filled, and the amount
+                    ' written comes from column 14.
+                    _currentDeductee.tdsReviseSizeS19PaidTdsDeducted = IIf(Len(AppStartup.HistoryItems(i).tdsExcelTdsDeductedColumn14) > 0, AppStartup.FormatAmountToWidth(AppStartup.HistoryItems(i).tdsExcelTdsDeductedColumn14, 5), "")
                 End If
                 myLine = myLine + _currentDeductee.tdsReviseSizeS19PaidTdsDeducted + TextHelper.Seperator()
                 ' LicenseKey is True only when the category equals ReadString(958) and
