@@ -95,6 +95,8 @@ Partial Public Class Frm_ExcelUtility
                         _currentDeductee.TaxValue = ""
                     ElseIf Len(Trim("" & dr(StringDecoder.ReadString(53034)))) > 0 And Len(Trim("" & dr(StringDecoder.ReadString(53500)))) > 0 Then
                         _currentDeductee.TaxValue = Trim("" & dr(StringDecoder.ReadString(53034)))
+                    Else
+                        _currentDeductee.TaxValue = ""
                     End If
                     gstrline = gstrline & _currentDeductee.TaxValue & TextHelper.DoubleQuote()
 
