@@ -78,6 +78,8 @@ Partial Public Class Frm_ExcelUtility
                     _currentDeductee.KeyPayment = ""
                 ElseIf Len(Trim(AppStartup.AuditItems(icnt).Last_KeyPayment)) > 0 And Len(Trim(AppStartup.AuditItems(icnt).Pay_CIN)) > 0 Then
                     _currentDeductee.KeyPayment = Trim(AppStartup.AuditItems(icnt).Last_KeyPayment)
+                Else
+                    _currentDeductee.KeyPayment = ""
                 End If
                 strChallan = strChallan + _currentDeductee.KeyPayment + TextHelper.Separator()
 
