@@ -210,19 +210,18 @@ Partial Public Class Frm_ExcelUtility
                             PanText = TextHelper.ToText(AppStartup.SummarySheet.Cells(row, 2).DisplayText)
                             _salaryNoteThirtyThreeText = Replace(Replace(Replace(Trim(AppStartup.SummarySheet.Cells(row, 4).DisplayText), "[DELETETHIS]", "", 1, -1, CompareMethod.Binary), "[NODISPLAY]", "", 1, -1, CompareMethod.Binary), "[NOMENU]", "", 1, -1, CompareMethod.Binary) + TextHelper.NewLine
 
-                            ' The argument is the cell's display text, which is a string, so the
-                            ' 0.00 format has no effect. The amount goes out exactly as shown in
-                            ' the sheet. The stored-section branch uses FormatNumber instead, so
-                            ' the same cell can read differently in the two places.
-                            _salaryNoteThirtyFourText = String.Format("{0:0.00}", AppStartup.SummarySheet.Cells(row, 11).DisplayText) + TextHelper.NewLine
-                            _salaryNoteThirtyFiveText = String.Format("{0:0.00}", AppStartup.SummarySheet.Cells(row, 12).DisplayText) + TextHelper.NewLine
-                            _salaryNoteThirtySixText = String.Format("{0:0.00}", AppStartup.SummarySheet.Cells(row, 13).DisplayText) + TextHelper.NewLine
-                            _salaryNoteThirtySevenText = String.Format("{0:0.00}", AppStartup.SummarySheet.Cells(row, 14).DisplayText) + TextHelper.NewLine
+                            ' Amounts are formatted with FormatNumber, as in the stored-section
+                            ' branch, so the same cell reads the same in both places. A blank cell
+                            ' stays an empty field instead of reaching FormatNumber.
+                            _salaryNoteThirtyFourText = If(Trim(AppStartup.SummarySheet.Cells(row, 11).DisplayText) = "", "", FormatNumber(Trim(AppStartup.SummarySheet.Cells(row, 11).DisplayText), 2, TriState.True, TriState.False, TriState.False)) + TextHelper.NewLine
+                            _salaryNoteThirtyFiveText = If(Trim(AppStartup.SummarySheet.Cells(row, 12).DisplayText) = "", "", FormatNumber(Trim(AppStartup.SummarySheet.Cells(row, 12).DisplayText), 2, TriState.True, TriState.False, TriState.False)) + TextHelper.NewLine
+                            _salaryNoteThirtySixText = If(Trim(AppStartup.SummarySheet.Cells(row, 13).DisplayText) = "", "", FormatNumber(Trim(AppStartup.SummarySheet.Cells(row, 13).DisplayText), 2, TriState.True, TriState.False, TriState.False)) + TextHelper.NewLine
+                            _salaryNoteThirtySevenText = If(Trim(AppStartup.SummarySheet.Cells(row, 14).DisplayText) = "", "", FormatNumber(Trim(AppStartup.SummarySheet.Cells(row, 14).DisplayText), 2, TriState.True, TriState.False, TriState.False)) + TextHelper.NewLine
                             _salaryNoteThirtyEightText = "" + TextHelper.NewLine
-                            _salaryNoteThirtyNineText = String.Format("{0:0.00}", AppStartup.SummarySheet.Cells(row, 16).DisplayText) + TextHelper.NewLine
+                            _salaryNoteThirtyNineText = If(Trim(AppStartup.SummarySheet.Cells(row, 16).DisplayText) = "", "", FormatNumber(Trim(AppStartup.SummarySheet.Cells(row, 16).DisplayText), 2, TriState.True, TriState.False, TriState.False)) + TextHelper.NewLine
                             _salaryNoteFortyText = "" + TextHelper.NewLine
-                            _salaryNoteFortyOneText = String.Format("{0:0.00}", AppStartup.SummarySheet.Cells(row, 5).DisplayText) + TextHelper.NewLine
-                            _salaryNoteFortyTwoText = String.Format("{0:0.00}", AppStartup.SummarySheet.Cells(row, 6).DisplayText) + TextHelper.NewLine
+                            _salaryNoteFortyOneText = If(Trim(AppStartup.SummarySheet.Cells(row, 5).DisplayText) = "", "", FormatNumber(Trim(AppStartup.SummarySheet.Cells(row, 5).DisplayText), 2, TriState.True, TriState.False, TriState.False)) + TextHelper.NewLine
+                            _salaryNoteFortyTwoText = If(Trim(AppStartup.SummarySheet.Cells(row, 6).DisplayText) = "", "", FormatNumber(Trim(AppStartup.SummarySheet.Cells(row, 6).DisplayText), 2, TriState.True, TriState.False, TriState.False)) + TextHelper.NewLine
 
                             dtTDSDate = CDate(AppStartup.SummarySheet.Cells(row, 7).DisplayText)
                             DedDate = dtTDSDate.ToString("dd/MM/yyyy")
