@@ -307,6 +307,11 @@ Partial Public Class Frm_ExcelUtility
                                 _salaryNoteSixtyOneText = "" & TextHelper.FieldSeparator()
                                 _salaryNoteSixtyTwoText = "" & TextHelper.FieldSeparator()
                             End If
+                        Else
+                            _salaryNoteFiftyNineText = "" & TextHelper.FieldSeparator()
+                            _salaryNoteSixtyText = "" & TextHelper.FieldSeparator()
+                            _salaryNoteSixtyOneText = "" & TextHelper.FieldSeparator()
+                            _salaryNoteSixtyTwoText = "" & TextHelper.FieldSeparator()
                         End If
                         ' The same three removals used on the name are applied to the whole
                         ' assembled line, separators included. The nil-deduction line above is not
