@@ -26,9 +26,9 @@ Partial Public Class Frm_ExcelUtility
 
             RowCounter.GrossIncome = intLastSlno + 1
             Dim wbNImp As New Scripting.FileSystemObject()
-            ' BottomRowIndex is zero-based, so subtracting 1 leaves the last row of the used range
-            ' unread. The loop also starts at 2, which skips rows 0 and 1.
-            Dim intEndRowIndex As Integer = AppStartup.SummarySheet.GetDataRange.BottomRowIndex - 1
+            ' BottomRowIndex is zero-based, so the inclusive loop reads up to the last row of the
+            ' used range. The loop also starts at 2, which skips rows 0 and 1.
+            Dim intEndRowIndex As Integer = AppStartup.SummarySheet.GetDataRange.BottomRowIndex
             ' The row index lives in LicenseValidator.RetryCount rather than in a local. After the
             ' loop it therefore still holds the last row read.
             For LicenseValidator.RetryCount = 2 To intEndRowIndex
