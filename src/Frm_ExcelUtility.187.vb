@@ -89,7 +89,7 @@ Partial Public Class Frm_ExcelUtility
         If UCase(Trim(section)) = "194I" Then
             getSectionCodeFY2013 = "194I"
         ElseIf UCase(Trim(section)) = "194A" Then
-            getSectionCodeFY2013 = "194H"
+            getSectionCodeFY2013 = "194A"
         ElseIf UCase(Trim(section)) = "194J" Then
             getSectionCodeFY2013 = "194J"
         ElseIf UCase(Trim(section)) = "194C" Then
@@ -138,7 +138,7 @@ Partial Public Class Frm_ExcelUtility
             getSectionCodeFY2013 = "1942"
         ElseIf UCase(Trim(section)) = "1943" Then
             getSectionCodeFY2013 = "1943"
-        ElseIf UCase(section) = "26QE" Then
+        ElseIf UCase(Trim(section)) = "26QE" Then
             getSectionCodeFY2013 = "26QE"
         ElseIf UCase(Trim(section)) = "194LBB" Or UCase(Trim(section)) = "194LBA_I" Or UCase(Trim(section)) = "194LBA_II" Then
             If UCase(Trim(section)) = "194LBA_I" Then
@@ -156,7 +156,7 @@ Partial Public Class Frm_ExcelUtility
             getSectionCodeFY2013 = "26QB"
         ElseIf UCase(Trim(section)) = "26QA" Then
             getSectionCodeFY2013 = "26QA"
-        ElseIf UCase(section) = "196B" Then
+        ElseIf UCase(Trim(section)) = "196B" Then
             getSectionCodeFY2013 = "196BA"
         ElseIf UCase(Trim(section)) = "196A" Then
             getSectionCodeFY2013 = "196B"
