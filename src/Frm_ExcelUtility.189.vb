@@ -117,7 +117,15 @@ Partial Public Class Frm_ExcelUtility
         Dim query As String = "SELECT * FROM Win32_PingStatus WHERE Address = '" & url & "'"
         Dim wmiService As Object = GetObject("winmgmts:")
         Dim pingResult As Object = wmiService.ExecQuery(query)
-        CheckUrlAvailable = CBool(pingResult.Count)
+        CheckUrlAvailable = False
+        For Each pingReply As Object In pingResult
+            Dim statusCode As Object = pingReply.StatusCode
+            If IsNumeric(statusCode) Then
+                If CLng(statusCode) = 0 Then
+                    CheckUrlAvailable = True
+                End If
+            End If
+        Next
     End Function
     Private Sub PrepareTempFolder()
         _selectedFilePath = "https://updates.example/tds/"
@@ -146,7 +154,7 @@ Partial Public Class Frm_ExcelUtility
 
     Private Sub CheckForUpdate()
         Dim myBackupPath As String = System.Windows.Forms.Application.StartupPath & "\" & "BackUpFolder"
-        Dim versionPath As String = Nothing
+        Dim versionPath As String = System.Windows.Forms.Application.StartupPath & "\" & "Web-eTSC.xml"
         If System.IO.File.Exists(System.Windows.Forms.Application.StartupPath & "\" & "Web-eTDS.xml") = False Then
             versionPath = System.Windows.Forms.Application.StartupPath & "\" & "Web-eTSC.xml"
         End If
@@ -235,7 +243,7 @@ Partial Public Class Frm_ExcelUtility
                         P.Kill()
                     Next
                     If System.IO.File.Exists(System.Windows.Forms.Application.StartupPath & "\" & "Web-eTDS.txt") = False Then
-                        System.IO.File.Create(System.Windows.Forms.Application.StartupPath & "\" & "Web-eTDS.txt")
+                        System.IO.File.Create(System.Windows.Forms.Application.StartupPath & "\" & "Web-eTDS.txt").Close()
                     End If
                     System.Diagnostics.Process.Start(System.Windows.Forms.Application.StartupPath & "\" & "BackUpFolder")
                     System.Windows.Forms.Application.Exit()
@@ -275,7 +283,8 @@ Partial Public Class Frm_ExcelUtility
                 Call cWebGet.ReadUrl(url, cFile)
                 Call AppStartup.CloseWaitMessage()
             Catch ex As Exception
-
+                Call AppStartup.CloseWaitMessage()
+                Call AppStartup.WriteLog("Web-e-TDS", Me.Name, "Read URL failed: " + ex.Message)
             End Try
         Else
             Try
