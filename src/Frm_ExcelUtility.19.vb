@@ -22,9 +22,10 @@ Partial Public Class Frm_ExcelUtility
     ''' <summary>
     ''' Writes the current DetailRecord and HeaderRecord into the worksheet for the form type held
     ''' in AppStartup.DownloadUrl. Each form type has its own cell layout. The method then ends the
-    ''' workbook update and logs the result, or logs the exception message.
+    ''' workbook update and logs the result, or logs the exception message and ends the update.
     ''' </summary>
     Private Sub FillReportSheet()
+        Dim updateEnded As Boolean = False
         Try
             ' Cells is indexed (row, column) from zero, so inc = 1 is column B. Several writes
             ' further down use the literal 1 for this same column.
@@ -147,7 +148,7 @@ Partial Public Class Frm_ExcelUtility
 
                     ' _errorRecords must hold at least one element at this point. If it is empty
                     ' or missing, an exception is raised, the rest of this sheet is not written
-                    ' and EndUpdate is skipped.
+                    ' and the Catch ends the update.
                     .Cells(15, 11).SetValue(_errorRecords(0).BranchName)
 
                     .Cells(16, 4).SetValue("CBDT")
@@ -490,14 +491,16 @@ Partial Public Class Frm_ExcelUtility
             ' These log calls and EndUpdate run only if nothing above threw. They also run when no
             ' form type matched and no cell was written.
             AppStartup.WriteLog(StringDecoder.ReadString(32481), StringDecoder.ReadString(32506), StringDecoder.ReadString(32565))
-            ' If any write or conversion above fails, the Catch logs and returns without reaching
-            ' this call.
+            ' If any write or conversion above fails, the Catch logs and ends the update instead
+            ' of this call.
             AppStartup.SourceWorkbook.EndUpdate()
+            updateEnded = True
             AppStartup.WriteLog(StringDecoder.ReadString(32594), StringDecoder.ReadString(32619), StringDecoder.ReadString(32565))
         Catch ex As Exception
             ' Only the message is logged, with the form name as source. Cells written before the
             ' failure stay in the workbook, so the sheet can be left partly filled.
             AppStartup.WriteLog(ex.Message, Me.Name, StringDecoder.ReadString(32156))
+            If Not updateEnded Then AppStartup.SourceWorkbook.EndUpdate()
         End Try
     End Sub
 
