@@ -427,6 +427,7 @@ ShowStatus:
             AppStartup.CloseWaitMessage()
 
         Catch ex As Exception
+            SpreadsheetControl1.EndUpdate()
             AppStartup.CloseWaitMessage()
             AppStartup.WriteLog(ex, Me.Name, StringDecoder.ReadString(88801))
         End Try
