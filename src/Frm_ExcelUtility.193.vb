@@ -8,6 +8,8 @@ Imports Activation
 Partial Public Class Frm_ExcelUtility
     Inherits System.Windows.Forms.Form
 
+    Private _lastSaveSucceeded As Boolean
+
     Private Sub ResetTotalsRow()
         AppStartup.ReportSheet = SpreadsheetControl1.Document.Worksheets(ReadConfigValue("IncStatement"))
         RowCount = 0
@@ -21,7 +23,7 @@ Partial Public Class Frm_ExcelUtility
     End Sub
     Private Sub WriteMatchedRow(ByVal SoicalCode As String, ByVal RacketVisa As Double, ByVal RacketMasterCard As Double, ByVal CashVisa As Double, ByVal CashMasterCard As Double,
                                  ByVal Total As Double, ByVal BycrcardVisa As Double, ByVal BycrcardMasterCard As Double, ByVal BycrcardTotal As Double)
-        On Error Resume Next
+        Try
 
         Dim workbook As IWorkbook = SpreadsheetControl1.Document
         AppStartup.ReportSheet = workbook.Worksheets(ReadConfigValue("IncStatement"))
@@ -54,6 +56,9 @@ Partial Public Class Frm_ExcelUtility
                 End If
             End If
         Next
+        Catch ex As Exception
+            AppStartup.WriteLog(ex, Me.Name, "Error in Write Matched Row")
+        End Try
     End Sub
     Private Sub RecalculateRows()
 
@@ -101,8 +106,10 @@ Partial Public Class Frm_ExcelUtility
         Try
             If MsgBox("Save before exiting?", vbYesNo + vbInformation) = vbYes Then
                 btn_Save_Click(sender, e)
-                ' btn_Save_Click catches its own errors, so the process exits even when the save
-                ' fails; answering No leaves the form open.
+                ' btn_Save_Click catches its own errors, so the process exits only when the save
+                ' completed; answering No exits without saving.
+                If _lastSaveSucceeded Then Environment.Exit(0)
+            Else
                 Environment.Exit(0)
             End If
         Catch ex As Exception
@@ -138,6 +145,7 @@ Partial Public Class Frm_ExcelUtility
         Return True
     End Function
     Public Sub btn_Save_Click(sender As Object, e As EventArgs) Handles SaveExcelToolStripMenuItem.Click, btn_Save.Click
+        _lastSaveSucceeded = False
         Try
 
 
@@ -150,8 +158,12 @@ Partial Public Class Frm_ExcelUtility
                 AppStartup.ShowWaitMessage("C:\Temp_NAK")
 
                 ' Xlsm keeps any macros in the workbook.
-                SpreadsheetControl1.Document.SaveDocument(AppStartup.ActiveFilePath, DocumentFormat.Xlsm)
-                AppStartup.CloseWaitMessage()
+                Try
+                    SpreadsheetControl1.Document.SaveDocument(AppStartup.ActiveFilePath, DocumentFormat.Xlsm)
+                Finally
+                    AppStartup.CloseWaitMessage()
+                End Try
+                _lastSaveSucceeded = True
                 Dim result As MsgBoxResult = MsgBox("Data Save succesfully...")
             End If
 
