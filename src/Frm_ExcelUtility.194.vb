@@ -139,7 +139,7 @@ Partial Public Class Frm_ExcelUtility
             Thread.Sleep(CInt(GetDelayTimeFromFile()))
 
             Try
-                While Val(hwnd) > 0
+                While hwnd = IntPtr.Zero
 
                     If CDbl(AppStartup.VersionText) > 2009 Then
                         hwnd = FindWindow(vbNullString, StringDecoder.ReadString(90640))
