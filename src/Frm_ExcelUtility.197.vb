@@ -33,6 +33,7 @@ Partial Public Class Frm_ExcelUtility
 
         ' Any exception ends the method quietly. Range settings applied before the failing call
         ' stay in place.
+        Dim updateBegun As Boolean = False
         Try
 
             ' The four branches differ only in the DownloadUrl value they match and, for the last
@@ -53,8 +54,10 @@ Partial Public Class Frm_ExcelUtility
                     If AppStartup.DataSheet.Cells(1, 2).DisplayText = StringDecoder.ReadString(62722) Then
                         ' BeginUpdate and EndUpdate bracket the range changes so the control
                         ' applies them as one batch. Each BeginUpdate here pairs with the
-                        ' EndUpdate at the end of its own branch.
+                        ' EndUpdate at the end of its own branch, or with the one in the Catch
+                        ' block when a call between them fails.
                         AppStartup.SourceWorkbook.BeginUpdate()
+                        updateBegun = True
                         ' The sheet is unprotected before any range is changed. A sheet that is
                         ' not protected is left as it is.
                         If AppStartup.DataSheet.IsProtected Then
@@ -85,6 +88,7 @@ Partial Public Class Frm_ExcelUtility
                     Else
                         ' Any other text in C2, including an empty cell, takes this white layout.
                         AppStartup.SourceWorkbook.BeginUpdate()
+                        updateBegun = True
                         If AppStartup.DataSheet.IsProtected Then
                             Dim unprotected As Boolean = AppStartup.DataSheet.Unprotect(StringDecoder.ReadString(31643))
                         End If
@@ -133,6 +137,7 @@ Partial Public Class Frm_ExcelUtility
                     AppStartup.DataSheet = AppStartup.SourceWorkbook.Worksheets(StringDecoder.ReadString(31610))
                     If AppStartup.DataSheet.Cells(1, 2).DisplayText = StringDecoder.ReadString(62722) Then
                         AppStartup.SourceWorkbook.BeginUpdate()
+                        updateBegun = True
                         If AppStartup.DataSheet.IsProtected Then
                             Dim unprotected As Boolean = AppStartup.DataSheet.Unprotect(StringDecoder.ReadString(31643))
                         End If
@@ -155,6 +160,7 @@ Partial Public Class Frm_ExcelUtility
                         AppStartup.SourceWorkbook.EndUpdate()
                     Else
                         AppStartup.SourceWorkbook.BeginUpdate()
+                        updateBegun = True
                         If AppStartup.DataSheet.IsProtected Then
                             AppStartup.DataSheet.Unprotect(StringDecoder.ReadString(31643))
                         End If
@@ -191,6 +197,7 @@ Partial Public Class Frm_ExcelUtility
                     AppStartup.DataSheet = AppStartup.SourceWorkbook.Worksheets(StringDecoder.ReadString(31610))
                     If AppStartup.DataSheet.Cells(1, 2).DisplayText = StringDecoder.ReadString(62722) Then
                         AppStartup.SourceWorkbook.BeginUpdate()
+                        updateBegun = True
                         If AppStartup.DataSheet.IsProtected Then
                             Dim unprotected As Boolean = AppStartup.DataSheet.Unprotect(StringDecoder.ReadString(31643))
                         End If
@@ -213,6 +220,7 @@ Partial Public Class Frm_ExcelUtility
                         AppStartup.SourceWorkbook.EndUpdate()
                     Else
                         AppStartup.SourceWorkbook.BeginUpdate()
+                        updateBegun = True
                         If AppStartup.DataSheet.IsProtected Then
                             Dim unprotected As Boolean = AppStartup.DataSheet.Unprotect(StringDecoder.ReadString(31643))
                         End If
@@ -250,6 +258,7 @@ Partial Public Class Frm_ExcelUtility
                     AppStartup.DataSheet = AppStartup.SourceWorkbook.Worksheets(StringDecoder.ReadString(32446))
                     If AppStartup.DataSheet.Cells(1, 2).DisplayText = StringDecoder.ReadString(62722) Then
                         AppStartup.SourceWorkbook.BeginUpdate()
+                        updateBegun = True
                         If AppStartup.DataSheet.IsProtected Then
                             Dim unprotected As Boolean = AppStartup.DataSheet.Unprotect(StringDecoder.ReadString(31643))
                         End If
@@ -272,6 +281,7 @@ Partial Public Class Frm_ExcelUtility
                         AppStartup.SourceWorkbook.EndUpdate()
                     Else
                         AppStartup.SourceWorkbook.BeginUpdate()
+                        updateBegun = True
                         If AppStartup.DataSheet.IsProtected Then
                             Dim unprotected As Boolean = AppStartup.DataSheet.Unprotect(StringDecoder.ReadString(31643))
                         End If
@@ -304,6 +314,7 @@ Partial Public Class Frm_ExcelUtility
             End If
 
         Catch ex As Exception
+            If updateBegun Then AppStartup.SourceWorkbook.EndUpdate()
 
         End Try
 
