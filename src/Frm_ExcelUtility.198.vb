@@ -113,8 +113,9 @@ Partial Public Class Frm_ExcelUtility
                         ' leaves it as it was.
                         AppStartup.DataSheet.Range(StringDecoder.ReadString(91212)).Protection.Locked = True
                         AppStartup.DataSheet.Range(StringDecoder.ReadString(91212)).FillColor = Color.White
-                        ' Closes the batch for this layout. The lock flags set here only
-                        ' restrict editing once the sheet is protected again.
+                        ' Protection is restored before the batch for this layout is closed,
+                        ' so the lock flags set here are in force once it is drawn.
+                        AppStartup.DataSheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
                         AppStartup.SourceWorkbook.EndUpdate()
                     End If
                 ElseIf AppStartup.SourceWorkbook.Worksheets.ActiveWorksheet.Name = StringDecoder.ReadString(29510) Then
@@ -589,9 +590,10 @@ Partial Public Class Frm_ExcelUtility
                             AppStartup.SummarySheet.Range(secondAddress).FillColor = Color.Yellow
                             AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
                         Else
-                            rangeAddress = StringDecoder.ReadString(34644) & rowNumber & StringDecoder.ReadString(36612) & rowNumber
                             AppStartup.SummarySheet.Range(rangeAddress).Protection.Locked = False
                             AppStartup.SummarySheet.Range(rangeAddress).FillColor = Color.Yellow
+                            AppStartup.SummarySheet.Range(secondAddress).Protection.Locked = False
+                            AppStartup.SummarySheet.Range(secondAddress).FillColor = Color.Yellow
                             AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
                         End If
                         ' Closes the batch for value 28448.
