@@ -28,8 +28,8 @@ Partial Public Class Frm_ExcelUtility
     Private Sub OnSearchClick(ByVal sender As Object, ByVal e As EventArgs) Handles _
         BtnSearch.Click
 
-        ' Any exception, such as a PAN shorter than five characters, ends the handler silently
-        ' with no message.
+        ' Any exception, such as a PAN shorter than five characters, ends the handler and shows
+        ' its message.
         Try
             If rdoNameofParty.Checked = True Then
                 If cboDeductee.Text = "" Then
@@ -57,6 +57,7 @@ Partial Public Class Frm_ExcelUtility
                 End If
             End If
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly)
         End Try
     End Sub
 
