@@ -46,6 +46,7 @@ Partial Public Class Frm_ExcelUtility
             ' BeginUpdate batches the header writes into one refresh. Every BeginUpdate here has
             ' a matching EndUpdate on the same workbook.
             CType(AppStartup.SourceWorkbook, DevExpress.Utils.IBatchUpdateable).BeginUpdate()
+            Try
             Dim CurrentSheet As DevExpress.Spreadsheet.Worksheet = AppStartup.ReportSheet
 
             ' DisplayText is the formatted text, so a cell whose value is formatted to show
@@ -53,10 +54,10 @@ Partial Public Class Frm_ExcelUtility
             ' goes to AE4 (row 3, column 30).
             If CurrentSheet.Cells(Fcell.TopRowIndex, 25).DisplayText = "" Then
               Dim IntFtype As String = AppStartup.DataSheet.Cells(15, 1).DisplayText
-              ' Substring(0, 4) throws when the display text of row 31, column B has fewer than
-              ' four characters. Val reads the leading digits: "2011" gives 2011. A non-numeric
+              ' Left takes at most the first four characters of the display text of row 31,
+              ' column B. Val reads the leading digits: "2011" gives 2011. A non-numeric
               ' prefix gives 0, which passes <= 2012.
-              Dim IntYY As String = AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString.Substring(0, 4)
+              Dim IntYY As String = Microsoft.VisualBasic.Left(AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString, 4)
               If (IntFtype = StringDecoder.ReadString(34644) Or IntFtype = StringDecoder.ReadString(34677)) And Val(IntYY) <= 2012 Then
                 CurrentSheet.Cells(3, 30).SetValue(StringDecoder.ReadString(28087))
               Else
@@ -67,7 +68,9 @@ Partial Public Class Frm_ExcelUtility
             End If
             CurrentSheet = Nothing
 
+            Finally
             CType(AppStartup.SourceWorkbook, DevExpress.Utils.IBatchUpdateable).EndUpdate()
+            End Try
           End If
 
         ElseIf AppStartup.SourceWorkbook.Worksheets.ActiveWorksheet.Name = StringDecoder.ReadString(29541) Then
@@ -149,9 +152,9 @@ Partial Public Class Frm_ExcelUtility
           AppStartup.WriteLog(StringDecoder.ReadString(91538), StringDecoder.ReadString(91412), StringDecoder.ReadString(29630))
 
         ElseIf AppStartup.SourceWorkbook.Worksheets.ActiveWorksheet.Name = StringDecoder.ReadString(29663) Then
-          ' Fcell comes from whatever sheet ArchiveSheet pointed at before the reassignment
-          ' below. Only its TopRowIndex is used, and it is applied to the active sheet.
-          Dim Fcell As Range = AppStartup.ArchiveSheet.SelectedCell
+          ' Fcell comes from the selection on the active sheet. Only its TopRowIndex is used,
+          ' and it is applied to the active sheet.
+          Dim Fcell As Range = AppStartup.SourceWorkbook.Worksheets.ActiveWorksheet.SelectedCell
           Dim cn As Integer = SpreadsheetControl1.ActiveCell.ColumnIndex
 
           ' Column BH (59). The test reads column CC (80) and writes to BJ3.
@@ -173,7 +176,7 @@ Partial Public Class Frm_ExcelUtility
           End If
 
         ElseIf AppStartup.SourceWorkbook.Worksheets.ActiveWorksheet.Name = StringDecoder.ReadString(29700) Then
-          Dim Fcell3 As Range = AppStartup.ArchiveSheet.SelectedCell
+          Dim Fcell3 As Range = AppStartup.SourceWorkbook.Worksheets.ActiveWorksheet.SelectedCell
           Dim c As DevExpress.Spreadsheet.Cell = SpreadsheetControl1.ActiveCell
           Dim Range_Cell_44E5 As String = StringDecoder.ReadString(48832)
           Dim cn As Integer = c.ColumnIndex
@@ -225,7 +228,7 @@ Partial Public Class Frm_ExcelUtility
               Else
                 CurrentSheet1.Cells(3, 30).SetValue("")
               End If
-            ElseIf CurrentSheet1.Cells(Fcell.TopRowIndex, 28).DisplayText <> "" Then
+            ElseIf CurrentSheet1.Cells(Fcell.TopRowIndex, 31).DisplayText <> "" Then
               CurrentSheet1.Cells(3, 30).SetValue(StringDecoder.ReadString(28448))
             End If
             CurrentSheet1 = Nothing
