@@ -17,6 +17,7 @@ Partial Public Class Frm_ExcelUtility
     Private Sub OnActiveSheetChangedHandler(ByVal sender As System.Object, ByVal e As ActiveSheetChangedEventArgs) Handles SpreadsheetControl1.ActiveSheetChanged
         ' Lets the form see key presses before the spreadsheet control does.
         Me.KeyPreview = True
+        Dim batchOpen As Boolean = False
         Try
             AppHelper.ExcelWorkbook.WriteLog(AppHelper.StringResources.ReadString(30385), AppHelper.StringResources.ReadString(91553), AppHelper.StringResources.ReadString(30708))
             ' The protection calls in both checks act on this sheet, the one that just became
@@ -30,6 +31,7 @@ Partial Public Class Frm_ExcelUtility
             ' Batches the workbook changes below and must stay paired with the EndUpdate after
             ' both checks.
             CType(AppHelper.ExcelWorkbook.Workbook, IBatchUpdateable).BeginUpdate()
+            batchOpen = True
             ' These sheets show GroupBox4 in the place of GroupBox3, show the template buttons,
             ' and are left unprotected so their cells can be typed into.
             If AppHelper.ExcelWorkbook.Workbook.Worksheets.ActiveWorksheet.Name = "Salary Register" Or AppHelper.ExcelWorkbook.Workbook.Worksheets.ActiveWorksheet.Name = "Section 194I(a) Machinery" Then
@@ -133,9 +135,8 @@ Partial Public Class Frm_ExcelUtility
             ElseIf AppHelper.ExcelWorkbook.Workbook.Worksheets.ActiveWorksheet.Name = "Define Challan" Then
                 ' Both values come from fixed cells of the data sheet as displayed text.
                 Dim HFT3 As String = AppHelper.ExcelWorkbook.DataSheet.Cells(15, 1).DisplayText
-                ' Substring throws when the text has fewer than four characters; the catch below
-                ' then shows the message and the rest of the layout is skipped.
-                Dim Bsr As String = AppHelper.ExcelWorkbook.DataSheet.Cells(30, 1).DisplayText.ToString.Substring(0, 4)
+                ' At most the first four characters are taken; shorter text is used as it is.
+                Dim Bsr As String = Microsoft.VisualBasic.Left(AppHelper.ExcelWorkbook.DataSheet.Cells(30, 1).DisplayText.ToString, 4)
                 EditMenuItem1.Visible = True
                 AddEditMenuItem.Text = "Add Challan"
                 ModifyEditMenuItem.Text = "Modify Challan"
@@ -192,8 +193,8 @@ Partial Public Class Frm_ExcelUtility
                 Label10.Left = Label11.Left - 150
                 Label14.Left = Label13.Left + 140
                 BtnImport.Visible = False
-                If Selectsheet.IsProtected <> True Then
-                    Selectsheet.Protect("S8LXd4WCZ7FQ", CType(3, WorksheetProtectionPermissions)) '17072019
+                If (Selectsheet.IsProtected()) Then
+                    Selectsheet.Unprotect("S8LXd4WCZ7FQ") '17072019
                 End If
             ElseIf AppHelper.ExcelWorkbook.Workbook.Worksheets.ActiveWorksheet.Name = "Form16Part-B" Then
                 Label19.Visible = False
@@ -257,7 +258,6 @@ Partial Public Class Frm_ExcelUtility
                 If Selectsheet.IsProtected <> True Then
                     Selectsheet.Protect("S8LXd4WCZ7FQ", CType(3, WorksheetProtectionPermissions)) '17072019
                 End If
-                CType(AppHelper.ExcelWorkbook.Workbook, IBatchUpdateable).EndUpdate()
             ElseIf AppHelper.ExcelWorkbook.Workbook.Worksheets.ActiveWorksheet.Name = "Advance tds 194N" Then
                 ' The template and bulk menus here depend on this exact CurrentApp text; for any
                 ' other value only the menu and label settings below apply.
@@ -321,7 +321,7 @@ Partial Public Class Frm_ExcelUtility
                 PANModifyDeducteeMenuItem.Visible = True
                 DeleteBlankAddedRecordMenuItem.Visible = False
                 ' This caption goes on the PAN-modify item while it stays visible.
-                PANModifyDeducteeMenuItem.Text = "Delete Contractor 194C"
+                PANModifyDeducteeMenuItem.Text = "PAN Modify 194C"
                 AddEditMenuItem.Text = "Add Employee Salary"
                 ModifyEditMenuItem.Text = "Modify Employee Salary"
                 DeleteEditMenuItem.Visible = True
@@ -349,11 +349,16 @@ Partial Public Class Frm_ExcelUtility
             End If
 
             CType(AppHelper.ExcelWorkbook.Workbook, IBatchUpdateable).EndUpdate()
+            batchOpen = False
             ' Runs only when nothing above has thrown, after the batch update has closed.
             AppHelper.ExcelWorkbook.ColorSelectedColumn()
         Catch ex As Exception
             ' Any failure is only shown to the user. Controls set before the failure keep their
             ' new state and the rest are not updated.
+            If batchOpen Then
+                batchOpen = False
+                CType(AppHelper.ExcelWorkbook.Workbook, IBatchUpdateable).EndUpdate()
+            End If
             MsgBox(ex.Message.ToString())
         End Try
     End Sub
