@@ -242,7 +242,7 @@ Partial Public Class Frm_ExcelUtility
                     If e.KeyChar = Convert.ToChar(9) Then
                         SpreadsheetControl1.ActiveWorksheet.SelectedCell = SpreadsheetControl1.ActiveWorksheet.Range("A" & x)
                         SpreadsheetControl1.ActiveWorksheet.ScrollTo(SpreadsheetControl1.ActiveWorksheet.SelectedCell)
-                    ElseIf AppStartup.SummarySheet.Cells(x, 27).DisplayText = "" Then
+                    ElseIf AppStartup.SummarySheet.Cells(x, 27).DisplayText = "" And AppStartup.SummarySheet.Cells(x - 1, 27).DisplayText = "" Then
                         e.KeyChar = Convert.ToChar(0)
                     Else
                         AppStartup.SourceWorkbook.BeginUpdate()
