@@ -59,9 +59,9 @@ Partial Public Class Frm_ExcelUtility
                         AppStartup.SourceWorkbook.EndUpdate()
                     ElseIf enteredType = StringDecoder.ReadString(28448) And colValue = StringDecoder.ReadString(29797) Then
 
-                        ' Unlike nextRow, this uses rowIndex unchanged. For example, index 5 gives
-                        ' "5".
-                        Dim refNo As String = rowIndex
+                        ' Like nextRow, this is rowIndex + 1, the one-based sheet row number. For
+                        ' example, index 5 gives "6".
+                        Dim refNo As String = rowIndex + 1
                         Dim synB2cTdsNextRow As String = StringDecoder.ReadString(29815) + refNo + StringDecoder.ReadString(36612) + refNo
 
                         AppStartup.SourceWorkbook.BeginUpdate()
