@@ -17,9 +17,11 @@ Partial Public Class Frm_ExcelUtility
         AppStartup.SourceWorkbook = SpreadsheetControl1.Document
 
         ' The year is the first four characters shown in B31 of the setup sheet (zero-based row
-        ' 30, column 1). Shorter text makes Substring throw. Non-numeric text gives Val 0, which
-        ' falls to the last branch.
-        Dim fyear As String = AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString().Substring(0, 4)
+        ' 30, column 1). Shorter text ends the command without changes. Non-numeric text gives
+        ' Val 0, which falls to the last branch.
+        Dim fyearText As String = AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString()
+        If fyearText.Length < 4 Then Return
+        Dim fyear As String = fyearText.Substring(0, 4)
 
         '///////////////////////   For CY 2018  Start
         If Val(fyear) >= 2018 Then
