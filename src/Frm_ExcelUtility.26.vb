@@ -14,8 +14,8 @@ Partial Public Class Frm_ExcelUtility
 
     ''' <summary>
     ''' Search rejects "All" (nothing selected) and an empty tax ID, and shows a prompt when no
-    ''' radio button is checked. Any exception in the search ends in the empty Catch, so it fails
-    ''' with no message.
+    ''' radio button is checked. Any exception in the search ends in the Catch, which shows its
+    ''' message.
     ''' </summary>
     Private Sub HandleSearchClick(sender As Object, e As EventArgs) Handles BtnSearchEmp.Click
         Try
@@ -35,7 +35,7 @@ Partial Public Class Frm_ExcelUtility
                     ' Writes the upper-cased value back so the box shows what was searched.
                     TxtEmpPan.Text = TxtEmpPan.Text.ToUpper
                     ' Only the first five characters of the tax ID are searched. Text shorter than
-                    ' five characters makes Substring throw, which the empty Catch absorbs.
+                    ' five characters makes Substring throw, which the Catch reports.
                     Dim search As String = TxtEmpPan.Text.ToUpper.Substring(0, 5)
                     SearchDeducteebyFilter(search, SearchBy.Pan)
                 End If
@@ -51,6 +51,7 @@ Partial Public Class Frm_ExcelUtility
                 Dim msg As MsgBoxResult = MsgBox("Please Select Employee From List")
             End If
         Catch ex As Exception
+            MsgBox(ex.Message)
         End Try
     End Sub
 
