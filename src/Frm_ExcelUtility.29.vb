@@ -40,6 +40,7 @@ Partial Public Class Frm_ExcelUtility
         Dim MsgInput As String = ""
         Dim Row As Integer = 0
         Dim NewRow As Integer = 0
+        Dim WorkbookUpdating As Boolean = False
         Try
             MsgInput = InputBox("Enter Number Of Rows To Be Added", "Add Rows", "ENTER NUMBER")
             ' Cancel returns "", and the prompt's own default text is also rejected, so both end
@@ -64,11 +65,13 @@ Partial Public Class Frm_ExcelUtility
             If Row > 0 Then Row -= 1
             NewRow = Newcount + Row
             SpreadsheetControl1.BeginUpdate()
+            Try
             ' Each return type unlocks its own columns and writes the "54" marker to its own
             ' column. Only this branch also writes the running number to column A.
             If AppStartup.DownloadUrl = StringDecoder.ReadString(18055) Then
                 Dim CoslIndex As String = "A" & Currcount & StringDecoder.ReadString(36335) & Currcount
                 AppStartup.SourceWorkbook.BeginUpdate()
+                WorkbookUpdating = True
                 If AppStartup.SummarySheet.IsProtected Then
                     ' Protection is lifted so that cell locks and values can be changed. It is
                     ' reapplied after the loop with the same password and Default permissions.
@@ -108,6 +111,7 @@ Partial Public Class Frm_ExcelUtility
                 SpreadsheetControl1.ActiveWorksheet.ScrollTo(SpreadsheetControl1.ActiveWorksheet.SelectedCell)
                 ' Closes the batch update opened before the loop so that all the cell changes are
                 ' applied together.
+                WorkbookUpdating = False
                 AppStartup.SourceWorkbook.EndUpdate()
             ElseIf AppStartup.DownloadUrl = StringDecoder.ReadString(29164) Then
                 ' The first range always starts at column A of the row. The second range's bounds
@@ -116,6 +120,7 @@ Partial Public Class Frm_ExcelUtility
                 Dim CoslIndex2 As String = StringDecoder.ReadString(49213) & Currcount & StringDecoder.ReadString(49218) & Currcount
 
                 AppStartup.SourceWorkbook.BeginUpdate()
+                WorkbookUpdating = True
                 If AppStartup.SummarySheet.IsProtected Then
                     Dim [Protected] As Boolean = AppStartup.SummarySheet.Unprotect(StringDecoder.ReadString(31643))
                     For Newcount = Newcount To NewRow
@@ -146,12 +151,14 @@ Partial Public Class Frm_ExcelUtility
                 End If
                 SpreadsheetControl1.ActiveWorksheet.SelectedCell = SpreadsheetControl1.ActiveWorksheet.Cells(RowMove)
                 SpreadsheetControl1.ActiveWorksheet.ScrollTo(SpreadsheetControl1.ActiveWorksheet.SelectedCell)
+                WorkbookUpdating = False
                 AppStartup.SourceWorkbook.EndUpdate()
             ElseIf AppStartup.DownloadUrl = StringDecoder.ReadString(29157) Then
                 Dim CoslIndex1 As String = "A" & Currcount & StringDecoder.ReadString(36612) & Currcount
                 Dim CoslIndex2 As String = StringDecoder.ReadString(49225) & Currcount & StringDecoder.ReadString(49230) & Currcount
 
                 AppStartup.SourceWorkbook.BeginUpdate()
+                WorkbookUpdating = True
                 If AppStartup.SummarySheet.IsProtected Then
                     Dim [Protected] As Boolean = AppStartup.SummarySheet.Unprotect(StringDecoder.ReadString(31643))
                     For Newcount = Newcount To NewRow
@@ -180,12 +187,14 @@ Partial Public Class Frm_ExcelUtility
                 End If
                 SpreadsheetControl1.ActiveWorksheet.SelectedCell = SpreadsheetControl1.ActiveWorksheet.Cells(RowMove)
                 SpreadsheetControl1.ActiveWorksheet.ScrollTo(SpreadsheetControl1.ActiveWorksheet.SelectedCell)
+                WorkbookUpdating = False
                 AppStartup.SourceWorkbook.EndUpdate()
             ElseIf AppStartup.DownloadUrl = StringDecoder.ReadString(29148) Then
                 Dim CoslIndex1 As String = "A" & Currcount & StringDecoder.ReadString(36612) & Currcount
                 Dim CoslIndex2 As String = StringDecoder.ReadString(49213) & Currcount & StringDecoder.ReadString(49237) & Currcount
 
                 AppStartup.SourceWorkbook.BeginUpdate()
+                WorkbookUpdating = True
                 If AppStartup.SummarySheet.IsProtected Then
                     Dim [Protected] As Boolean = AppStartup.SummarySheet.Unprotect(StringDecoder.ReadString(31643))
                     For Newcount = Newcount To NewRow
@@ -215,13 +224,20 @@ Partial Public Class Frm_ExcelUtility
                 End If
                 SpreadsheetControl1.ActiveWorksheet.SelectedCell = SpreadsheetControl1.ActiveWorksheet.Cells(RowMove)
                 SpreadsheetControl1.ActiveWorksheet.ScrollTo(SpreadsheetControl1.ActiveWorksheet.SelectedCell)
+                WorkbookUpdating = False
                 AppStartup.SourceWorkbook.EndUpdate()
             End If
+            Finally
+                If WorkbookUpdating Then AppStartup.SourceWorkbook.EndUpdate()
             ' Pairs with the control-level BeginUpdate, which covers every branch, including when
             ' no DownloadUrl value matches.
             SpreadsheetControl1.EndUpdate()
+            End Try
         Catch ex As Exception
-
+            If WorkbookUpdating AndAlso Not AppStartup.SummarySheet.IsProtected Then
+                AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
+            End If
+            MessageBox.Show(ex.Message)
         End Try
 
     End Sub
