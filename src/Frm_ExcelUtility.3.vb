@@ -42,8 +42,7 @@ Partial Public Class Frm_ExcelUtility
             _isExcelLoaded = True
             AppStartup.WriteLog(StringDecoder.ReadString(29301), StringDecoder.ReadString(29251), StringDecoder.ReadString(29272))
 
-            ' An exception before this point skips closing the wait notice, because the Catch
-            ' block only writes a log entry.
+            ' If an exception occurs before this point, the Catch block closes the wait notice.
             AppStartup.CloseWaitMessage()
 
             AppStartup.WriteLog(StringDecoder.ReadString(29075), StringDecoder.ReadString(29326), StringDecoder.ReadString(29272))
@@ -55,9 +54,11 @@ Partial Public Class Frm_ExcelUtility
             AppStartup.WriteLog(StringDecoder.ReadString(29301), StringDecoder.ReadString(29429), StringDecoder.ReadString(29272))
 
         Catch ex As Exception
-            ' Only the message is logged, and the exception is not rethrown, so the caller sees a
+            ' The message is logged and shown, and the exception is not rethrown, so the caller sees a
             ' normal return.
             AppStartup.WriteLog(ex.Message, Me.Name, StringDecoder.ReadString(29272))
+            AppStartup.CloseWaitMessage()
+            MessageBox.Show(ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 
     End Sub
