@@ -94,7 +94,7 @@ Partial Public Class Frm_ExcelUtility
             Counter = 2
             While Counter <= rowSevere_sheet2
 
-                list1.Add(AppStartup.SummarySheet.Cells(Counter, 3).DisplayText)
+                list1.Add(AppStartup.ArchiveSheet.Cells(Counter, 3).DisplayText)
                 Counter = Counter + 1
             End While
             list1 = list1.Distinct.ToList
@@ -121,10 +121,10 @@ Partial Public Class Frm_ExcelUtility
                 Counter1 = Counter1 + 1
             End While
         Else
-            ' Here the row bound comes from this sheet's data range, replacing the one set above.
+            ' The row bound comes from the summary sheet's data range, whose cells are read below.
             ' Reading starts at row index 3, the fourth row.
             AppStartup.ReportSheet = AppStartup.SourceWorkbook.Worksheets(StringDecoder.ReadString(29510))
-            Dim range1 As DevExpress.Spreadsheet.Range = AppStartup.ReportSheet.GetDataRange
+            Dim range1 As DevExpress.Spreadsheet.Range = AppStartup.SummarySheet.GetDataRange
             rowSevere = 0.0
             rowSevere = range1.BottomRowIndex
             Dim s As Integer = cboChallan.Items.Add(StringDecoder.ReadString(32821))
