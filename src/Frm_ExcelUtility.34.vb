@@ -39,9 +39,9 @@ Partial Public Class Frm_ExcelUtility
             ' Both ends of the address use the same row number, so only the new row is unlocked
             ' and shaded.
             Dim locking As String = StringDecoder.ReadString(34644) + PrintRowIndex + StringDecoder.ReadString(49595) + PrintRowIndex
-            ' Substring(0, 4) needs at least four characters in this cell, or it throws. Text like
-            ' "2012-13" yields 2012, which passes the year check below.
-            Dim finyear As String = AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString.Substring(0, 4)
+            ' Strings.Left takes up to four characters, so a shorter or empty cell gives shorter text.
+            ' Text like "2012-13" yields 2012, which passes the year check below.
+            Dim finyear As String = Strings.Left(AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString, 4)
             ' A year cell with no leading digits gives Val 0, which also passes the 2012 limit.
             If (selectedvalue = StringDecoder.ReadString(34644) Or selectedvalue = StringDecoder.ReadString(34677)) And Val(finyear) <= 2012 Then
                 With AppStartup.SourceWorkbook
@@ -61,7 +61,6 @@ Partial Public Class Frm_ExcelUtility
                         ' except the cells unlocked above.
                         AppStartup.ReportSheet.Protect("tdd", WorksheetProtectionPermissions.Objects Or WorksheetProtectionPermissions.Scenarios)
                     Else
-                        AppStartup.ReportSheet.Cells(3, 30).SetValue("NO")
                         AppStartup.ReportSheet.Cells(RowIndex, 0).SetValue(maxSNo)
                         AppStartup.ReportSheet.Cells(RowIndex, 29).SetValue("NO")
                         AppStartup.ReportSheet.Range(locking).Protection.Locked = False
