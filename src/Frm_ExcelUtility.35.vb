@@ -49,6 +49,8 @@ Partial Public Class Frm_ExcelUtility
                     ' Batches the edits so the control redraws once, when EndUpdate is called.
                     AppHelper.ExcelWorkbook.oDoc.BeginUpdate()
 
+                    Try
+
                     ' Both paths end by protecting the sheet with the same password. The sheet is
                     ' therefore always left protected afterwards, even if it was unprotected on
                     ' entry.
@@ -80,8 +82,14 @@ Partial Public Class Frm_ExcelUtility
 
                     End If
 
+                    Finally
+
+                    If Not AppHelper.ExcelWorkbook.oSheet.IsProtected Then AppHelper.ExcelWorkbook.oSheet.Protect(AppHelper.StringResources.GetString(31643), WorksheetProtectionPermissions.Default)
+
                     ' Keep EndUpdate after Protect so the whole change is applied in one batch.
                     AppHelper.ExcelWorkbook.oDoc.EndUpdate()
+
+                    End Try
 
                 ElseIf cValP_DED10 = AppHelper.StringResources.GetString(29797) Then
 
