@@ -94,9 +94,9 @@ Partial Public Class Frm_ExcelUtility
         AppStartup.SourceWorkbook = SpreadsheetControl1.Document
 
         ' The first four characters of this cell are read as a year. For example, "2019-20" gives
-        ' 2019. Text shorter than four characters makes Substring throw, and non-numeric text
-        ' gives Val = 0, which falls into the last branch.
-        Dim conChkArray As String = AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString.Substring(0, 4)
+        ' 2019. Text shorter than four characters is padded with spaces first, and non-numeric or
+        ' empty text gives Val = 0, which falls into the last branch.
+        Dim conChkArray As String = AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString.PadRight(4).Substring(0, 4)
         ' This is the zero-based row of the active cell, but it is applied to the sheet chosen by
         ' year, not to the active sheet.
         Dim temp As Integer = SpreadsheetControl1.ActiveCell.RowIndex
