@@ -27,76 +27,93 @@ Partial Public Class Frm_ExcelUtility
         ' Batches the row deletions into one update; EndUpdate below must be reached to release
         ' it.
         AppStartup.SourceWorkbook.BeginUpdate()
-        If AppStartup.SummarySheet.IsProtected Then
-            ' Rows cannot be deleted while the sheet is protected, so protection is lifted first
-            ' with Passmatt.
-            Dim st As Boolean = AppStartup.SummarySheet.Unprotect(Passmatt)
-            ' Return type decides the checked column: 21 (V) for Rectification, 27 (AB) for
-            ' Computation or Correction, 28 (AC) for Refund Adjustment.
-            If AppStartup.DownloadUrl = "TDS Rectification" Then
-                Do
-                    For Each C As Cell In MyList
-                        row = C.RowIndex
-                        ' And evaluates both cell reads even when the first one fails.
-                        If AppStartup.SummarySheet.Cells(row, 21).DisplayText = "Searchstring" And AppStartup.SummarySheet.Cells(row, 4).DisplayText = "" Then
-                            AppStartup.SummarySheet.Rows(row).Delete()
-                        End If
-                    Next
-                Loop While MyList.Count > 0
-            ElseIf AppStartup.DownloadUrl = "TDS Computation" Or AppStartup.DownloadUrl = "TDS Correction" Then
-                Do
-                    For Each C As Cell In MyList
-                        row = C.RowIndex
-                        If AppStartup.SummarySheet.Cells(row, 27).DisplayText = "Searchstring" And AppStartup.SummarySheet.Cells(row, 4).DisplayText = "" Then
-                            AppStartup.SummarySheet.Rows(row).Delete()
-                        End If
-                    Next
-                Loop While MyList.Count > 0
-            ElseIf AppStartup.DownloadUrl = "Refund Adjustment" Then
-                Do
-                    For Each C As Cell In MyList
-                        row = C.RowIndex
-                        If AppStartup.SummarySheet.Cells(row, 28).DisplayText = "Searchstring" And AppStartup.SummarySheet.Cells(row, 4).DisplayText = "" Then
-                            AppStartup.SummarySheet.Rows(row).Delete()
-                        End If
-                    Next
-                Loop While MyList.Count > 0
+        Dim removed As Boolean
+        Try
+            If AppStartup.SummarySheet.IsProtected Then
+                ' Rows cannot be deleted while the sheet is protected, so protection is lifted first
+                ' with Passmatt.
+                Dim st As Boolean = AppStartup.SummarySheet.Unprotect(Passmatt)
+                If Not st Then Return
+                ' Return type decides the checked column: 21 (V) for Rectification, 27 (AB) for
+                ' Computation or Correction, 28 (AC) for Refund Adjustment.
+                If AppStartup.DownloadUrl = "TDS Rectification" Then
+                    Do
+                        removed = False
+                        For Each C As Cell In MyList
+                            row = C.RowIndex
+                            ' And evaluates both cell reads even when the first one fails.
+                            If AppStartup.SummarySheet.Cells(row, 21).DisplayText = "Searchstring" And AppStartup.SummarySheet.Cells(row, 4).DisplayText = "" Then
+                                AppStartup.SummarySheet.Rows(row).Delete()
+                                removed = True
+                            End If
+                        Next
+                    Loop While removed AndAlso MyList.Count > 0
+                ElseIf AppStartup.DownloadUrl = "TDS Computation" Or AppStartup.DownloadUrl = "TDS Correction" Then
+                    Do
+                        removed = False
+                        For Each C As Cell In MyList
+                            row = C.RowIndex
+                            If AppStartup.SummarySheet.Cells(row, 27).DisplayText = "Searchstring" And AppStartup.SummarySheet.Cells(row, 4).DisplayText = "" Then
+                                AppStartup.SummarySheet.Rows(row).Delete()
+                                removed = True
+                            End If
+                        Next
+                    Loop While removed AndAlso MyList.Count > 0
+                ElseIf AppStartup.DownloadUrl = "Refund Adjustment" Then
+                    Do
+                        removed = False
+                        For Each C As Cell In MyList
+                            row = C.RowIndex
+                            If AppStartup.SummarySheet.Cells(row, 28).DisplayText = "Searchstring" And AppStartup.SummarySheet.Cells(row, 4).DisplayText = "" Then
+                                AppStartup.SummarySheet.Rows(row).Delete()
+                                removed = True
+                            End If
+                        Next
+                    Loop While removed AndAlso MyList.Count > 0
+                End If
+                ' Reapplies protection with default permissions, not with the permissions the sheet
+                ' had before.
+                AppStartup.SummarySheet.Protect(Passmatt, WorksheetProtectionPermissions.Default)
+            Else
+                If AppStartup.DownloadUrl = "TDS Rectification" Then
+                    Do
+                        removed = False
+                        For Each C As Cell In MyList
+                            row = C.RowIndex
+                            If AppStartup.SummarySheet.Cells(row, 21).DisplayText = "Searchstring" And AppStartup.SummarySheet.Cells(row, 4).DisplayText = "" Then
+                                AppStartup.SummarySheet.Rows(row).Delete()
+                                removed = True
+                            End If
+                        Next
+                    Loop While removed AndAlso MyList.Count > 0
+                ElseIf AppStartup.DownloadUrl = "TDS Computation" Or AppStartup.DownloadUrl = "TDS Correction" Then
+                    Do
+                        removed = False
+                        For Each C As Cell In MyList
+                            row = C.RowIndex
+                            If AppStartup.SummarySheet.Cells(row, 27).DisplayText = "Searchstring" And AppStartup.SummarySheet.Cells(row, 4).DisplayText = "" Then
+                                AppStartup.SummarySheet.Rows(row).Delete()
+                                removed = True
+                            End If
+                        Next
+                    Loop While removed AndAlso MyList.Count > 0
+                ElseIf AppStartup.DownloadUrl = "Refund Adjustment" Then
+                    Do
+                        removed = False
+                        For Each C As Cell In MyList
+                            row = C.RowIndex
+                            If AppStartup.SummarySheet.Cells(row, 28).DisplayText = "Searchstring" And AppStartup.SummarySheet.Cells(row, 4).DisplayText = "" Then
+                                AppStartup.SummarySheet.Rows(row).Delete()
+                                removed = True
+                            End If
+                        Next
+                    Loop While removed AndAlso MyList.Count > 0
+                End If
+                AppStartup.SummarySheet.Protect(Passmatt, WorksheetProtectionPermissions.Default)
             End If
-            ' Reapplies protection with default permissions, not with the permissions the sheet
-            ' had before.
-            AppStartup.SummarySheet.Protect(Passmatt, WorksheetProtectionPermissions.Default)
-        Else
-            If AppStartup.DownloadUrl = "TDS Rectification" Then
-                Do
-                    For Each C As Cell In MyList
-                        row = C.RowIndex
-                        If AppStartup.SummarySheet.Cells(row, 21).DisplayText = "Searchstring" And AppStartup.SummarySheet.Cells(row, 4).DisplayText = "" Then
-                            AppStartup.SummarySheet.Rows(row).Delete()
-                        End If
-                    Next
-                Loop While MyList.Count > 0
-            ElseIf AppStartup.DownloadUrl = "TDS Computation" Or AppStartup.DownloadUrl = "TDS Correction" Then
-                Do
-                    For Each C As Cell In MyList
-                        row = C.RowIndex
-                        If AppStartup.SummarySheet.Cells(row, 27).DisplayText = "Searchstring" And AppStartup.SummarySheet.Cells(row, 4).DisplayText = "" Then
-                            AppStartup.SummarySheet.Rows(row).Delete()
-                        End If
-                    Next
-                Loop While MyList.Count > 0
-            ElseIf AppStartup.DownloadUrl = "Refund Adjustment" Then
-                Do
-                    For Each C As Cell In MyList
-                        row = C.RowIndex
-                        If AppStartup.SummarySheet.Cells(row, 28).DisplayText = "Searchstring" And AppStartup.SummarySheet.Cells(row, 4).DisplayText = "" Then
-                            AppStartup.SummarySheet.Rows(row).Delete()
-                        End If
-                    Next
-                Loop While MyList.Count > 0
-            End If
-            AppStartup.SummarySheet.Protect(Passmatt, WorksheetProtectionPermissions.Default)
-        End If
-        AppStartup.SourceWorkbook.EndUpdate()
+        Finally
+            AppStartup.SourceWorkbook.EndUpdate()
+        End Try
     End Sub
 
     ''' <summary>
