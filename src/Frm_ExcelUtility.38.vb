@@ -61,7 +61,8 @@ Partial Public Class Frm_ExcelUtility
             End If
             AppStartup.SourceWorkbook = SpreadsheetControl1.Document
             ' BeginUpdate is called once here. The matching EndUpdate calls sit inside the
-            ' formatting branches below, so the number of calls depends on which branch runs.
+            ' formatting branches below; the later ones, and the one after all branches, run
+            ' only while the update is still open, so it is ended once whichever branch runs.
             CType(AppStartup.SourceWorkbook, IBatchUpdateable).BeginUpdate()
             btnImportTemplate.Visible = False
             btnExportTemplate.Visible = False
@@ -169,8 +170,9 @@ Partial Public Class Frm_ExcelUtility
                             End If
 
                         End If
-                        ' EndUpdate runs here whichever formatting branch above was taken.
-                        CType(AppStartup.SourceWorkbook, IBatchUpdateable).EndUpdate()
+                        ' EndUpdate runs here whichever formatting branch above was taken, if the
+                        ' update is still open.
+                        If CType(AppStartup.SourceWorkbook, IBatchUpdateable).IsUpdateLocked Then CType(AppStartup.SourceWorkbook, IBatchUpdateable).EndUpdate()
 
                     ElseIf AppStartup.DataSheet.Cells(30, 1).DisplayText.Substring(0, 4) >= 2013 Then
                         AppStartup.ArchiveSheet = AppStartup.SourceWorkbook.Worksheets("Annex Demand - Salary_2013_2017")
@@ -189,7 +191,7 @@ Partial Public Class Frm_ExcelUtility
                             End If
 
                         End If
-                        CType(AppStartup.SourceWorkbook, IBatchUpdateable).EndUpdate()
+                        If CType(AppStartup.SourceWorkbook, IBatchUpdateable).IsUpdateLocked Then CType(AppStartup.SourceWorkbook, IBatchUpdateable).EndUpdate()
 
 
                     Else
@@ -207,7 +209,7 @@ Partial Public Class Frm_ExcelUtility
                             End If
 
                         End If
-                        CType(AppStartup.SourceWorkbook, IBatchUpdateable).EndUpdate()
+                        If CType(AppStartup.SourceWorkbook, IBatchUpdateable).IsUpdateLocked Then CType(AppStartup.SourceWorkbook, IBatchUpdateable).EndUpdate()
 
                     End If
                 End If
@@ -378,6 +380,8 @@ Partial Public Class Frm_ExcelUtility
                 End If
 
             End If
+            ' Ends the update if no formatting branch above ended it.
+            If CType(AppStartup.SourceWorkbook, IBatchUpdateable).IsUpdateLocked Then CType(AppStartup.SourceWorkbook, IBatchUpdateable).EndUpdate()
             If AppStartup.DownloadUrl = "File 26Q" Then
                 ' For 26Q, Substring throws on a year shorter than four characters. Left in
                 ' the other branch returns the shorter text instead. _exportFilePath is set
@@ -411,8 +415,8 @@ Partial Public Class Frm_ExcelUtility
                             FillSalaryCombo("LC_NRSalary_2004_2012")
                         End If
                         ' SelectedIndex = 0 throws if the list came back empty. The outer
-                        ' Catch then logs it, and protection and CloseWaitMessage below are
-                        ' skipped.
+                        ' Catch then logs it and closes the wait message, and protection below
+                        ' is skipped.
                         cboEmployee.SelectedIndex = 0
                     End If
 
@@ -462,7 +466,7 @@ Partial Public Class Frm_ExcelUtility
                     ApplySheetProtectionMode()
                 End If
             End If
-            ' Reached only when nothing above throws. The Catch below logs without calling it.
+            ' Reached only when nothing above throws. The Catch below also calls it.
             AppStartup.CloseWaitMessage()
 
 
@@ -472,6 +476,8 @@ Partial Public Class Frm_ExcelUtility
             ' Logs the exception message with the form name, so the failing step has to be
             ' read from the message.
             AppStartup.WriteLog(ex.Message, Me.Name, StringDecoder.ReadString(29251))
+            If AppStartup.SourceWorkbook IsNot Nothing AndAlso CType(AppStartup.SourceWorkbook, IBatchUpdateable).IsUpdateLocked Then CType(AppStartup.SourceWorkbook, IBatchUpdateable).EndUpdate()
+            AppStartup.CloseWaitMessage()
         End Try
     End Sub
 End Class

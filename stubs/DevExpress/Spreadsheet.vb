@@ -6,6 +6,7 @@ Namespace DevExpress.Utils
     Public Interface IBatchUpdateable
         Sub BeginUpdate()
         Sub EndUpdate()
+        ReadOnly Property IsUpdateLocked As Boolean
     End Interface
 End Namespace
 
@@ -279,6 +280,12 @@ Namespace DevExpress.Spreadsheet
             If _updates > 0 Then _updates -= 1
             Touch()
         End Sub
+
+        Public ReadOnly Property IsUpdateLocked As Boolean Implements DevExpress.Utils.IBatchUpdateable.IsUpdateLocked
+            Get
+                Return _updates > 0
+            End Get
+        End Property
 
         ''' <summary>After rows move: ClosedXML keeps parsed formulas bound to the cells they named
         ''' before; a new formula engine per sheet parses them again.</summary>
