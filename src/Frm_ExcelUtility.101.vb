@@ -98,8 +98,9 @@ Partial Public Class Frm_ExcelUtility
                     RowCounter.Factor = 1
                 End If
                 If Trim(.Cells(22, 5).DisplayText) <> "" Then
-                    ' A value of exactly 20 characters is used as is. Shorter values are
-                    ' left-padded. Longer ones match neither branch.
+                    ' Cleared first. A value of exactly 20 characters is used as is. Shorter
+                    ' values are left-padded. Longer ones match neither branch and leave it empty.
+                    GetHashValueConsolidated = ""
                     If Len(Trim(.Cells(22, 5).DisplayText)) = 20 Then
                         GetHashValueConsolidated = Trim(.Cells(22, 5).DisplayText)
                     ElseIf Len(Trim(.Cells(22, 5).DisplayText)) < 20 Then
