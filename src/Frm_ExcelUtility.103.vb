@@ -107,16 +107,16 @@ Partial Public Class Frm_ExcelUtility
 
 
                 ' The reference code is kept at 20 characters: an exact 20-character value is
-                ' taken as is, and a shorter one is zero-padded on the left. A blank cell clears
-                ' GetHashValueConsolidated.
+                ' taken as is, and a shorter one is zero-padded on the left. A blank cell or a
+                ' longer value clears GetHashValueConsolidated.
                 If Trim(.Cells(22, 5).DisplayText) <> "" Then
+                    GetHashValueConsolidated = ""
                     If Len(Trim(.Cells(22, 5).DisplayText)) = 20 Then
                         GetHashValueConsolidated = .Cells(22, 5).DisplayText
                     ElseIf Len(Trim(.Cells(22, 5).DisplayText)) < 20 Then
                         ' Each pass prepends one zero, and the trimmed code is appended after the
                         ' loop. A 7-character code takes 13 passes, giving 13 zeros followed by
                         ' the 7 characters.
-                        GetHashValueConsolidated = ""
                         For d = 1 To (20 - Len(Trim(.Cells(22, 5).DisplayText)))
                             GetHashValueConsolidated = "0" + GetHashValueConsolidated
                         Next
@@ -211,10 +211,10 @@ Partial Public Class Frm_ExcelUtility
                 ' This is the same 20-character zero-padding rule as the first layout, but it
                 ' reads the code from row 15, column F.
                 If Trim(.Cells(14, 5).DisplayText) <> "" Then
+                    GetHashValueConsolidated = ""
                     If Len(Trim(.Cells(14, 5).DisplayText)) = 20 Then
                         GetHashValueConsolidated = .Cells(14, 5).DisplayText
                     ElseIf Len(Trim(.Cells(14, 5).DisplayText)) < 20 Then
-                        GetHashValueConsolidated = ""
                         For d = 1 To (20 - Len(Trim(.Cells(14, 5).DisplayText)))
                             GetHashValueConsolidated = "0" + GetHashValueConsolidated
                         Next
