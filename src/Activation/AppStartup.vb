@@ -357,12 +357,12 @@ Module AppStartup
                     port = 0
                 End Try
                 Try
-                    userName = settings.SelectSingleNode(StringDecoder.ReadString(9162)).InnerXml
+                    userName = settings.SelectSingleNode(StringDecoder.ReadString(9162)).InnerText
                 Catch ex As Exception
                     userName = ""
                 End Try
                 Try
-                    password = settings.SelectSingleNode(StringDecoder.ReadString(9189)).InnerXml
+                    password = settings.SelectSingleNode(StringDecoder.ReadString(9189)).InnerText
                 Catch ex As Exception
                     password = ""
                 End Try
