@@ -636,12 +636,12 @@ Public Class OnlineChallan
                     intPortNo = 0
                 End Try
                 Try
-                    strUser = xmlDoc.SelectSingleNode(StringDecoder.ReadString(9162)).InnerXml
+                    strUser = xmlDoc.SelectSingleNode(StringDecoder.ReadString(9162)).InnerText
                 Catch ex As Exception
                     strUser = ""
                 End Try
                 Try
-                    strPass = xmlDoc.SelectSingleNode(StringDecoder.ReadString(9189)).InnerXml
+                    strPass = xmlDoc.SelectSingleNode(StringDecoder.ReadString(9189)).InnerText
                 Catch ex As Exception
                     strPass = ""
                 End Try
