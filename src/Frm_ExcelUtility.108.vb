@@ -17,8 +17,8 @@ Partial Public Class Frm_ExcelUtility
 
     ''' <summary>
     ''' Scans the sheet for the first row whose serial in column 0 equals iDODSrno and copies it
-    ''' into BatchItems at _recordIndex. Any exception, including non-numeric serial text, is logged
-    ''' and ends the scan.
+    ''' into BatchItems at _recordIndex. Rows whose serial is not a number are skipped. Any
+    ''' exception is logged and ends the scan.
     ''' </summary>
     Private Sub StoreMatchingRow(ByVal iDODSrno As Double)
 
@@ -39,9 +39,8 @@ Partial Public Class Frm_ExcelUtility
                 ' example, an index of 2 gives slots 0 to 2. Preserve keeps the earlier records.
                 ReDim Preserve AppStartup.BatchItems(_recordIndex)
 
-                ' CDbl throws on text that is not a number. The Catch below logs it and nothing
-                ' more is read.
-                If CDbl(CType(W1.Cells(I, 0), Range).DisplayText) = iDODSrno Then
+                ' A serial that is not a number is skipped, so the scan goes on to the rows below.
+                If IsNumeric(CType(W1.Cells(I, 0), Range).DisplayText) AndAlso CDbl(CType(W1.Cells(I, 0), Range).DisplayText) = iDODSrno Then
                     AppStartup.BatchItems(_recordIndex).sSrno = Val(CType(W1.Cells(I, 0), Range).DisplayText)
                     AppStartup.BatchItems(_recordIndex).sSheetName = ItemType
                     AppStartup.BatchItems(_recordIndex).sDODTDSDt = CType(W1.Cells(I, 1), Range).DisplayText
