@@ -219,8 +219,8 @@ Partial Public Class Frm_ExcelUtility
                     _salaryNoteNinetyNineText = "" & TextHelper.Separator()
                     _salaryNoteHundredText = "" & TextHelper.Separator()
 
-                    ' Only years after 2012 emit fields 101 onward with a line break. The Else
-                    ' branch below produces the older layout.
+                    ' Only years after 2012 emit fields 101 onward. The Else branch below
+                    ' produces the older layout.
                     If AppStartup.VersionText > 2012 Then
                         If _rows(i).strTDSHead = StringDecoder.ReadString(34644) Then
                             ' Field 101 is the sum of three parts. The same parts are written
@@ -521,7 +521,7 @@ Partial Public Class Frm_ExcelUtility
                             _salaryNoteHundredSixteenText & _salaryNoteHundredSeventeenText & _salaryNoteHundredEighteenText & _salaryNoteHundredNineteenText & _salaryNoteHundredTwentyText &
                             _salaryNoteHundredTwentyOneText & _salaryNoteHundredTwentyTwoText & _salaryNoteHundredTwentyThreeText & _salaryNoteHundredTwentyFourText & _salaryNoteHundredTwentyFiveText &
                             _salaryNoteHundredTwentySixText & _salaryNoteHundredTwentySevenText & _salaryNoteHundredTwentyEightText & _salaryNoteHundredTwentyNineText & _salaryNoteHundredThirtyText &
-                            _salaryNoteHundredThirtyOneText & _salaryNoteHundredThirtyTwoText & _salaryNoteHundredThirtyThreeText & _salaryNoteHundredThirtyFourText, StringDecoder.ReadString(83859), ""), StringDecoder.ReadString(83862), ""))
+                            _salaryNoteHundredThirtyOneText & _salaryNoteHundredThirtyTwoText & _salaryNoteHundredThirtyThreeText & _salaryNoteHundredThirtyFourText, StringDecoder.ReadString(83859), ""), StringDecoder.ReadString(83862), "") & System.Environment.NewLine)
                         ' Up to 2012 both heads get the extra detail records. From 2013 only head
                         ' 34644 gets them.
                         strSQL.Append(BuildReportText(iSrNo, strRAR, ReportTag, AppStartup.StatusText, i))
