@@ -97,6 +97,9 @@ Partial Public Class Frm_ExcelUtility
                     ElseIf AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
                         ReportLine.StatusText = StringDecoder.ReadString(34644)
                         str = str & ReportLine.StatusText & TextHelper.FieldSeparator()
+                    Else
+                        ReportLine.StatusText = ""
+                        str = str & ReportLine.StatusText & TextHelper.FieldSeparator()
                     End If
 
                     ' These fixed blank columns keep every later field in place; removing one
