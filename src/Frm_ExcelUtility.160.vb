@@ -79,8 +79,8 @@ Partial Public Class Frm_ExcelUtility
                     End If
                     contents += .Quantity & TextHelper.Delimiter
 
-                    ' Each row needs one of these three type values. Otherwise no status field is
-                    ' appended, and every later field moves one place left.
+                    ' A row with none of these three type values gets an empty status field, so
+                    ' later fields keep their places.
                     If r(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(52093) Then
                         .StatusText = StringDecoder.ReadString(29815)
                         contents += .StatusText & TextHelper.Delimiter
@@ -90,6 +90,9 @@ Partial Public Class Frm_ExcelUtility
                         contents += .StatusText & TextHelper.Delimiter
                     ElseIf r(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
                         .StatusText = StringDecoder.ReadString(34644)
+                        contents += .StatusText & TextHelper.Delimiter
+                    Else
+                        .StatusText = ""
                         contents += .StatusText & TextHelper.Delimiter
                     End If
 
