@@ -47,8 +47,9 @@ Partial Public Class Frm_ExcelUtility
                 selrow = selrow & _currentChallan.Quantity & TextHelper.FieldSeparator()
 
                 ' A field is added here only when UpdateMode equals one of these three values.
-                ' Any other mode adds no field and leaves StatusText as the previous entry set
-                ' it.
+                ' Any other mode adds no field and leaves StatusText empty, since it is cleared
+                ' first for each entry.
+                _currentChallan.StatusText = ""
                 If AppStartup.HistorySections(I).UpdateMode = StringDecoder.ReadString(28448) Then
                     _currentChallan.StatusText = StringDecoder.ReadString(29815)
                     selrow = selrow & _currentChallan.StatusText & TextHelper.FieldSeparator()
@@ -238,8 +239,8 @@ Partial Public Class Frm_ExcelUtility
                 _currentChallan.Prefix = ""
                 selrow = selrow & _currentChallan.Prefix & TextHelper.FieldSeparator()
 
-                ' StatusText is the value set above for this entry, or the one left from an
-                ' earlier entry when the mode matched none of the three.
+                ' StatusText is the value set above for this entry, or empty when the mode
+                ' matched none of the three.
                 If _currentChallan.StatusText = StringDecoder.ReadString(34671) Then
                     ' When the status is the ReadString(34671) value, a remark code equal to
                     ' any of these three values is left blank; otherwise it passes through
