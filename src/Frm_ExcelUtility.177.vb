@@ -207,6 +207,11 @@ Partial Public Class Frm_ExcelUtility
                                 _salaryNoteSixtyOneText = TextHelper.Delimiter() & ""
                                 _salaryNoteSixtyTwoText = TextHelper.Delimiter() & ""
                             End If
+                        Else
+                            _salaryNoteFiftyNineText = TextHelper.Delimiter() & ""
+                            _salaryNoteSixtyText = TextHelper.Delimiter() & ""
+                            _salaryNoteSixtyOneText = TextHelper.Delimiter() & ""
+                            _salaryNoteSixtyTwoText = TextHelper.Delimiter() & ""
                         End If
 
                         ' The field order in this concatenation fixes the output column layout.
