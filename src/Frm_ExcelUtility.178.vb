@@ -185,6 +185,11 @@ Partial Public Class Frm_ExcelUtility
                                         Sections(InitialMatchCount)._salaryNoteSixtyOneText = "" & TextHelper.RegGstIn()
                                         Sections(InitialMatchCount)._salaryNoteSixtyTwoText = "" & TextHelper.RegGstIn()
                                     End If
+                                Else
+                                    Sections(InitialMatchCount)._salaryNoteFiftyNineText = "" & TextHelper.RegGstIn()
+                                    Sections(InitialMatchCount)._salaryNoteSixtyText = "" & TextHelper.RegGstIn()
+                                    Sections(InitialMatchCount)._salaryNoteSixtyOneText = "" & TextHelper.RegGstIn()
+                                    Sections(InitialMatchCount)._salaryNoteSixtyTwoText = "" & TextHelper.RegGstIn()
                                 End If
                             End If
                             ' Overwrites all ten later fields with blanks for years before 2013.
@@ -298,8 +303,7 @@ Partial Public Class Frm_ExcelUtility
                             _salaryNoteFiftySevenText = Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 23).DisplayText) & TextHelper.RegGstIn()
                             _salaryNoteFiftyEightText = RowCounter.NormalizeCode(Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 24).DisplayText)) & TextHelper.RegGstIn()
                         End If
-                        ' For years 2013 to 2015 the four fields below are not assigned by this
-                        ' method, so they keep whatever value they already held.
+                        ' Before 2016 the four fields below are written empty.
                         If CDbl(AppStartup.VersionText) >= 2016 Then
                             str = ""
                             str = ""
@@ -328,6 +332,11 @@ Partial Public Class Frm_ExcelUtility
                                 _salaryNoteSixtyOneText = "" & TextHelper.RegGstIn()
                                 _salaryNoteSixtyTwoText = "" & TextHelper.RegGstIn()
                             End If
+                        Else
+                            _salaryNoteFiftyNineText = "" & TextHelper.RegGstIn()
+                            _salaryNoteSixtyText = "" & TextHelper.RegGstIn()
+                            _salaryNoteSixtyOneText = "" & TextHelper.RegGstIn()
+                            _salaryNoteSixtyTwoText = "" & TextHelper.RegGstIn()
                         End If
 
                         ' The three removals run over the whole joined line, including Header and
