@@ -28,10 +28,10 @@ Partial Public Class Frm_ExcelUtility
             RowCounter.GrossIncome = FCount + 1
             Dim FSO As New Scripting.FileSystemObject
             Dim intWord As Double
-            ' Reading starts at row index 2 and stops before the last row of the data range. The
+            ' Reading starts at row index 2 and ends at the last row of the data range. The
             ' row index is held in LicenseValidator.RetryCount rather than a local, so after the
             ' loop it holds the row where reading stopped.
-            For LicenseValidator.RetryCount = 2 To AppStartup.SummarySheet.GetDataRange.BottomRowIndex - 1
+            For LicenseValidator.RetryCount = 2 To AppStartup.SummarySheet.GetDataRange.BottomRowIndex
 
                 ' Rows with an amount in column 8 that is zero, negative, blank or non-numeric are
                 ' collected into Sections instead of being written; Val gives 0 for blank or
