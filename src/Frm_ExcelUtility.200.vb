@@ -222,7 +222,7 @@ Partial Public Class Frm_ExcelUtility
 
             If CurrentSheet1.Cells(Fcell.TopRowIndex, 31).DisplayText = "" Then
               Dim IntFtype As String = AppStartup.DataSheet.Cells(15, 1).DisplayText
-              Dim IntYY As String = AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString.Substring(0, 4)
+              Dim IntYY As String = Microsoft.VisualBasic.Left(AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString, 4)
               If (IntFtype = StringDecoder.ReadString(34644) Or IntFtype = StringDecoder.ReadString(34677)) And Val(IntYY) <= 2012 Then
                 CurrentSheet1.Cells(3, 30).SetValue(StringDecoder.ReadString(28087))
               Else
@@ -277,7 +277,7 @@ Partial Public Class Frm_ExcelUtility
 
           If CurrentSheet1.Cells(Fcell.TopRowIndex, 25).DisplayText = "" Then
             Dim IntFtype As String = AppStartup.DataSheet.Cells(15, 1).DisplayText
-            Dim IntYY As String = AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString.Substring(0, 4)
+            Dim IntYY As String = Microsoft.VisualBasic.Left(AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString, 4)
             ' Same year test but with > 2012. Here a zero from a non-numeric prefix fails, so
             ' the header is cleared.
             If (IntFtype = StringDecoder.ReadString(34644) Or IntFtype = StringDecoder.ReadString(34677)) And Val(IntYY) > 2012 Then
@@ -327,7 +327,7 @@ Partial Public Class Frm_ExcelUtility
 
           If CurrentSheet1.Cells(Fcell.TopRowIndex, 29).DisplayText = "" Then
             Dim IntFtype As String = AppStartup.DataSheet.Cells(15, 1).DisplayText
-            Dim IntYY As String = AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString.Substring(0, 4)
+            Dim IntYY As String = Microsoft.VisualBasic.Left(AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString, 4)
             If (IntFtype = StringDecoder.ReadString(34644) Or IntFtype = StringDecoder.ReadString(34677)) And Val(IntYY) > 2012 Then
               CurrentSheet1.Cells(3, 31).SetValue(StringDecoder.ReadString(28087))
             Else
@@ -368,8 +368,7 @@ Partial Public Class Frm_ExcelUtility
       AppStartup.WriteLog(StringDecoder.ReadString(31538), StringDecoder.ReadString(91412), StringDecoder.ReadString(30708))
 
     Catch ex As Exception
-      ' Any exception ends up here as a message box, and the exit log is skipped. This includes
-      ' a date text too short for Substring(0, 4).
+      ' Any exception ends up here as a message box, and the exit log is skipped.
       Dim result = MsgBox(ex.Message.ToString)
     End Try
   End Sub
