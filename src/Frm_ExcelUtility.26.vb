@@ -74,8 +74,9 @@ Partial Public Class Frm_ExcelUtility
     ''' </summary>
     Private Sub UpdateWorksheetByYear(sender As Object, e As EventArgs) Handles AddMenuItem1.Click
 
-        ' Needs at least four characters in that cell or Substring throws. Text that Val cannot
-        ' read as a number gives 0, which falls through to the bonus sheet.
+        ' Text shorter than four characters in that cell ends the command without changes. Text
+        ' that Val cannot read as a number gives 0, which falls through to the bonus sheet.
+        If Len(AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString) < 4 Then Exit Sub
         Dim YearofWorkSheet As String = AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString.Substring(0, 4)
 
         AppStartup.SourceWorkbook = SpreadsheetControl1.Document

@@ -4,9 +4,10 @@ Partial Public Class Frm_ExcelUtility
     Inherits System.Windows.Forms.Form
 
     Private Sub FillNextRowFromTemplate(sender As Object, e As EventArgs) Handles ModifyAddedrecord.Click
-        ' The return year is the first four characters of that cell's displayed text. Substring
-        ' throws if the text is shorter than four characters. Val returns 0 for non-numeric text,
-        ' which sends the row to the last branch.
+        ' The return year is the first four characters of that cell's displayed text. Shorter
+        ' text ends the command without changes. Val returns 0 for non-numeric text, which sends
+        ' the row to the last branch.
+        If Len(AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString) < 4 Then Exit Sub
         Dim ITRYear As String = AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString.Substring(0, 4)
         AppStartup.SourceWorkbook = SpreadsheetControl1.Document
         ' Each year band uses its own sheet, status column and range text: 2018 and later, 2013 to
