@@ -301,6 +301,8 @@ Public Class EditJobsTests
             Go(f, "Salary Register")
             Assert.True(f.GroupBox4.Visible AndAlso Not f.GroupBox3.Visible AndAlso f.btnImportTemplate.Visible)
             Assert.Equal("Add Employee Salary", f.AddEditMenuItem.Text)
+            ' The salary register is left unprotected so its cells can be typed into.
+            Assert.False(f.SpreadsheetControl1.Document.Worksheets("Salary Register").IsProtected)
             Dim ws = Go(f, "Contractor 194C")
             Assert.True(f.GroupBox3.Visible AndAlso Not f.GroupBox4.Visible AndAlso Not f.btnImportTemplate.Visible)
             Assert.Equal({"Add Contractor 194C", "PAN Modify 194C"}, {f.AddEditMenuItem.Text, f.PANModifyDeducteeMenuItem.Text})
@@ -317,6 +319,11 @@ Public Class EditJobsTests
             Unlock(ws)
             Type(f, "X")
             Assert.Equal("X", Cell(f, T(29541), 2, 6))
+            Assert.True(ws.IsProtected)
+            ' An edit on the data sheet S31610 (C2 not S62722) protects it again too.
+            ws = Go(f, T(31610), 5, 1)
+            Unlock(ws)
+            Type(f, "Y")
             Assert.True(ws.IsProtected)
             Assert.Empty(a.Seen)
         End Sub)
