@@ -111,7 +111,7 @@ Partial Public Class Frm_ExcelUtility
             Counter = 2
             While Counter <= rowSevere_sheet2
 
-                list1.Add(AppStartup.SummarySheet.Cells(Counter, 2).DisplayText)
+                list1.Add(AppStartup.ArchiveSheet.Cells(Counter, 2).DisplayText)
                 Counter = Counter + 1
             End While
             list1 = list1.Distinct.ToList
