@@ -79,7 +79,7 @@ Partial Public Class Frm_ExcelUtility
         ElseIf AppStartup.DownloadUrl = StringDecoder.ReadString(29164) Then
             Dim locking As String = StringDecoder.ReadString(34644) + PrintRowIndex + StringDecoder.ReadString(49778) + PrintRowIndex
             ' For this report type the year comes from one row higher than in the first type.
-            Dim finyear As String = AppStartup.DataSheet.Cells(29, 1).DisplayText.ToString.Substring(0, 4)
+            Dim finyear As String = Strings.Left(AppStartup.DataSheet.Cells(29, 1).DisplayText.ToString, 4)
             If (selectedvalue = StringDecoder.ReadString(34644) Or selectedvalue = StringDecoder.ReadString(34677)) And Val(finyear) <= 2012 Then
                 With AppStartup.SourceWorkbook
                     .BeginUpdate()
@@ -105,7 +105,7 @@ Partial Public Class Frm_ExcelUtility
             End If
         ElseIf AppStartup.DownloadUrl = StringDecoder.ReadString(29157) Then
             Dim locking As String = StringDecoder.ReadString(34644) + PrintRowIndex + StringDecoder.ReadString(49778) + PrintRowIndex
-            Dim finyear As String = AppStartup.DataSheet.Cells(29, 1).DisplayText.ToString.Substring(0, 4)
+            Dim finyear As String = Strings.Left(AppStartup.DataSheet.Cells(29, 1).DisplayText.ToString, 4)
             If (selectedvalue = StringDecoder.ReadString(34644) Or selectedvalue = StringDecoder.ReadString(34677)) And Val(finyear) <= 2012 Then
                 With AppStartup.SourceWorkbook
                     .BeginUpdate()
@@ -132,7 +132,7 @@ Partial Public Class Frm_ExcelUtility
         ElseIf AppStartup.DownloadUrl = StringDecoder.ReadString(29148) Then
             ' This report type uses its own end column for the unlocked range.
             Dim locking As String = StringDecoder.ReadString(34644) + PrintRowIndex + StringDecoder.ReadString(48827) + PrintRowIndex
-            Dim finyear As String = AppStartup.DataSheet.Cells(29, 1).DisplayText.ToString.Substring(0, 4)
+            Dim finyear As String = Strings.Left(AppStartup.DataSheet.Cells(29, 1).DisplayText.ToString, 4)
             If (selectedvalue = StringDecoder.ReadString(34644) Or selectedvalue = StringDecoder.ReadString(34677)) And Val(finyear) <= 2012 Then
                 With AppStartup.SourceWorkbook
                     .BeginUpdate()
