@@ -99,6 +99,8 @@ Partial Public Class Frm_ExcelUtility
 
                     AppHelper.ExcelWorkbook.oDoc.BeginUpdate()
 
+                    Try
+
                     If AppHelper.ExcelWorkbook.oSheet.IsProtected Then
 
                         AppHelper.ExcelWorkbook.oSheet.Unprotect(AppHelper.StringResources.GetString(31643))
@@ -123,7 +125,13 @@ Partial Public Class Frm_ExcelUtility
 
                     End If
 
+                    Finally
+
+                    If Not AppHelper.ExcelWorkbook.oSheet.IsProtected Then AppHelper.ExcelWorkbook.oSheet.Protect(AppHelper.StringResources.GetString(31643), WorksheetProtectionPermissions.Default)
+
                     AppHelper.ExcelWorkbook.oDoc.EndUpdate()
+
+                    End Try
 
                     Dim bOk3 As MsgBoxResult
 
@@ -146,6 +154,8 @@ Partial Public Class Frm_ExcelUtility
 
                     AppHelper.ExcelWorkbook.oDoc.BeginUpdate()
 
+                    Try
+
                     If AppHelper.ExcelWorkbook.oSheet.IsProtected Then
 
                         AppHelper.ExcelWorkbook.oSheet.Unprotect(AppHelper.StringResources.GetString(31643))
@@ -170,7 +180,13 @@ Partial Public Class Frm_ExcelUtility
 
                     End If
 
+                    Finally
+
+                    If Not AppHelper.ExcelWorkbook.oSheet.IsProtected Then AppHelper.ExcelWorkbook.oSheet.Protect(AppHelper.StringResources.GetString(31643), WorksheetProtectionPermissions.Default)
+
                     AppHelper.ExcelWorkbook.oDoc.EndUpdate()
+
+                    End Try
 
                 ElseIf cValP_DED12 = AppHelper.StringResources.GetString(29797) Then
 
@@ -181,6 +197,8 @@ Partial Public Class Frm_ExcelUtility
                     Dim ColRg12 As String = AppHelper.StringResources.GetString(34641) & aRowInx1 & AppHelper.StringResources.GetString(50089) & aRowInx1
 
                     AppHelper.ExcelWorkbook.oDoc.BeginUpdate()
+
+                    Try
 
                     If AppHelper.ExcelWorkbook.oSheet.IsProtected Then
 
@@ -216,7 +234,13 @@ Partial Public Class Frm_ExcelUtility
 
                     End If
 
+                    Finally
+
+                    If Not AppHelper.ExcelWorkbook.oSheet.IsProtected Then AppHelper.ExcelWorkbook.oSheet.Protect(AppHelper.StringResources.GetString(31643), WorksheetProtectionPermissions.Default)
+
                     AppHelper.ExcelWorkbook.oDoc.EndUpdate()
+
+                    End Try
 
                     Dim bOk3 As MsgBoxResult
 
@@ -235,6 +259,8 @@ Partial Public Class Frm_ExcelUtility
 
                     AppHelper.ExcelWorkbook.oDoc.BeginUpdate()
 
+                    Try
+
                     If AppHelper.ExcelWorkbook.oSheet.IsProtected Then
 
                         AppHelper.ExcelWorkbook.oSheet.Unprotect(AppHelper.StringResources.GetString(31643))
@@ -259,7 +285,13 @@ Partial Public Class Frm_ExcelUtility
 
                     End If
 
+                    Finally
+
+                    If Not AppHelper.ExcelWorkbook.oSheet.IsProtected Then AppHelper.ExcelWorkbook.oSheet.Protect(AppHelper.StringResources.GetString(31643), WorksheetProtectionPermissions.Default)
+
                     AppHelper.ExcelWorkbook.oDoc.EndUpdate()
+
+                    End Try
 
                 ElseIf cValP_DED13 = AppHelper.StringResources.GetString(29797) Then
 
@@ -269,6 +301,8 @@ Partial Public Class Frm_ExcelUtility
 
                     AppHelper.ExcelWorkbook.oDoc.BeginUpdate()
 
+                    Try
+
                     If AppHelper.ExcelWorkbook.oSheet.IsProtected Then
 
                         AppHelper.ExcelWorkbook.oSheet.Unprotect(AppHelper.StringResources.GetString(31643))
@@ -301,7 +335,13 @@ Partial Public Class Frm_ExcelUtility
 
                     End If
 
+                    Finally
+
+                    If Not AppHelper.ExcelWorkbook.oSheet.IsProtected Then AppHelper.ExcelWorkbook.oSheet.Protect(AppHelper.StringResources.GetString(31643), WorksheetProtectionPermissions.Default)
+
                     AppHelper.ExcelWorkbook.oDoc.EndUpdate()
+
+                    End Try
 
                     Dim bOk3 As MsgBoxResult
 
@@ -320,6 +360,8 @@ Partial Public Class Frm_ExcelUtility
                 If cValP_DED14 = AppHelper.StringResources.GetString(29815) Then
 
                     AppHelper.ExcelWorkbook.oDoc.BeginUpdate()
+
+                    Try
 
                     If AppHelper.ExcelWorkbook.oSheet.IsProtected Then
 
@@ -347,7 +389,13 @@ Partial Public Class Frm_ExcelUtility
 
                     End If
 
+                    Finally
+
+                    If Not AppHelper.ExcelWorkbook.oSheet.IsProtected Then AppHelper.ExcelWorkbook.oSheet.Protect(AppHelper.StringResources.GetString(31643), WorksheetProtectionPermissions.Default)
+
                     AppHelper.ExcelWorkbook.oDoc.EndUpdate()
+
+                    End Try
 
                 ElseIf cValP_DED14 = AppHelper.StringResources.GetString(29797) Then
 
@@ -357,6 +405,8 @@ Partial Public Class Frm_ExcelUtility
                     Dim ColRg12 As String = AppHelper.StringResources.GetString(34641) & aRowInx1 & AppHelper.StringResources.GetString(50089) & aRowInx1
 
                     AppHelper.ExcelWorkbook.oDoc.BeginUpdate()
+
+                    Try
 
                     If AppHelper.ExcelWorkbook.oSheet.IsProtected Then
 
@@ -390,7 +440,13 @@ Partial Public Class Frm_ExcelUtility
 
                     End If
 
+                    Finally
+
+                    If Not AppHelper.ExcelWorkbook.oSheet.IsProtected Then AppHelper.ExcelWorkbook.oSheet.Protect(AppHelper.StringResources.GetString(31643), WorksheetProtectionPermissions.Default)
+
                     AppHelper.ExcelWorkbook.oDoc.EndUpdate()
+
+                    End Try
 
                     Dim bOk3 As MsgBoxResult
 
