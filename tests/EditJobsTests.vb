@@ -87,7 +87,8 @@ Public Class EditJobsTests
     ' Add rows: F2 on the salary sheet of the year (UpdateWorksheetByYear 26), then the Add menu item on
     ' "Deductee List": each adds a numbered row, its input cells unlocked and light green, the FY column
     ' unlocked, and the sheet protected again. F2 on the deductee sheet (FillNumberedRows 29) marks the
-    ' new row, then stops on its hidden range address (S36612). F2 on the challan sheet (RefreshReportSheet
+    ' new row, then stops on its hidden range address (S36612), shows the error and ends its batch update
+    ' (the sheet repaints again). F2 on the challan sheet (RefreshReportSheet
     ' 34) refuses unless B16 is S34644/S34677 and the year 2012 or earlier.
     <Fact>
     Public Sub AddRows_F2AndMenu()
@@ -96,6 +97,8 @@ Public Class EditJobsTests
             Key(f, Keys.F2)
             Go(f, T(30733), 2, 4)
             Key(f, Keys.F2)
+            Assert.Equal(2, a.Seen.Count)
+            Assert.False(CType(f.SpreadsheetControl1.Document, DevExpress.Utils.IBatchUpdateable).IsUpdateLocked)
             Go(f, TestWorkbook.ChallanSheet)
             Key(f, Keys.F2)
             Assert.True(a.Saw("This option is not implemented."), String.Join("; ", a.Seen))
