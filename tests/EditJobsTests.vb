@@ -126,9 +126,16 @@ Public Class EditJobsTests
 
     ' Modify a row: F3 on the deductee sheet (HighlightEditableCells 30) marks the row modified (S28448
     ' in column AC); F3 on a salary row that was not added (FillNextRowFromTemplate 28) only shows S48966.
+    ' Modify on the challan sheet (UpdateRowLockState 35) stops with an error here, and still ends its
+    ' batch update and leaves the sheet protected.
     <Fact>
     Public Sub ModifyRow_F3()
         WithWindow(TypeExcel, Sub(f, a)
+            Dim cs = Go(f, TestWorkbook.ChallanSheet, 3, 0)
+            cs.Cells(3, 47).SetValue(T(29815))
+            MainWindow.Click(f.ModifyChallanMenuItem1)
+            Assert.False(CType(f.SpreadsheetControl1.Document, DevExpress.Utils.IBatchUpdateable).IsUpdateLocked)
+            Assert.True(cs.IsProtected)
             Go(f, T(30733), 3, 4)
             Key(f, Keys.F3)
             Assert.Equal(T(28448), Cell(f, T(30733), 3, 28))
