@@ -228,6 +228,13 @@ Public Class EditJobsTests
             MainWindow.Click(f.DeleteBlankAddedRecordMenuItem)
             Assert.Equal({"DEDUCTEE 3", "FILLED", ""}, {ws.Cells(4, 4).DisplayText, ws.Cells(5, 4).DisplayText, ws.Cells(6, 28).DisplayText})
             Assert.True(ws.IsProtected)
+            ' An added row whose column E is filled stays (the one above it goes), and the removal ends.
+            For r = 7 To 8
+                ws.Cells(r, 2).SetValue("-Kolkata") : ws.Cells(r, 28).SetValue("Searchstring")
+            Next
+            ws.Cells(8, 4).SetValue("KEPT")
+            MainWindow.Click(f.DeleteBlankAddedRecordMenuItem)
+            Assert.Equal({"KEPT", ""}, {ws.Cells(7, 4).DisplayText, ws.Cells(8, 28).DisplayText})
         End Sub)
     End Sub
 
