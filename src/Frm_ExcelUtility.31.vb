@@ -34,19 +34,21 @@ Partial Public Class Frm_ExcelUtility
                 ' Every BeginUpdate needs its matching EndUpdate below, or the control stays in
                 ' update mode.
                 AppStartup.SourceWorkbook.BeginUpdate()
-                If AppStartup.SummarySheet.IsProtected Then
-                    ' Protection is lifted only around the delete and then put back with the same
-                    ' password.
-                    AppStartup.SummarySheet.Unprotect(StringDecoder.ReadString(31643))
-                    AppStartup.SummarySheet.Rows(deleteAddedDeducteeRow2).Delete()
-                    AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
-                Else
-                    AppStartup.SummarySheet.Rows(deleteAddedDeducteeRow2).Delete()
-                    ' The sheet ends up protected even if it was not protected before.
-                    AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
-                End If
-
-                AppStartup.SourceWorkbook.EndUpdate()
+                Try
+                    If AppStartup.SummarySheet.IsProtected Then
+                        ' Protection is lifted only around the delete and then put back with the same
+                        ' password.
+                        If Not AppStartup.SummarySheet.Unprotect(StringDecoder.ReadString(31643)) Then Return
+                        AppStartup.SummarySheet.Rows(deleteAddedDeducteeRow2).Delete()
+                        AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
+                    Else
+                        AppStartup.SummarySheet.Rows(deleteAddedDeducteeRow2).Delete()
+                        ' The sheet ends up protected even if it was not protected before.
+                        AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
+                    End If
+                Finally
+                    AppStartup.SourceWorkbook.EndUpdate()
+                End Try
             Else
                 Dim msg As DialogResult = MessageBox.Show(StringDecoder.ReadString(49259))
             End If
@@ -55,16 +57,18 @@ Partial Public Class Frm_ExcelUtility
             ' For these two return types, the marker is in column 27.
             If AppStartup.SummarySheet.Cells(deleteAddedDeducteeRow2, 27).DisplayText = StringDecoder.ReadString(28087) Then
                 AppStartup.SourceWorkbook.BeginUpdate()
-                If AppStartup.SummarySheet.IsProtected Then
-                    AppStartup.SummarySheet.Unprotect(StringDecoder.ReadString(31643))
-                    AppStartup.SummarySheet.Rows(deleteAddedDeducteeRow2).Delete()
-                    AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
-                Else
-                    AppStartup.SummarySheet.Rows(deleteAddedDeducteeRow2).Delete()
-                    AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
-                End If
-
-                AppStartup.SourceWorkbook.EndUpdate()
+                Try
+                    If AppStartup.SummarySheet.IsProtected Then
+                        If Not AppStartup.SummarySheet.Unprotect(StringDecoder.ReadString(31643)) Then Return
+                        AppStartup.SummarySheet.Rows(deleteAddedDeducteeRow2).Delete()
+                        AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
+                    Else
+                        AppStartup.SummarySheet.Rows(deleteAddedDeducteeRow2).Delete()
+                        AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
+                    End If
+                Finally
+                    AppStartup.SourceWorkbook.EndUpdate()
+                End Try
             Else
                 Dim msg As DialogResult = MessageBox.Show(StringDecoder.ReadString(49259))
             End If
@@ -72,16 +76,18 @@ Partial Public Class Frm_ExcelUtility
             ' For this return type, the marker is in column 28.
             If AppStartup.SummarySheet.Cells(deleteAddedDeducteeRow2, 28).DisplayText = StringDecoder.ReadString(28087) Then
                 AppStartup.SourceWorkbook.BeginUpdate()
-                If AppStartup.SummarySheet.IsProtected Then
-                    AppStartup.SummarySheet.Unprotect(StringDecoder.ReadString(31643))
-                    AppStartup.SummarySheet.Rows(deleteAddedDeducteeRow2).Delete()
-                    AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
-                Else
-                    AppStartup.SummarySheet.Rows(deleteAddedDeducteeRow2).Delete()
-                    AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
-                End If
-
-                AppStartup.SourceWorkbook.EndUpdate()
+                Try
+                    If AppStartup.SummarySheet.IsProtected Then
+                        If Not AppStartup.SummarySheet.Unprotect(StringDecoder.ReadString(31643)) Then Return
+                        AppStartup.SummarySheet.Rows(deleteAddedDeducteeRow2).Delete()
+                        AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
+                    Else
+                        AppStartup.SummarySheet.Rows(deleteAddedDeducteeRow2).Delete()
+                        AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
+                    End If
+                Finally
+                    AppStartup.SourceWorkbook.EndUpdate()
+                End Try
             Else
                 MessageBox.Show(StringDecoder.ReadString(49259))
             End If
