@@ -284,14 +284,38 @@ Public Class EditJobsTests
         End Using
     End Sub
 
-    ' Exit: Exit (button and menu item) asks to save first; No keeps the window open.
+    ' Exit: the Exit button asks to save first; answering No ends the program without saving (a child program,
+    ' since it exits).
     <Fact>
     Public Sub Exit_AsksToSave()
+        Dim wb = Book(), saved = File.ReadAllBytes(wb)
+        Dim before = ChildProgram.Windows().Keys.ToList()
+        Using p = ChildProgram.Start(wb, "", TypeExcel)
+            Try
+                Dim w = ChildProgram.WaitWindow(Function(n) n.Contains(TypeExcel), before, 90000)
+                Assert.NotNull(w)
+                ChildProgram.Click(w, "Exit")
+                Dim box = ChildProgram.WaitWindow(Function(n) n = "ExcelTestVB", before)
+                Assert.NotNull(box)
+                ChildProgram.Click(box, "No")
+                Assert.True(p.WaitForExit(30000))
+                Assert.Equal(0, p.ExitCode)
+            Finally
+                If Not p.HasExited Then p.Kill()
+            End Try
+        End Using
+        Assert.Equal(saved, File.ReadAllBytes(wb))
+    End Sub
+
+    ' Exit: the Exit menu item asks the same; answering Yes exits only after a save that worked, so a failed save (a
+    ' folder now stands at the workbook's path) shows its error and leaves the window open.
+    <Fact>
+    Public Sub Exit_FailedSave_KeepsWindowOpen()
         WithWindow(TypeExcel, Sub(f, a)
-            a.Buttons = {"No"}
-            MainWindow.Click(f.btn_close)
+            Dim wb = Activation.AppStartup.ActiveFilePath
+            File.Delete(wb) : Directory.CreateDirectory(wb)
             MainWindow.Click(f.ExitToolStripMenuItem)
-            Assert.Equal(2, a.Seen.Where(Function(s) s.Contains("Save before exiting?")).Count())
+            Assert.True(a.Saw("Save before exiting?") AndAlso a.Saw("Do you want to save?") AndAlso Not a.Saw("Data Save succesfully..."), String.Join("; ", a.Seen))
             Assert.True(f.Visible AndAlso Not f.IsDisposed)
         End Sub)
     End Sub

@@ -448,6 +448,11 @@ Public Module ChildProgram
         <FieldOffset(40)> Public MessageType As IntPtr
         <FieldOffset(48)> Public Format As Integer
         <FieldOffset(56)> Public Data0 As IntPtr
+        ' A button event's fields (ButtonPress 4, ButtonRelease 5).
+        <FieldOffset(64)> Public X As Integer
+        <FieldOffset(68)> Public Y As Integer
+        <FieldOffset(84)> Public Button As Integer
+        <FieldOffset(88)> Public SameScreen As Integer
     End Structure
     Private Declare Function XOpenDisplay Lib "libX11.so.6" (d As IntPtr) As IntPtr
     Private Declare Ansi Function XInternAtom Lib "libX11.so.6" (d As IntPtr, name As String, onlyIfExists As Boolean) As IntPtr
@@ -460,6 +465,19 @@ Public Module ChildProgram
         Dim ev As New XClientMessageEvent With {.Type = 33, .Display = d, .Window = New IntPtr(Convert.ToInt64(id, 16)),
             .MessageType = XInternAtom(d, "WM_PROTOCOLS", False), .Format = 32, .Data0 = XInternAtom(d, "WM_DELETE_WINDOW", False)}
         XSendEvent(d, ev.Window, False, IntPtr.Zero, ev)
+        XCloseDisplay(d)
+    End Sub
+
+    ''' <summary>Clicks a control of a shown window by its text, as the mouse's left button does (press and release on
+    ''' the control's client window, the child X window under the one Mono names with the text).</summary>
+    Public Sub Click(id As String, label As String)
+        Dim d = XOpenDisplay(IntPtr.Zero), m = Text.RegularExpressions.Regex.Match(Run("xwininfo", "-tree -id " & id), """" & label & """: \(\)\s+(\d+)x(\d+)\S+\s+\S+\s+1 child:\s+(0x[0-9a-f]+)")
+        Dim ev As New XClientMessageEvent With {.Display = d, .Window = New IntPtr(Convert.ToInt64(m.Groups(3).Value, 16)),
+            .X = CInt(m.Groups(1).Value) \ 2, .Y = CInt(m.Groups(2).Value) \ 2, .Button = 1, .SameScreen = 1}
+        For Each type In {4, 5}
+            ev.Type = type
+            XSendEvent(d, ev.Window, False, IntPtr.Zero, ev)
+        Next
         XCloseDisplay(d)
     End Sub
 End Module
