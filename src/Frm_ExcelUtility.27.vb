@@ -7,8 +7,9 @@ Partial Public Class Frm_ExcelUtility
 
     Private Sub ApplyProtectionByVersion(sender As Object, e As EventArgs) Handles DeleteMenuItem1.Click
         ' Reads the first four characters of the display text in row 31, column B (Cells is
-        ' zero-based). The text must have at least four characters or Substring throws. Val
+        ' zero-based). Text shorter than four characters ends the command without changes. Val
         ' returns 0 for non-numeric text, so such codes fall to the final branch.
+        If Len(AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString) < 4 Then Exit Sub
         Dim myasscode As String = AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString.Substring(0, 4)
         AppStartup.SourceWorkbook = SpreadsheetControl1.Document
         ' Assessment years 2018 and later use the marker in column CO (zero-based index 92). Years
