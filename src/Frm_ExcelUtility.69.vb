@@ -12,9 +12,9 @@ Partial Public Class Frm_ExcelUtility
         Call BuildResultTable()
         _addedRowCount = 0
         Dim ctr As Double
-        ' This runs before the Try, so display text shorter than four characters throws to the
-        ' caller instead of reaching the message box.
-        AppStartup.VersionText = AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString.Substring(0, 4)
+        ' This runs before the Try. Strings.Left takes at most four characters, so display text
+        ' shorter than four characters is kept as it is.
+        AppStartup.VersionText = Strings.Left(AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString, 4)
 
         Dim workbook As DevExpress.Spreadsheet.IWorkbook = SpreadsheetControl1.Document
         AppStartup.ArchiveSheet = workbook.Worksheets(StringDecoder.ReadString(29700))
