@@ -11,9 +11,9 @@ Partial Public Class Frm_ExcelUtility
    Private Sub ImportSpreadsheetRows2()
       BuildResultTable()
       _addedRowCount = 0
-      ' Substring(0, 4) throws when the cell shows fewer than four characters. This runs before
-      ' the Try, so that exception is not logged or shown here.
-      AppStartup.VersionText = AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString().Substring(0, 4)
+      ' Strings.Left takes at most four characters, so a cell showing fewer than four characters
+      ' gives the shorter text.
+      AppStartup.VersionText = Strings.Left(AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString(), 4)
       Dim R As Double
       Dim wb As DevExpress.Spreadsheet.IWorkbook = SpreadsheetControl1.Document
 
