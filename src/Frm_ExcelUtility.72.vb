@@ -23,9 +23,8 @@ Partial Public Class Frm_ExcelUtility
             If Not AppStartup.SourceWorkbook.Sheets.Count >= 8 Then
                 Return
             End If
-            ' Substring(0, 4) needs the cell text to have at least four characters. Shorter text
-            ' throws and is handled by the Catch.
-            AppStartup.VersionText = AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString.Substring(0, 4)
+            ' Strings.Left takes at most the first four characters; shorter text is kept as it is.
+            AppStartup.VersionText = Strings.Left(AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString, 4)
             AppStartup.SourceWorkbook = SpreadsheetControl1.Document
             AppStartup.ControlSheet = AppStartup.SourceWorkbook.Worksheets(StringDecoder.ReadString(67152))
             ' The bottom row of the data range caps the loop, so the loop still ends if no blank
