@@ -34,9 +34,9 @@ Partial Public Class Frm_ExcelUtility
 
         Try
             RecordIndex = 0
-            ' Row index 30, column 1 is zero-based. Substring(0, 4) throws if that cell shows
-            ' fewer than four characters, and the Catch below then handles it.
-            AppStartup.VersionText = AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString.Substring(0, 4)
+            ' Row index 30, column 1 is zero-based. Strings.Left takes at most four characters, so
+            ' a cell showing fewer than four characters gives the shorter text.
+            AppStartup.VersionText = Strings.Left(AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString, 4)
             AppStartup.SourceWorkbook = Me.SpreadsheetControl1.Document
             AppStartup.ArchiveSheet = AppStartup.SourceWorkbook.Worksheets(StringDecoder.ReadString(29630))
             Dim item As DataRow
