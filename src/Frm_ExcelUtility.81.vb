@@ -26,11 +26,11 @@ Partial Public Class Frm_ExcelUtility
             ReDim _rows(CInt(RecordIndex))
             InitiateSalaryType()
             ' The assessment year is the first four characters of the displayed text of
-            ' DataSheet at row index 30, column index 1 (B31). Text shorter than four
-            ' characters throws here. Text that is not a number passes here but throws at the
-            ' first CDbl(AppStartup.VersionText) inside the loop. In both cases the Catch
-            ' below ends the whole run.
-            AppStartup.VersionText = AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString().Substring(0, 4)
+            ' DataSheet at row index 30, column index 1 (B31), or all of it when shorter.
+            ' Text that is not a number passes here but throws at the first
+            ' CDbl(AppStartup.VersionText) inside the loop, and the Catch below then ends the
+            ' whole run.
+            AppStartup.VersionText = Strings.Left(AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString(), 4)
             AppStartup.SourceWorkbook = SpreadsheetControl1.Document
             AppStartup.ArchiveSheet = AppStartup.SourceWorkbook.Worksheets.Item("Main")
             Dim idType As String
