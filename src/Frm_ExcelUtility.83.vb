@@ -28,10 +28,8 @@ Partial Public Class Frm_ExcelUtility
                 Exit Sub
             End If
 
-            ' Takes the first four characters of that cell. If the cell text is shorter than four
-            ' characters, Substring throws and the run ends in the Catch before any row is
-            ' checked.
-            AppStartup.VersionText = AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString().Substring(0, 4)
+            ' Takes the first four characters of that cell, or all of its text when shorter.
+            AppStartup.VersionText = Strings.Left(AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString(), 4)
             AppStartup.ControlSheet = AppStartup.SourceWorkbook.Worksheets(StringDecoder.ReadString(67152))
             ' The upper bound comes from the archive sheet's data range, but the rows are read
             ' from the control sheet.
