@@ -26,10 +26,9 @@ Partial Public Class Frm_ExcelUtility
         _addedRowCount = 0
         Dim dataCells As CellCollection = AppStartup.DataSheet.Cells
         ' VersionText is the first four characters of that cell. The checks compare it with 2013
-        ' and 2015 through CDbl. Shorter text makes Substring throw here, before the Try, so that
-        ' error reaches the caller. Non-numeric text makes CDbl throw inside the loop, which is
-        ' caught below and ends the run.
-        AppStartup.VersionText = dataCells(30, 1).DisplayText.ToString.Substring(0, 4)
+        ' and 2015 through CDbl; shorter text is taken as it is. Empty or non-numeric text makes
+        ' CDbl throw inside the loop, which is caught below and ends the run.
+        AppStartup.VersionText = Strings.Left(dataCells(30, 1).DisplayText.ToString, 4)
         Dim EachSheetName As String
         Dim workbook As IWorkbook = SpreadsheetControl1.Document
         AppStartup.ArchiveSheet = workbook.Worksheets.Item("Details")
