@@ -52,11 +52,10 @@ Partial Public Class Frm_ExcelUtility
             End If
 
 
-            ' Cells indices are zero-based, so (30, 1) is B31. Substring throws when the text is
-            ' shorter than 4 characters, which sends control to the outer Catch and leaves the
-            ' buttons disabled. Strings.Left in the other branch does not throw.
+            ' Cells indices are zero-based, so (30, 1) is B31. Strings.Left in both branches
+            ' takes at most four characters and does not throw on shorter text.
             If AppStartup.DownloadUrl = "2019" Then
-                AppStartup.VersionText = AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString.Substring(0, 4)
+                AppStartup.VersionText = Strings.Left(AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString, 4)
                 _exportFilePath = AppStartup.DataSheet.Cells(31, 1).DisplayText.ToString()
             Else
                 AppStartup.VersionText = Strings.Left(AppStartup.DataSheet.Cells(29, 1).DisplayText.ToString(), 4)
