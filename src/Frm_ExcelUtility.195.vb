@@ -63,10 +63,9 @@ Partial Public Class Frm_ExcelUtility
                 AppStartup.DataSheet = IDoc.Worksheets("TDS")
             End If
             If AppStartup.DownloadUrl = "TCS" Then
-                ' Cell indices are zero-based, so this reads row 31, column B. Substring(0, 4)
-                ' throws when the text is shorter than four characters, while the Strings.Left
-                ' used in the other branch returns the shorter text.
-                AppStartup.VersionText = AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString.Substring(0, 4)
+                ' Cell indices are zero-based, so this reads row 31, column B. Strings.Left, as
+                ' in the other branch, returns the shorter text when it has fewer than four.
+                AppStartup.VersionText = Strings.Left(AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString, 4)
                 _exportFilePath = AppStartup.DataSheet.Cells(31, 1).DisplayText.ToString
             Else
                 AppStartup.VersionText = Strings.Left(AppStartup.DataSheet.Cells(29, 1).DisplayText.ToString, 4)
