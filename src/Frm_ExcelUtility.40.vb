@@ -85,10 +85,9 @@ Partial Public Class Frm_ExcelUtility
                 ElseIf Columnvalue = "Form Name" Then
 
                     ' The first four characters of the year cell are compared as a number. For
-                    ' example, "2019-20" gives 2019, which chooses "Annexure A". Text shorter than
-                    ' four characters, or text that is not numeric, throws and goes to the Catch
-                    ' block.
-                    If AppStartup.DataSheet.Cells.Item(30, 1).DisplayText.Substring(0, 4) >= 2018 Then
+                    ' example, "2019-20" gives 2019, which chooses "Annexure A". Empty or
+                    ' non-numeric text gives Val 0, which chooses "Annexure".
+                    If Val(Strings.Left(AppStartup.DataSheet.Cells.Item(30, 1).DisplayText, 4)) >= 2018 Then
 
                         filterRange = AppStartup.ArchiveSheet.Range(StringDecoder.ReadString(51244))
                         selectedrang = StringDecoder.ReadString(51255)
@@ -103,7 +102,7 @@ Partial Public Class Frm_ExcelUtility
                         End With
 
 
-                    ElseIf AppStartup.DataSheet.Cells.Item(30, 1).DisplayText.Substring(0, 4) < 2018 Then
+                    ElseIf Val(Strings.Left(AppStartup.DataSheet.Cells.Item(30, 1).DisplayText, 4)) < 2018 Then
 
                         filterRange = AppStartup.ArchiveSheet.Range(StringDecoder.ReadString(51244))
                         selectedrang = StringDecoder.ReadString(51265)
@@ -120,7 +119,7 @@ Partial Public Class Frm_ExcelUtility
 
                     ' Both year branches filter the same column for form number. They differ only
                     ' in which sheet is made active.
-                    If AppStartup.DataSheet.Cells.Item(30, 1).DisplayText.Substring(0, 4) >= 2018 Then
+                    If Val(Strings.Left(AppStartup.DataSheet.Cells.Item(30, 1).DisplayText, 4)) >= 2018 Then
 
                         filterRange = AppStartup.ArchiveSheet.Range(StringDecoder.ReadString(51244))
                         selectedrang = StringDecoder.ReadString(51270)
@@ -135,7 +134,7 @@ Partial Public Class Frm_ExcelUtility
 
                         End With
 
-                    ElseIf AppStartup.DataSheet.Cells.Item(30, 1).DisplayText.Substring(0, 4) < 2018 Then
+                    ElseIf Val(Strings.Left(AppStartup.DataSheet.Cells.Item(30, 1).DisplayText, 4)) < 2018 Then
 
                         filterRange = AppStartup.ArchiveSheet.Range(StringDecoder.ReadString(51244))
                         selectedrang = StringDecoder.ReadString(51270)
