@@ -208,16 +208,16 @@ Partial Public Class Frm_ExcelUtility
             Dim result As DialogResult = dlgSave.ShowDialog()
             ' The first four characters of cell (30,1) are read as a year and compared as a
             ' number. For example, "2019-20" gives 2019 and selects sheet "1", "2015-16"
-            ' selects sheet "2", and "2012-13" selects sheet "3". Text shorter than four
-            ' characters or a non-numeric prefix throws here.
-            If CType(AppStartup.DataSheet.Cells, DevExpress.Spreadsheet.Range)(30, 1).DisplayText.Substring(0, 4) >= 2018 Then
+            ' selects sheet "2", and "2012-13" selects sheet "3". Empty text or a non-numeric
+            ' prefix gives Val 0, which selects sheet "3".
+            If Val(Strings.Left(CType(AppStartup.DataSheet.Cells, DevExpress.Spreadsheet.Range)(30, 1).DisplayText, 4)) >= 2018 Then
                 v_worksheet = v_workbook.Sheets("ChallaNo")
                 ' ChallaNo!A1 records which year band was chosen: 2018, 2013 or 2012.
                 v_worksheet.Cells(1, 1) = "2018"
                 v_worksheet = v_workbook.Sheets("1")
                 v_worksheet.Activate()
                 v_worksheet.Visible = Excel.XlSheetVisibility.xlSheetVisible
-            ElseIf CType(AppStartup.DataSheet.Cells, DevExpress.Spreadsheet.Range)(30, 1).DisplayText.Substring(0, 4) < 2018 And CType(AppStartup.DataSheet.Cells, DevExpress.Spreadsheet.Range)(30, 1).DisplayText.Substring(0, 4) > 2012 Then
+            ElseIf Val(Strings.Left(CType(AppStartup.DataSheet.Cells, DevExpress.Spreadsheet.Range)(30, 1).DisplayText, 4)) < 2018 And Val(Strings.Left(CType(AppStartup.DataSheet.Cells, DevExpress.Spreadsheet.Range)(30, 1).DisplayText, 4)) > 2012 Then
 
                 v_worksheet = v_workbook.Sheets("ChallaNo")
                 v_worksheet.Cells(1, 1) = "2013"
@@ -225,7 +225,7 @@ Partial Public Class Frm_ExcelUtility
                 v_worksheet.Activate()
                 v_worksheet.Visible = Excel.XlSheetVisibility.xlSheetVisible
                 v_worksheet.Visible = Excel.XlSheetVisibility.xlSheetVisible
-            ElseIf CType(AppStartup.DataSheet.Cells, DevExpress.Spreadsheet.Range)(30, 1).DisplayText.Substring(0, 4) < 2013 Then
+            ElseIf Val(Strings.Left(CType(AppStartup.DataSheet.Cells, DevExpress.Spreadsheet.Range)(30, 1).DisplayText, 4)) < 2013 Then
                 v_worksheet = v_workbook.Sheets("ChallaNo")
                 v_worksheet.Cells(1, 1) = "2012"
                 v_worksheet = v_workbook.Sheets("3")
