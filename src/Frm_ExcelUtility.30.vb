@@ -26,40 +26,43 @@ Partial Public Class Frm_ExcelUtility
                 ' Batching all edits means the control refreshes once, at EndUpdate. BeginUpdate
                 ' and EndUpdate must stay paired on every path through this case.
                 CType(AppStartup.SourceWorkbook, D.IBatchUpdateable).BeginUpdate()
-                ' Both branches make the same edits. The protected branch first lifts protection
-                ' with the same password that is used to restore it.
-                If AppStartup.SummarySheet.IsProtected Then
-                    AppStartup.SummarySheet.Unprotect(StringDecoder.ReadString(31643))
-                    ' This marks the row as modified. The column index is zero-based and differs
-                    ' between sections, so keep it in step with that section's layout.
-                    CType(AppStartup.SummarySheet.Cells(rw, 21), Range).SetValue(StringDecoder.ReadString(28448))
+                Try
+                    ' Both branches make the same edits. The protected branch first lifts protection
+                    ' with the same password that is used to restore it.
+                    If AppStartup.SummarySheet.IsProtected Then
+                        AppStartup.SummarySheet.Unprotect(StringDecoder.ReadString(31643))
+                        ' This marks the row as modified. The column index is zero-based and differs
+                        ' between sections, so keep it in step with that section's layout.
+                        CType(AppStartup.SummarySheet.Cells(rw, 21), Range).SetValue(StringDecoder.ReadString(28448))
 
-                    ' Clearing Locked only matters once the sheet is protected again. Then these
-                    ' cells stay editable while the rest of the row stays locked.
-                    AppStartup.SummarySheet.Range(Sq_cell).Protection.Locked = False
-                    AppStartup.SummarySheet.Range(Sq_cell).FillColor = Color.Yellow
+                        ' Clearing Locked only matters once the sheet is protected again. Then these
+                        ' cells stay editable while the rest of the row stays locked.
+                        AppStartup.SummarySheet.Range(Sq_cell).Protection.Locked = False
+                        AppStartup.SummarySheet.Range(Sq_cell).FillColor = Color.Yellow
 
-                    AppStartup.SummarySheet.Range(Sq_cell1).Protection.Locked = False
-                    AppStartup.SummarySheet.Range(Sq_cell1).FillColor = Color.Yellow
+                        AppStartup.SummarySheet.Range(Sq_cell1).Protection.Locked = False
+                        AppStartup.SummarySheet.Range(Sq_cell1).FillColor = Color.Yellow
 
-                    ' This runs in both branches, so the sheet always ends protected, even if it
-                    ' started unprotected. Without it the unlocked cells would not differ from the
-                    ' rest of the sheet.
-                    AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
-                Else
-                    CType(AppStartup.SummarySheet.Cells(rw, 21), Range).SetValue(StringDecoder.ReadString(28448))
+                        ' This runs in both branches, so the sheet always ends protected, even if it
+                        ' started unprotected. Without it the unlocked cells would not differ from the
+                        ' rest of the sheet.
+                        AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
+                    Else
+                        CType(AppStartup.SummarySheet.Cells(rw, 21), Range).SetValue(StringDecoder.ReadString(28448))
 
-                    AppStartup.SummarySheet.Range(Sq_cell).Protection.Locked = False
-                    AppStartup.SummarySheet.Range(Sq_cell).FillColor = Color.Yellow
+                        AppStartup.SummarySheet.Range(Sq_cell).Protection.Locked = False
+                        AppStartup.SummarySheet.Range(Sq_cell).FillColor = Color.Yellow
 
-                    AppStartup.SummarySheet.Range(Sq_cell1).Protection.Locked = False
-                    AppStartup.SummarySheet.Range(Sq_cell1).FillColor = Color.Yellow
+                        AppStartup.SummarySheet.Range(Sq_cell1).Protection.Locked = False
+                        AppStartup.SummarySheet.Range(Sq_cell1).FillColor = Color.Yellow
 
-                    AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
-                End If
-                ' This must follow Protect so that the protection change is part of the same
-                ' batch.
-                CType(AppStartup.SourceWorkbook, D.IBatchUpdateable).EndUpdate()
+                        AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
+                    End If
+                Finally
+                    ' This must follow Protect so that the protection change is part of the same
+                    ' batch.
+                    CType(AppStartup.SourceWorkbook, D.IBatchUpdateable).EndUpdate()
+                End Try
             ' This section reuses the first two column spans of the next section and adds a third,
             ' with the marker in zero-based column 27.
             Case StringDecoder.ReadString(29164)
@@ -67,35 +70,38 @@ Partial Public Class Frm_ExcelUtility
                 Sq_cell1 = StringDecoder.ReadString(34674) & strrw & StringDecoder.ReadString(36612) & strrw
                 Sq_cell2 = StringDecoder.ReadString(49213) & strrw & StringDecoder.ReadString(49218) & strrw
                 CType(AppStartup.SourceWorkbook, D.IBatchUpdateable).BeginUpdate()
-                If AppStartup.SummarySheet.IsProtected Then
-                    Dim rtn As Boolean = AppStartup.SummarySheet.Unprotect(StringDecoder.ReadString(31643))
-                    CType(AppStartup.SummarySheet.Cells(rw, 27), Range).SetValue(StringDecoder.ReadString(28448))
+                Try
+                    If AppStartup.SummarySheet.IsProtected Then
+                        Dim rtn As Boolean = AppStartup.SummarySheet.Unprotect(StringDecoder.ReadString(31643))
+                        CType(AppStartup.SummarySheet.Cells(rw, 27), Range).SetValue(StringDecoder.ReadString(28448))
 
-                    AppStartup.SummarySheet.Range(Sq_cell).Protection.Locked = False
-                    AppStartup.SummarySheet.Range(Sq_cell).FillColor = Color.Yellow
+                        AppStartup.SummarySheet.Range(Sq_cell).Protection.Locked = False
+                        AppStartup.SummarySheet.Range(Sq_cell).FillColor = Color.Yellow
 
-                    AppStartup.SummarySheet.Range(Sq_cell1).Protection.Locked = False
-                    AppStartup.SummarySheet.Range(Sq_cell1).FillColor = Color.Yellow
+                        AppStartup.SummarySheet.Range(Sq_cell1).Protection.Locked = False
+                        AppStartup.SummarySheet.Range(Sq_cell1).FillColor = Color.Yellow
 
-                    AppStartup.SummarySheet.Range(Sq_cell2).Protection.Locked = False
-                    AppStartup.SummarySheet.Range(Sq_cell2).FillColor = Color.Yellow
+                        AppStartup.SummarySheet.Range(Sq_cell2).Protection.Locked = False
+                        AppStartup.SummarySheet.Range(Sq_cell2).FillColor = Color.Yellow
 
-                    AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
-                Else
-                    CType(AppStartup.SummarySheet.Cells(rw, 27), Range).SetValue(StringDecoder.ReadString(28448))
+                        AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
+                    Else
+                        CType(AppStartup.SummarySheet.Cells(rw, 27), Range).SetValue(StringDecoder.ReadString(28448))
 
-                    AppStartup.SummarySheet.Range(Sq_cell).Protection.Locked = False
-                    AppStartup.SummarySheet.Range(Sq_cell).FillColor = Color.Yellow
+                        AppStartup.SummarySheet.Range(Sq_cell).Protection.Locked = False
+                        AppStartup.SummarySheet.Range(Sq_cell).FillColor = Color.Yellow
 
-                    AppStartup.SummarySheet.Range(Sq_cell1).Protection.Locked = False
-                    AppStartup.SummarySheet.Range(Sq_cell1).FillColor = Color.Yellow
+                        AppStartup.SummarySheet.Range(Sq_cell1).Protection.Locked = False
+                        AppStartup.SummarySheet.Range(Sq_cell1).FillColor = Color.Yellow
 
-                    AppStartup.SummarySheet.Range(Sq_cell2).Protection.Locked = False
-                    AppStartup.SummarySheet.Range(Sq_cell2).FillColor = Color.Yellow
+                        AppStartup.SummarySheet.Range(Sq_cell2).Protection.Locked = False
+                        AppStartup.SummarySheet.Range(Sq_cell2).FillColor = Color.Yellow
 
-                    AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
-                End If
-                CType(AppStartup.SourceWorkbook, D.IBatchUpdateable).EndUpdate()
+                        AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
+                    End If
+                Finally
+                    CType(AppStartup.SourceWorkbook, D.IBatchUpdateable).EndUpdate()
+                End Try
             ' This section matches the one above, except for the third span.
             Case StringDecoder.ReadString(29157)
                 Sq_cell = StringDecoder.ReadString(34644) & strrw & StringDecoder.ReadString(49249) & strrw
@@ -104,35 +110,38 @@ Partial Public Class Frm_ExcelUtility
                 ' column 27.
                 Dim Sq_cell12 As String = StringDecoder.ReadString(49225) & strrw & StringDecoder.ReadString(49230) & strrw
                 CType(AppStartup.SourceWorkbook, D.IBatchUpdateable).BeginUpdate()
-                If AppStartup.SummarySheet.IsProtected Then
-                    Dim rtn As Boolean = AppStartup.SummarySheet.Unprotect(StringDecoder.ReadString(31643))
-                    CType(AppStartup.SummarySheet.Cells(rw, 27), Range).SetValue(StringDecoder.ReadString(28448))
+                Try
+                    If AppStartup.SummarySheet.IsProtected Then
+                        Dim rtn As Boolean = AppStartup.SummarySheet.Unprotect(StringDecoder.ReadString(31643))
+                        CType(AppStartup.SummarySheet.Cells(rw, 27), Range).SetValue(StringDecoder.ReadString(28448))
 
-                    AppStartup.SummarySheet.Range(Sq_cell).Protection.Locked = False
-                    AppStartup.SummarySheet.Range(Sq_cell).FillColor = Color.Yellow
+                        AppStartup.SummarySheet.Range(Sq_cell).Protection.Locked = False
+                        AppStartup.SummarySheet.Range(Sq_cell).FillColor = Color.Yellow
 
-                    AppStartup.SummarySheet.Range(Sq_cell1).Protection.Locked = False
-                    AppStartup.SummarySheet.Range(Sq_cell1).FillColor = Color.Yellow
+                        AppStartup.SummarySheet.Range(Sq_cell1).Protection.Locked = False
+                        AppStartup.SummarySheet.Range(Sq_cell1).FillColor = Color.Yellow
 
-                    AppStartup.SummarySheet.Range(Sq_cell12).Protection.Locked = False
-                    AppStartup.SummarySheet.Range(Sq_cell12).FillColor = Color.Yellow
+                        AppStartup.SummarySheet.Range(Sq_cell12).Protection.Locked = False
+                        AppStartup.SummarySheet.Range(Sq_cell12).FillColor = Color.Yellow
 
-                    AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
-                Else
-                    CType(AppStartup.SummarySheet.Cells(rw, 27), Range).SetValue(StringDecoder.ReadString(28448))
+                        AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
+                    Else
+                        CType(AppStartup.SummarySheet.Cells(rw, 27), Range).SetValue(StringDecoder.ReadString(28448))
 
-                    AppStartup.SummarySheet.Range(Sq_cell).Protection.Locked = False
-                    AppStartup.SummarySheet.Range(Sq_cell).FillColor = Color.Yellow
+                        AppStartup.SummarySheet.Range(Sq_cell).Protection.Locked = False
+                        AppStartup.SummarySheet.Range(Sq_cell).FillColor = Color.Yellow
 
-                    AppStartup.SummarySheet.Range(Sq_cell1).Protection.Locked = False
-                    AppStartup.SummarySheet.Range(Sq_cell1).FillColor = Color.Yellow
+                        AppStartup.SummarySheet.Range(Sq_cell1).Protection.Locked = False
+                        AppStartup.SummarySheet.Range(Sq_cell1).FillColor = Color.Yellow
 
-                    AppStartup.SummarySheet.Range(Sq_cell12).Protection.Locked = False
-                    AppStartup.SummarySheet.Range(Sq_cell12).FillColor = Color.Yellow
+                        AppStartup.SummarySheet.Range(Sq_cell12).Protection.Locked = False
+                        AppStartup.SummarySheet.Range(Sq_cell12).FillColor = Color.Yellow
 
-                    AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
-                End If
-                CType(AppStartup.SourceWorkbook, D.IBatchUpdateable).EndUpdate()
+                        AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
+                    End If
+                Finally
+                    CType(AppStartup.SourceWorkbook, D.IBatchUpdateable).EndUpdate()
+                End Try
             ' This section writes its marker to zero-based column 28, one column to the right of
             ' the two sections above.
             Case StringDecoder.ReadString(29148)
@@ -140,35 +149,38 @@ Partial Public Class Frm_ExcelUtility
                 Sq_cell1 = StringDecoder.ReadString(49213) & strrw & StringDecoder.ReadString(49237) & strrw
                 Dim Sq_cell11 As String = StringDecoder.ReadString(29815) & strrw & StringDecoder.ReadString(36612) & strrw
                 CType(AppStartup.SourceWorkbook, D.IBatchUpdateable).BeginUpdate()
-                If AppStartup.SummarySheet.IsProtected Then
-                    Dim rtn As Boolean = AppStartup.SummarySheet.Unprotect(StringDecoder.ReadString(31643))
-                    CType(AppStartup.SummarySheet.Cells(rw, 28), Range).SetValue(StringDecoder.ReadString(28448))
+                Try
+                    If AppStartup.SummarySheet.IsProtected Then
+                        Dim rtn As Boolean = AppStartup.SummarySheet.Unprotect(StringDecoder.ReadString(31643))
+                        CType(AppStartup.SummarySheet.Cells(rw, 28), Range).SetValue(StringDecoder.ReadString(28448))
 
-                    AppStartup.SummarySheet.Range(Sq_cell).Protection.Locked = False
-                    AppStartup.SummarySheet.Range(Sq_cell).FillColor = Color.Yellow
+                        AppStartup.SummarySheet.Range(Sq_cell).Protection.Locked = False
+                        AppStartup.SummarySheet.Range(Sq_cell).FillColor = Color.Yellow
 
-                    AppStartup.SummarySheet.Range(Sq_cell1).Protection.Locked = False
-                    AppStartup.SummarySheet.Range(Sq_cell1).FillColor = Color.Yellow
+                        AppStartup.SummarySheet.Range(Sq_cell1).Protection.Locked = False
+                        AppStartup.SummarySheet.Range(Sq_cell1).FillColor = Color.Yellow
 
-                    AppStartup.SummarySheet.Range(Sq_cell11).Protection.Locked = False
-                    AppStartup.SummarySheet.Range(Sq_cell11).FillColor = Color.Yellow
+                        AppStartup.SummarySheet.Range(Sq_cell11).Protection.Locked = False
+                        AppStartup.SummarySheet.Range(Sq_cell11).FillColor = Color.Yellow
 
-                    AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
-                Else
-                    CType(AppStartup.SummarySheet.Cells(rw, 28), Range).SetValue(StringDecoder.ReadString(28448))
+                        AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
+                    Else
+                        CType(AppStartup.SummarySheet.Cells(rw, 28), Range).SetValue(StringDecoder.ReadString(28448))
 
-                    AppStartup.SummarySheet.Range(Sq_cell).Protection.Locked = False
-                    AppStartup.SummarySheet.Range(Sq_cell).FillColor = Color.Yellow
+                        AppStartup.SummarySheet.Range(Sq_cell).Protection.Locked = False
+                        AppStartup.SummarySheet.Range(Sq_cell).FillColor = Color.Yellow
 
-                    AppStartup.SummarySheet.Range(Sq_cell1).Protection.Locked = False
-                    AppStartup.SummarySheet.Range(Sq_cell1).FillColor = Color.Yellow
+                        AppStartup.SummarySheet.Range(Sq_cell1).Protection.Locked = False
+                        AppStartup.SummarySheet.Range(Sq_cell1).FillColor = Color.Yellow
 
-                    AppStartup.SummarySheet.Range(Sq_cell11).Protection.Locked = False
-                    AppStartup.SummarySheet.Range(Sq_cell11).FillColor = Color.Yellow
+                        AppStartup.SummarySheet.Range(Sq_cell11).Protection.Locked = False
+                        AppStartup.SummarySheet.Range(Sq_cell11).FillColor = Color.Yellow
 
-                    AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
-                End If
-                CType(AppStartup.SourceWorkbook, D.IBatchUpdateable).EndUpdate()
+                        AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
+                    End If
+                Finally
+                    CType(AppStartup.SourceWorkbook, D.IBatchUpdateable).EndUpdate()
+                End Try
         End Select
     End Sub
 
