@@ -111,24 +111,27 @@ Partial Public Class Frm_ExcelUtility
             If AppStartup.ArchiveSheet.Cells(temp, 92).DisplayText = "TRUE" Then
                 ' Groups the unprotect, delete and re-protect steps into one layout update.
                 AppStartup.SourceWorkbook.BeginUpdate()
-                If AppStartup.ArchiveSheet.IsProtected = True Then
-                    Dim vbok As Boolean
-                    ' Protection must be lifted before Rows.Delete on a protected sheet. It is
-                    ' restored right after with the same password.
-                    vbok = AppStartup.ArchiveSheet.Unprotect("vb")
+                Try
+                    If AppStartup.ArchiveSheet.IsProtected = True Then
+                        Dim vbok As Boolean
+                        ' Protection must be lifted before Rows.Delete on a protected sheet. It is
+                        ' restored right after with the same password.
+                        vbok = AppStartup.ArchiveSheet.Unprotect("vb")
 
-                    AppStartup.ArchiveSheet.Rows(temp).Delete()
-                    AppStartup.ArchiveSheet.Protect("vb", WorksheetProtectionPermissions.Objects Or WorksheetProtectionPermissions.Scenarios)
-                Else
+                        AppStartup.ArchiveSheet.Rows(temp).Delete()
+                        AppStartup.ArchiveSheet.Protect("vb", WorksheetProtectionPermissions.Objects Or WorksheetProtectionPermissions.Scenarios)
+                    Else
 
-                    ' The sheet is protected afterwards even if it was not protected before. It is
-                    ' left allowing only object and scenario edits.
-                    AppStartup.ArchiveSheet.Rows(temp).Delete()
-                    AppStartup.ArchiveSheet.Protect("vb", WorksheetProtectionPermissions.Objects Or WorksheetProtectionPermissions.Scenarios)
-                End If
+                        ' The sheet is protected afterwards even if it was not protected before. It is
+                        ' left allowing only object and scenario edits.
+                        AppStartup.ArchiveSheet.Rows(temp).Delete()
+                        AppStartup.ArchiveSheet.Protect("vb", WorksheetProtectionPermissions.Objects Or WorksheetProtectionPermissions.Scenarios)
+                    End If
 
 
-                AppStartup.SourceWorkbook.EndUpdate()
+                Finally
+                    AppStartup.SourceWorkbook.EndUpdate()
+                End Try
             Else
                 Dim dr As System.Windows.Forms.DialogResult
                 dr = System.Windows.Forms.MessageBox.Show("Please first mark deductee Entry and then Delete the Entry.")
@@ -139,18 +142,21 @@ Partial Public Class Frm_ExcelUtility
 
             If AppStartup.ArchiveSheet.Cells(temp, 59).DisplayText = "TRUE" Then
                 AppStartup.SourceWorkbook.BeginUpdate()
-                If AppStartup.ArchiveSheet.IsProtected = True Then
-                    AppStartup.ArchiveSheet.Unprotect("vb")
-                    AppStartup.ArchiveSheet.Rows(temp).Delete()
-                    AppStartup.ArchiveSheet.Protect("vb", WorksheetProtectionPermissions.Objects Or WorksheetProtectionPermissions.Scenarios)
-                Else
+                Try
+                    If AppStartup.ArchiveSheet.IsProtected = True Then
+                        AppStartup.ArchiveSheet.Unprotect("vb")
+                        AppStartup.ArchiveSheet.Rows(temp).Delete()
+                        AppStartup.ArchiveSheet.Protect("vb", WorksheetProtectionPermissions.Objects Or WorksheetProtectionPermissions.Scenarios)
+                    Else
 
-                    AppStartup.ArchiveSheet.Rows(temp).Delete()
-                    AppStartup.ArchiveSheet.Protect("vb", WorksheetProtectionPermissions.Objects Or WorksheetProtectionPermissions.Scenarios)
-                End If
+                        AppStartup.ArchiveSheet.Rows(temp).Delete()
+                        AppStartup.ArchiveSheet.Protect("vb", WorksheetProtectionPermissions.Objects Or WorksheetProtectionPermissions.Scenarios)
+                    End If
 
 
-                AppStartup.SourceWorkbook.EndUpdate()
+                Finally
+                    AppStartup.SourceWorkbook.EndUpdate()
+                End Try
             Else
                 System.Windows.Forms.MessageBox.Show("Please first mark deductee Entry and then Delete the Entry.")
             End If
@@ -161,20 +167,23 @@ Partial Public Class Frm_ExcelUtility
 
             If AppStartup.ArchiveSheet.Cells(temp, 27).DisplayText = "TRUE" Then
                 AppStartup.SourceWorkbook.BeginUpdate()
-                If AppStartup.ArchiveSheet.IsProtected = True Then
-                    Dim vbok As Boolean
-                    vbok = AppStartup.ArchiveSheet.Unprotect("vb")
+                Try
+                    If AppStartup.ArchiveSheet.IsProtected = True Then
+                        Dim vbok As Boolean
+                        vbok = AppStartup.ArchiveSheet.Unprotect("vb")
 
-                    AppStartup.ArchiveSheet.Rows(temp).Delete()
-                    AppStartup.ArchiveSheet.Protect("vb", WorksheetProtectionPermissions.Objects Or WorksheetProtectionPermissions.Scenarios)
-                Else
+                        AppStartup.ArchiveSheet.Rows(temp).Delete()
+                        AppStartup.ArchiveSheet.Protect("vb", WorksheetProtectionPermissions.Objects Or WorksheetProtectionPermissions.Scenarios)
+                    Else
 
-                    AppStartup.ArchiveSheet.Rows(temp).Delete()
-                    AppStartup.ArchiveSheet.Protect("vb", WorksheetProtectionPermissions.Objects Or WorksheetProtectionPermissions.Scenarios)
-                End If
+                        AppStartup.ArchiveSheet.Rows(temp).Delete()
+                        AppStartup.ArchiveSheet.Protect("vb", WorksheetProtectionPermissions.Objects Or WorksheetProtectionPermissions.Scenarios)
+                    End If
 
 
-                AppStartup.SourceWorkbook.EndUpdate()
+                Finally
+                    AppStartup.SourceWorkbook.EndUpdate()
+                End Try
             Else
                 Dim dr As System.Windows.Forms.DialogResult
                 dr = System.Windows.Forms.MessageBox.Show("Please first mark deductee Entry and then Delete the Entry.")
