@@ -125,7 +125,7 @@ Public Class EditJobsTests
     End Sub
 
     ' Modify a row: F3 on the deductee sheet (HighlightEditableCells 30) marks the row modified (S28448
-    ' in column AC); F3 on a salary row that was not added (FillNextRowFromTemplate 28) only shows S48966.
+    ' in column AC) and ends its batch update; F3 on a salary row that was not added (FillNextRowFromTemplate 28) only shows S48966.
     ' Modify on the challan sheet (UpdateRowLockState 35) stops with an error here, and still ends its
     ' batch update and leaves the sheet protected.
     <Fact>
@@ -139,6 +139,7 @@ Public Class EditJobsTests
             Go(f, T(30733), 3, 4)
             Key(f, Keys.F3)
             Assert.Equal(T(28448), Cell(f, T(30733), 3, 28))
+            Assert.False(CType(f.SpreadsheetControl1.Document, DevExpress.Utils.IBatchUpdateable).IsUpdateLocked)
             Go(f, T(29630), 1, 1)
             Key(f, Keys.F3)
             Assert.True(a.Saw(T(48966)), String.Join("; ", a.Seen))
