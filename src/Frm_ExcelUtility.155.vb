@@ -79,6 +79,7 @@ Partial Public Class Frm_ExcelUtility
                     Return_str_final = Return_str_final & _currentChallan.Quantity & TextHelper.Separator()
 
                     ' Mode
+                    _currentChallan.StatusText = ""
                     If AppStartup.HistorySections(I).ActionType = StringDecoder.ReadString(28448) Then
                         _currentChallan.StatusText = StringDecoder.ReadString(29815)
                         Return_str_final = Return_str_final & _currentChallan.StatusText & TextHelper.Separator()
