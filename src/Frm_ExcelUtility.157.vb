@@ -64,6 +64,7 @@ Partial Public Class Frm_ExcelUtility
                     ' what the footer receives.
                     rno = CInt(Val(_currentChallan.Quantity))
                     rowText = rowText + _currentChallan.Quantity + TextHelper.Separator()
+                    _currentChallan.StatusText = ""
                     If AppStartup.HistorySections(i).EntryMode = StringDecoder.ReadString(28448) Then
                         _currentChallan.StatusText = StringDecoder.ReadString(29815)
                         rowText = rowText + _currentChallan.StatusText + TextHelper.Separator()
@@ -153,9 +154,9 @@ Partial Public Class Frm_ExcelUtility
                         _currentChallan.Tax = FormatNumber(Val(AppStartup.HistorySections(i).TaxDeposited), 2, TriState.True, TriState.False, TriState.False)
                         rowText = rowText + _currentChallan.Tax + TextHelper.Separator()
                     Else
-                        ' Unlike the Val calls above, non-numeric text here raises an exception,
-                        ' and the Catch block reports it.
-                        _currentChallan.Tax = FormatNumber(AppStartup.HistorySections(i).TaxDeposited, 2, TriState.True, TriState.False, TriState.False)
+                        ' Unlike the Val calls above, only a blank value becomes 0.00 here;
+                        ' non-numeric text raises an exception, and the Catch block reports it.
+                        _currentChallan.Tax = FormatNumber(If(Trim(AppStartup.HistorySections(i).TaxDeposited) = "", "0", AppStartup.HistorySections(i).TaxDeposited), 2, TriState.True, TriState.False, TriState.False)
                         rowText = rowText + _currentChallan.Tax + TextHelper.Separator()
                     End If
                     If AppStartup.HistorySections(i).EntryMode = StringDecoder.ReadString(28087) Then
