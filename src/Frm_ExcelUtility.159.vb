@@ -155,9 +155,10 @@ Partial Public Class Frm_ExcelUtility
                         ReportLine.Tax = FormatNumber(Val(AppStartup.HistorySections(r).TaxDeposited), 2, TriState.True, TriState.False, TriState.False)
                         str = str & ReportLine.Tax & TextHelper.FieldSeparator()
                     Else
-                        ' This branch passes TaxDeposited without Val. A value that cannot convert
-                        ' to a number raises an exception and ends the whole call in the Catch.
-                        ReportLine.Tax = FormatNumber(AppStartup.HistorySections(r).TaxDeposited, 2, TriState.True, TriState.False, TriState.False)
+                        ' This branch passes TaxDeposited without Val. A blank value becomes 0.00; a
+                        ' value that cannot convert to a number raises an exception and ends the
+                        ' whole call in the Catch.
+                        ReportLine.Tax = FormatNumber(If(Trim(AppStartup.HistorySections(r).TaxDeposited) = "", "0", AppStartup.HistorySections(r).TaxDeposited), 2, TriState.True, TriState.False, TriState.False)
                         str = str & ReportLine.Tax & TextHelper.FieldSeparator()
                     End If
 
