@@ -14,9 +14,8 @@ Partial Public Class Frm_ExcelUtility
         ' The counter is reset so each run reports only its own rows.
         _addedRowCount = 0
 
-        ' This is outside the Try block, so a cell shorter than four characters throws to the
-        ' caller before the wait message opens.
-        AppStartup.VersionText = AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString.Substring(0, 4)
+        ' This is outside the Try block. A cell shorter than four characters gives its whole text.
+        AppStartup.VersionText = Strings.Left(AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString, 4)
         AppStartup.ArchiveSheet = SpreadsheetControl1.Document.Worksheets(StringDecoder.ReadString(29700))
 
         Dim lastRow As Integer = AppStartup.ArchiveSheet.GetDataRange.BottomRowIndex - 1

@@ -56,15 +56,15 @@ Partial Public Class Frm_ExcelUtility
             Exit Sub
         End If
         ' The year cell moves with the sheet layout. DevExpress cell indexes are zero-based,
-        ' so Cells(30, 1) is B31, Cells(29, 1) is B30 and Cells(28, 1) is B29. Substring(0, 4)
-        ' throws if the displayed text is shorter than four characters. For example, "2014-15"
+        ' so Cells(30, 1) is B31, Cells(29, 1) is B30 and Cells(28, 1) is B29. The first four
+        ' characters are taken, or fewer when the text is shorter. For example, "2014-15"
         ' gives "2014".
         If AppStartup.DownloadUrl = "YES" Then
-            AppStartup.VersionText = AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString.Substring(0, 4)
+            AppStartup.VersionText = Strings.Left(AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString, 4)
         ElseIf AppStartup.DownloadUrl = "NO" Then
-            AppStartup.VersionText = AppStartup.DataSheet.Cells(29, 1).DisplayText.ToString.Substring(0, 4)
+            AppStartup.VersionText = Strings.Left(AppStartup.DataSheet.Cells(29, 1).DisplayText.ToString, 4)
         Else
-            AppStartup.VersionText = AppStartup.DataSheet.Cells(28, 1).DisplayText.ToString.Substring(0, 4)
+            AppStartup.VersionText = Strings.Left(AppStartup.DataSheet.Cells(28, 1).DisplayText.ToString, 4)
         End If
         ' The whole ADP flow runs only when this derived path does not exist. When it does
         ' exist, the method ends with no message.
