@@ -14,17 +14,15 @@ Partial Public Class Frm_ExcelUtility
     ''' the outer Catch, and rows already written stay in the workbook.
     ''' </summary>
     Private Sub ImportExcelFile3()
-        ' These Doubles live for the whole call and are not cleared per archive record.
-        ' chargeAmount, chargeRevised, serviceAmount, serviceRevised, receivedAmount,
-        ' stampAmount, depositRevised and netAmount keep the previous record's values until a
-        ' matching line overwrites them.
+        ' These Doubles live for the whole call. Each archive record clears the amounts that
+        ' its fee and charge lines set, and netAmount is set by the pre-2013 archive branch.
         Dim receivedAmount, stampAmount, otherAmount4, otherAmount5, otherAmount3, taxAmount, otherAmount1, otherAmount2, otherAmount6, chargeRevised, chargeAmount, serviceAmount, serviceRevised, depositAmount, depositRevised, outstandingAmount, outstandingCharges, outstandingTax, netAmount, linesRead As Double
+        Dim reader As StreamReader = Nothing
         Try
             ' Group numbers are remembered per call, while _rowCount and _balanceAmount are
             ' fields that persist between calls.
             Dim groupMap As New Dictionary(Of String, Integer)
             Dim openDialog As New OpenFileDialog
-            Dim reader As StreamReader
             Dim groupValue As Double
             Dim summarySerial As Double = 0
             Dim computedAmount As Double = 0
@@ -60,9 +58,10 @@ Partial Public Class Frm_ExcelUtility
                 ' parse error also falls back to 400000.
                 If IO.File.Exists(Application.StartupPath & StringDecoder.ReadString(29462)) Then
                     Dim settingsReader As New StreamReader(Application.StartupPath & StringDecoder.ReadString(29462))
-                    batchSize = CDbl(settingsReader.ReadLine())
+                    Dim settingsLine As String = settingsReader.ReadLine()
                     settingsReader.Close()
                     settingsReader.Dispose()
+                    batchSize = CDbl(settingsLine)
                 Else
                     Dim settingsWriter As New StreamWriter(Application.StartupPath & StringDecoder.ReadString(29462))
                     settingsWriter.WriteLine(StringDecoder.ReadString(29497))
@@ -89,8 +88,9 @@ Partial Public Class Frm_ExcelUtility
             While Not reader.EndOfStream
 
                 ' Field 0 is never read, and field 1 is the record type. A blank line splits
-                ' into a single empty element, so fields(1) throws and the import stops.
+                ' into a single empty element and is skipped.
                 Dim fields() As String = Split(reader.ReadLine, StringDecoder.ReadString(206), -1, CompareMethod.Text)
+                If UBound(fields) < 1 Then Continue While
 
                 If fields(1) = StringDecoder.ReadString(209) Then
 
@@ -160,7 +160,7 @@ Partial Public Class Frm_ExcelUtility
                     _reportSettings.DetailField43 = fields(43)
                     _reportSettings.DetailReference = fields(47)
 
-                    If UBound(fields) > 52 Then
+                    If UBound(fields) >= 60 Then
                         _reportSettings.DetailExtraA = fields(54)
                         _reportSettings.Note2 = fields(55)
                         _reportSettings.Note3 = fields(56)
@@ -256,7 +256,7 @@ Partial Public Class Frm_ExcelUtility
 
                         ElseIf fields(13).ToString.Trim <> "" And fields(11).ToString.Trim = "" Then
 
-                            targetSheet.Cells(detailRow, 13).SetValue(fields(11).ToString())
+                            targetSheet.Cells(detailRow, 13).SetValue(fields(13).ToString())
                             targetSheet.Cells(detailRow, 12).SetValue(StringDecoder.ReadString(29794))
 
                         ElseIf fields(13).ToString.Trim <> "" And fields(11).ToString.Trim <> "" Then
@@ -497,9 +497,8 @@ Partial Public Class Frm_ExcelUtility
                     End If
 
                     ' Column 13 uses the second date and falls back to the first. If fields 22
-                    ' and 23 are both empty, CDate receives an empty string and the import
-                    ' stops.
-                    groupSheet.Cells(summaryRow, 13).SetValue(CDate(IIf(Len(secondDate) <= 0, firstDate, secondDate)))
+                    ' and 23 are both empty, column 13 is left as it is.
+                    If Len(secondDate) > 0 Or Len(firstDate) > 0 Then groupSheet.Cells(summaryRow, 13).SetValue(CDate(IIf(Len(secondDate) <= 0, firstDate, secondDate)))
                     If Len(fields(24)) > 0 Then
                         dayText = fields(24).ToString.Substring(0, 2)
                         monthText = fields(24).ToString.Substring(2, 2)
@@ -549,9 +548,8 @@ SkipFormatting:
 
                 ElseIf fields(1) = StringDecoder.ReadString(987) Then
 
-                    ' Only these totals restart for each archive record. The charge, service,
-                    ' received, stamp and revised-deposit values carry over from the previous
-                    ' record, and the sums written below use them until new lines arrive.
+                    ' These totals and amounts restart for each archive record, so the sums
+                    ' written below start from this record's own lines.
                     Dim totalDue As Double = 0
                     Dim recoveredAmount As Double = 0
                     feePending = 0
@@ -566,6 +564,13 @@ SkipFormatting:
                     otherAmount2 = 0
                     otherAmount6 = 0
                     depositAmount = 0
+                    chargeAmount = 0
+                    chargeRevised = 0
+                    serviceAmount = 0
+                    serviceRevised = 0
+                    receivedAmount = 0
+                    stampAmount = 0
+                    depositRevised = 0
                     baseAmount = 0
                     outstandingAmount = 0
                     outstandingCharges = 0
@@ -619,7 +624,7 @@ SkipFormatting:
                                 AppStartup.ArchiveSheet.Cells(archiveRow, 18).SetValue(StringDecoder.ReadString(1013))
                                 AppStartup.ArchiveSheet.Cells(archiveRow, 19).SetValue(StringDecoder.ReadString(1013))
                                 AppStartup.ArchiveSheet.Cells(archiveRow, 25).SetValue(StringDecoder.ReadString(1013))
-                                AppStartup.ArchiveSheet.Cells(archiveRow, 53).SetValue(Val(fields(78).ToString))
+                                AppStartup.ArchiveSheet.Cells(archiveRow, 53).SetValue(StringDecoder.ReadString(1013))
                             Else
 
                                 AppStartup.ArchiveSheet.Cells(archiveRow, 7).SetValue(Val(fields(67).ToString))
@@ -664,8 +669,8 @@ SkipFormatting:
                         AppStartup.ArchiveSheet.Cells(archiveRow, 23).SetValue(Val(outstandingAmount) + Val(outstandingCharges) - (Val(outstandingTax) + Val(feeWrittenOff) + Val(feeReceived) + Val(feePending)))
                         AppStartup.ArchiveSheet.Cells(archiveRow, 24).SetValue(Val(fields(17).ToString))
                         AppStartup.ArchiveSheet.Cells(archiveRow, 26).SetValue(Val(fields(18).ToString))
-                        ' This is a first value of column 50, built from amounts that may
-                        ' still belong to the previous record. Each charge line rebuilds it.
+                        ' This is a first value of column 50, built before this record's
+                        ' charge lines arrive. Each charge line rebuilds it.
                         If Val(chargeRevised) = 0 Then
                             AppStartup.ArchiveSheet.Cells(archiveRow, 50).SetValue(Val(chargeAmount) + Val(serviceAmount) + Val(taxAmount) + Val(otherAmount1) + Val(otherAmount2) + Val(otherAmount3) + Val(otherAmount4) + Val(otherAmount5) + Val(otherAmount6) + Val(depositAmount))
                         Else
@@ -819,9 +824,8 @@ SkipFormatting:
                         AppStartup.ArchiveSheet.Cells(archiveRow, 15).SetValue(computedAmount)
                         AppStartup.ArchiveSheet.Cells(archiveRow, 15).SetValue(Val(receivedAmount))
 
-                        ' Columns 15 to 17 take received, stamp and revised-deposit values
-                        ' that still hold the previous record's amounts. The charge lines for
-                        ' this record overwrite them.
+                        ' Columns 15 to 17 start at zero for received, stamp and revised
+                        ' deposit. The charge lines for this record overwrite them.
                         AppStartup.ArchiveSheet.Cells(archiveRow, 16).SetValue(Val(stampAmount))
                         AppStartup.ArchiveSheet.Cells(archiveRow, 17).SetValue(Val(depositRevised))
                         AppStartup.ArchiveSheet.Cells(archiveRow, 18).SetValue(Val(fields(21).ToString))
@@ -1121,18 +1125,20 @@ SkipFormatting:
                             chargeAmount = CDbl(fields(6))
                             chargeRevised = CDbl(fields(7))
                         End If
-                        If Val(chargeRevised) = 0 Then
-                            If Val(receivedAmount) > 0 Then
-                                AppStartup.ArchiveSheet.Cells(archiveRow, 27).SetValue(Val(receivedAmount))
+                        If RowCounter.ReportYear < 2013 Or RowCounter.ReportYear > 2017 Then
+                            If Val(chargeRevised) = 0 Then
+                                If Val(receivedAmount) > 0 Then
+                                    AppStartup.ArchiveSheet.Cells(archiveRow, 27).SetValue(Val(receivedAmount))
+                                Else
+                                    AppStartup.ArchiveSheet.Cells(archiveRow, 27).SetValue(Val(chargeAmount))
+                                End If
+                            ElseIf Val(chargeRevised) > 0 Then
+                                AppStartup.ArchiveSheet.Cells(archiveRow, 27).SetValue(Val(chargeRevised))
                             Else
                                 AppStartup.ArchiveSheet.Cells(archiveRow, 27).SetValue(Val(chargeAmount))
                             End If
-                        ElseIf Val(chargeRevised) > 0 Then
-                            AppStartup.ArchiveSheet.Cells(archiveRow, 27).SetValue(Val(chargeRevised))
-                        Else
-                            AppStartup.ArchiveSheet.Cells(archiveRow, 27).SetValue(Val(chargeAmount))
+                            AppStartup.ArchiveSheet.Cells(archiveRow, 28).SetValue(Val(chargeAmount))
                         End If
-                        AppStartup.ArchiveSheet.Cells(archiveRow, 28).SetValue(Val(chargeAmount))
                     ElseIf fields(5) = StringDecoder.ReadString(1130) Then
                         serviceRevised = 0
                         If fields.Length = 8 Then
@@ -1153,7 +1159,7 @@ SkipFormatting:
                         End If
                     ElseIf fields(5) = StringDecoder.ReadString(1141) Then
                         ' The revised tax and the original tax go to columns 31 and 32 in
-                        ' every year layout.
+                        ' every year layout except 2013 to 2017.
                         taxRevised = 0
                         If fields.Length = 8 Then
                             taxAmount = CDbl(fields(6).ToString)
@@ -1162,41 +1168,55 @@ SkipFormatting:
                             taxAmount = CDbl(fields(6).ToString)
                             taxRevised = CDbl(fields(7).ToString)
                         End If
-                        AppStartup.ArchiveSheet.Cells(archiveRow, 31).SetValue(Val(taxRevised))
-                        AppStartup.ArchiveSheet.Cells(archiveRow, 32).SetValue(Val(taxAmount))
+                        If RowCounter.ReportYear < 2013 Or RowCounter.ReportYear > 2017 Then
+                            AppStartup.ArchiveSheet.Cells(archiveRow, 31).SetValue(Val(taxRevised))
+                            AppStartup.ArchiveSheet.Cells(archiveRow, 32).SetValue(Val(taxAmount))
+                        End If
                     ElseIf fields(5) = StringDecoder.ReadString(1158) Then
                         If fields.Length = 8 Then
                             otherAmount1 = CDbl(fields(6).ToString)
-                            AppStartup.ArchiveSheet.Cells(archiveRow, 33).SetValue(StringDecoder.ReadString(1013))
-                            AppStartup.ArchiveSheet.Cells(archiveRow, 34).SetValue(Val(fields(6).ToString))
+                            If RowCounter.ReportYear < 2013 Or RowCounter.ReportYear > 2017 Then
+                                AppStartup.ArchiveSheet.Cells(archiveRow, 33).SetValue(StringDecoder.ReadString(1013))
+                                AppStartup.ArchiveSheet.Cells(archiveRow, 34).SetValue(Val(fields(6).ToString))
+                            End If
                         ElseIf fields.Length = 10 Then
                             otherAmount1 = CDbl(fields(6).ToString)
                             Dim checkValue As Double = CDbl(fields(7).ToString)
-                            AppStartup.ArchiveSheet.Cells(archiveRow, 33).SetValue(Val(fields(7).ToString))
-                            AppStartup.ArchiveSheet.Cells(archiveRow, 34).SetValue(Val(fields(6).ToString))
+                            If RowCounter.ReportYear < 2013 Or RowCounter.ReportYear > 2017 Then
+                                AppStartup.ArchiveSheet.Cells(archiveRow, 33).SetValue(Val(fields(7).ToString))
+                                AppStartup.ArchiveSheet.Cells(archiveRow, 34).SetValue(Val(fields(6).ToString))
+                            End If
                         End If
                     ElseIf fields(5) = StringDecoder.ReadString(1177) Then
                         If fields.Length = 8 Then
                             otherAmount2 = CDbl(fields(6).ToString)
-                            AppStartup.ArchiveSheet.Cells(archiveRow, 35).SetValue(StringDecoder.ReadString(1013))
-                            AppStartup.ArchiveSheet.Cells(archiveRow, 36).SetValue(Val(fields(6).ToString))
+                            If RowCounter.ReportYear < 2013 Or RowCounter.ReportYear > 2017 Then
+                                AppStartup.ArchiveSheet.Cells(archiveRow, 35).SetValue(StringDecoder.ReadString(1013))
+                                AppStartup.ArchiveSheet.Cells(archiveRow, 36).SetValue(Val(fields(6).ToString))
+                            End If
                         ElseIf fields.Length = 10 Then
                             otherAmount2 = CDbl(fields(6).ToString)
                             Dim checkValue As Double = CDbl(fields(7).ToString)
-                            AppStartup.ArchiveSheet.Cells(archiveRow, 35).SetValue(Val(fields(7).ToString))
-                            AppStartup.ArchiveSheet.Cells(archiveRow, 36).SetValue(Val(fields(6).ToString))
+                            If RowCounter.ReportYear < 2013 Or RowCounter.ReportYear > 2017 Then
+                                AppStartup.ArchiveSheet.Cells(archiveRow, 35).SetValue(Val(fields(7).ToString))
+                                AppStartup.ArchiveSheet.Cells(archiveRow, 36).SetValue(Val(fields(6).ToString))
+                            End If
                         End If
                     ElseIf fields(5) = StringDecoder.ReadString(1194) Then
                         otherAmount3 = 0
                         If fields.Length = 8 Then
                             otherAmount3 = CDbl(fields(6).ToString)
-                            AppStartup.ArchiveSheet.Cells(archiveRow, 37).SetValue(StringDecoder.ReadString(1013))
-                            AppStartup.ArchiveSheet.Cells(archiveRow, 38).SetValue(Val(fields(6).ToString))
+                            If RowCounter.ReportYear < 2013 Or RowCounter.ReportYear > 2017 Then
+                                AppStartup.ArchiveSheet.Cells(archiveRow, 37).SetValue(StringDecoder.ReadString(1013))
+                                AppStartup.ArchiveSheet.Cells(archiveRow, 38).SetValue(Val(fields(6).ToString))
+                            End If
                         ElseIf fields.Length = 10 Then
                             otherAmount3 = CDbl(fields(6).ToString)
                             Dim checkValue As Double = CDbl(fields(7).ToString)
-                            AppStartup.ArchiveSheet.Cells(archiveRow, 37).SetValue(Val(fields(7).ToString))
-                            AppStartup.ArchiveSheet.Cells(archiveRow, 38).SetValue(Val(fields(6).ToString))
+                            If RowCounter.ReportYear < 2013 Or RowCounter.ReportYear > 2017 Then
+                                AppStartup.ArchiveSheet.Cells(archiveRow, 37).SetValue(Val(fields(7).ToString))
+                                AppStartup.ArchiveSheet.Cells(archiveRow, 38).SetValue(Val(fields(6).ToString))
+                            End If
                         End If
                     ElseIf fields(5) = StringDecoder.ReadString(1201) Then
                         ' Unlike the other amounts, otherAmount4 takes the revised value in
@@ -1206,41 +1226,53 @@ SkipFormatting:
                         If fields.Length = 8 Then
                             Dim checkValue As Double = CDbl(fields(6).ToString)
                             otherAmount4 = 0
-                            AppStartup.ArchiveSheet.Cells(archiveRow, 39).SetValue(StringDecoder.ReadString(1013))
-                            AppStartup.ArchiveSheet.Cells(archiveRow, 40).SetValue(Val(fields(6).ToString))
+                            If RowCounter.ReportYear < 2013 Or RowCounter.ReportYear > 2017 Then
+                                AppStartup.ArchiveSheet.Cells(archiveRow, 39).SetValue(StringDecoder.ReadString(1013))
+                                AppStartup.ArchiveSheet.Cells(archiveRow, 40).SetValue(Val(fields(6).ToString))
+                            End If
                         ElseIf fields.Length = 10 Then
                             Dim checkValue As Double = CDbl(fields(6).ToString)
                             otherAmount4 = CDbl(fields(7).ToString)
-                            AppStartup.ArchiveSheet.Cells(archiveRow, 39).SetValue(Val(fields(7).ToString))
-                            AppStartup.ArchiveSheet.Cells(archiveRow, 40).SetValue(Val(fields(6).ToString))
+                            If RowCounter.ReportYear < 2013 Or RowCounter.ReportYear > 2017 Then
+                                AppStartup.ArchiveSheet.Cells(archiveRow, 39).SetValue(Val(fields(7).ToString))
+                                AppStartup.ArchiveSheet.Cells(archiveRow, 40).SetValue(Val(fields(6).ToString))
+                            End If
                         End If
                     ElseIf fields(5) = StringDecoder.ReadString(1208) Then
                         If fields.Length = 8 Then
                             otherAmount5 = CDbl(fields(6).ToString)
-                            AppStartup.ArchiveSheet.Cells(archiveRow, 41).SetValue(StringDecoder.ReadString(1013))
-                            AppStartup.ArchiveSheet.Cells(archiveRow, 42).SetValue(StringDecoder.ReadString(1013))
-                            AppStartup.ArchiveSheet.Cells(archiveRow, 43).SetValue(Val(fields(6).ToString))
+                            If RowCounter.ReportYear < 2013 Or RowCounter.ReportYear > 2017 Then
+                                AppStartup.ArchiveSheet.Cells(archiveRow, 41).SetValue(StringDecoder.ReadString(1013))
+                                AppStartup.ArchiveSheet.Cells(archiveRow, 42).SetValue(StringDecoder.ReadString(1013))
+                                AppStartup.ArchiveSheet.Cells(archiveRow, 43).SetValue(Val(fields(6).ToString))
+                            End If
                         ElseIf fields.Length = 10 Then
                             otherAmount5 = CDbl(fields(6).ToString)
                             Dim checkValue As Double = CDbl(fields(7).ToString)
                             Dim extraValue As Double = CDbl(fields(8).ToString)
-                            AppStartup.ArchiveSheet.Cells(archiveRow, 41).SetValue(Val(fields(7).ToString))
-                            AppStartup.ArchiveSheet.Cells(archiveRow, 42).SetValue(Val(fields(8).ToString))
-                            AppStartup.ArchiveSheet.Cells(archiveRow, 43).SetValue(Val(fields(6).ToString))
+                            If RowCounter.ReportYear < 2013 Or RowCounter.ReportYear > 2017 Then
+                                AppStartup.ArchiveSheet.Cells(archiveRow, 41).SetValue(Val(fields(7).ToString))
+                                AppStartup.ArchiveSheet.Cells(archiveRow, 42).SetValue(Val(fields(8).ToString))
+                                AppStartup.ArchiveSheet.Cells(archiveRow, 43).SetValue(Val(fields(6).ToString))
+                            End If
                         End If
                     ElseIf fields(5) = StringDecoder.ReadString(1215) Then
                         If fields.Length = 8 Then
                             otherAmount6 = CDbl(fields(6).ToString)
-                            AppStartup.ArchiveSheet.Cells(archiveRow, 44).SetValue(StringDecoder.ReadString(1013))
-                            AppStartup.ArchiveSheet.Cells(archiveRow, 45).SetValue(StringDecoder.ReadString(1013))
-                            AppStartup.ArchiveSheet.Cells(archiveRow, 46).SetValue(Val(fields(6).ToString))
+                            If RowCounter.ReportYear < 2013 Or RowCounter.ReportYear > 2017 Then
+                                AppStartup.ArchiveSheet.Cells(archiveRow, 44).SetValue(StringDecoder.ReadString(1013))
+                                AppStartup.ArchiveSheet.Cells(archiveRow, 45).SetValue(StringDecoder.ReadString(1013))
+                                AppStartup.ArchiveSheet.Cells(archiveRow, 46).SetValue(Val(fields(6).ToString))
+                            End If
                         ElseIf fields.Length = 10 Then
                             otherAmount6 = CDbl(fields(6).ToString)
                             Dim checkValue As Double = CDbl(fields(7).ToString)
                             Dim extraValue As Double = CDbl(fields(8).ToString)
-                            AppStartup.ArchiveSheet.Cells(archiveRow, 44).SetValue(Val(fields(7).ToString))
-                            AppStartup.ArchiveSheet.Cells(archiveRow, 45).SetValue(Val(fields(8).ToString))
-                            AppStartup.ArchiveSheet.Cells(archiveRow, 46).SetValue(Val(fields(6).ToString))
+                            If RowCounter.ReportYear < 2013 Or RowCounter.ReportYear > 2017 Then
+                                AppStartup.ArchiveSheet.Cells(archiveRow, 44).SetValue(Val(fields(7).ToString))
+                                AppStartup.ArchiveSheet.Cells(archiveRow, 45).SetValue(Val(fields(8).ToString))
+                                AppStartup.ArchiveSheet.Cells(archiveRow, 46).SetValue(Val(fields(6).ToString))
+                            End If
                         End If
                     End If
 
@@ -1292,6 +1324,8 @@ SkipFormatting:
             AppStartup.WriteLog(StringDecoder.ReadString(30491), StringDecoder.ReadString(30518), StringDecoder.ReadString(29104))
         Catch ex As Exception
             AppStartup.WriteLog(ex.Message, Name, StringDecoder.ReadString(29104))
+        Finally
+            If reader IsNot Nothing Then reader.Dispose()
         End Try
 
     End Sub
