@@ -268,6 +268,7 @@ Partial Public Class Frm_ExcelUtility
 
             AppStartup.CloseWaitMessage()
         Catch ex As Exception
+            AppStartup.CloseWaitMessage()
             Dim lngmessage As MsgBoxResult
             ' The user sees only the exception text.
             lngmessage = MsgBox(ex.Message.ToString)
