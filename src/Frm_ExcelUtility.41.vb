@@ -239,7 +239,7 @@ Partial Public Class Frm_ExcelUtility
         With SpreadsheetControl1.Document
             If DownloadUrl = "2016" Then
                 ' SummarySheet is rebound here, so later code uses this worksheet.
-                SummarySheet = .Worksheets("Annexure-II")
+                SummarySheet = .Worksheets("Annexure-I")
             Else
                 SummarySheet = .Worksheets("Annexure-I")
             End If
