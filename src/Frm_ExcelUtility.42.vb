@@ -112,10 +112,10 @@ Partial Public Class Frm_ExcelUtility
             End If
             Return SrNo
         Catch ex As Exception
-
+            System.Windows.Forms.MessageBox.Show(ex.Message)
         End Try
 
-
+        Return SrNo
     End Function
     ''' <summary>
     ''' This runs on the worker thread. _dataLoaded is set only when verification succeeds, and
