@@ -64,9 +64,9 @@ Partial Public Class Frm_ExcelUtility
 
             For RowNo = 3 To LastRowNo
 
-                ' The marker is tested on the next row. So when row RowNo+1 holds the marker, row
-                ' RowNo itself is not processed either.
-                If Trim(AppStartup.ReportSheet.Cells(RowNo + 1, 1).DisplayText.ToString) = StringDecoder.ReadString(51556) Then Exit For
+                ' The marker is tested on the current row, so the pass ends at the marker row and
+                ' every row before it is processed.
+                If Trim(AppStartup.ReportSheet.Cells(RowNo, 1).DisplayText.ToString) = StringDecoder.ReadString(51556) Then Exit For
 
                 If Trim(AppStartup.ReportSheet.Cells(RowNo, 0).DisplayText.ToString) = "" And Trim(AppStartup.ReportSheet.Cells(RowNo, 1).DisplayText.ToString) = "" Then Exit For
 
@@ -428,7 +428,7 @@ Partial Public Class Frm_ExcelUtility
                                 AppStartup.ReportSheet.Range(dataconvert).FillColor = Color.Yellow
 
                             ElseIf DescVal.Trim.ToUpper = StringDecoder.ReadString(28448).ToUpper And ChallNofo = StringDecoder.ReadString(29797) Then
-                                dataconvert = StringDecoder.ReadString(29815) & RowNo & StringDecoder.ReadString(36612) & RowNo
+                                dataconvert = StringDecoder.ReadString(29815) & RowNo + 1 & StringDecoder.ReadString(36612) & RowNo + 1
 
                                 AppStartup.ReportSheet.Range(dataconvert).FillColor = Color.Yellow
 
