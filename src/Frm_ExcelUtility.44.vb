@@ -142,9 +142,9 @@ Partial Public Class Frm_ExcelUtility
                             WriteRowTotal(m, kk)
 
                             ' This runs after CheckAmountChallan and WriteRowTotal, so whatever
-                            ' text the cell holds after them is added. Val stops at the first
-                            ' character it cannot read, so "1,500" adds 1.
-                            RunningTotal = RunningTotal + Val(AppStartup.ReportSheet.Cells(m, kk).DisplayText.ToString())
+                            ' text the cell holds after them is added. Group separators are
+                            ' removed before Val reads it, so "1,500" adds 1500.
+                            RunningTotal = RunningTotal + Val(Replace(AppStartup.ReportSheet.Cells(m, kk).DisplayText.ToString(), System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberGroupSeparator, ""))
 
                         Case 9
                         Case 10
@@ -222,7 +222,7 @@ Partial Public Class Frm_ExcelUtility
                                 If AppStartup.VersionText < 2013 Then
                                     If Trim(AppStartup.ReportSheet.Cells(m, kk).DisplayText.ToString()) = "" Then
                                         AppStartup.ReportSheet.Cells(m, kk).FillColor = Color.Red
-                                        AddErrorListItem(StringDecoder.ReadString(29510), m + 1, AppStartup.SummarySheet.Cells(m, kk).Value.ToString(), StringDecoder.ReadString(52041), AppStartup.ReportSheet.Cells(m, kk).GetReferenceA1().ToString(), StringDecoder.ReadString(21330))
+                                        AddErrorListItem(StringDecoder.ReadString(29510), m + 1, AppStartup.ReportSheet.Cells(m, kk).DisplayText.ToString(), StringDecoder.ReadString(52041), AppStartup.ReportSheet.Cells(m, kk).GetReferenceA1().ToString(), StringDecoder.ReadString(21330))
                                     Else
                                         FlagInvalidCell(m, kk)
 
