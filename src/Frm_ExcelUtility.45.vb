@@ -142,6 +142,8 @@ Partial Public Class Frm_ExcelUtility
                                         Else
                                             HighlightCellIfLong(Introw, aa)
                                         End If
+                                    Else
+                                        HighlightCellIfLong(Introw, aa)
                                     End If
                                 Else
                                     HighlightCellIfLong(Introw, aa)
@@ -149,7 +151,7 @@ Partial Public Class Frm_ExcelUtility
 
                             Case 11
                                 MarkFutureDate(Introw, aa)
-                                If ((Val(Trim(AppStartup.ReportSheet.Cells(Introw, 8).DisplayText.ToString) > 0)) And (AppStartup.ReportSheet.Cells(Introw, aa).DisplayText.ToString <> "")) Then
+                                If ((Val(Trim(AppStartup.ReportSheet.Cells(Introw, 8).DisplayText.ToString)) > 0) And (AppStartup.ReportSheet.Cells(Introw, aa).DisplayText.ToString <> "")) Then
                                     Call CheckDate(Introw, aa)
                                 End If
                             Case 12
