@@ -24,7 +24,7 @@ Partial Public Class Frm_ExcelUtility
 
             result = Val(ReportSheet.Cells(RowIndex1, 8).DisplayText.ToString) - (Val(ReportSheet.Cells(RowIndex1, 21).DisplayText.ToString) + Val(ReportSheet.Cells(RowIndex1, Colindex1).DisplayText.ToString))
         Else
-            result = Val(ReportSheet.Cells(RowIndex1, 8).DisplayText.ToString) - Val(ReportSheet.Cells(RowIndex1, 21).DisplayText.ToString) + Val(ReportSheet.Cells(RowIndex1, Colindex1).DisplayText.ToString)
+            result = Val(ReportSheet.Cells(RowIndex1, 8).DisplayText.ToString) - (Val(ReportSheet.Cells(RowIndex1, 21).DisplayText.ToString) + Val(ReportSheet.Cells(RowIndex1, Colindex1).DisplayText.ToString))
         End If
 
         Dim bool As Boolean
