@@ -26,7 +26,7 @@ Partial Public Class Frm_ExcelUtility
             ' A cancelled dialog leaves the path empty, so nothing is read.
             If AppStartup.ErrorText = "" Then
                 Exit Sub : End If
-            Dim sr As New StreamReader(AppStartup.ErrorText)
+            Using sr As New StreamReader(AppStartup.ErrorText)
             AppStartup.WriteLog(StringDecoder.ReadString(29574), StringDecoder.ReadString(29104), StringDecoder.ReadString(29630))
             While (Not sr.EndOfStream)
                 Dim W As Double
@@ -103,7 +103,7 @@ Partial Public Class Frm_ExcelUtility
                         _reportSettings.DetailColumn43 = colA(43)
                         _reportSettings.DetailReference = colA(47)
 
-                        If (UBound(colA) > 52) Then
+                        If (UBound(colA) >= 60) Then
                             _reportSettings.DetailExtraA = colA(54)
                             _reportSettings.Note2 = colA(55)
                             _reportSettings.Note3 = colA(56)
@@ -420,10 +420,11 @@ Partial Public Class Frm_ExcelUtility
                             End If
                         End If
                         If (RowCounter.ReportYear > 2017) Then
-                            ' Lines for years after 2017 that stop before field 68 get the default
-                            ' string in fields 67 to 78 instead of failing on a missing index.
-                            If (UBound(colA) < 68) Then
-                                _salaryRecordsBackup(CInt(_roundedAmount)).SalaryColumn67 = StringDecoder.ReadString(1013)
+                            ' Lines for years after 2017 that stop before field 78 get the default
+                            ' string in fields 68 to 78, and in field 67 when it is missing,
+                            ' instead of failing on a missing index.
+                            If (UBound(colA) < 78) Then
+                                If (UBound(colA) >= 67) Then _salaryRecordsBackup(CInt(_roundedAmount)).SalaryColumn67 = colA(67) Else _salaryRecordsBackup(CInt(_roundedAmount)).SalaryColumn67 = StringDecoder.ReadString(1013)
                                 _salaryRecordsBackup(CInt(_roundedAmount)).SalaryColumn68 = StringDecoder.ReadString(1013)
                                 _salaryRecordsBackup(CInt(_roundedAmount)).SalaryColumn69 = StringDecoder.ReadString(1013)
                                 _salaryRecordsBackup(CInt(_roundedAmount)).SalaryColumn70 = StringDecoder.ReadString(1013)
@@ -589,6 +590,7 @@ Partial Public Class Frm_ExcelUtility
                         End Select
                 End Select
             End While
+            End Using
             ' The closing log entry and the spreadsheet fill happen only after the last line is
             ' read without an early exit.
             AppStartup.WriteLog(StringDecoder.ReadString(30491), StringDecoder.ReadString(29104), StringDecoder.ReadString(29630))
