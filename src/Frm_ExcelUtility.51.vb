@@ -129,7 +129,6 @@ Partial Public Class Frm_ExcelUtility
                 RowCount += 1
             Next
 
-            AppStartup.SourceWorkbook.EndUpdate()
             ' AcceptChanges marks the added rows Unchanged, so a later GetChanges on this table
             ' will not return them.
             If bottomrowindex > 0 Then
@@ -143,6 +142,8 @@ Partial Public Class Frm_ExcelUtility
             MsgBox("Error in extraction. Row = " & p_Iterator)
             msgResult = MsgBox(ex.Message.ToString)
             AppStartup.CloseWaitMessage()
+        Finally
+            AppStartup.SourceWorkbook.EndUpdate()
         End Try
 
 
