@@ -26,6 +26,7 @@ Partial Public Class Frm_ExcelUtility
         Dim exQry As New System.Text.StringBuilder
         Dim k As Integer = 0
         Dim sPAN As String
+        Dim inUpdate As Boolean = False
         Try
             _addedRowCount = 0
             AppStartup.SourceWorkbook = SpreadsheetControl1.Document
@@ -35,6 +36,7 @@ Partial Public Class Frm_ExcelUtility
             ' Holds layout updates while cells are read. EndUpdate after the loop must pair with
             ' this call.
             AppStartup.SourceWorkbook.BeginUpdate()
+            inUpdate = True
 
             Dim lastRow As Integer = 0
             ' Adds a margin of 100 rows past the data range. The blank-row check below usually
@@ -232,6 +234,7 @@ Partial Public Class Frm_ExcelUtility
             End If
 
             AppStartup.SourceWorkbook.EndUpdate()
+            inUpdate = False
 
 
             ' Total is only raised here when the first data row has all three key columns filled.
@@ -255,6 +258,10 @@ Partial Public Class Frm_ExcelUtility
         Catch ex As Exception
             ' The wait message opened before the loop is closed here on failure.
             AppStartup.CloseWaitMessage()
+            If inUpdate Then
+                inUpdate = False
+                AppStartup.SourceWorkbook.EndUpdate()
+            End If
             AppStartup.WriteLog(ex, Me.Name, StringDecoder.ReadString(60068))
             MsgBox(ex.Message.ToString)
         End Try
