@@ -22,6 +22,7 @@ Partial Public Class Frm_ExcelUtility
         Dim xqltext As New StringBuilder
         Dim ColNo = 0
         Dim RowNo = 0
+        Dim g As System.Threading.ManualResetEvent = Nothing
 
         Try
 
@@ -47,7 +48,7 @@ Partial Public Class Frm_ExcelUtility
             ' This event is never set, so each per-row wait ends at its zero timeout. The handle
             ' array must hold exactly this one handle, and the event must stay alive until the
             ' loop ends.
-            Dim g As New System.Threading.ManualResetEvent(False)
+            g = New System.Threading.ManualResetEvent(False)
             Dim h() As System.IntPtr = New System.IntPtr(0) {}
             h(0) = g.SafeWaitHandle.DangerousGetHandle()
 
@@ -61,7 +62,7 @@ Partial Public Class Frm_ExcelUtility
                 If Trim(AppStartup.SummarySheet.Cells(RowNo, 0).DisplayText.ToString()) = "" And Trim(AppStartup.SummarySheet.Cells(RowNo, 4).DisplayText.ToString()) = "" And Trim(AppStartup.SummarySheet.Cells(RowNo, 2).DisplayText.ToString()) = "" Then
                     Exit For
                 End If
-                AppStartup.ShowWaitMessage("Revise TDS " & lastRow & " of " & _addedRowCount)
+                AppStartup.ShowWaitMessage("Revise TDS " & _addedRowCount & " of " & lastRow)
                 BDate = AppStartup.SummarySheet.Cells(RowNo, 27).DisplayText.ToString().ToUpper
 
                 ' A row with a blank column 27 adds nothing to the table but is still counted in
@@ -201,6 +202,7 @@ Partial Public Class Frm_ExcelUtility
                 _addedRowCount = _addedRowCount + 1
                 Dim t As Integer = CoWaitForMultipleHandles(0, 0, h.Length, h, v)
             Next
+            GC.KeepAlive(g)
 
             ' AcceptChanges marks the imported rows as unchanged, so later revisions show as
             ' modifications against these values.
@@ -234,6 +236,8 @@ Partial Public Class Frm_ExcelUtility
             ' RowNo reports the sheet row being read when the error occurred.
             Dim response_EROR As MsgBoxResult = MsgBox(StringDecoder.ReadString(60738) & RowNo & StringDecoder.ReadString(60743) & ColNo)
             MsgBox(ex.Message.ToString)
+        Finally
+            If g IsNot Nothing Then g.Dispose()
         End Try
 
 
