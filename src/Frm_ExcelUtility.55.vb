@@ -16,6 +16,8 @@ Partial Public Class Frm_ExcelUtility
         Call BuildExcelTable2()
         Dim sbLogs As New StringBuilder
         Dim iCnt As Integer = 0
+        Dim updateStarted As Boolean = False
+        Dim manualResetEvent As System.Threading.ManualResetEvent = Nothing
         Try
             _addedRowCount = 0
             AppStartup.SourceWorkbook = SpreadsheetControl1.Document
@@ -34,9 +36,10 @@ Partial Public Class Frm_ExcelUtility
             ' This BeginUpdate is paired with the EndUpdate at 174, which comes after the loop and
             ' the ready message.
             AppStartup.SourceWorkbook.BeginUpdate()
+            updateStarted = True
             Dim _tryCnt As Integer = 0
 
-            Dim manualResetEvent As New System.Threading.ManualResetEvent(False)
+            manualResetEvent = New System.Threading.ManualResetEvent(False)
             Dim waitHandels() As System.IntPtr = New System.IntPtr() {manualResetEvent.SafeWaitHandle.DangerousGetHandle()}
             Dim waitedHandle1 As Integer = 0
 
@@ -203,6 +206,7 @@ Partial Public Class Frm_ExcelUtility
 
                 End Select
             Next
+            manualResetEvent.Dispose()
             If intRowCntr > 0 Then
                 ' AcceptChanges marks the loaded rows as unchanged, so later change tracking
                 ' starts from the data as read.
@@ -215,9 +219,16 @@ Partial Public Class Frm_ExcelUtility
                 MsgBox(ChangeString(objAppLang.Msg_ReadyToUpload), MsgBoxStyle.Information, ChangeString(objAppLang.Thid_AppTitle))
             End If
             AppStartup.SourceWorkbook.EndUpdate()
+            updateStarted = False
         Catch ex As Exception
             ' Rows added before the failure stay in _sourceTable, because nothing here removes
             ' them.
+            If updateStarted Then
+                AppStartup.SourceWorkbook.EndUpdate()
+            End If
+            If manualResetEvent IsNot Nothing Then
+                manualResetEvent.Dispose()
+            End If
             AppStartup.CloseWaitMessage()
             AppStartup.WriteLog(ex, Me.Name, ChangeString(objAppLang.GetCorrectData_Revised1))
             MsgBox(ex.Message.ToString())
