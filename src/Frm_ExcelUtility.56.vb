@@ -118,7 +118,7 @@ Partial Public Class Frm_ExcelUtility
             ' The first true flag in this chain sets the latest allowed year, so flags must
             ' stay in this order. IsLocked allows up to 2023, IsDirty up to 2022, and so on
             ' down to ComponentEnabled1 at 2005. With no flag set the export is refused. CDbl
-            ' throws on a non-numeric VersionText, and the outer Catch only logs it.
+            ' throws on a non-numeric VersionText, and the outer Catch logs it and tells the user.
             If LicenseValidator.IsLocked Then
                 If CDbl(AppStartup.VersionText) > 2023 Then
                     Dim result As MsgBoxResult = MsgBox(StringDecoder.ReadString(61725), MsgBoxStyle.OkOnly)
@@ -288,10 +288,12 @@ Partial Public Class Frm_ExcelUtility
             End If
 
             AppStartup.WriteLog(StringDecoder.ReadString(63067), StringDecoder.ReadString(61095) & AppStartup.DownloadUrl, StringDecoder.ReadString(62893))
-            ' On Cancel StatusText is left as it was. The length check below stops the export
-            ' only when it is still empty.
+            ' On Cancel StatusText is cleared. The length check below stops the export
+            ' when it is empty.
             If saveFileDialog1.ShowDialog() = DialogResult.OK Then
                 AppStartup.StatusText = saveFileDialog1.FileName
+            Else
+                AppStartup.StatusText = ""
             End If
             If Len(AppStartup.StatusText) <= 0 Then
                 MsgBox(StringDecoder.ReadString(63138), MsgBoxStyle.OkOnly)
@@ -418,6 +420,7 @@ Partial Public Class Frm_ExcelUtility
         Catch ex As Exception
             AppStartup.CloseWaitMessage()
             AppStartup.WriteLog(ex, Me.Name, StringDecoder.ReadString(64384))
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly)
         End Try
     End Sub
 End Class
