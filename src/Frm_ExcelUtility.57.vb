@@ -12,12 +12,16 @@ Partial Public Class Frm_ExcelUtility
         Try
             Dim Allproc() As Process = Process.GetProcesses()
             For Each proc As Process In Allproc
+                Try
                 ' This is a case-sensitive substring match. When several windows match, the last
                 ' process enumerated wins.
                 If proc.MainWindowTitle.Contains(wName) Then
                     ParentHandle = proc.MainWindowHandle
                 End If
                 AppStartup.WriteLog("Browser title found " & proc.MainWindowTitle.ToString, "GetWindowHandleByTtitle", "All gathered winows")
+                Catch exProc As Exception
+
+                End Try
             Next
         Catch ex As Exception
 
