@@ -40,9 +40,10 @@ Partial Public Class Frm_ExcelUtility
                 CType(AppStartup.ReportSheet.Cells(CInt(r), CInt(c)), DevExpress.Spreadsheet.Range).FillColor = Color.Red
                 Exit Try
             End If
-            ' Stops when the date is after today, or before the date built from the prefix text
+            ' Marks the cell red and stops when the date is after today, or before the date built from the prefix text
             ' and VersionText, as counted in the given DateDiff interval.
             If (DateDiff(StringDecoder.ReadString(65182), System.DateTime.Today, _cellText) > 0) Or (DateDiff(StringDecoder.ReadString(65182), StringDecoder.ReadString(31773) & AppStartup.VersionText, _cellText) < 0) Then
+                CType(AppStartup.ReportSheet.Cells(CInt(r), CInt(c)), DevExpress.Spreadsheet.Range).FillColor = Color.Red
                 Exit Sub
             End If
             If (blnSW026) Then
