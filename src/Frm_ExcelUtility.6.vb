@@ -8,6 +8,8 @@ Partial Public Class Frm_ExcelUtility
     Private Sub ImportExcelFile()
         ' Summary rows start at row index 2 and go up by one per DD record.
         Dim Rowid As Double = 2
+        Dim objReader001 As StreamReader = Nothing
+        Dim batchOpen As Boolean = False
         Try
             Dim openFileDialog1 As New OpenFileDialog
             _salaryAmount = 0
@@ -30,9 +32,12 @@ Partial Public Class Frm_ExcelUtility
                 ' failure also falls back to 400000.
                 If File.Exists(Application.StartupPath & StringDecoder.ReadString(29462)) Then
                     Dim sr_year As New StreamReader(Application.StartupPath & StringDecoder.ReadString(29462))
-                    _Year = sr_year.ReadLine()
-                    sr_year.Close()
-                    sr_year.Dispose()
+                    Try
+                        _Year = sr_year.ReadLine()
+                    Finally
+                        sr_year.Close()
+                        sr_year.Dispose()
+                    End Try
                 Else
                     Dim sw_year As New StreamWriter(Application.StartupPath & StringDecoder.ReadString(29462))
                     sw_year.WriteLine(StringDecoder.ReadString(29497))
@@ -46,7 +51,7 @@ Partial Public Class Frm_ExcelUtility
             _totalTaxAmount = _Year
 
             Dim RR As Double = 2
-            Dim objReader001 As New StreamReader(AppStartup.ErrorText)
+            objReader001 = New StreamReader(AppStartup.ErrorText)
 
             AppStartup.WriteLog(StringDecoder.ReadString(30385), StringDecoder.ReadString(29230), StringDecoder.ReadString(30708))
             AppStartup.SourceWorkbook = SpreadsheetControl1.Document
@@ -56,6 +61,7 @@ Partial Public Class Frm_ExcelUtility
             ' Updates stay batched from here until EndUpdate, so each cell write does not trigger
             ' a redraw.
             AppStartup.SourceWorkbook.BeginUpdate()
+            batchOpen = True
 
             While objReader001.EndOfStream = False
                 ' Field 1 is the record type: CD, DT, B or DD. Lines of any other type are
@@ -129,7 +135,7 @@ Partial Public Class Frm_ExcelUtility
                     _reportSettings.DetailReference = ScreenArraylist(47)
                     ' The trailing fields 54 to 60 are read only on longer lines. Shorter lines
                     ' leave these settings as they were.
-                    If UBound(ScreenArraylist) > 52 Then
+                    If UBound(ScreenArraylist) > 59 Then
                         _reportSettings.DetailExtraA = ScreenArraylist(54)
                         _reportSettings.Note2 = ScreenArraylist(55)
                         _reportSettings.Note3 = ScreenArraylist(56)
@@ -164,11 +170,11 @@ Partial Public Class Frm_ExcelUtility
                     _errorRecords(_recordIndex).DeducteeCode = ScreenArraylist(13)
                     _errorRecords(_recordIndex).amountCredited = ScreenArraylist(15)
                     If Len(ScreenArraylist(17)) > 0 Then
-                        ' Field 17 is taken as ddMMyyyy and rebuilt as dd/MM/yyyy before CDate.
-                        ' CDate reads that text in the current culture's date order. For example,
+                        ' Field 17 is taken as ddMMyyyy and rebuilt as dd/MM/yyyy before parsing.
+                        ' That text is always read as day, month, year. For example,
                         ' "15032020" becomes "15/03/2020" and then "15-03-2020". Text shorter than
                         ' 8 characters makes Substring throw.
-                        _errorRecords(_recordIndex).datepayment = Format(CDate(ScreenArraylist(17).ToString.Substring(0, 2) & "/" & ScreenArraylist(17).ToString.Substring(2, 2) & "/" & ScreenArraylist(17).ToString.Substring(4, 4)), "dd-MM-yyyy")
+                        _errorRecords(_recordIndex).datepayment = Format(DateTime.ParseExact(ScreenArraylist(17).ToString.Substring(0, 2) & "/" & ScreenArraylist(17).ToString.Substring(2, 2) & "/" & ScreenArraylist(17).ToString.Substring(4, 4), "dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture), "dd-MM-yyyy")
                     End If
 
                     _errorRecords(_recordIndex).TotalTaxDeposited = ScreenArraylist(20)
@@ -215,7 +221,7 @@ Partial Public Class Frm_ExcelUtility
                     End If
 
                     If Len(ScreenArraylist(17)) > 0 Then
-                        Ddf1.Cells(RR, 11).SetValue(Format(CDate(ScreenArraylist(17).ToString.Substring(0, 2) & "/" & ScreenArraylist(17).ToString.Substring(2, 2) & "/" & ScreenArraylist(17).ToString.Substring(4, 4)), "dd-MM-yyyy"))
+                        Ddf1.Cells(RR, 11).SetValue(Format(DateTime.ParseExact(ScreenArraylist(17).ToString.Substring(0, 2) & "/" & ScreenArraylist(17).ToString.Substring(2, 2) & "/" & ScreenArraylist(17).ToString.Substring(4, 4), "dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture), "dd-MM-yyyy"))
                     Else
                         Ddf1.Cells(RR, 11).SetValue("")
                     End If
@@ -239,7 +245,7 @@ Partial Public Class Frm_ExcelUtility
                             Ddf1.Cells(RR, 7).SetValue("2019-20")
                         End If
 
-                        If Trim(ScreenArraylist(40).ToString()) <> "" Then
+                        If ScreenArraylist.Count() > 40 AndAlso Trim(ScreenArraylist(40).ToString()) <> "" Then
                             Ddf1.Cells(RR, 16).SetValue((ScreenArraylist(40).ToString()))
                         End If
                     End If
@@ -255,7 +261,7 @@ Partial Public Class Frm_ExcelUtility
                         Ddf1.Cells(RR, 26).SetValue(IIf(Val(ScreenArraylist(26).ToString()) <= 0, Val(ScreenArraylist(28).ToString()), Val(ScreenArraylist(26).ToString())))
                         Ddf1.Cells(RR, 27).SetValue(ScreenArraylist(15).ToString())
                         If Len(ScreenArraylist(17)) > 0 Then
-                            Ddf1.Cells(RR, 28).SetValue(Format(CDate(ScreenArraylist(17).ToString.Substring(0, 2) & "/" & ScreenArraylist(17).ToString.Substring(2, 2) & "/" & ScreenArraylist(17).ToString.Substring(4, 4)), "dd-MM-yyyy"))
+                            Ddf1.Cells(RR, 28).SetValue(Format(DateTime.ParseExact(ScreenArraylist(17).ToString.Substring(0, 2) & "/" & ScreenArraylist(17).ToString.Substring(2, 2) & "/" & ScreenArraylist(17).ToString.Substring(4, 4), "dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture), "dd-MM-yyyy"))
                         Else
                             Ddf1.Cells(RR, 28).SetValue("")
                         End If
@@ -292,7 +298,7 @@ Partial Public Class Frm_ExcelUtility
                         Ddf1.Cells(RR, 25).SetValue(IIf(Val(ScreenArraylist(26).ToString()) <= 0, Val(ScreenArraylist(28).ToString()), Val(ScreenArraylist(26).ToString())))
                         Ddf1.Cells(RR, 26).SetValue(ScreenArraylist(15).ToString())
                         If Len(ScreenArraylist(17)) > 0 Then
-                            Ddf1.Cells(RR, 27).SetValue(Format(CDate(ScreenArraylist(17).ToString.Substring(0, 2) & "/" & ScreenArraylist(17).ToString.Substring(2, 2) & "/" & ScreenArraylist(17).ToString.Substring(4, 4)), "dd-MM-yyyy"))
+                            Ddf1.Cells(RR, 27).SetValue(Format(DateTime.ParseExact(ScreenArraylist(17).ToString.Substring(0, 2) & "/" & ScreenArraylist(17).ToString.Substring(2, 2) & "/" & ScreenArraylist(17).ToString.Substring(4, 4), "dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture), "dd-MM-yyyy"))
                         Else
                             Ddf1.Cells(RR, 27).SetValue("")
                         End If
@@ -431,7 +437,7 @@ Partial Public Class Frm_ExcelUtility
                     If Len(ScreenArraylist(22)) > 0 And Trim(ScreenArraylist(22)) <> "" Then
                         DDOtan = CDate(Format(CDate(ScreenArraylist(22).ToString.Substring(0, 2) & "/" & ScreenArraylist(22).ToString.Substring(2, 2) & "/" & ScreenArraylist(22).ToString.Substring(4, 4)), "dd-MMM-yyyy"))
                     End If
-                    Mydocument.Cells(Rowid, 7).SetValue(CDate(DDOtan))
+                    If DDOtan <> "" Then Mydocument.Cells(Rowid, 7).SetValue(CDate(DDOtan)) Else Mydocument.Cells(Rowid, 7).SetValue("")
                     Mydocument.Cells(Rowid, 8).SetValue(Trim(ScreenArraylist(27)).ToUpper())
                     Mydocument.Cells(Rowid, 9).SetValue(Val(ScreenArraylist(25).ToString()))
                     Mydocument.Cells(Rowid, 10).SetValue(Val(ScreenArraylist(26).ToString()))
@@ -451,7 +457,7 @@ Partial Public Class Frm_ExcelUtility
                     Mydocument.Cells(Rowid, 18).SetValue(chlnCode)
                     Mydocument.Cells(Rowid, 19).SetValue(Val(chlnyear))
                     Mydocument.Cells(Rowid, 20).SetValue(ScreenArraylist(29))
-                    If ScreenArraylist.Count() > 33 Then
+                    If ScreenArraylist.Count() > 34 Then
                         Mydocument.Cells(Rowid, 42).SetValue(UCase(Trim(ScreenArraylist(34))))
                     Else
                         Mydocument.Cells(Rowid, 42).SetValue(StringDecoder.ReadString(29794))
@@ -552,10 +558,14 @@ Partial Public Class Frm_ExcelUtility
             AppStartup.ShowWaitMessage(StringDecoder.ReadString(30258))
             ' EndUpdate runs before FillExcelSheet, so the fill works on a workbook with every
             ' imported row already applied.
+            batchOpen = False
             AppStartup.SourceWorkbook.EndUpdate()
             FillExcelSheet()
         Catch ex As Exception
             MsgBox(ex.Message.ToString)
+        Finally
+            If batchOpen Then AppStartup.SourceWorkbook.EndUpdate()
+            If objReader001 IsNot Nothing Then objReader001.Close()
         End Try
     End Sub
 
