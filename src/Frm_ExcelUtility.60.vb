@@ -34,9 +34,9 @@ Partial Public Class Frm_ExcelUtility
             Cond = False
         ElseIf sections = "194B" And Val(Tdsrates) < 7.5 Then
             Cond = False
-        ElseIf sections = "194J(b)" And Val(Tdsrates) < CDbl("10") Then
+        ElseIf sections = "194J(B)" And Val(Tdsrates) < CDbl("10") Then
             Cond = False
-        ElseIf sections = "194J(a)" And Val(Tdsrates) < 3.75 Then
+        ElseIf sections = "194J(A)" And Val(Tdsrates) < 3.75 Then
             Cond = False
         ElseIf sections = "194J" And Val(Tdsrates) < 3.75 Then
             Cond = False
@@ -80,7 +80,7 @@ Partial Public Class Frm_ExcelUtility
             Else
                 Cond = False
             End If
-        ElseIf sections = "194I(b)" Then
+        ElseIf sections = "194I(B)" Then
             If Val(Tdsrates) >= 7.5 Or Val(Tdsrates) >= 3.75 Then
                 Cond = True
             Else
