@@ -44,13 +44,13 @@ Partial Public Class Frm_ExcelUtility
             Ret = False
         ElseIf narration = "CARD-FEE-DEBIT" And Val(amt) < 10 Then
             Ret = False
-        ElseIf narration = "CASH PAID IN " And Val(amt) < 10 Then
+        ElseIf narration = "CASH PAID IN" And Val(amt) < 10 Then
             Ret = False
         ElseIf narration = "CASH RECD FROM BK M" And Val(amt) < 10 Then
             Ret = False
         ElseIf narration = "CHEQUE BOOK CHARGES" And Val(amt) < 10 Then
             Ret = False
-        ElseIf narration = "CHEQUE RETURN LESS " And Val(amt) < 10 Then
+        ElseIf narration = "CHEQUE RETURN LESS" And Val(amt) < 10 Then
             Ret = False
         ElseIf narration = "INTERNET FT-CHARGE" And Val(amt) < 10 And Activation.AppStartup.DownloadUrl = Activation.StringDecoder.ReadString(29164) Then
             Ret = False
@@ -60,7 +60,7 @@ Partial Public Class Frm_ExcelUtility
             Ret = False
         ElseIf narration = "RETURNED CHEQUE" And Val(amt) < 30 And Activation.AppStartup.DownloadUrl = Activation.StringDecoder.ReadString(29157) Then
             Ret = False
-        ElseIf narration = "Trade" Then
+        ElseIf narration = "TRADE" Then
             If Val(amt) >= 25 Or Val(amt) >= 30 Then
                 Ret = True
             Else
@@ -132,7 +132,7 @@ Partial Public Class Frm_ExcelUtility
             Ret = False
         ElseIf narration = "CLG.INWD CHRG" And Val(amt) < 1.875 Then
             Ret = False
-        ElseIf narration = "CGST AC " And Val(amt) < 0.75 Then
+        ElseIf narration = "CGST AC" And Val(amt) < 0.75 Then
             Ret = False
         ElseIf narration = "SERVICE TAX" And Val(amt) < 1.5 Then
             Ret = False
@@ -144,7 +144,7 @@ Partial Public Class Frm_ExcelUtility
             Ret = False
         ElseIf narration = "OTHER CHARGES" And Val(amt) < 0.75 Then
             Ret = False
-        ElseIf narration = "Bank Other Charges" And Val(amt) < 0.75 Then
+        ElseIf narration = "BANK OTHER CHARGES" And Val(amt) < 0.75 Then
             Ret = False
         ElseIf narration = "DEBIT CARD CHARGES" And Val(amt) < 0.75 Then
             Ret = False
@@ -176,7 +176,7 @@ Partial Public Class Frm_ExcelUtility
             Ret = False
         ElseIf narration = "CLG.INWD CHRG" And Val(amt) < 2.5 Then
             Ret = False
-        ElseIf narration = "CGST AC " And Val(amt) < 1 Then
+        ElseIf narration = "CGST AC" And Val(amt) < 1 Then
             Ret = False
         ElseIf narration = "SERVICE TAX" And Val(amt) < 2 Then
             Ret = False
@@ -188,7 +188,7 @@ Partial Public Class Frm_ExcelUtility
             Ret = False
         ElseIf narration = "OTHER CHARGES" And Val(amt) < 1 Then
             Ret = False
-        ElseIf narration = "Bank Other Charges" And Val(amt) < 1 Then
+        ElseIf narration = "BANK OTHER CHARGES" And Val(amt) < 1 Then
             Ret = False
         ElseIf narration = "DEBIT CARD CHARGES" And Val(amt) < 1 Then
             Ret = False
