@@ -74,20 +74,21 @@ Partial Public Class Frm_ExcelUtility
 
         ' The shared field is overwritten on every call, so it only holds the last checked cell.
         _cellText = Trim(AppHelper.ExcelWorkbook.ReportSheet.Cells(r, c).DisplayText.ToString)
+        Dim rawText As String = Trim(AppHelper.ExcelWorkbook.ReportSheet.Cells(r, c).DisplayText.ToString)
 
         ' Val stops at the first character that is not part of a number. For example, "1,200"
         ' becomes 1 and "abc" becomes 0, and the field then holds that number as text.
         _cellText = Val(_cellText)
 
 
-        If (Len(_cellText)) > 0 Then
+        If (Len(rawText)) > 0 Then
             _cellText = Val(_cellText)
             If (Len(_cellText)) = 0 Then
 
                 _cellText = 0
 
             End If
-            If IsNumeric(_cellText) = False Then
+            If IsNumeric(rawText) = False Then
                 AppHelper.ExcelWorkbook.ReportSheet.Cells(r, c).FillColor = Color.Red
                 Call AddErrorListItem(AppHelper.StringResources.ReadString(29510), _
                             CInt(r + 1), _
@@ -148,7 +149,7 @@ Partial Public Class Frm_ExcelUtility
                     AppHelper.ExcelWorkbook.ReportSheet.Cells(r, c).FillColor = Color.Red
                     Call AddErrorListItem(AppHelper.StringResources.ReadString(29510), _
                           CInt(r + 1), _
-                          AppHelper.ExcelWorkbook.SummarySheet.Cells(r, c).Value.ToString, _
+                          AppHelper.ExcelWorkbook.ReportSheet.Cells(r, c).Value.ToString, _
                           AppHelper.StringResources.ReadString(52041), _
                           AppHelper.ExcelWorkbook.ReportSheet.Cells(r, c).GetReferenceA1().ToString, _
                           AppHelper.StringResources.ReadString(21330))
@@ -167,7 +168,7 @@ Partial Public Class Frm_ExcelUtility
                     AppHelper.ExcelWorkbook.ReportSheet.Cells(r, c).FillColor = Color.Red
                     Call AddErrorListItem(AppHelper.StringResources.ReadString(29510), _
                           CInt(r + 1), _
-                          AppHelper.ExcelWorkbook.SummarySheet.Cells(r, c).Value.ToString, _
+                          AppHelper.ExcelWorkbook.ReportSheet.Cells(r, c).Value.ToString, _
                           AppHelper.StringResources.ReadString(52041), _
                           AppHelper.ExcelWorkbook.ReportSheet.Cells(r, c).GetReferenceA1().ToString, _
                           AppHelper.StringResources.ReadString(21330))
@@ -183,7 +184,7 @@ Partial Public Class Frm_ExcelUtility
                     AppHelper.ExcelWorkbook.ReportSheet.Cells(r, c).FillColor = Color.Red
                     Call AddErrorListItem(AppHelper.StringResources.ReadString(29510), _
                           CInt(r + 1), _
-                          AppHelper.ExcelWorkbook.SummarySheet.Cells(r, c).Value.ToString, _
+                          AppHelper.ExcelWorkbook.ReportSheet.Cells(r, c).Value.ToString, _
                           AppHelper.StringResources.ReadString(52041), _
                           AppHelper.ExcelWorkbook.ReportSheet.Cells(r, c).GetReferenceA1().ToString, _
                           AppHelper.StringResources.ReadString(21330))
