@@ -164,6 +164,7 @@ Partial Public Class Frm_ExcelUtility
 
                         ' Row 17 also checks column C with IsPlaceholderOrMatch and then
                         ' writes that cell back trimmed and upper-cased.
+                        AppStartup.DataSheet.Cells(l_int_ErrNo1, 2).FillColor = Color.White
                         If Not IsPlaceholderOrMatch(AppStartup.DataSheet.Cells(l_int_ErrNo1, 2).DisplayText.ToString) Then
                             AppStartup.DataSheet.Cells(l_int_ErrNo1, 2).FillColor = Color.Red
                             AddErrorListItem(StringDecoder.ReadString(32983), l_int_ErrNo1 + 1, AppStartup.SummarySheet.Cells(l_int_ErrNo1, 2).DisplayText.ToString, StringDecoder.ReadString(66244), AppStartup.SummarySheet.Cells(l_int_ErrNo1, 2).GetReferenceA1().ToString, StringDecoder.ReadString(21330))
@@ -250,7 +251,7 @@ Partial Public Class Frm_ExcelUtility
                             If Trim(AppStartup.DataSheet.Cells(12, l_int_ErrRow).DisplayText.ToString) <> "" Then
                                 If Trim(AppStartup.DataSheet.Cells(11, l_int_ErrRow).DisplayText.ToString) = "" Then
                                     AppStartup.DataSheet.Cells(11, l_int_ErrRow).FillColor = Color.Red
-                                    AddErrorListItem(StringDecoder.ReadString(32983), 12, AppStartup.SummarySheet.Cells(l_int_ErrNo1, l_int_ErrRow).DisplayText.ToString, StringDecoder.ReadString(66487), AppStartup.SummarySheet.Cells(11, l_int_ErrRow).GetReferenceA1().ToString, StringDecoder.ReadString(21330))
+                                    AddErrorListItem(StringDecoder.ReadString(32983), 12, AppStartup.SummarySheet.Cells(11, l_int_ErrRow).DisplayText.ToString, StringDecoder.ReadString(66487), AppStartup.SummarySheet.Cells(11, l_int_ErrRow).GetReferenceA1().ToString, StringDecoder.ReadString(21330))
                                 End If
                             End If
                         End If
@@ -305,7 +306,7 @@ Partial Public Class Frm_ExcelUtility
                         ' Row 36 is rewritten only when its current value differs from
                         ' AppStartup.Total. A matching cell is left as the user entered it.
                         If Val(AppStartup.DataSheet.Cells(l_int_ErrNo1, l_int_ErrRow).DisplayText.ToString) <> Val(AppStartup.Total) Then
-                            AppStartup.DataSheet.Cells(l_int_ErrNo1, l_int_ErrRow).SetValue(Val(AppStartup.Total + 1))
+                            AppStartup.DataSheet.Cells(l_int_ErrNo1, l_int_ErrRow).SetValue(Val(AppStartup.Total))
                         End If
 
                     ' Rows 37 to 51 have no checks. Because the loop stops at 50, the Case for
