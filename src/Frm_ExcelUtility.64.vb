@@ -101,6 +101,7 @@ Partial Public Class Frm_ExcelUtility
                         End If
 
                     Case 6
+                        DataSheet.Cells(rowIndex, columnIndex).FillColor = Color.White
                         If Len(Trim(DataSheet.Cells(rowIndex, columnIndex).DisplayText.ToString)) > 25 Then
                             DataSheet.Cells(rowIndex, columnIndex).FillColor = Color.Red
                             AddErrorListItem(StringDecoder.ReadString(32983), rowIndex + 1, SummarySheet.Cells(rowIndex, columnIndex).DisplayText.ToString(), StringDecoder.ReadString(65758), SummarySheet.Cells(rowIndex, columnIndex).GetReferenceA1.ToString(), StringDecoder.ReadString(21330))
@@ -270,7 +271,7 @@ Partial Public Class Frm_ExcelUtility
                                     DataSheet.Cells(11, columnIndex).FillColor = Color.Red
                                     ' Error list row numbers are 1-based, so row index 11 is
                                     ' reported as 12.
-                                    AddErrorListItem(StringDecoder.ReadString(32983), 12, SummarySheet.Cells(rowIndex, columnIndex).DisplayText.ToString(), StringDecoder.ReadString(66487), SummarySheet.Cells(11, columnIndex).GetReferenceA1.ToString(), StringDecoder.ReadString(21330))
+                                    AddErrorListItem(StringDecoder.ReadString(32983), 12, SummarySheet.Cells(11, columnIndex).DisplayText.ToString(), StringDecoder.ReadString(66487), SummarySheet.Cells(11, columnIndex).GetReferenceA1.ToString(), StringDecoder.ReadString(21330))
                                 End If
                             End If
                         End If
@@ -359,7 +360,7 @@ Partial Public Class Frm_ExcelUtility
                             If CheckBookEntryForAIN(13) = True Then
                                 If Trim(DataSheet.Cells(rowIndex, columnIndex).DisplayText.ToString()) = "" Then
                                     DataSheet.Cells(rowIndex, columnIndex).FillColor = Color.Red
-                                    AddErrorListItem(StringDecoder.ReadString(32983), rowIndex + 1, SummarySheet.Cells(rowIndex, columnIndex).DisplayText.ToString(), StringDecoder.ReadString(66651), SummarySheet.Cells(12, columnIndex).GetReferenceA1.ToString(), StringDecoder.ReadString(21330))
+                                    AddErrorListItem(StringDecoder.ReadString(32983), rowIndex + 1, SummarySheet.Cells(rowIndex, columnIndex).DisplayText.ToString(), StringDecoder.ReadString(66651), SummarySheet.Cells(rowIndex, columnIndex).GetReferenceA1.ToString(), StringDecoder.ReadString(21330))
                                 End If
                             End If
                         End If
