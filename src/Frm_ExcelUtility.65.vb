@@ -175,6 +175,7 @@ Partial Public Class Frm_ExcelUtility
                         ' Column C of row 19 is optional. When it is filled, it is marked red if
                         ' row 1 is blank or one of the four listed values. Otherwise it goes to
                         ' the row check.
+                        AppStartup.DataSheet.Cells(rr, 2).FillColor = Color.White
                         If Trim(AppStartup.DataSheet.Cells(rr, 2).DisplayText.ToString) <> "" Then
                             If Trim(AppStartup.DataSheet.Cells(rr, 2).DisplayText.ToString) <> "" And NatureDed = "" Then
                                 AppStartup.DataSheet.Cells(rr, 2).FillColor = Color.Red
@@ -235,7 +236,7 @@ Partial Public Class Frm_ExcelUtility
                             If Trim(AppStartup.DataSheet.Cells(12, Col_Int1).DisplayText.ToString) <> "" Then
                                 If Trim(AppStartup.DataSheet.Cells(11, Col_Int1).DisplayText.ToString) = "" Then
                                     AppStartup.DataSheet.Cells(11, Col_Int1).FillColor = Color.Red
-                                    AddErrorListItem(StringDecoder.ReadString(32446), 12, AppStartup.SummarySheet.Cells(rr, Col_Int1).DisplayText.ToString, StringDecoder.ReadString(66487), AppStartup.SummarySheet.Cells(11, Col_Int1).GetReferenceA1.ToString, StringDecoder.ReadString(21330))
+                                    AddErrorListItem(StringDecoder.ReadString(32446), 12, AppStartup.SummarySheet.Cells(11, Col_Int1).DisplayText.ToString, StringDecoder.ReadString(66487), AppStartup.SummarySheet.Cells(11, Col_Int1).GetReferenceA1.ToString, StringDecoder.ReadString(21330))
                                 End If
                             End If
                         End If
@@ -310,7 +311,7 @@ Partial Public Class Frm_ExcelUtility
             ' Reached only when every row finished without an exception.
             AppStartup.WriteLog(StringDecoder.ReadString(66545), StringDecoder.ReadString(52074), StringDecoder.ReadString(65426))
         Catch ex As Exception
-
+            System.Windows.Forms.MessageBox.Show(ex.Message)
         End Try
     End Sub
 
