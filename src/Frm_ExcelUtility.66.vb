@@ -21,13 +21,15 @@ Partial Public Class Frm_ExcelUtility
     Inherits System.Windows.Forms.Form
 
     Function CheckBookEntryForAIN(c As Integer) As Boolean
-        ' An error on any line just moves on to the next one, so the result stays True unless
+        ' If the sheet or its data range cannot be read the result is False. Inside the scan an
+        ' error on any line just moves on to the next one, so the result stays True unless
         ' a TOTAL cell is actually read.
-        On Error Resume Next
+        On Error GoTo SetupFailed
         Dim IWK As DevExpress.Spreadsheet.IWorkbook = SpreadsheetControl1.Document
         AppStartup.ReportSheet = IWK.Worksheets("Book Entry")
         Dim gr As Range = AppStartup.ReportSheet.GetDataRange()
         Dim maxRow As Integer = gr.BottomRowIndex
+        On Error Resume Next
         CheckBookEntryForAIN = True
         ' Cell indexes here are zero-based, so the scan starts at the fifth sheet row and
         ' reads column B to find where the data ends.
@@ -44,6 +46,9 @@ Partial Public Class Frm_ExcelUtility
                 Exit For
             End If
         Next
+        Exit Function
+SetupFailed:
+        CheckBookEntryForAIN = False
     End Function
 
     Private Sub ValidateCellRow(row As Double, col As Double)
