@@ -8,16 +8,18 @@ Partial Public Class Frm_ExcelUtility
     ''' <summary>
     ''' Asks for an amount, filters the summary sheet to it and, for each matching row, clears the
     ''' deduction fields, highlights the row and marks it "Deleted". Only the two revision modes do
-    ''' anything, and any exception is swallowed without a message.
+    ''' anything, and any exception is shown in a message box.
     ''' </summary>
     Private Sub ApplyFilterFromInput(sender As Object, e As EventArgs) Handles DeleteAllWithinChallanMenu.Click
         Dim strNature As String
         Dim strAmount As String
         strAmount = InputBox("Enter Amount", "Amount")
+        If String.IsNullOrWhiteSpace(strAmount) Then Exit Sub
         Dim r As Range
         Dim actualRow As Integer
         Dim ActualAmount As String
         Dim searchOptions As SearchOptions
+        Dim updateStarted As Boolean = False
 
         Try
             If AppStartup.DownloadUrl = "AORTDS" Then
@@ -29,6 +31,7 @@ Partial Public Class Frm_ExcelUtility
                 r = AppStartup.SummarySheet.Range("A8:AI" & 8)
                 ' Every cell change below is batched until the matching EndUpdate call.
                 AppStartup.SourceWorkbook.BeginUpdate()
+                updateStarted = True
 
                 ' This is a zero-based index 100 rows past the last used row, and +1 turns it into
                 ' an A1 row number. For example, a last index of 49 (row 50) gives row 150.
@@ -76,6 +79,7 @@ Partial Public Class Frm_ExcelUtility
                         End If
                     Next
                     AppStartup.SourceWorkbook.EndUpdate()
+                    updateStarted = False
                 End If
 
             ElseIf AppStartup.DownloadUrl = "AOR6CTDS" Then
@@ -83,6 +87,7 @@ Partial Public Class Frm_ExcelUtility
 
                 r = AppStartup.SummarySheet.Range("A8:AI" & 8)
                 AppStartup.SourceWorkbook.BeginUpdate()
+                updateStarted = True
 
                 actualRow = AppStartup.SummarySheet.GetDataRange().BottomRowIndex + 100
                 AppStartup.SummarySheet.Range(StringDecoder.ReadString(66894) & actualRow + 1).NumberFormat = "yyyy-mm-dd HH:mm:ss"
@@ -102,32 +107,37 @@ Partial Public Class Frm_ExcelUtility
                     searchOptions.SearchIn = SearchIn.Values
                     searchOptions.MatchEntireCellContents = True
                     Dim i = 0
-                    ' Every row holding a cell equal to the amount is cleared, whichever column
-                    ' the match is in.
+                    ' The search can hit the amount in any column, so only rows whose column T
+                    ' shows the same text are cleared.
                     For Each c As Cell In AppStartup.SummarySheet.Search(ActualAmount, searchOptions)
                         i = c.RowIndex
-                        AppStartup.SummarySheet.Cells(i, 5).SetValue("")
-                        AppStartup.SummarySheet.Cells(i, 6).SetValue("")
-                        AppStartup.SummarySheet.Cells(i, 9).SetValue("")
-                        AppStartup.SummarySheet.Cells(i, 11).SetValue("")
-                        AppStartup.SummarySheet.Cells(i, 12).SetValue("")
-                        AppStartup.SummarySheet.Cells(i, 13).SetValue("")
-                        AppStartup.SummarySheet.Cells(i, 14).SetValue("")
-                        AppStartup.SummarySheet.Cells(i, 16).SetValue("")
-                        AppStartup.SummarySheet.Range("Q" & i + 1 & StringDecoder.ReadString(36612) & i + 1).FillColor = Color.Yellow
-                        AppStartup.SummarySheet.Range("AD" & i + 1 & ":AE" & i + 1).FillColor = Color.Yellow
-                        AppStartup.SummarySheet.Cells(i, 28).SetValue("Deleted")
+                        If AppStartup.SummarySheet.Cells(i, 19).DisplayText.Trim.ToUpper = Val(strAmount).ToString Then
+                            AppStartup.SummarySheet.Cells(i, 5).SetValue("")
+                            AppStartup.SummarySheet.Cells(i, 6).SetValue("")
+                            AppStartup.SummarySheet.Cells(i, 9).SetValue("")
+                            AppStartup.SummarySheet.Cells(i, 11).SetValue("")
+                            AppStartup.SummarySheet.Cells(i, 12).SetValue("")
+                            AppStartup.SummarySheet.Cells(i, 13).SetValue("")
+                            AppStartup.SummarySheet.Cells(i, 14).SetValue("")
+                            AppStartup.SummarySheet.Cells(i, 16).SetValue("")
+                            AppStartup.SummarySheet.Range("Q" & i + 1 & StringDecoder.ReadString(36612) & i + 1).FillColor = Color.Yellow
+                            AppStartup.SummarySheet.Range("AD" & i + 1 & ":AE" & i + 1).FillColor = Color.Yellow
+                            AppStartup.SummarySheet.Cells(i, 28).SetValue("Deleted")
+                        End If
                     Next
-
-                    AppStartup.SourceWorkbook.EndUpdate()
                 End If
+
+                AppStartup.SourceWorkbook.EndUpdate()
+                updateStarted = False
                 Dim strResponse As MsgBoxResult
                 strResponse = MsgBox("Now The cursor goes to selected Challan No if available (in case of filter, identify challan no row number from spread and furthers enter the same serial number at left side), please see it and respond.", vbOKOnly)
 
             End If
 
         Catch ex As Exception
-
+            MsgBox(ex.Message)
+        Finally
+            If updateStarted Then AppStartup.SourceWorkbook.EndUpdate()
         End Try
 
 
