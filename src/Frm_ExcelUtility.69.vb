@@ -101,7 +101,6 @@ Partial Public Class Frm_ExcelUtility
                 ' This counts every visited row, not only the rows that were added.
                 _addedRowCount = _addedRowCount + 1
             Next
-            workbook.EndUpdate()
             If rowCount > 0 Then
                 ' This marks the imported rows as Unchanged, so they are not reported as Added
                 ' changes later.
@@ -115,6 +114,8 @@ Partial Public Class Frm_ExcelUtility
             AppStartup.WriteLog(ex, Me.Name, StringDecoder.ReadString(66991))
             Dim msg As MsgBoxResult
             msg = MsgBox(ex.Message.ToString)
+        Finally
+            workbook.EndUpdate()
         End Try
 
     End Sub
