@@ -159,7 +159,6 @@ Partial Public Class Frm_ExcelUtility
             ' R - 1.
             _addedRowCount += 1
          Next
-         wb.EndUpdate()
 
          ' AcceptChanges marks the added rows Unchanged, so later GetChanges calls do not report
          ' them. A sheet whose last data row is index 0 skips this.
@@ -173,6 +172,8 @@ Partial Public Class Frm_ExcelUtility
          AppStartup.CloseWaitMessage()
          AppStartup.WriteLog(ex, Me.Name, StringDecoder.ReadString(67105))
          MsgBox(ex.Message.ToString(), MsgBoxStyle.OkOnly)
+      Finally
+         wb.EndUpdate()
       End Try
 
    End Sub
