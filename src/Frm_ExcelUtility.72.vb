@@ -17,6 +17,7 @@ Partial Public Class Frm_ExcelUtility
         Dim strMsg As New StringBuilder
         ' Reset here so the AcceptChanges check below counts only rows from this run.
         _addedRowCount = 0
+        Dim inUpdate As Boolean = False
         Try
             RecordIndex = 0
             ' With fewer than eight sheets the method returns without a log entry or a message.
@@ -31,6 +32,7 @@ Partial Public Class Frm_ExcelUtility
             ' row is found.
             Dim Last_RowIndex As Integer = AppStartup.ControlSheet.GetDataRange.BottomRowIndex
             AppStartup.SourceWorkbook.BeginUpdate()
+            inUpdate = True
             ' Indexes are zero-based, so rows 0 and 1 are skipped and reading starts at the third
             ' sheet row.
             For r As Double = 2 To Last_RowIndex
@@ -53,7 +55,7 @@ Partial Public Class Frm_ExcelUtility
                 nr("STCG111ANonChepter") = Val(AppStartup.ControlSheet.Cells(r, 6).DisplayText.ToString)
                 nr("STCG111ALongChepter") = Val(AppStartup.ControlSheet.Cells(r, 7).DisplayText.ToString)
                 nr("LTCG112A") = Val(AppStartup.ControlSheet.Cells(r, 8).DisplayText.ToString)
-                nr("ChptVIATotal") = Val(AppStartup.ControlSheet.Cells(r, 7).DisplayText.ToString) + Val(AppStartup.ControlSheet.Cells(r, 8).DisplayText.ToString)
+                nr("ChptVIATotal") = Val(AppStartup.ControlSheet.Cells(r, 9).DisplayText.ToString)
                 nr("LTCG112ANonHold") = Val(AppStartup.ControlSheet.Cells(r, 10).DisplayText.ToString)
                 nr("VOLTCG112ANotAMT") = Val(AppStartup.ControlSheet.Cells(r, 11).DisplayText.ToString)
                 nr("VOLTCG112AIntNotAmt") = Val(AppStartup.ControlSheet.Cells(r, 12).DisplayText.ToString)
@@ -122,6 +124,7 @@ Partial Public Class Frm_ExcelUtility
                 _addedRowCount = _addedRowCount + 1
             Next
             AppStartup.SourceWorkbook.EndUpdate()
+            inUpdate = False
             ' AcceptChanges marks the imported rows as unchanged, so later change tracking does
             ' not report them as added.
             If _addedRowCount > 0 Then
@@ -137,6 +140,8 @@ Partial Public Class Frm_ExcelUtility
             ' The caller gets no exception. Rows added before the failure stay in RecordTable, and
             ' AcceptChanges is not called for them.
             Exit Sub
+        Finally
+            If inUpdate Then AppStartup.SourceWorkbook.EndUpdate()
         End Try
     End Sub
 
