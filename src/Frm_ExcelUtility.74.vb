@@ -47,6 +47,7 @@ Partial Public Class Frm_ExcelUtility
 
             ' Workbook updates stay suspended from here until EndUpdate after the loop.
             AppStartup.SourceWorkbook.BeginUpdate()
+            Try
             AppStartup.WriteLog(StringDecoder.ReadString(66944), StringDecoder.ReadString(51845), StringDecoder.ReadString(68114))
             AppStartup.ShowWaitMessage("")
             ' Rows 0 and 1 are never read, so the first data row is sheet row index 2. The Double
@@ -218,7 +219,9 @@ Partial Public Class Frm_ExcelUtility
 
             Next
 
-            AppStartup.SourceWorkbook.EndUpdate()
+            Finally
+                AppStartup.SourceWorkbook.EndUpdate()
+            End Try
             ' AcceptChanges marks the added rows as unchanged. It runs only when the used range
             ' goes past the first row.
             If iEndRowNo > 0 Then
