@@ -16,6 +16,7 @@ Partial Public Class Frm_ExcelUtility
         Dim drExcel As DataRow
         Dim intCol As Integer = 0
         Dim strPanSnType As String = ""
+        Dim blnUpdating As Boolean = False
         Try
             ' Reset the shared and per-form totals so a repeated import starts from zero instead
             ' of adding to the last run.
@@ -34,8 +35,9 @@ Partial Public Class Frm_ExcelUtility
             End If
             AppStartup.DataSheet = AppStartup.SourceWorkbook.Worksheets.Item(StringDecoder.ReadString(31610))
 
-            ' Each exit below, the early one included, calls EndUpdate to pair with this.
+            ' The loop's end, or the Finally on every other exit, calls EndUpdate to pair with this.
             AppStartup.SourceWorkbook.BeginUpdate()
+            blnUpdating = True
             ' A non-blank cell (15, 11) wins. Otherwise the type comes from cell (16, 2), trimmed
             ' and uppercased, so case and padding there do not change the match.
             If Trim(AppStartup.DataSheet.Cells(15, 11).DisplayText) <> "" Then
@@ -63,7 +65,6 @@ Partial Public Class Frm_ExcelUtility
                 For i = 1 To 5
                     AppStartup.SummarySheet.Cells(3, i).FillColor = Color.Red
                 Next
-                AppStartup.SourceWorkbook.EndUpdate()
                 Exit Sub
             End If
 
@@ -142,9 +143,9 @@ Partial Public Class Frm_ExcelUtility
                         drExcel(StringDecoder.ReadString(58629)) = 3
                     End If
 
-                    ' Counts rank-1 rows, using the same uppercase-and-remove step as above but
-                    ' without Trim.
-                    If AppStartup.SummarySheet.Cells(lngCounter, 21).DisplayText.ToUpper.Replace(StringDecoder.ReadString(29794), "") = StringDecoder.ReadString(52093) Then
+                    ' Counts rank-1 rows, using the same uppercase-and-remove step as above, then
+                    ' Trim.
+                    If AppStartup.SummarySheet.Cells(lngCounter, 21).DisplayText.ToUpper.Replace(StringDecoder.ReadString(29794), "").Trim = StringDecoder.ReadString(52093) Then
                         MinimumAmount = MinimumAmount + 1
                     End If
 
@@ -170,6 +171,7 @@ Partial Public Class Frm_ExcelUtility
             Next
 
             AppStartup.SourceWorkbook.EndUpdate()
+            blnUpdating = False
 
             ' AcceptChanges marks the added rows unchanged, so later change tracking does not
             ' report them as new. It runs whenever the range reaches past row 0, even if no row
@@ -189,6 +191,8 @@ Partial Public Class Frm_ExcelUtility
             AppStartup.CloseWaitMessage()
             AppStartup.WriteLog(ex, Me.Name, StringDecoder.ReadString(68273))
             MsgBox(ex.Message.ToString)
+        Finally
+            If blnUpdating Then AppStartup.SourceWorkbook.EndUpdate()
         End Try
     End Sub
 
