@@ -17,6 +17,7 @@ Partial Public Class Frm_ExcelUtility
         Dim strSalaryType As String = ""
         Dim i As Integer = 0
         Dim j As Integer = 0
+        Dim blnSheetOpened As Boolean = False
         Try
             ' Per-run totals are reset here. The mode flags set in the row loop are not reset.
             AppStartup.SheetIndex = 0
@@ -25,8 +26,9 @@ Partial Public Class Frm_ExcelUtility
             _addedRowCount = 0
             AppStartup.SourceWorkbook = SpreadsheetControl1.Document
             AppStartup.SummarySheet = AppStartup.SourceWorkbook.Worksheets("Sheet2")
-            ' Sheet2 is unprotected before any cell is written. It is protected again only at the
-            ' end of the Else branch below, so the early exits and the Catch leave it unprotected.
+            ' Sheet2 is unprotected before any cell is written. It is protected again at the end
+            ' of the Else branch below, and in the Finally for the early exits and the Catch.
+            blnSheetOpened = True
             If AppStartup.SummarySheet.IsProtected = True Then
                 AppStartup.SummarySheet.Unprotect("wbt")
             End If
@@ -66,7 +68,7 @@ Partial Public Class Frm_ExcelUtility
             intMaxRow = xlRange.BottomRowIndex
             ' Between 50000 and 100000 rows, processing continues whatever SubmitTdsReturn
             ' returns. Above 100000 with a False result, the method returns here, before any
-            ' validation and before the sheet is protected again.
+            ' validation.
             If intMaxRow > 50000 Then
                 AppStartup.IsReady = LicenseValidator.SubmitTdsReturn(lblAssessName.Text, Strings.Right(_exportFilePath, 1), AppStartup.DownloadUrl, intMaxRow)
                 AppStartup.WriteLog("Frm_ExcelUtility", "Check Added Row to Excel : " & AppStartup.IsReady, CommonConfig.STR_ERROR_LOG_FILE_DESCRIPTION_INCORRECT)
@@ -101,12 +103,12 @@ Partial Public Class Frm_ExcelUtility
                     ' The quarter-from cell is used as a scratch cell. A formula is written into
                     ' it, copied as a formula into the quarter-to and first-month-end cells
                     ' (relative references shift to each target), then cleared. The A1 row number
-                    ' is built from the zero-based BottomRowIndex, so a bottom index of 120
-                    ' addresses A1 row 120, which is zero-based row 119.
-                    AppStartup.SummarySheet.Range(CommonConfig.COL_NAME_SALARY_QUARTER_FROM & CStr(intMaxRow)).Formula = "=" & CommonConfig.COL_NAME_SALARY_FIRST_MONTH_END_DATE
-                    AppStartup.SummarySheet.Range(CommonConfig.COL_NAME_SALARY_QUARTER_TO & CStr(intMaxRow)).CopyFrom(AppStartup.SummarySheet.Range(CommonConfig.COL_NAME_SALARY_QUARTER_FROM & CStr(intMaxRow)), PasteSpecial.Formulas)
-                    AppStartup.SummarySheet.Range(CommonConfig.COL_NAME_SALARY_FIRST_MONTH_END_DATE & CStr(intMaxRow)).CopyFrom(AppStartup.SummarySheet.Range(CommonConfig.COL_NAME_SALARY_QUARTER_FROM & CStr(intMaxRow)), PasteSpecial.Formulas)
-                    AppStartup.SummarySheet.Range(CommonConfig.COL_NAME_SALARY_QUARTER_FROM & CStr(intMaxRow)).Clear()
+                    ' is the row after the zero-based BottomRowIndex, so a bottom index of 120
+                    ' addresses A1 row 122, which is zero-based row 121.
+                    AppStartup.SummarySheet.Range(CommonConfig.COL_NAME_SALARY_QUARTER_FROM & CStr(intMaxRow + 2)).Formula = "=" & CommonConfig.COL_NAME_SALARY_FIRST_MONTH_END_DATE
+                    AppStartup.SummarySheet.Range(CommonConfig.COL_NAME_SALARY_QUARTER_TO & CStr(intMaxRow + 2)).CopyFrom(AppStartup.SummarySheet.Range(CommonConfig.COL_NAME_SALARY_QUARTER_FROM & CStr(intMaxRow + 2)), PasteSpecial.Formulas)
+                    AppStartup.SummarySheet.Range(CommonConfig.COL_NAME_SALARY_FIRST_MONTH_END_DATE & CStr(intMaxRow + 2)).CopyFrom(AppStartup.SummarySheet.Range(CommonConfig.COL_NAME_SALARY_QUARTER_FROM & CStr(intMaxRow + 2)), PasteSpecial.Formulas)
+                    AppStartup.SummarySheet.Range(CommonConfig.COL_NAME_SALARY_QUARTER_FROM & CStr(intMaxRow + 2)).Clear()
                 End If
                 ' After this format, DisplayText shows grouped digits and a dash for zero. For
                 ' example, 1234567 shows as "1,234,567" and 0 as "-". Every later read of
@@ -431,6 +433,10 @@ Partial Public Class Frm_ExcelUtility
             AppStartup.CloseWaitMessage()
             Call AppStartup.WriteLog(ex, Me.Name, "ReviseTDSExcel")
             MsgBox(ex.Message.ToString)
+        Finally
+            If blnSheetOpened AndAlso AppStartup.SummarySheet.IsProtected = False Then
+                AppStartup.SummarySheet.Protect("wbt", WorksheetProtectionPermissions.Objects Or WorksheetProtectionPermissions.Scenarios)
+            End If
         End Try
     End Sub
 End Class
