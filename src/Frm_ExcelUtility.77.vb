@@ -86,7 +86,7 @@ Partial Public Class Frm_ExcelUtility
                     _rows(RecordIndex).relation = (AppStartup.ArchiveSheet.Cells(i, 27).DisplayText.ToString())
                     _rows(RecordIndex).bufrdForm = (AppStartup.ArchiveSheet.Cells(i, 28).DisplayText.ToString())
                     _rows(RecordIndex).bnk_code = (AppStartup.ArchiveSheet.Cells(i, 29).DisplayText.ToString())
-                    _rows(RecordIndex).bufrdForm2 = (AppStartup.ArchiveSheet.Cells(i, 28).DisplayText.ToString())
+                    _rows(RecordIndex).bufrdForm2 = (AppStartup.ArchiveSheet.Cells(i, 30).DisplayText.ToString())
 
                     _rows(RecordIndex).bnk_brnchcode = (AppStartup.ArchiveSheet.Cells(i, 31).DisplayText.ToString())
                     ' Text that is not numeric becomes 0. CInt rounds a fraction to the nearest
@@ -186,9 +186,10 @@ Partial Public Class Frm_ExcelUtility
 
 
         Catch ex As Exception
-            ' The exception is swallowed. The caller sees no error, and _rows keeps the records
-            ' filled before the failure.
+            ' The progress display is closed and the exception is passed on to the caller. _rows
+            ' keeps the records filled before the failure.
             AppStartup.CloseWaitMessage()
+            Throw
         End Try
     End Sub
 
