@@ -72,7 +72,7 @@ Partial Public Class Frm_ExcelUtility
                             .CreditBranch = StringDecoder.ReadString(34671)
                         ElseIf AppStartup.ArchiveSheet.Cells(i, 27).DisplayText.ToString().ToUpper() = StringDecoder.ReadString(50190) Then
                             .CreditBranch = StringDecoder.ReadString(34644)
-                        ElseIf AppStartup.ArchiveSheet.Cells(i, 27).DisplayText.ToString() = StringDecoder.ReadString(25585) Then
+                        ElseIf AppStartup.ArchiveSheet.Cells(i, 27).DisplayText.ToString().ToUpper() = StringDecoder.ReadString(25585).ToUpper() Then
                             _rows(RecordIndex).CreditBranch = StringDecoder.ReadString(67057)
 
                         End If
