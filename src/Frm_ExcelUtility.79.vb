@@ -63,12 +63,10 @@ Partial Public Class Frm_ExcelUtility
                     ' example, "100", "" and "25.5" sum to 125.5, but "1,200" counts as 1.
                     _rows(RecordIndex).Total_Oth_Ded = Val(_rows(RecordIndex).Oth_Ded_1) + Val(_rows(RecordIndex).Oth_Ded_2) + Val(_rows(RecordIndex).Oth_Ded_3) 'Total_Oth_Ded
 
-                    ' OT_Bonus is not read from the sheet. It copies the deduction total, so
-                    ' Total_Bonus below adds that total to Bonus. For example, 125.5 + 1000 gives
-                    ' 1125.5.
-                    _rows(RecordIndex).OT_Bonus = _rows(RecordIndex).Total_Oth_Ded
+                    ' OT_Bonus is read from column 10, and Total_Bonus below adds it to Bonus.
+                    _rows(RecordIndex).OT_Bonus = AppStartup.ArchiveSheet.Cells(col1, 10).DisplayText.ToString
 
-                    ' Columns 10 and 12 are not read.
+                    ' Column 12 is not read.
                     _rows(RecordIndex).Bonus = AppStartup.ArchiveSheet.Cells(col1, 11).DisplayText.ToString
                     _rows(RecordIndex).Total_Bonus = Val(_rows(RecordIndex).OT_Bonus) + Val(_rows(RecordIndex).Bonus)
 
@@ -221,9 +219,9 @@ Partial Public Class Frm_ExcelUtility
 
                     ' Columns 93 and 94 are not read.
                     _rows(RecordIndex).Remarks = AppStartup.ArchiveSheet.Cells(col1, 95).DisplayText.ToString
+                    RecordIndex += 1
 
                 End If
-                RecordIndex += 1
 
             Next
             ' The wait message is closed on both the normal path and the exception path, so it
