@@ -15,13 +15,13 @@ Partial Public Class Frm_ExcelUtility
     Private Sub ImportDataFile()
         ' Summary rows start at zero-based index 2 and advance once per line of type 961.
         Dim row As Double = 2
+        Dim fileReader As System.IO.StreamReader = Nothing
 
         Try
             Dim fd As OpenFileDialog = New OpenFileDialog()
             ' Only _salaryAmount is reset here. _recordIndex, _roundedAmount, _rowCount and
             ' the record arrays keep whatever values they hold when this runs.
             _salaryAmount = 0
-            Dim fileReader As System.IO.StreamReader
             Dim rowno As Double = 0
             AppStartup.WriteLog(StringDecoder.ReadString(31044), StringDecoder.ReadString(29230), StringDecoder.ReadString(30708))
             ' The dialog appears only when AppStartup.ErrorText is empty; otherwise the path
@@ -44,10 +44,11 @@ Partial Public Class Frm_ExcelUtility
                 ' locked file, also falls back to 400000.
                 If File.Exists(Application.StartupPath & StringDecoder.ReadString(29462)) Then
 
-                    Dim reader As New StreamReader(Application.StartupPath & StringDecoder.ReadString(29462))
-                    totalrecreducebyn400000 = CDbl(reader.ReadLine)
-                    reader.Close()
-                    reader.Dispose()
+                    Using reader As New StreamReader(Application.StartupPath & StringDecoder.ReadString(29462))
+                        totalrecreducebyn400000 = CDbl(reader.ReadLine)
+                        reader.Close()
+                        reader.Dispose()
+                    End Using
                     AppStartup.WriteLog(StringDecoder.ReadString(31106), StringDecoder.ReadString(29230), StringDecoder.ReadString(30708))
                 Else
                     Dim writer As New StreamWriter(Application.StartupPath & StringDecoder.ReadString(29462))
@@ -165,7 +166,7 @@ Partial Public Class Frm_ExcelUtility
                         _reportSettings.Militaryno = columns1(42)
                         _reportSettings.Passportno = columns1(43)
                         _reportSettings.DetailReference = columns1(47)
-                        If columns1.Count > 52 Then
+                        If columns1.Count > 60 Then
                             _reportSettings.DetailExtraA = columns1(54)
                             _reportSettings.Note2 = columns1(55)
                             _reportSettings.Note3 = columns1(56)
@@ -347,7 +348,7 @@ Partial Public Class Frm_ExcelUtility
                                     Next
                                 ElseIf columns1(8).ToString().ToUpper() = StringDecoder.ReadString(29837) Then
                                     .Cells(CInt(recdrow), 32).SetValue(StringDecoder.ReadString(29840))
-                                    .Cells(CInt(recdrow), 31).FillColor = Color.Green
+                                    .Cells(CInt(recdrow), 32).FillColor = Color.Green
 
                                 ElseIf columns1(8).ToString().ToUpper() = StringDecoder.ReadString(29881) Then
                                     .Cells(CInt(recdrow), 31).SetValue(StringDecoder.ReadString(29884))
@@ -563,7 +564,7 @@ Partial Public Class Frm_ExcelUtility
                                     .Cells(CInt(row), 44).SetValue(UCase(Trim(columns1(37).ToString())))
                                     .Cells(CInt(row), 45).SetValue(ResolveUpperLabel(Trim(columns1(38).ToString())))
                                 End If
-                                If columns1.Count() > 39 Then
+                                If columns1.Count() > 42 Then
                                     .Cells(CInt(row), 34).SetValue(UCase(Trim(columns1(39))))
                                     .Cells(CInt(row), 35).SetValue(Trim(columns1(40)))
                                     .Cells(CInt(row), 30).SetValue(UCase(Trim(columns1(41))))
@@ -712,9 +713,9 @@ Partial Public Class Frm_ExcelUtility
                             End If
                         End If
                         If RowCounter.ReportYear > 2017 Then
-                            ' Lines with fewer than 68 fields get the same default value in
+                            ' Lines with fewer than 79 fields get the same default value in
                             ' Col67 to Col78.
-                            If columns1.Count() < 68 Then
+                            If columns1.Count() < 79 Then
                                 _salaryRecordsBackup(CInt(_roundedAmount)).Col67 = StringDecoder.ReadString(1013)
                                 _salaryRecordsBackup(CInt(_roundedAmount)).Col68 = StringDecoder.ReadString(1013)
                                 _salaryRecordsBackup(CInt(_roundedAmount)).Col69 = StringDecoder.ReadString(1013)
@@ -843,6 +844,10 @@ Partial Public Class Frm_ExcelUtility
             ' Any exception in the import is only logged, together with the next summary row.
             ' No message is shown, and values already written to the sheets stay there.
             AppStartup.WriteLog(ex.Message, Me.Name, StringDecoder.ReadString(29230) & row)
+        Finally
+            If fileReader IsNot Nothing Then
+                fileReader.Dispose()
+            End If
         End Try
 
     End Sub
