@@ -34,9 +34,9 @@ Partial Public Class Frm_ExcelUtility
             AppStartup.SourceWorkbook = SpreadsheetControl1.Document
             AppStartup.ArchiveSheet = AppStartup.SourceWorkbook.Worksheets.Item("Main")
             Dim idType As String
-            ' The bottom row of the used range is never visited. With BottomRowIndex 101 the
-            ' loop stops at index 100.
-            Dim LastY As Integer = AppStartup.ArchiveSheet.GetDataRange().BottomRowIndex - 1
+            ' The bottom row of the used range is the last row visited. With BottomRowIndex 101
+            ' the loop stops at index 101.
+            Dim LastY As Integer = AppStartup.ArchiveSheet.GetDataRange().BottomRowIndex
             AppStartup.WriteLog("From", "Increment", StringDecoder.ReadString(69528))
             AppStartup.ShowWaitMessage("")
             ' Rows at index 0 and 1 are never checked, so the first checked row is sheet row
@@ -557,17 +557,14 @@ Partial Public Class Frm_ExcelUtility
                                 If CDbl(AppStartup.VersionText) > 2015 Then
                                     FirmshipType = ""
                                     ' FirmshipType is read again here, and columns 74 to 79
-                                    ' use this value instead of the one from column 63. Unlike
-                                    ' 62 and 63, this test compares the cell text with
-                                    ' upper-cased constants without upper-casing the text.
-                                    ' Only "RESIDENT INDIVIDUAL" or "NON-RESIDENT INDIVIDUAL"
-                                    ' written in capitals passes. Later columns compare
+                                    ' use this value instead of the one from column 63. Like
+                                    ' 62 and 63, this test ignores case. Later columns compare
                                     ' UCase(FirmshipType), so they accept any case.
                                     FirmshipType = TextHelper.ToText(AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText)
                                     If (FirmshipType = "") Then
                                         AppStartup.ArchiveSheet.Cells(cntRow, cntCol).FillColor = Color.Red
                                         AddErrorListItem("Main", cntRow + 1, AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText.ToString(), StringDecoder.ReadString(71492), AppStartup.ArchiveSheet.Cells(cntRow, cntCol).GetReferenceA1().ToString(), "No data")
-                                    ElseIf (FirmshipType <> UCase("Resident Individual") And FirmshipType <> UCase("Non-Resident Individual")) Then
+                                    ElseIf (UCase(FirmshipType) <> UCase("Resident Individual") And UCase(FirmshipType) <> UCase("Non-Resident Individual")) Then
                                         AppStartup.ArchiveSheet.Cells(cntRow, cntCol).FillColor = Color.Red
                                         AddErrorListItem("Main", cntRow + 1, AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText.ToString(), StringDecoder.ReadString(71492), AppStartup.ArchiveSheet.Cells(cntRow, cntCol).GetReferenceA1().ToString(), "No data")
                                     Else
