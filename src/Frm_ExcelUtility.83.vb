@@ -31,9 +31,9 @@ Partial Public Class Frm_ExcelUtility
             ' Takes the first four characters of that cell, or all of its text when shorter.
             AppStartup.VersionText = Strings.Left(AppStartup.DataSheet.Cells(30, 1).DisplayText.ToString(), 4)
             AppStartup.ControlSheet = AppStartup.SourceWorkbook.Worksheets(StringDecoder.ReadString(67152))
-            ' The upper bound comes from the archive sheet's data range, but the rows are read
-            ' from the control sheet.
-            lastRowIndex = AppStartup.ArchiveSheet.GetDataRange().BottomRowIndex
+            ' The upper bound comes from the control sheet's data range, the same sheet the rows
+            ' are read from.
+            lastRowIndex = AppStartup.ControlSheet.GetDataRange().BottomRowIndex
             _challanSerial = 0
             Dim Formno As String = ""
             ' Rows are zero-based. Row index 2 is the third sheet row, and rowno + 1 is the
