@@ -95,9 +95,7 @@ Partial Public Class Frm_ExcelUtility
                                 If TextHelper.ToText(AppStartup.ArchiveSheet.Cells(i, j).DisplayText) = "" Then
                                     AppStartup.ArchiveSheet.Cells(i, j).FillColor = Color.Red
                                     AddErrorListItem(StringDecoder.ReadString(29700), i + 1, AppStartup.ArchiveSheet.Cells(i, j).DisplayText.ToString, StringDecoder.ReadString(69614), AppStartup.ArchiveSheet.Cells(i, j).GetReferenceA1.ToString, StringDecoder.ReadString(21330))
-                                End If
-
-                                If Not (TextHelper.ToText(AppStartup.ArchiveSheet.Cells(i, j).DisplayText) = StringDecoder.ReadString(69665) Or TextHelper.ToText(AppStartup.ArchiveSheet.Cells(i, j).DisplayText) = StringDecoder.ReadString(34677) Or TextHelper.ToText(AppStartup.ArchiveSheet.Cells(i, j).DisplayText) = StringDecoder.ReadString(29881) Or TextHelper.ToText(AppStartup.ArchiveSheet.Cells(i, j).DisplayText) = StringDecoder.ReadString(34823)) Then
+                                ElseIf Not (TextHelper.ToText(AppStartup.ArchiveSheet.Cells(i, j).DisplayText) = StringDecoder.ReadString(69665) Or TextHelper.ToText(AppStartup.ArchiveSheet.Cells(i, j).DisplayText) = StringDecoder.ReadString(34677) Or TextHelper.ToText(AppStartup.ArchiveSheet.Cells(i, j).DisplayText) = StringDecoder.ReadString(29881) Or TextHelper.ToText(AppStartup.ArchiveSheet.Cells(i, j).DisplayText) = StringDecoder.ReadString(34823)) Then
                                     AppStartup.ArchiveSheet.Cells(i, j).FillColor = Color.Red
                                     AddErrorListItem(StringDecoder.ReadString(29700), i + 1, AppStartup.ArchiveSheet.Cells(i, j).DisplayText.ToString, StringDecoder.ReadString(69614), AppStartup.ArchiveSheet.Cells(i, j).GetReferenceA1.ToString, StringDecoder.ReadString(21330))
                                 End If
