@@ -403,9 +403,9 @@ Partial Public Class Frm_ExcelUtility
                 End If
 
                 ' From here on, strDataFilePath no longer holds the license path. It holds the
-                ' workbook path with ChrW(19507) removed. That value is the prefix for
-                ' Designer.exe and the seventh argument field.
-                strDataFilePath = Replace(strExcelWorkBookName, ChrW(19507), "")
+                ' workbook folder with ChrW(19507) removed, ending in a backslash. That value is
+                ' the prefix for Designer.exe and the seventh argument field.
+                strDataFilePath = Replace(Path.GetDirectoryName(strExcelWorkBookName), ChrW(19507), "") & "\"
                 Dim pinfo As New ProcessStartInfo()
                 ' Blocks the UI thread for six seconds. DoEvents then processes the window
                 ' messages that queued up during the wait.
