@@ -65,6 +65,7 @@ Partial Public Class Frm_ExcelUtility
                 For CellColor As Integer = 1 To 5 Step 1
                     AppStartup.SummarySheet.Cells(3, CellColor).FillColor = System.Drawing.Color.Red
                 Next
+                AppStartup.CloseWaitMessage()
                 Return
             Else
                 MyMax = 0
@@ -84,6 +85,7 @@ Partial Public Class Frm_ExcelUtility
                     AppStartup.WriteLog(StringDecoder.ReadString(68167), StringDecoder.ReadString(78537) & AppStartup.IsReady, StringDecoder.ReadString(68373))
                     If AppStartup.IsReady = False Then
                         If MyMax > 100000 Then
+                            AppStartup.CloseWaitMessage()
                             MessageBox.Show(StringDecoder.ReadString(68406), StringDecoder.ReadString(29410))
                             Return
                         End If
@@ -266,7 +268,7 @@ Partial Public Class Frm_ExcelUtility
                                     ' date and the version is below 2010. Every other case gets
                                     ' ReadString(955), including a column 7 that already held
                                     ' text.
-                                    If TextHelper.ToText(AppStartup.SummarySheet.Cells(i, ExcelCol).DisplayText) = "" And strPaymentDate <> "" Then
+                                    If TextHelper.ToText(AppStartup.SummarySheet.Cells(i, ExcelCol).DisplayText) = "" And strPaymentDate <> "" And TextHelper.ToText(AppStartup.SummarySheet.Cells(i, 14).DisplayText) <> "" Then
                                         If CDate(TextHelper.ToText(AppStartup.SummarySheet.Cells(i, 14).DisplayText)) = CDate(strPaymentDate) Then
                                             If AppStartup.VersionText < 2010 Then
                                                 AppStartup.SummarySheet.Cells(i, ExcelCol).Value = StringDecoder.ReadString(958)
@@ -298,7 +300,7 @@ Partial Public Class Frm_ExcelUtility
                                     ' Val. Example: 2.00 passes and 2.5 is flagged. A zero rate is
                                     ' not checked here.
                                     If TextHelper.ParseAmount(strTaxRate) > 0 And strIncomeCode = StringDecoder.ReadString(34556) Then
-                                        If (Val(strTaxRate) <> 2.0) And (CDate(TextHelper.ToText(AppStartup.SummarySheet.Cells(i, 6).DisplayText)) >= CDate(StringDecoder.ReadString(34610))) Then
+                                        If (Val(strTaxRate) <> 2.0) AndAlso TextHelper.ToText(AppStartup.SummarySheet.Cells(i, 6).DisplayText) <> "" AndAlso IsValidDate(TextHelper.ToText(AppStartup.SummarySheet.Cells(i, 6).DisplayText)) AndAlso (CDate(TextHelper.ToText(AppStartup.SummarySheet.Cells(i, 6).DisplayText)) >= CDate(StringDecoder.ReadString(34610))) Then
                                             AppStartup.SummarySheet.Cells(i, ExcelCol).FillColor = System.Drawing.Color.Red
                                             AddErrorListItem(StringDecoder.ReadString(29541), i + 1, AppStartup.SummarySheet.Cells(i, ExcelCol).DisplayText.ToString, StringDecoder.ReadString(74552), AppStartup.SummarySheet.Cells(i, ExcelCol).GetReferenceA1.ToString, StringDecoder.ReadString(21330))
                                         End If
@@ -404,7 +406,7 @@ Partial Public Class Frm_ExcelUtility
                                     ' IsFlaggedCell does not return True.
                                     If Not IsFlaggedCell(i, ExcelCol) = True Then
                                         AppStartup.SummarySheet.Cells(i, ExcelCol).FillColor = System.Drawing.Color.Red
-                                        AddErrorListItem(StringDecoder.ReadString(29541), i, AppStartup.SummarySheet.Cells(i, ExcelCol).DisplayText.ToString, StringDecoder.ReadString(68788), AppStartup.SummarySheet.Cells(i, ExcelCol).GetReferenceA1.ToString, StringDecoder.ReadString(21330))
+                                        AddErrorListItem(StringDecoder.ReadString(29541), i + 1, AppStartup.SummarySheet.Cells(i, ExcelCol).DisplayText.ToString, StringDecoder.ReadString(68788), AppStartup.SummarySheet.Cells(i, ExcelCol).GetReferenceA1.ToString, StringDecoder.ReadString(21330))
                                     End If
                                     ' Column 15 now holds the sum written by Case 15, so a
                                     ' positive total requires column 18 to be filled.
@@ -583,11 +585,11 @@ Partial Public Class Frm_ExcelUtility
                                             End If
                                         End If
                                     End If
-                                Case 20, 21, 22, 23, 24, 25, 26, 28, 29, 31, 32, 33, 34, 35, 36, 37, 38, 39, 40, 43, 44, 46, 47, 48, 49, 50, 51, 52, 53
+                                Case 20, 21, 22, 23, 24, 25, 26, 28, 29, 30, 31, 32, 33, 34, 35, 36, 37, 38, 39, 40, 43, 44, 46, 47, 48, 49, 50, 51, 52, 53
                                     If ExcelCol = 20 Then
                                         If UCase(Strings.Trim(AppStartup.SummarySheet.Cells(i, ExcelCol).DisplayText.ToString)) = StringDecoder.ReadString(34641) Then
                                             If UCase(Strings.Trim(AppStartup.SummarySheet.Cells(i, ExcelCol).DisplayText.ToString)) <> "" Then
-                                                If CDate(Strings.Trim(AppStartup.SummarySheet.Cells(i, 14).DisplayText.ToString)) >= CDate(StringDecoder.ReadString(34802)) Then
+                                                If Strings.Trim(AppStartup.SummarySheet.Cells(i, 14).DisplayText.ToString) <> "" AndAlso CDate(Strings.Trim(AppStartup.SummarySheet.Cells(i, 14).DisplayText.ToString)) >= CDate(StringDecoder.ReadString(34802)) Then
                                                     If Not (((Strings.Left(UCase(Strings.Trim(AppStartup.SummarySheet.Cells(i, 20).DisplayText.ToString)), 1) = StringDecoder.ReadString(34823)) Or (Strings.Left(UCase(Strings.Trim(AppStartup.SummarySheet.Cells(i, 20).DisplayText.ToString)), 1) = StringDecoder.ReadString(34826))) And Strings.Len(Strings.Trim(AppStartup.SummarySheet.Cells(i, ExcelCol).DisplayText.ToString)) = 10) Then
                                                         Exit Select
                                                     End If
