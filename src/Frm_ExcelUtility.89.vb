@@ -121,13 +121,14 @@ Partial Public Class Frm_ExcelUtility
                 For row = 2 To Rcnt
                     Dim rwChallan As DataRow = _deducteeTable.NewRow
                     Dim paidAmount As Double = 0
-                    ' Total is set before the blank-row exit, so it ends as row − 2 of the last
-                    ' row entered. A sheet whose only data row is index 2 leaves it at 0, and the
-                    ' check after the loop uses that to tell one row apart from none.
+                    ' Total is set before the blank-row exit and raised once the row holds data,
+                    ' so it ends as the number of data rows read, whether the loop exits early or
+                    ' runs to the end.
                     Total = row - 2
                     If Trim(CStr(SummarySheet.Cells(row, 0).DisplayText.ToString)) = "" Then
                         Exit For
                     End If
+                    Total = row - 1
                     ' These flags only ever go from False to True here, and this method never sets
                     ' them back. Once a row in column 28 matches, they stay on for every later
                     ' row. The third value also turns on IsVerbose.
@@ -289,18 +290,17 @@ Partial Public Class Frm_ExcelUtility
                                                 If tdsRate < 5 Then
                                                     tdsRate = 5
                                                 End If
-                                                If CDate(TextHelper.ToText(SummarySheet.Cells(row, 7).DisplayText)) >= CDate("01/04/2017") And stt.ToUpper = StringDecoder.ReadString(35315) And Val(SummarySheet.Cells(row, col).DisplayText.Trim) < tdsRate Then
+                                                If IsDate(TextHelper.ToText(SummarySheet.Cells(row, 7).DisplayText)) AndAlso CDate(TextHelper.ToText(SummarySheet.Cells(row, 7).DisplayText)) >= CDate("01/04/2017") And stt.ToUpper = StringDecoder.ReadString(35315) And Val(SummarySheet.Cells(row, col).DisplayText.Trim) < tdsRate Then
                                                     SummarySheet.Cells(row, col).FillColor = Color.Red
                                                     AddErrorListItem(StringDecoder.ReadString(79881), row + 1, SummarySheet.Cells(row, col).DisplayText.ToString, "Rate Of TDS Is Less", SummarySheet.Cells(row, col).GetReferenceA1.ToString, StringDecoder.ReadString(21330))
                                                 End If
                                             End If
-                                        End If
-                                        If CDbl(VersionText) >= 2021 Then
+                                        ElseIf CDbl(VersionText) >= 2021 Then
                                             Dim tdsRate As Double = GetCodeWeight(SummarySheet.Cells(row, 0).DisplayText.Trim)
                                             If tdsRate < 5 Then
                                                 tdsRate = 5
                                             End If
-                                            If CDate(TextHelper.ToText(SummarySheet.Cells(row, 7).DisplayText)) >= CDate("01/04/2017") And stt.ToUpper = StringDecoder.ReadString(35315) And Val(SummarySheet.Cells(row, col).DisplayText.Trim) < tdsRate Then
+                                            If IsDate(TextHelper.ToText(SummarySheet.Cells(row, 7).DisplayText)) AndAlso CDate(TextHelper.ToText(SummarySheet.Cells(row, 7).DisplayText)) >= CDate("01/04/2017") And stt.ToUpper = StringDecoder.ReadString(35315) And Val(SummarySheet.Cells(row, col).DisplayText.Trim) < tdsRate Then
                                                 SummarySheet.Cells(row, col).FillColor = Color.Red
                                                 AddErrorListItem(StringDecoder.ReadString(79881), row + 1, SummarySheet.Cells(row, col).DisplayText.ToString, "Rate Of TDS Is Less", SummarySheet.Cells(row, col).GetReferenceA1.ToString, StringDecoder.ReadString(21330))
                                             End If
@@ -533,7 +533,7 @@ Partial Public Class Frm_ExcelUtility
                                         End If
                                     End If
 
-                                Case 21, 22, 23, 24, 25, 26, 27, 29, 31, 32, 33, 38, 40, 41, 42, 43, 44, 45, 46
+                                Case 21, 22, 23, 24, 25, 26, 27, 29, 31, 32, 33, 34, 35, 36, 38, 40, 41, 42, 43, 44, 45, 46
 
                                     ' Column 21 is in the Case list but gets no check.
                                     If Not col = 21 Then
@@ -616,7 +616,7 @@ Partial Public Class Frm_ExcelUtility
 
                                         ElseIf col = 34 Then
 
-                                            If (CDate(TextHelper.ToText(SummarySheet.Cells(row, 7).DisplayText)) >= CDate("04/01/2017")) Then
+                                            If IsDate(TextHelper.ToText(SummarySheet.Cells(row, 7).DisplayText)) AndAlso (CDate(TextHelper.ToText(SummarySheet.Cells(row, 7).DisplayText)) >= CDate("04/01/2017")) Then
 
                                                 Dim sectionCode As String = UCase(TextHelper.ToText(SummarySheet.Cells(row, 20).DisplayText))
                                                 If sectionCode = StringDecoder.ReadString(35727) Or sectionCode = StringDecoder.ReadString(34823) Then
@@ -638,7 +638,7 @@ Partial Public Class Frm_ExcelUtility
                                                 End If
 
                                             End If
-                                            If (CDate(TextHelper.ToText(SummarySheet.Cells(row, 7).DisplayText)) >= CDate("04/01/2017")) Then
+                                            If IsDate(TextHelper.ToText(SummarySheet.Cells(row, 7).DisplayText)) AndAlso (CDate(TextHelper.ToText(SummarySheet.Cells(row, 7).DisplayText)) >= CDate("04/01/2017")) Then
 
                                                 If SummarySheet.Cells(row, 34).DisplayText.Trim.ToUpper = StringDecoder.ReadString(35730) And SummarySheet.Cells(row, col).DisplayText = "" Then
                                                     SummarySheet.Cells(row, col).FillColor = Color.Red
@@ -653,7 +653,7 @@ Partial Public Class Frm_ExcelUtility
                                                 End If
                                             End If
                                         ElseIf col = 36 Then
-                                            If (CDate(TextHelper.ToText(SummarySheet.Cells(row, 7).DisplayText)) >= CDate("04/01/2017")) Then
+                                            If IsDate(TextHelper.ToText(SummarySheet.Cells(row, 7).DisplayText)) AndAlso (CDate(TextHelper.ToText(SummarySheet.Cells(row, 7).DisplayText)) >= CDate("04/01/2017")) Then
                                                 If SummarySheet.Cells(row, 34).DisplayText.Trim.ToUpper = StringDecoder.ReadString(35730) And SummarySheet.Cells(row, col).DisplayText = "" Then
                                                     SummarySheet.Cells(row, col).FillColor = Color.Red
                                                     AddErrorListItem(StringDecoder.ReadString(30733), row + 1, SummarySheet.Cells(row, col).DisplayText.ToString, "Invalid Minor Head", SummarySheet.Cells(row, col).GetReferenceA1.ToString, StringDecoder.ReadString(21330))
@@ -714,8 +714,8 @@ Partial Public Class Frm_ExcelUtility
                 If Val(Trim(SummarySheet.Cells(Rcnt + 1, 16).DisplayText.ToString)) = 0 Then
                     SummarySheet.Cells(Rcnt + 1, 16).SetValue("")
                 End If
-                ' Total = 0 means either no rows were walked or only index 2 was. It becomes 1
-                ' only if row 2 has columns A, C and E filled.
+                ' Total = 0 means no data row was counted in the loop. It becomes 1 here only if
+                ' row 2 has columns A, C and E filled.
                 If Total = 0 Then
                     If Trim(SummarySheet.Cells(2, 0).DisplayText.ToString) <> "" And Trim(SummarySheet.Cells(2, 4).DisplayText.ToString) <> "" And Trim(SummarySheet.Cells(2, 2).DisplayText.ToString) <> "" Then
                         Total = 1
