@@ -9,11 +9,11 @@ Partial Public Class Frm_ExcelUtility
 
         _runStopwatch = New Stopwatch()
         Dim CounterJahcho As Double = 2
+        Dim sr As StreamReader = Nothing
 
         Try
 
             Dim fd As OpenFileDialog = New OpenFileDialog
-            Dim sr As StreamReader
             Dim MyRSumm As New StringBuilder()
             Dim MyRDets As New StringBuilder()
             _salaryAmount = 0
@@ -142,7 +142,7 @@ Partial Public Class Frm_ExcelUtility
                     _reportSettings.FC_BR_Inst_IFSC = arRou(43)
 
                     _reportSettings.DetailReference = arRou(47)
-                    If arRou.Count > 52 Then
+                    If arRou.Count > 68 Then
                         _reportSettings.DetailExtraA = arRou(54)
                         _reportSettings.Note2 = arRou(55)
                         _reportSettings.Note3 = arRou(56)
@@ -385,9 +385,9 @@ Partial Public Class Frm_ExcelUtility
 
                         SanDateColl = CDate(Format(CDate(arRou(22).ToString.Substring(0, 2) & StringDecoder.ReadString(356) & arRou(22).ToString.Substring(2, 2) & StringDecoder.ReadString(356) & arRou(22).ToString.Substring(4, 4)), StringDecoder.ReadString(992)))
                     End If
-                    ' CDate of an empty string throws. A summary record with a blank field 22
-                    ' therefore ends the run through the outer handler.
-                    DoExtra = DoExtra & CDate(SanDateColl) & TcnNoHold 'Sanction Date
+                    ' A summary record with a blank field 22 leaves the sanction date column
+                    ' empty.
+                    DoExtra = DoExtra & If(Len(SanDateColl) > 0, CStr(CDate(SanDateColl)), "") & TcnNoHold 'Sanction Date
                     DoExtra = DoExtra & Trim(arRou(27)) & TcnNoHold
                     DoExtra = DoExtra & Val(arRou(25).ToString).ToString(StringDecoder.ReadString(31442)) + TcnNoHold ' Loan Amount
                     If AppStartup.DownloadUrl = StringDecoder.ReadString(29157) Then
@@ -406,7 +406,7 @@ Partial Public Class Frm_ExcelUtility
                     End If
                     ' When field 23 is blank, the sanction date stands in for the disbursement
                     ' date.
-                    DoExtra = DoExtra & CDate(IIf(Len(DisDateColl) <= 0, SanDateColl, DisDateColl)) & TcnNoHold ' DISBURSMENT DATE
+                    DoExtra = DoExtra & If(Len(DisDateColl) <= 0, If(Len(SanDateColl) > 0, CStr(CDate(SanDateColl)), ""), CStr(CDate(DisDateColl))) & TcnNoHold ' DISBURSMENT DATE
                     DoExtra = DoExtra & Val(arRou(18).ToString).ToString(StringDecoder.ReadString(1013)) + TcnNoHold
                     DoExtra = DoExtra & StringDecoder.ReadString(29794) + TcnNoHold
 
@@ -623,10 +623,10 @@ Partial Public Class Frm_ExcelUtility
                     If RowCounter.ReportYear > 2017 Then
 
 
-                        ' A record with fewer than 68 fields gets the default value for all twelve
+                        ' A record with fewer than 79 fields gets the default value for all twelve
                         ' fields. Otherwise fields up to index 78 are read, so the record must
                         ' carry at least 79 fields.
-                        If arRou.Count < 68 Then
+                        If arRou.Count < 79 Then
                             _salaryRecordsBackup(_roundedAmount).CO_LAST_TRANSC_MODE = StringDecoder.ReadString(1013)
                             _salaryRecordsBackup(_roundedAmount).CO_LAST_TRANSC_DATE = StringDecoder.ReadString(1013)
                             _salaryRecordsBackup(_roundedAmount).CO_LAST_TRANSC_AMT = StringDecoder.ReadString(1013)
@@ -759,6 +759,10 @@ Partial Public Class Frm_ExcelUtility
             ' Any failure abandons the rest of the file. The count of summary rows reached is
             ' added to the log entry.
             AppStartup.WriteLog(ex.Message, Me.Name, StringDecoder.ReadString(29230) & CounterJahcho)
+        Finally
+            If sr IsNot Nothing Then
+                sr.Dispose()
+            End If
         End Try
 
     End Sub
