@@ -60,7 +60,7 @@ Partial Public Class Frm_ExcelUtility
 
         If AppStartup.DownloadUrl = "SALARY" Then
 
-            If TextHelper.ParseAmount(AppStartup.SummarySheet.Cells(RowNo, 6).DisplayText) > TextHelper.ParseAmount(AppStartup.SummarySheet.Cells(RowNo, 10).DisplayText) Then
+            If TextHelper.ParseAmount(AppStartup.SummarySheet.Cells(RowNo, ColNo).DisplayText) > TextHelper.ParseAmount(AppStartup.SummarySheet.Cells(RowNo, 10).DisplayText) Then
                 AppStartup.SummarySheet.Cells(RowNo, ColNo).FillColor = Color.Red
             ElseIf TextHelper.ParseAmount(AppStartup.SummarySheet.Cells(RowNo, ColNo).DisplayText) < TextHelper.ParseAmount(AppStartup.SummarySheet.Cells(RowNo, 10).DisplayText) Then
                 AppStartup.SummarySheet.Cells(RowNo, ColNo).FillColor = Color.Red
