@@ -26,10 +26,10 @@ Partial Public Class Frm_ExcelUtility
 
             If CKKRate = 0 Then
                 If TotAmount <> 0 Then
-                    AppStartup.SummarySheet.Cells(r, 14).FillColor = Color.Red
+                    AppStartup.SummarySheet.Cells(r, 13).FillColor = Color.Red
                     ' The error entry always carries column 11's A1 reference, whichever cell was
                     ' coloured.
-                    AddErrorListItem(ctl_Cell_Colour_Red, r + 1, AppStartup.SummarySheet.Cells(r, 14).DisplayText.ToString(), ctl_Cause_Yellow_Amount, AppStartup.SummarySheet.Cells(r, 11).GetReferenceA1().ToString(), ctl_Null)
+                    AddErrorListItem(ctl_Cell_Colour_Red, r + 1, AppStartup.SummarySheet.Cells(r, 13).DisplayText.ToString(), ctl_Cause_Yellow_Amount, AppStartup.SummarySheet.Cells(r, 11).GetReferenceA1().ToString(), ctl_Null)
                 End If
                 ' Column 18 is cleared only when columns 14 and 17 are both blank. When both
                 ' values are zero, this test runs twice with the same result.
