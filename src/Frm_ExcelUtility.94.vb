@@ -32,7 +32,7 @@ Partial Public Class Frm_ExcelUtility
             AddErrorListItem("Remarks ", CInt(r + 1), AppStartup.ArchiveSheet.Cells(CInt(r), CInt(c)).DisplayText.ToString, "Higher Rate Pan", AppStartup.ArchiveSheet.Cells(CInt(r), CInt(c)).GetReferenceA1.ToString, "error")
 
             If CDbl(AppStartup.VersionText) >= 2018 Then
-                AppStartup.ArchiveSheet.Cells(CInt(r), 48).SetValue(RATE_RBI)
+                AppStartup.ArchiveSheet.Cells(CInt(r), 61).SetValue(RATE_RBI)
             Else
 				AppStartup.ArchiveSheet.Cells(CInt(r), 29).SetValue(RATE_RBI)
             End If
