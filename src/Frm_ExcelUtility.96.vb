@@ -29,7 +29,7 @@ Partial Public Class Frm_ExcelUtility
             Case StringDecoder.ReadString(29837), StringDecoder.ReadString(35637), StringDecoder.ReadString(29881), StringDecoder.ReadString(34683)
                 ' For these four codes, column 7 of the same row must hold a date. A date earlier
                 ' than the cutoff flags the code cell.
-                If (CDate(Trim(AppStartup.SummarySheet.Cells(CInt(StartRow), 7).DisplayText.ToString())) < CDate(StringDecoder.ReadString(35737))) Then
+                If IsDate(Trim(AppStartup.SummarySheet.Cells(CInt(StartRow), 7).DisplayText.ToString())) AndAlso (CDate(Trim(AppStartup.SummarySheet.Cells(CInt(StartRow), 7).DisplayText.ToString())) < CDate(StringDecoder.ReadString(35737))) Then
                     AppStartup.SummarySheet.Cells(CInt(StartRow), CInt(StartCol)).FillColor = Color.Red
                     ' Cells are zero-based, so StartRow + 1 is the row number the user sees.
                     ' StartRow 4 is reported as row 5.
