@@ -113,10 +113,10 @@ Partial Public Class Frm_ExcelUtility
                         End If
                     End If
 
-                    ' Codes outside this list are coloured red, but this step alone does not set
-                    ' the result to False.
+                    ' Codes outside this list are coloured red, and the result is set to False.
                     If Not (xCondition = StringDecoder.ReadString(1381) Or xCondition = StringDecoder.ReadString(34689) Or xCondition = StringDecoder.ReadString(34734) Or xCondition = StringDecoder.ReadString(34745) Or xCondition = StringDecoder.ReadString(34752) Or xCondition = StringDecoder.ReadString(1233) Or xCondition = StringDecoder.ReadString(1249) Or xCondition = StringDecoder.ReadString(1265) Or xCondition = StringDecoder.ReadString(1283) Or xCondition = StringDecoder.ReadString(1299) Or xCondition = StringDecoder.ReadString(1315) Or xCondition = StringDecoder.ReadString(1333) Or xCondition = StringDecoder.ReadString(1349) Or xCondition = StringDecoder.ReadString(1365) Or xCondition = StringDecoder.ReadString(1397) Or xCondition = StringDecoder.ReadString(52453) Or xCondition = StringDecoder.ReadString(34759) Or xCondition = StringDecoder.ReadString(34770) Or xCondition = StringDecoder.ReadString(1413) Or xCondition = StringDecoder.ReadString(34556) Or xCondition = StringDecoder.ReadString(52453) And xCondition <> "") Then
                         AppStartup.SettingsSheet.Cells(ro, co).FillColor = Color.Red
+                        ValidateCell2 = False
                     End If
 
                     ' This code is in the allowed list above, but it is rejected for years after
