@@ -15,10 +15,10 @@ Partial Public Class Frm_ExcelUtility
         ' ignore the case used in the sheet.
         Dim OurColName As String = UCase(TextHelper.ToText(AppStartup.SummarySheet.Cells(Row, col).DisplayText))
         If OurColName = "CREDIT DATE" Or OurColName = "DEBIT DATE" Then
-            ' Column index 6 of the heading row holds the return date. CDate throws if that text
-            ' is not a date. The test is strictly less-than, so a return date equal to the cut-off
+            ' Column index 6 of the heading row holds the return date. If that text is not a date
+            ' the cell is flagged. The test is strictly less-than, so a return date equal to the cut-off
             ' passes.
-            If CDate(Trim(AppStartup.SummarySheet.Cells(Row, 6).DisplayText.ToString)) < CDate(StringDecoder.ReadString(34650)) Then
+            If Not IsDate(Trim(AppStartup.SummarySheet.Cells(Row, 6).DisplayText.ToString)) OrElse CDate(Trim(AppStartup.SummarySheet.Cells(Row, 6).DisplayText.ToString)) < CDate(StringDecoder.ReadString(34650)) Then
                 AppStartup.SummarySheet.Cells(Row, col).FillColor = Color.Red
                 ' Row + 1 turns the zero-based row index into the row number the user sees in the
                 ' sheet. For example, index 4 is reported as row 5.
