@@ -393,10 +393,16 @@ Partial Public Class Frm_ExcelUtility
     ''' access. The call returns nonzero on success, and SetLastError lets Marshal.GetLastWin32Error
     ''' report the failure code.
     ''' </summary>
-    <DllImport("kernel32.dll", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _
     Private Shared Function SetProcessWorkingSetSize(ByVal process As IntPtr, _
             ByVal minimumWorkingSetSize As Integer, _
             ByVal maximumWorkingSetSize As Integer) As Integer
+        Return SetProcessWorkingSetSizeNative(process, New IntPtr(minimumWorkingSetSize), New IntPtr(maximumWorkingSetSize))
+    End Function
+
+    <DllImport("kernel32.dll", EntryPoint:="SetProcessWorkingSetSize", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _
+    Private Shared Function SetProcessWorkingSetSizeNative(ByVal process As IntPtr, _
+            ByVal minimumWorkingSetSize As IntPtr, _
+            ByVal maximumWorkingSetSize As IntPtr) As Integer
     End Function
 
     ''' <summary>
