@@ -1045,7 +1045,7 @@ L0:
             str = xplace(str, s, i)
             s = "."
             i = ""
-            AddZero = Mid(xplace(str, s, i), 1, num)
+            str = Mid(xplace(str, s, i), 1, num)
             AddZero = IIf(Len(str) = num, str, xplace(Space(num - Len(str)) + str, " ", "0"))
         End If
     End Function
@@ -1069,7 +1069,7 @@ L0:
             str = xplace(str, s, i)
             s = "."
             i = ""
-            AddZero15 = Mid(xplace(str, s, i), 1, num)
+            str = Mid(xplace(str, s, i), 1, num)
             AddZero15 = IIf(Len(str) = num, str, xplace(Space(num - Len(str)) + str, " ", "0"))
         End If
     End Function
