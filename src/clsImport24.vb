@@ -30,10 +30,10 @@ Public Class clsImport24
         Dim Hederrec As String
         Dim WideSeperator As Int64
         Hederrec = lastRowValue
-        ' Left returns text that is converted to Int64. A first character that is not a digit
-        ' makes the conversion throw.
-        WideSeperator = Microsoft.VisualBasic.Left(Hederrec, 1)
-        If Len(Hederrec) = 15 And WideSeperator = 0 Then
+        ' Left returns text that Val converts to Int64. A first character that is not a digit
+        ' gives 0, so the character itself is also compared with "0".
+        WideSeperator = Val(Microsoft.VisualBasic.Left(Hederrec, 1))
+        If Len(Hederrec) = 15 And WideSeperator = 0 And Microsoft.VisualBasic.Left(Hederrec, 1) = "0" Then
             Newconsolfile = True
         Else : Newconsolfile = False
         End If
@@ -46,7 +46,7 @@ Public Class clsImport24
         Dim dlgres As DialogResult
 
         ofDTA = New OpenFileDialog
-        ofDTA.Filter = "All Files |* txt"
+        ofDTA.Filter = "All Files |*.txt"
 
         dlgres = ofDTA.ShowDialog
         ' Counters are reset before the file check, so a cancelled selection still clears them.
@@ -58,6 +58,8 @@ Public Class clsImport24
 
         If dlgres = DialogResult.OK Then
             strFileName = ofDTA.FileName
+        Else
+            strFileName = ""
         End If
 
         'If the Length of File Name 0 Mead the File is not Selected Error Massage is Given
@@ -68,6 +70,11 @@ Public Class clsImport24
         End If
 
         Dim fileReader As New System.IO.StreamReader(ofDTA.FileName, True)
+        Try
+            dataImport(fileReader)
+        Finally
+            fileReader.Close()
+        End Try
 
     End Sub
     Private Sub dataImport(ByRef srFileRead As System.IO.StreamReader)
@@ -143,8 +150,8 @@ Public Class clsImport24
                 DetailRecord.Column42 = strSplitItem(42)
                 DetailRecord.Column43 = strSplitItem(43)
                 DetailRecord.DetailReference = strSplitItem(47)
-                ' Fields 54 to 60 are read only from lines longer than 53 fields.
-                If UBound(strSplitItem) > 52 Then
+                ' Fields 54 to 60 are read only from lines longer than 60 fields.
+                If UBound(strSplitItem) > 59 Then
                     DetailRecord.DetailExtraA = strSplitItem(54)
                     DetailRecord.Note2 = strSplitItem(55)
                     DetailRecord.Note3 = strSplitItem(56)
@@ -162,9 +169,13 @@ Public Class clsImport24
                 End If
                 ' Built from DeductorTAN, which the BD line sets, so the BD line must be read
                 ' before the CD line.
-                tdsDateRwVo = Format(CDate(Mid(Companyinfo.DeductorTAN, 1, 2) & trnSplit & Mid(Companyinfo.DeductorTAN, 3, 2) & trnSplit & Mid(Companyinfo.DeductorTAN, 5, 8)), dtFMT)
-                If Not Trim(Companyinfo.DeductorTAN) = "" Then
-                    MsgBox("Received Return Date: " & tdsDateRwVo & "Do you want Continue?", vbOKOnly)
+                tdsDateRwVo = Mid(Companyinfo.DeductorTAN, 1, 2) & trnSplit & Mid(Companyinfo.DeductorTAN, 3, 2) & trnSplit & Mid(Companyinfo.DeductorTAN, 5, 8)
+                If Not Trim(Companyinfo.DeductorTAN) = "" AndAlso IsDate(tdsDateRwVo) Then
+                    tdsDateRwVo = Format(CDate(tdsDateRwVo), dtFMT)
+                    tvHeadrecord = MsgBox("Received Return Date: " & tdsDateRwVo & "Do you want Continue?", vbYesNo)
+                    If tvHeadrecord = MsgBoxResult.No Then
+                        Exit Sub
+                    End If
                 End If
                 DetailRecord.DetailStartText = strSplitItem(7)
                 DetailRecord.DetailEndText = strSplitItem(8)
@@ -428,9 +439,9 @@ Public Class clsImport24
                     End If
                 End If
                 If RowCounter.ReportYear > 2017 Then
-                    ' Lines with fewer than 69 fields get blanks for fields 67 to 78 instead of
+                    ' Lines with fewer than 79 fields get blanks for fields 67 to 78 instead of
                     ' being indexed past the end.
-                    If UBound(strSplitItem) < 68 Then
+                    If UBound(strSplitItem) < 78 Then
                         Sal(detailIndex).TDSPayMoreThnOnelak = "" : Sal(detailIndex).InterestAmount = "" : Sal(detailIndex).LateFeeAmt = "" : Sal(detailIndex).AlBankCharge = "" : Sal(detailIndex).TotalDepoAmt = "" : Sal(detailIndex).Field72 = "" : Sal(detailIndex).chanDate = "" : Sal(detailIndex).FillerChalanYr = "" : Sal(detailIndex).Field75 = "" : Sal(detailIndex).Field76 = "" : Sal(detailIndex).Field77 = "" : Sal(detailIndex).Field78 = ""
                     Else
                         Sal(detailIndex).TDSPayMoreThnOnelak = strSplitItem(67) : Sal(detailIndex).InterestAmount = strSplitItem(68) : Sal(detailIndex).LateFeeAmt = strSplitItem(69) : Sal(detailIndex).AlBankCharge = strSplitItem(70) : Sal(detailIndex).TotalDepoAmt = strSplitItem(71) : Sal(detailIndex).Field72 = strSplitItem(72) : Sal(detailIndex).chanDate = strSplitItem(73) : Sal(detailIndex).FillerChalanYr = strSplitItem(74) : Sal(detailIndex).Field75 = strSplitItem(75) : Sal(detailIndex).Field76 = strSplitItem(76) : Sal(detailIndex).Field77 = strSplitItem(77) : Sal(detailIndex).Field78 = strSplitItem(78)
