@@ -33,11 +33,13 @@ Partial Public Class Frm_ExcelUtility
         If AppStartup.SourceWorkbook.Worksheets.ActiveWorksheet.Name = "408AER" Or AppStartup.SourceWorkbook.Worksheets.ActiveWorksheet.Name = "408AEP" Then
 
             ' All four modes read the same Form_408AE_MDB.xls and differ only in the sheet
-            ' shown and the suggested name. Any other mode does nothing.
+            ' shown and the suggested name. Any other mode exports nothing.
             If AppStartup.DownloadUrl = "MDB" Then
 
                 If System.IO.File.Exists(Application.StartupPath & "\XLTemplateOutput\" & "Form_408AE_MDB.xls") = False Then
                     MsgBox("Template Does not Exist ", vbInformation, Nothing)
+                    v_app.Quit()
+                    Marshal.FinalReleaseComObject(v_app)
                     Exit Sub
                 End If
 
@@ -75,6 +77,9 @@ Partial Public Class Frm_ExcelUtility
                 Dim v_result As MsgBoxResult = MsgBox("Template Exported Successfully ", vbOKOnly, Nothing)
 
 
+                v_workbook.Close(False)
+                v_app.Quit()
+
                 ' Collecting first finalizes unreferenced wrappers, such as the one from the
                 ' Sheets(1) cast, so that the final releases below leave no COM references
                 ' open.
@@ -82,6 +87,7 @@ Partial Public Class Frm_ExcelUtility
                 GC.WaitForPendingFinalizers()
 
                 ' The workbook is released before the application that owns it.
+                Marshal.FinalReleaseComObject(v_worksheet)
                 Marshal.FinalReleaseComObject(v_workbook)
                 Marshal.FinalReleaseComObject(v_app)
 
@@ -92,6 +98,8 @@ Partial Public Class Frm_ExcelUtility
 
                 If System.IO.File.Exists(Application.StartupPath & "\XLTemplateOutput\" & "Form_408AE_MDB.xls") = False Then
                     Dim v_Processresult As MsgBoxResult = MsgBox("Template Does not Exist ", vbInformation, Nothing)
+                    v_app.Quit()
+                    Marshal.FinalReleaseComObject(v_app)
                     Exit Sub
                 End If
                 AppStartup.WriteLog("Finding Template for Form 24Q", "Please Wait", "")
@@ -109,8 +117,10 @@ Partial Public Class Frm_ExcelUtility
                 End If
                 AppStartup.WriteLog("Updating Deductee file Please Wait", "Please Wait", "")
                 Dim v_Answer As MsgBoxResult = MsgBox("Template Exported Successfully ", vbOKOnly, Nothing)
+                v_app.Quit()
                 GC.Collect()
                 GC.WaitForPendingFinalizers()
+                Marshal.FinalReleaseComObject(v_app)
 
             ElseIf AppStartup.DownloadUrl = "26QE" Then
 
@@ -146,9 +156,12 @@ Partial Public Class Frm_ExcelUtility
                 Dim v_result As MsgBoxResult = MsgBox("Template Exported Successfully ", vbOKOnly, Nothing)
 
 
+                v_workbook.Close(False)
+                v_app.Quit()
                 GC.Collect()
                 GC.WaitForPendingFinalizers()
 
+                Marshal.FinalReleaseComObject(v_worksheet)
                 Marshal.FinalReleaseComObject(v_workbook)
                 Marshal.FinalReleaseComObject(v_app)
 
@@ -178,19 +191,27 @@ Partial Public Class Frm_ExcelUtility
                 CType(v_workbook.Sheets(1), Excel.Worksheet).Visible = Excel.XlSheetVisibility.xlSheetHidden
                 If result = DialogResult.OK AndAlso Trim(dlgSave.FileName) <> "" Then
 
+                    v_workbook.Application.DisplayAlerts = False
                     v_workbook.SaveAs(dlgSave.FileName, , , , , , , , , , , )
+                    v_workbook.Application.DisplayAlerts = True
 
                 End If
 
                 Dim v_result As MsgBoxResult = MsgBox("Template Exported Successfully ", vbOKOnly, Nothing)
 
 
+                v_workbook.Close(False)
+                v_app.Quit()
                 GC.Collect()
                 GC.WaitForPendingFinalizers()
 
+                Marshal.FinalReleaseComObject(v_worksheet)
                 Marshal.FinalReleaseComObject(v_workbook)
                 Marshal.FinalReleaseComObject(v_app)
 
+            Else
+                v_app.Quit()
+                Marshal.FinalReleaseComObject(v_app)
             End If
 
         Else
@@ -239,10 +260,11 @@ Partial Public Class Frm_ExcelUtility
             Dim v_result As MsgBoxResult = MsgBox("Template Exported Successfully ", vbOKOnly, Nothing)
 
 
+            v_workbook.Close(False)
+            v_app.Quit()
             GC.Collect()
             GC.WaitForPendingFinalizers()
-            ' Only this branch holds a worksheet reference when it reaches cleanup, so only
-            ' this branch releases one.
+            ' The worksheet reference is released before the workbook and the application.
             Marshal.FinalReleaseComObject(v_worksheet)
             Marshal.FinalReleaseComObject(v_workbook)
             Marshal.FinalReleaseComObject(v_app)

@@ -20,6 +20,10 @@ Namespace Microsoft.Office.Interop.Excel
         Public Sub New()
             Workbooks = New Workbooks(Me)
         End Sub
+        ''' <summary>Ends Excel: its workbooks close unsaved.</summary>
+        Public Sub Quit()
+            CloseAll()
+        End Sub
         ''' <summary>Closes, unsaved, the workbooks opened through this Application.</summary>
         Friend Sub CloseAll()
             For Each wb In Workbook.OpenBooks.Values.Where(Function(w) w.Application Is Me).ToList()
@@ -95,8 +99,9 @@ Namespace Microsoft.Office.Interop.Excel
             End Using
         End Sub
 
-        ''' <summary>Closes without saving.</summary>
-        Public Sub Close()
+        ''' <summary>Closes, saving first only when SaveChanges is True.</summary>
+        Public Sub Close(Optional SaveChanges As Object = Nothing)
+            If SaveChanges IsNot Nothing AndAlso CBool(SaveChanges) Then Save()
             OpenBooks.Remove(_path)
             Book.Dispose()
         End Sub
