@@ -17,12 +17,12 @@ Public Class frm_SearchDeductee
             cboDeductee.Items.Clear()
             AppStartup.ShowWaitMessage("")
             cboDeductee.Items.AddRange(SearchDeductee.FillCombo("DeducteeName").Items.Cast(Of String).ToArray)
-            cboDeductee.SelectedIndex = 0
+            If cboDeductee.Items.Count > 0 Then cboDeductee.SelectedIndex = 0
             AppStartup.CloseWaitMessage()
         Catch ex As Exception
-            ' Closes the wait message if loading fails, including an empty list at SelectedIndex =
-            ' 0.
+            ' Closes the wait message and tells the user if loading fails.
             AppStartup.CloseWaitMessage()
+            MessageBox.Show(ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 
     End Sub
