@@ -468,6 +468,7 @@ L0:
 
 
             ' client is a module-level field and is replaced on every call.
+            If client IsNot Nothing Then client.Dispose()
             client = New HttpClient
             client.BaseAddress = New Uri(str_Url)
             client.DefaultRequestHeaders.Accept.Clear()
@@ -514,6 +515,7 @@ L0:
     Public Async Function UpdateITDPassword(ByVal str_Url As String, ByVal userName As String, ByVal password As String, ByVal tanNo As String, ByVal ITDPassword As String) As Task(Of Integer?)
         Try
 
+            If client IsNot Nothing Then client.Dispose()
             client = New HttpClient
             client.BaseAddress = New Uri(str_Url)
             client.DefaultRequestHeaders.Accept.Clear()
