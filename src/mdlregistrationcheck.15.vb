@@ -61,7 +61,7 @@ Partial Module mdlregistrationcheck
                 Return Nothing
             End If
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Function
@@ -94,7 +94,7 @@ Partial Module mdlregistrationcheck
                 Return Nothing
             End If
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Function
@@ -131,7 +131,7 @@ Partial Module mdlregistrationcheck
 
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Function
 End Module
