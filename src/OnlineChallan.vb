@@ -94,6 +94,7 @@ Public Class OnlineChallan
             ' request below sends the same container, so the image belongs to that session.
             Me.HttpResp = DirectCast(Me.HttpReq.GetResponse(), Net.HttpWebResponse)
             AppStartup.WriteLog("Connected  ", StringDecoder.ReadString(6450), StringDecoder.ReadString(6477))
+            Me.HttpResp.Close()
 
 
             Application.DoEvents()
@@ -248,7 +249,10 @@ Public Class OnlineChallan
                 End Using
 
                 Me.HttpResp = DirectCast(Me.HttpReq.GetResponse(), Net.HttpWebResponse)
-                Me.strPostData = New IO.StreamReader(Me.HttpResp.GetResponseStream()).ReadToEnd
+                Using rdrPost As New IO.StreamReader(Me.HttpResp.GetResponseStream())
+                    Me.strPostData = rdrPost.ReadToEnd
+                End Using
+                Me.HttpResp.Close()
             End If
 
             Application.DoEvents()
@@ -406,7 +410,10 @@ Public Class OnlineChallan
                 End Using
 
                 Me.HttpResp = DirectCast(Me.HttpReq.GetResponse(), Net.HttpWebResponse)
-                Me.strPostData = New IO.StreamReader(Me.HttpResp.GetResponseStream()).ReadToEnd
+                Using rdrPost As New IO.StreamReader(Me.HttpResp.GetResponseStream())
+                    Me.strPostData = rdrPost.ReadToEnd
+                End Using
+                Me.HttpResp.Close()
             End If
 
             Application.DoEvents()
@@ -490,6 +497,7 @@ Public Class OnlineChallan
             str_content = New IO.StreamReader(str_filepath)
             Dim data As String
             data = str_content.ReadToEnd.ToString()
+            str_content.Close()
 
             If data.Contains("You do not have permission to access this page.") Then
                 AppStartup.IsBusy = False
@@ -504,6 +512,7 @@ Public Class OnlineChallan
     Public Sub CheckValidCSIFile1(str_filepath As String, strtan As String) 'Modified on TRACES
         Dim str_tanno As String
         str_tanno = String.Empty
+        downlComplete = False
 
 
         If IO.File.Exists(str_filepath) Then
@@ -530,7 +539,7 @@ Public Class OnlineChallan
                 End If
                 ' After the increment, the first three refusals (RetryCount 1 to 3) always get the
                 ' limit message. From the fourth refusal on, the local copy is offered, but only
-                ' when IsLocalCSIExist accepts it. downlComplete is not set on this path.
+                ' when IsLocalCSIExist accepts it. downlComplete stays False on this path.
                 If Not (IsLocalCSIExist(strtan)) Or AppStartup.RetryCount < 4 Then
 
                     Dim DR5 As DialogResult = MessageBox.Show("Limit exceeded for downloading CSI.Please try after 2 hours.", "Download Csi file", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -538,7 +547,7 @@ Public Class OnlineChallan
                     Return
                 Else
                     ' OK copies the stored file over the download path and counts as success.
-                    ' Cancel returns with downlComplete left as it was.
+                    ' Cancel returns with downlComplete still False.
                     If MessageBox.Show("You cannot download CSI using this tool." & Environment.NewLine & StringDecoder.ReadString(8804), "", MessageBoxButtons.OKCancel, MessageBoxIcon.Information) = DialogResult.OK Then
                         CopyCSI(Application.StartupPath & "\CSI\" & strtan & StringDecoder.ReadString(9035), str_filepath)
                         downlComplete = True
