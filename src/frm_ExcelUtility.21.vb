@@ -126,6 +126,8 @@ Partial Public Class Frm_ExcelUtility
 
                 If System.IO.File.Exists(Application.StartupPath & "\XLTemplateOutput\" & "Form_408AE_MDB.xls") = False Then
                     Dim v_Processresult As MsgBoxResult = MsgBox("Template Does not Exist ", vbInformation, Nothing)
+                    v_app.Quit()
+                    Marshal.FinalReleaseComObject(v_app)
                     Exit Sub
                 End If
                 v_workbook = v_app.Workbooks.Open(My.Application.Info.DirectoryPath & "\XLTemplateOutput\" & "Form_408AE_MDB.xls")
@@ -169,6 +171,8 @@ Partial Public Class Frm_ExcelUtility
 
                 If System.IO.File.Exists(Application.StartupPath & "\XLTemplateOutput\" & "Form_408AE_MDB.xls") = False Then
                     Dim v_Processresult As MsgBoxResult = MsgBox("Template Does not Exist ", vbInformation, Nothing)
+                    v_app.Quit()
+                    Marshal.FinalReleaseComObject(v_app)
                     Exit Sub
                 End If
 
@@ -218,6 +222,8 @@ Partial Public Class Frm_ExcelUtility
 
             If System.IO.File.Exists(Application.StartupPath & "\XLTemplateOutput\" & "Form.xls") = False Then
                 Dim v_Processresult As MsgBoxResult = MsgBox("Template Does not Exist ", vbInformation, Nothing)
+                v_app.Quit()
+                Marshal.FinalReleaseComObject(v_app)
                 Exit Sub
             End If
 
@@ -255,7 +261,9 @@ Partial Public Class Frm_ExcelUtility
             End If
 
             If result = DialogResult.OK AndAlso Trim(dlgSave.FileName) <> "" Then
+                v_workbook.Application.DisplayAlerts = False
                 v_workbook.SaveAs(dlgSave.FileName, , , , , , , , , , , )
+                v_workbook.Application.DisplayAlerts = True
             End If
             Dim v_result As MsgBoxResult = MsgBox("Template Exported Successfully ", vbOKOnly, Nothing)
 
