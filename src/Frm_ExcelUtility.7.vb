@@ -122,7 +122,7 @@ Partial Public Class Frm_ExcelUtility
                     _reportSettings.ResponsibleStdCode = strArray(43)
                     _reportSettings.DetailReference = strArray(47)
 
-                    If UBound(strArray, 1) > 52 Then
+                    If UBound(strArray, 1) > 59 Then
                         _reportSettings.DetailExtraA = strArray(54)
                         _reportSettings.Note2 = strArray(55)
                         _reportSettings.Note3 = strArray(56)
