@@ -194,7 +194,7 @@ Partial Public Class Frm_ExcelUtility
                             ' The cell is read after CheckAmountChallan and WriteRowTotal, so the
                             ' total uses whatever those calls leave in it. A blank cell adds 0
                             ' through Val.
-                            RunningTotal = RunningTotal + Val(AppStartup.ReportSheet.Cells(RowNo, ColNo).DisplayText.ToString)
+                            RunningTotal = RunningTotal + Val(Replace(AppStartup.ReportSheet.Cells(RowNo, ColNo).DisplayText.ToString, System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberGroupSeparator, ""))
                             _cellText = TextHelper.ToText(AppStartup.ReportSheet.Cells(RowNo, ColNo).DisplayText)
 
 
