@@ -81,6 +81,17 @@ Public Class SearchJobsTests
                    End Sub)
     End Sub
 
+    ' Search and filter: a search that ends in an error (the challan search) closes its wait message.
+    <Fact>
+    Public Sub FailedSearch_ClosesWaitMessage()
+        WithWindow(Sub(f, d)
+                       f.rbochallanno.Checked = True
+                       f.cboChallanNo.Text = "1"
+                       MainWindow.Click(f.BtnSearch)
+                       Assert.Null(Activation.AppStartup.WaitForm)
+                   End Sub)
+    End Sub
+
     ' Search and filter: FilterMenuItem1 (DeducteeFilter) shows Annexure-II for this return type.
     <Fact>
     Public Sub FilterMenu_ShowsAnnexureII()
