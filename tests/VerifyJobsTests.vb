@@ -82,6 +82,30 @@ Public Class VerifyJobsTests
         End Sub)
     End Sub
 
+    ' Verify data behind the gate for form type S18055: every challan row up to the marker row S51556
+    ' is checked, and the totals, shown with group separators, are added in full into the control total
+    ' (S31610 B35).
+    <Fact>
+    Public Sub VerifyReport_TotalsEveryChallanBeforeMarker()
+        Dim wb = TestWorkbook.Create(Path.Combine(TestFiles.NewDir(), "return.xlsm"), 2, 3)
+        Using x As New ClosedXML.Excel.XLWorkbook(wb)
+            x.Worksheet(T(31610)).Cell(31, 2).SetValue("2019-20")
+            x.Worksheet(TestWorkbook.ChallanSheet).Cell(6, 2).SetValue(T(51556))
+            x.Worksheet(TestWorkbook.ChallanSheet).Range("H4:H5").Style.NumberFormat.Format = "#,##0.00"
+            x.Save()
+        End Using
+        MainWindow.Use(wb, "", TypeExcel3, Sub(f, d)
+            Dim wasInitialized = Activation.LicenseValidator.IsInitialized
+            Activation.LicenseValidator.IsInitialized = True
+            Try
+                f.VerifyData_Brasatia_ETDS()
+                Assert.Equal("3000", TestWorkbook.Cell(f, T(31610), 34, 1))
+            Finally
+                Activation.LicenseValidator.IsInitialized = wasInitialized
+            End Try
+        End Sub)
+    End Sub
+
     ' Generate the text file behind the gate (a year tier set), after a clean verification: New1DataPinFy
     ' reads the deductee rows to the end with no message (its message pump, CoWaitForMultipleHandles,
     ' runs here); GetTextdata, given the path the save dialog would give, writes the file header (the
