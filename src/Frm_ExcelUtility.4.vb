@@ -607,11 +607,12 @@ SkipFormatting:
                         End If
 
                         If RowCounter.ReportYear > 2017 Then
-                            ' Records with fewer than 69 fields get the placeholder string in
-                            ' the revised-amount columns 7 to 9, 13 to 19 and 25.
-                            If UBound(fields) < 68 Then
+                            ' Records that stop before field 78 get the placeholder string in
+                            ' the revised-amount columns 8, 9, 13 to 19, 25 and 53, and in
+                            ' column 7 when field 67 is missing.
+                            If UBound(fields) < 78 Then
 
-                                AppStartup.ArchiveSheet.Cells(archiveRow, 7).SetValue(StringDecoder.ReadString(1013))
+                                If UBound(fields) >= 67 Then AppStartup.ArchiveSheet.Cells(archiveRow, 7).SetValue(Val(fields(67).ToString)) Else AppStartup.ArchiveSheet.Cells(archiveRow, 7).SetValue(StringDecoder.ReadString(1013))
                                 AppStartup.ArchiveSheet.Cells(archiveRow, 8).SetValue(StringDecoder.ReadString(1013))
                                 AppStartup.ArchiveSheet.Cells(archiveRow, 9).SetValue(StringDecoder.ReadString(1013))
 
