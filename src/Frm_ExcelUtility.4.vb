@@ -770,11 +770,12 @@ SkipFormatting:
                             AppStartup.ArchiveSheet.Cells(archiveRow, 90).SetValue(Val(fields(66).ToString))
 
                             ' From 2020, field 79 is compared exactly, with case and spaces as
-                            ' in the file. Anything else gets the third label.
+                            ' in the file. Anything else, or a record without field 79, gets
+                            ' the third label.
                             If RowCounter.ReportYear >= 2020 Then
-                                If fields(79).ToString = StringDecoder.ReadString(958) Then
+                                If UBound(fields) >= 79 AndAlso fields(79).ToString = StringDecoder.ReadString(958) Then
                                     AppStartup.ArchiveSheet.Cells(archiveRow, 91).SetValue(StringDecoder.ReadString(20234))
-                                ElseIf fields(79).ToString = StringDecoder.ReadString(955) Then
+                                ElseIf UBound(fields) >= 79 AndAlso fields(79).ToString = StringDecoder.ReadString(955) Then
                                     AppStartup.ArchiveSheet.Cells(archiveRow, 91).SetValue(StringDecoder.ReadString(20202))
                                 Else
                                     AppStartup.ArchiveSheet.Cells(archiveRow, 91).SetValue(StringDecoder.ReadString(29794))
