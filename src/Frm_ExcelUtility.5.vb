@@ -37,6 +37,8 @@ Partial Public Class Frm_ExcelUtility
                 ' The Catch then shows the message and stops the import with the earlier lines
                 ' already stored.
                 colA = Split(Line, StringDecoder.ReadString(206), -1, CompareMethod.Text)
+                ' A blank line splits into a single empty element and is skipped.
+                If UBound(colA) < 1 Then Continue While
                 ' Lines whose type code matches no case are skipped without notice.
                 Select Case colA(1)
                     Case StringDecoder.ReadString(209)
