@@ -169,6 +169,56 @@ Public Class StartJobsTests
         End Sub)
     End Sub
 
+    ' Import a text return with ImportExcelFile3: a blank line is skipped and the records after it are imported.
+    <Fact>
+    Public Sub Excel3Import_SkipsBlankLine()
+        Dim dir = TestFiles.NewDir()
+        Dim wb = TestWorkbook.Create(Path.Combine(dir, "return.xlsm"))
+        Dim txt = New ReturnFile(TypeExcel3).Header().Batch().Challan(1, 5000).Challan(2, 10000).Save(Path.Combine(dir, "return.txt"))
+        Dim lines = File.ReadAllLines(txt).ToList() : lines.Insert(3, "") : File.WriteAllLines(txt, lines)
+        MainWindow.Use(wb, txt, TypeExcel3, Sub(f, d)
+            Assert.Equal(10000.0, Activation.TextHelper.ParseAmount(Cell(f, TestWorkbook.ChallanSheet, 4, 7)))
+        End Sub)
+    End Sub
+
+    ' Import a text return with ImportExcelFile3: a deductee without dates is imported, and so is the one after it.
+    <Fact>
+    Public Sub Excel3Import_DeducteeWithoutDates()
+        Dim dir = TestFiles.NewDir()
+        Dim wb = TestWorkbook.Create(Path.Combine(dir, "return.xlsm"))
+        Dim txt = New ReturnFile(TypeExcel3).Header().Batch().Challan(1, 5000).Deductee(1, "NO DATE", 100, "").Deductee(2, "NO DATE EITHER", 200, "").Save(Path.Combine(dir, "return.txt"))
+        MainWindow.Use(wb, txt, TypeExcel3, Sub(f, d)
+            Assert.Equal({"NO DATE", "NO DATE EITHER"}, {Cell(f, T(29541), 2, 4), Cell(f, T(29541), 3, 4)})
+        End Sub)
+    End Sub
+
+    ' Import a text return with ImportExcelFile3, short archive records (S987, 67 fields) and their charge lines (S1070)
+    ' of a 2019 return: both are imported, and a record without charge lines gets none of the previous record's amounts
+    ' in its total (column 50).
+    <Fact>
+    Public Sub Excel3Import_ArchiveRecordStartsFromZero()
+        Dim dir = TestFiles.NewDir()
+        Dim wb = TestWorkbook.Create(Path.Combine(dir, "return.xlsm"))
+        Dim txt = New ReturnFile(TypeExcel3).Header().Add(T(234), 62, 4, TypeExcel3, 7, ReturnFile.ChallanValue, 16, "20192020", 17, T(15050)).
+            Challan(1, 5000).Add(T(987), 67, 3, 1).Add(T(1070), 7, 5, T(1123), 6, "700").Add(T(987), 67, 3, 2).Save(Path.Combine(dir, "return.txt"))
+        MainWindow.Use(wb, txt, TypeExcel3, Sub(f, d)
+            Assert.Equal({"700", "0"}, {Cell(f, T(29630), 2, 50), Cell(f, T(29630), 3, 50)})
+        End Sub)
+    End Sub
+
+    ' Import a text return with ImportExcelFile3, an archive record of a 2016 return and its tax line: the tax keeps out
+    ' of columns 31 and 32, which in that year's layout hold the record's status fields.
+    <Fact>
+    Public Sub Excel3Import_TaxLineKeepsStatusColumns2016()
+        Dim dir = TestFiles.NewDir()
+        Dim wb = TestWorkbook.Create(Path.Combine(dir, "return.xlsm"))
+        Dim txt = New ReturnFile(TypeExcel3).Header().Add(T(234), 62, 4, TypeExcel3, 7, ReturnFile.ChallanValue, 16, "20162017", 17, T(15050)).
+            Challan(1, 5000).Add(T(987), 67, 3, 1, 39, "A", 40, "B").Add(T(1070), 7, 5, T(1141), 6, "100").Save(Path.Combine(dir, "return.txt"))
+        MainWindow.Use(wb, txt, TypeExcel3, Sub(f, d)
+            Assert.Equal({"A", "B"}, {Cell(f, T(29663), 2, 31), Cell(f, T(29663), 2, 32)})
+        End Sub)
+    End Sub
+
     ' About: a click on the window's own surface opens the About form.
     <Fact>
     Public Sub WindowClick_ShowsAbout()
