@@ -435,7 +435,7 @@ Partial Public Class Frm_ExcelUtility
                     Mydocument.Cells(Rowid, 4).SetValue(Trim(ScreenArraylist(12)).ToUpper())
                     Mydocument.Cells(Rowid, 6).SetValue(Val(ScreenArraylist(21).ToString()))
                     If Len(ScreenArraylist(22)) > 0 And Trim(ScreenArraylist(22)) <> "" Then
-                        DDOtan = CDate(Format(CDate(ScreenArraylist(22).ToString.Substring(0, 2) & "/" & ScreenArraylist(22).ToString.Substring(2, 2) & "/" & ScreenArraylist(22).ToString.Substring(4, 4)), "dd-MMM-yyyy"))
+                        DDOtan = CDate(Format(DateTime.ParseExact(ScreenArraylist(22).ToString.Substring(0, 2) & "/" & ScreenArraylist(22).ToString.Substring(2, 2) & "/" & ScreenArraylist(22).ToString.Substring(4, 4), "dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture), "dd-MMM-yyyy"))
                     End If
                     If DDOtan <> "" Then Mydocument.Cells(Rowid, 7).SetValue(CDate(DDOtan)) Else Mydocument.Cells(Rowid, 7).SetValue("")
                     Mydocument.Cells(Rowid, 8).SetValue(Trim(ScreenArraylist(27)).ToUpper())
@@ -448,7 +448,7 @@ Partial Public Class Frm_ExcelUtility
                     ' 1070. Val turns blank or non-numeric parts into 0.
                     Mydocument.Cells(Rowid, 14).SetValue(Val(ScreenArraylist(15).ToString()) + Val(ScreenArraylist(14).ToString()) + Val(ScreenArraylist(13).ToString()))
                     If Len(ScreenArraylist(23)) > 0 And Trim(ScreenArraylist(23)) <> "" Then
-                        chlnDate = CDate(Format(CDate(ScreenArraylist(23).ToString.Substring(0, 2) & "/" & ScreenArraylist(23).ToString.Substring(2, 2) & "/" & ScreenArraylist(23).ToString.Substring(4, 4)), "dd-MMM-yyyy"))
+                        chlnDate = CDate(Format(DateTime.ParseExact(ScreenArraylist(23).ToString.Substring(0, 2) & "/" & ScreenArraylist(23).ToString.Substring(2, 2) & "/" & ScreenArraylist(23).ToString.Substring(4, 4), "dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture), "dd-MMM-yyyy"))
                     End If
                     ' The date in field 22 is used when field 23 is empty.
                     Mydocument.Cells(Rowid, 15).SetValue(CDate(IIf(Len(chlnDate) <= 0, DDOtan, chlnDate)))
