@@ -189,8 +189,8 @@ Partial Public Class Frm_ExcelUtility
 
                     Ddf1.Cells(RR, 0).SetValue(ScreenArraylist(3).ToString())
                     ' The DownloadUrl test picks between two column layouts. Here the amount goes
-                    ' to column 26, the code to 27, the date to 28 and the deductee code to 29. P
-                    ' and F status text goes to column 32, and M and C fill column 31.
+                    ' to column 26, the code to 27, the date to 28 and the deductee code to 29. P,
+                    ' F and M status goes to column 32, and C to column 31.
                     If AppStartup.DownloadUrl = StringDecoder.ReadString(29148) Then
                         Ddf1.Cells(RR, 1).SetValue(StringDecoder.ReadString(30862))
 
@@ -282,7 +282,7 @@ Partial Public Class Frm_ExcelUtility
                             Next
                         ElseIf ScreenArraylist(8).ToString().ToUpper() = "M" Then
                             Ddf1.Cells(RR, 32).SetValue("Modified")
-                            Ddf1.Cells(RR, 31).FillColor = Color.Green
+                            Ddf1.Cells(RR, 32).FillColor = Color.Green
                         ElseIf ScreenArraylist(8).ToString().ToUpper() = "C" Then
                             Ddf1.Cells(RR, 31).SetValue("Correction")
                             Ddf1.Cells(RR, 31).FillColor = Color.Silver
