@@ -16,6 +16,7 @@ Partial Public Class Frm_ExcelUtility
         ' Summary rows start at zero-based index 2 and advance once per line of type 961.
         Dim row As Double = 2
         Dim fileReader As System.IO.StreamReader = Nothing
+        Dim batchOpen As Boolean = False
 
         Try
             Dim fd As OpenFileDialog = New OpenFileDialog()
@@ -83,6 +84,7 @@ Partial Public Class Frm_ExcelUtility
             ' Batching keeps every SetValue below from refreshing the control one by one.
             ' Changes stay pending until the matching EndUpdate on this workbook.
             CType(AppStartup.SourceWorkbook, IBatchUpdateable).BeginUpdate()
+            batchOpen = True
 
             AppStartup.WriteLog(StringDecoder.ReadString(31232), StringDecoder.ReadString(29230), StringDecoder.ReadString(30708))
             Dim intrec As Integer = -1
@@ -848,6 +850,7 @@ Partial Public Class Frm_ExcelUtility
             If fileReader IsNot Nothing Then
                 fileReader.Dispose()
             End If
+            If batchOpen Then CType(AppStartup.SourceWorkbook, IBatchUpdateable).EndUpdate()
         End Try
 
     End Sub
