@@ -305,7 +305,7 @@ Partial Public Class Frm_ExcelUtility
 
                                 End If
 
-                                If Trim(columns1(40).ToString()) <> "" Then
+                                If columns1.Count() > 40 AndAlso Trim(columns1(40).ToString()) <> "" Then
 
                                     .Cells(CInt(recdrow), 16).SetValue(columns1(40).ToString())
                                 End If
