@@ -545,7 +545,7 @@ Partial Public Class Frm_ExcelUtility
                             ' The total is fields 15 + 14 + 13; for example, 1000 + 40 + 10
                             ' gives 1050. The same sum goes into column 24.
                             .Cells(CInt(row), 13).SetValue(Val(columns1(15).ToString()) + Val(columns1(14).ToString()) + Val(columns1(13).ToString()))
-                            If columns1.Count() > 33 Then
+                            If columns1.Count() > 34 Then
                                 .Cells(CInt(row), 20).SetValue(UCase(Trim(columns1(34))))
                             Else
                                 .Cells(CInt(row), 20).SetValue(StringDecoder.ReadString(29794))
@@ -555,7 +555,7 @@ Partial Public Class Frm_ExcelUtility
                             .Cells(CInt(row), 23).SetValue(columns1(9))
                             .Cells(CInt(row), 24).SetValue(Val(columns1(15).ToString()) + Val(columns1(14).ToString()) + Val(columns1(13).ToString()))
                             .Cells(CInt(row), 25).SetValue(Val(columns1(18).ToString()))
-                            If columns1.Count() > 33 Then
+                            If columns1.Count() > 38 Then
                                 If AppStartup.DownloadUrl = StringDecoder.ReadString(29157) Then
                                     .Cells(CInt(row), 54).SetValue(UCase(Trim(columns1(35))))
                                     .Cells(CInt(row), 55).SetValue(UCase(Trim(columns1(36))))
