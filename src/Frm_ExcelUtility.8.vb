@@ -516,10 +516,9 @@ Partial Public Class Frm_ExcelUtility
                             If Len(columns1(22)) > 0 And Trim(columns1(22)) <> "" Then
                                 startDate = CStr(CDate(Format(CDate(columns1(22).ToString().Substring(0, 2) & StringDecoder.ReadString(356) & columns1(22).ToString().Substring(2, 2) & StringDecoder.ReadString(356) & columns1(22).ToString().Substring(4, 4)), StringDecoder.ReadString(992))))
                             End If
-                            ' When field 22 is blank, startDate stays empty and CDate("")
-                            ' throws. That ends the whole import through the outer Catch, so
-                            ' field 22 is effectively required on every line of this type.
-                            .Cells(CInt(row), 6).SetValue(CDate(startDate))
+                            ' When field 22 is blank, startDate stays empty and the column is
+                            ' cleared.
+                            If startDate <> "" Then .Cells(CInt(row), 6).SetValue(CDate(startDate)) Else .Cells(CInt(row), 6).SetValue("")
                             .Cells(CInt(row), 7).SetValue(Trim(columns1(27)).ToUpper())
                             .Cells(CInt(row), 8).SetValue(Val(columns1(25).ToString()))
                             If Len(columns1(23)) > 0 And Trim(columns1(23)) <> "" Then
