@@ -42,9 +42,12 @@ Partial Public Class Frm_ExcelUtility
             'open command File
             If System.IO.File.Exists(Application.StartupPath & StringDecoder.ReadString(29462)) Then
                 Dim OBRCFLE As New StreamReader(Application.StartupPath & StringDecoder.ReadString(29462))
-                BrNoChk = OBRCFLE.ReadLine()
-                OBRCFLE.Close()
-                OBRCFLE.Dispose()
+                Try
+                    BrNoChk = OBRCFLE.ReadLine()
+                Finally
+                    OBRCFLE.Close()
+                    OBRCFLE.Dispose()
+                End Try
             Else
                 'command not exist so create it
                 Dim WriteBrNuncommand As System.IO.StreamWriter
