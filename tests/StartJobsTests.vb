@@ -109,14 +109,15 @@ Public Class StartJobsTests
         Assert.Equal(Deductor, f.lblAssessName.Text)
     End Sub
 
-    ' Import a text return from the open window: BtnImport imports the start's text file again, over cells changed since.
-    ' (ImportExcelFile leaves that file open, so it can't be rewritten while the window is open.)
+    ' Import a text return from the open window: BtnImport imports the start's text file again, written anew since (the
+    ' start's import has closed it), over cells changed since.
     <Fact>
     Public Sub ImportButton_ImportsRecords()
         Dim dir = TestFiles.NewDir()
         Dim wb = TestWorkbook.Create(Path.Combine(dir, "return.xlsm"))
         Dim txt = ReturnFile.Sample(TypeExcel, 2, 2).Save(Path.Combine(dir, "return.txt"))
         MainWindow.Use(wb, txt, TypeExcel, Sub(f, d)
+            ReturnFile.Sample(TypeExcel, 2, 2).Save(txt)
             f.SpreadsheetControl1.Document.Worksheets(TestWorkbook.ChallanSheet).Cells(3, 8).SetValue(0)
             f.SpreadsheetControl1.Document.Worksheets(T(30733)).Cells(5, 4).SetValue("")
             MainWindow.Click(f.BtnImport)
@@ -137,6 +138,21 @@ Public Class StartJobsTests
             Assert.Equal("", Cell(f, T(30733), 4, 7))
             Assert.Equal("NO DATE", Cell(f, T(30733), 4, 4))
             Assert.Contains("Date", d.Seen(0))
+        End Sub)
+    End Sub
+
+    ' Import a text return, a batch of another form type: ImportExcelFile and ImportDataFile refuse it with their message
+    ' and close the text file, so it can be written again.
+    <Theory>
+    <InlineData(29148, 18055, "TAN is Not Matching")>
+    <InlineData(29157, 29164, "S239")>
+    Public Sub BatchOfOtherType_IsRejected(typeToken As Integer, otherToken As Integer, message As String)
+        Dim dir = TestFiles.NewDir()
+        Dim wb = TestWorkbook.Create(Path.Combine(dir, "return.xlsm"))
+        Dim txt = New ReturnFile(T(typeToken)).Header().Batch(T(otherToken)).Save(Path.Combine(dir, "return.txt"))
+        MainWindow.Use(wb, txt, T(typeToken), Sub(f, d)
+            Assert.True(d.Saw(message), String.Join("; ", d.Seen))
+            File.WriteAllText(txt, "")
         End Sub)
     End Sub
 
