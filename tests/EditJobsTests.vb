@@ -268,6 +268,13 @@ Public Class EditJobsTests
             Assert.True(a.Saw("Enter Amount"), String.Join("; ", a.Seen))
             Assert.Equal(T(29541), f.SpreadsheetControl1.ActiveWorksheet.Name)
         End Sub, "1")
+        ' AOR6CTDS: the challan menu's item stops on its hidden range address (S66894), shows the error
+        ' and ends its batch update (the sheet repaints again).
+        WithWindow("AOR6CTDS", Sub(f, a)
+            MainWindow.Click(f.DeleteAllWithinChallanMenu)
+            Assert.Equal(2, a.Seen.Count)
+            Assert.False(CType(f.SpreadsheetControl1.Document, DevExpress.Utils.IBatchUpdateable).IsUpdateLocked)
+        End Sub, "1")
     End Sub
 
     ' Save: Save writes the workbook back to its file. (The menu item is disabled in the designer.)
