@@ -146,4 +146,21 @@ Public Class VerifyJobsTests
                    End Using
                End Sub)
     End Sub
+
+    ' The deductee rows read for the text file (New1DataPinFy) with a 12-digit number in column AX of
+    ' the second row: the read stops there with its error and still ends its batch update.
+    <Fact>
+    Public Sub Generate_ReadErrorEndsBatchUpdate()
+        Dim wb = Workbook(badDate:=False)
+        Using x As New ClosedXML.Excel.XLWorkbook(wb)
+            x.Worksheet(T(30733)).Cell(4, 50).SetValue("123456789012")
+            x.Save()
+        End Using
+        MainWindow.Use(wb, "", TypeExcel, Sub(f, d)
+            f.GetType().GetMethod("New1DataPinFy", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f, Nothing)
+            Ui.Pump(200)
+            Assert.Single(d.Seen)
+            Assert.False(CType(f.SpreadsheetControl1.Document, DevExpress.Utils.IBatchUpdateable).IsUpdateLocked)
+        End Sub)
+    End Sub
 End Class
