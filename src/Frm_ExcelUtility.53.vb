@@ -27,6 +27,7 @@ Partial Public Class Frm_ExcelUtility
         Dim k As Integer = 0
         Dim sPAN As String
         Dim inUpdate As Boolean = False
+        Dim eve As Threading.ManualResetEvent = Nothing
         Try
             _addedRowCount = 0
             AppStartup.SourceWorkbook = SpreadsheetControl1.Document
@@ -46,7 +47,7 @@ Partial Public Class Frm_ExcelUtility
 
 
             Dim Rst As Integer = 0
-            Dim eve As New Threading.ManualResetEvent(False)
+            eve = New Threading.ManualResetEvent(False)
             Dim handles2(0) As IntPtr
             ' The event is never set. Its handle only gives CoWaitForMultipleHandles something to
             ' wait on.
@@ -264,6 +265,8 @@ Partial Public Class Frm_ExcelUtility
             End If
             AppStartup.WriteLog(ex, Me.Name, StringDecoder.ReadString(60068))
             MsgBox(ex.Message.ToString)
+        Finally
+            If eve IsNot Nothing Then eve.Dispose()
         End Try
     End Sub
 
