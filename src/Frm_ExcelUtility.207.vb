@@ -32,6 +32,8 @@ Partial Public Class Frm_ExcelUtility
         ' appears before any register branch is chosen.
         If Not (AppStartup.DownloadUrl = "GOODS" Or AppStartup.DownloadUrl = "Goods") Then
             Dim challan As String = InputBox("Amount", "Within Challan")
+            If String.IsNullOrWhiteSpace(challan) Then Exit Sub
+            Dim updateStarted As Boolean = False
 
             Try
                 If AppStartup.DownloadUrl = "GOODS" Then
@@ -104,6 +106,7 @@ Partial Public Class Frm_ExcelUtility
                     Dim rR As DevExpress.Spreadsheet.Range
                     rR = AppStartup.SummarySheet.Range("A:BC")
                     CType(AppStartup.SourceWorkbook, DevExpress.Utils.IBatchUpdateable).BeginUpdate()
+                    updateStarted = True
 
                     Dim FilterLastRow As Integer
                     FilterLastRow = AppStartup.SummarySheet.GetDataRange().BottomRowIndex + 100
@@ -129,25 +132,31 @@ Partial Public Class Frm_ExcelUtility
                         Dim searchResults As IEnumerable(Of Cell) = AppStartup.SummarySheet.Search(challann, findOptions)
                         For Each foundCell As Cell In searchResults
                             j = foundCell.RowIndex
-                            ' Clear columns F, G, J, L, M, N, O and Q of every row with a matching
-                            ' cell. Column index 28 (AC) is then set to "NO".
-                            CType(CType(AppStartup.SummarySheet.Cells(j, 5), DevExpress.Spreadsheet.Range), DevExpress.Spreadsheet.Range).SetValue("")
-                            CType(CType(AppStartup.SummarySheet.Cells(j, 6), DevExpress.Spreadsheet.Range), DevExpress.Spreadsheet.Range).SetValue("")
-                            CType(CType(AppStartup.SummarySheet.Cells(j, 9), DevExpress.Spreadsheet.Range), DevExpress.Spreadsheet.Range).SetValue("")
-                            CType(CType(AppStartup.SummarySheet.Cells(j, 11), DevExpress.Spreadsheet.Range), DevExpress.Spreadsheet.Range).SetValue("")
-                            CType(CType(AppStartup.SummarySheet.Cells(j, 12), DevExpress.Spreadsheet.Range), DevExpress.Spreadsheet.Range).SetValue("")
-                            CType(CType(AppStartup.SummarySheet.Cells(j, 13), DevExpress.Spreadsheet.Range), DevExpress.Spreadsheet.Range).SetValue("")
-                            CType(CType(AppStartup.SummarySheet.Cells(j, 14), DevExpress.Spreadsheet.Range), DevExpress.Spreadsheet.Range).SetValue("")
-                            CType(CType(AppStartup.SummarySheet.Cells(j, 16), DevExpress.Spreadsheet.Range), DevExpress.Spreadsheet.Range).SetValue("")
-                            AppStartup.SummarySheet.Range("K" + (j + 1).ToString + ":M" + (j + 1).ToString).FillColor = Color.Yellow
-                            AppStartup.SummarySheet.Range("E" + (j + 1).ToString + ":F" + (j + 1).ToString).FillColor = Color.Yellow
-                            CType(CType(AppStartup.SummarySheet.Cells(j, 28), DevExpress.Spreadsheet.Range), DevExpress.Spreadsheet.Range).SetValue("NO")
+                            ' The search covers every column, so only rows whose column T holds the
+                            ' amount have columns F, G, J, L, M, N, O and Q cleared and AC set to "NO".
+                            If (CType(AppStartup.SummarySheet.Cells(j, 19), DevExpress.Spreadsheet.Range).DisplayText.Trim.ToUpper() = Val(challan).ToString) Then
+                                CType(CType(AppStartup.SummarySheet.Cells(j, 5), DevExpress.Spreadsheet.Range), DevExpress.Spreadsheet.Range).SetValue("")
+                                CType(CType(AppStartup.SummarySheet.Cells(j, 6), DevExpress.Spreadsheet.Range), DevExpress.Spreadsheet.Range).SetValue("")
+                                CType(CType(AppStartup.SummarySheet.Cells(j, 9), DevExpress.Spreadsheet.Range), DevExpress.Spreadsheet.Range).SetValue("")
+                                CType(CType(AppStartup.SummarySheet.Cells(j, 11), DevExpress.Spreadsheet.Range), DevExpress.Spreadsheet.Range).SetValue("")
+                                CType(CType(AppStartup.SummarySheet.Cells(j, 12), DevExpress.Spreadsheet.Range), DevExpress.Spreadsheet.Range).SetValue("")
+                                CType(CType(AppStartup.SummarySheet.Cells(j, 13), DevExpress.Spreadsheet.Range), DevExpress.Spreadsheet.Range).SetValue("")
+                                CType(CType(AppStartup.SummarySheet.Cells(j, 14), DevExpress.Spreadsheet.Range), DevExpress.Spreadsheet.Range).SetValue("")
+                                CType(CType(AppStartup.SummarySheet.Cells(j, 16), DevExpress.Spreadsheet.Range), DevExpress.Spreadsheet.Range).SetValue("")
+                                AppStartup.SummarySheet.Range("K" + (j + 1).ToString + ":M" + (j + 1).ToString).FillColor = Color.Yellow
+                                AppStartup.SummarySheet.Range("E" + (j + 1).ToString + ":F" + (j + 1).ToString).FillColor = Color.Yellow
+                                CType(CType(AppStartup.SummarySheet.Cells(j, 28), DevExpress.Spreadsheet.Range), DevExpress.Spreadsheet.Range).SetValue("NO")
+                            End If
                         Next foundCell
-                        CType(AppStartup.SourceWorkbook, DevExpress.Utils.IBatchUpdateable).EndUpdate()
                     End If
+                    CType(AppStartup.SourceWorkbook, DevExpress.Utils.IBatchUpdateable).EndUpdate()
+                    updateStarted = False
                     Dim mssg As MsgBoxResult = MsgBox("Data deleted Sucessfully !", MsgBoxStyle.OkOnly)
                 End If
             Catch ex As Exception
+                MsgBox(ex.Message)
+            Finally
+                If updateStarted Then CType(AppStartup.SourceWorkbook, DevExpress.Utils.IBatchUpdateable).EndUpdate()
             End Try
         End If
     End Sub
