@@ -257,6 +257,20 @@ Public Class EditJobsTests
             Assert.Equal(Drawing.Color.Yellow, ws.Cells(5, 11).FillColor)
             Assert.Equal({"600", "60", ""}, {Cell(f, "SERVICE_REGISTER", 6, 5), Cell(f, "SERVICE_REGISTER", 6, 6), Cell(f, "SERVICE_REGISTER", 6, 28)})
         End Sub, "1")
+        ' SERVICE: an empty amount changes nothing (a 0 in column J stays), and a row of another challan
+        ' holding the amount in column J stays.
+        WithWindow("SERVICE", Sub(f, a)
+            Dim ws = Go(f, "SERVICE_REGISTER", 5, 1)
+            Raise(f.SpreadsheetControl1, "OnKeyDown", New KeyEventArgs(Keys.Right))
+            For r = 5 To 6
+                ws.Cells(r, 5).SetValue(100 * r) : ws.Cells(r, 9).SetValue(r - 5) : ws.Cells(r, 19).SetValue(r - 4)
+            Next
+            MainWindow.Click(f.DeleteAllWithinchallanMainMenu)
+            Assert.Equal({"500", "600"}, {Cell(f, "SERVICE_REGISTER", 5, 5), Cell(f, "SERVICE_REGISTER", 6, 5)})
+            a.Inputs.Enqueue("1")
+            MainWindow.Click(f.DeleteAllWithinchallanMainMenu)
+            Assert.Equal({"", "600"}, {Cell(f, "SERVICE_REGISTER", 5, 5), Cell(f, "SERVICE_REGISTER", 6, 5)})
+        End Sub)
         WithWindow(TypeExcel3, Sub(f, a)
             Go(f, T(29630))
             Key(f, Keys.F8)
