@@ -401,6 +401,8 @@ Partial Public Class Frm_ExcelUtility
 
 
         Catch ex As Exception
+            ' An F8 branch that stops after its BeginUpdate ends its batch here.
+            If e.KeyCode = Keys.F8 AndAlso CType(AppStartup.SourceWorkbook, DevExpress.Utils.IBatchUpdateable).IsUpdateLocked Then AppStartup.SourceWorkbook.EndUpdate()
             MsgBox(ex.Message)
             AppStartup.WriteLog(StringDecoder.ReadString(31538), StringDecoder.ReadString(92710), StringDecoder.ReadString(30708))
         End Try
