@@ -241,7 +241,8 @@ Public Class EditJobsTests
 
     ' Delete all within a challan: the main menu's item (FilterAndHighlightMatches 207) for SERVICE:
     ' rows with the challan number lose their amounts, get yellow K:M and E:F and "NO" in AC. F8
-    ' (HandleKeyDown) for the token type asks for the challan and switches to S29541; the challan
+    ' (HandleKeyDown) for the token type asks for the challan, switches to S29541, stops on a hidden
+    ' range address and ends its batch update; the challan
     ' menu's item (ApplyFilterFromInput 67) for AORTDS likewise.
     <Fact>
     Public Sub DeleteAllWithinChallan_F8()
@@ -276,6 +277,7 @@ Public Class EditJobsTests
             Key(f, Keys.F8)
             Assert.True(a.Saw(T(66767)), String.Join("; ", a.Seen))
             Assert.Equal(T(29541), f.SpreadsheetControl1.ActiveWorksheet.Name)
+            Assert.False(CType(f.SpreadsheetControl1.Document, DevExpress.Utils.IBatchUpdateable).IsUpdateLocked)
         End Sub, "1")
         WithWindow("AORTDS", Sub(f, a)
             MainWindow.Click(f.DeleteAllWithinChallanMenu)
