@@ -191,6 +191,7 @@ Partial Public Class Frm_ExcelUtility
                         ' Column C of row 19 is checked only when it is filled. It turns red
                         ' when there is no category or when the category is one of four listed
                         ' values. Any other category sends it to ValidateCellRow.
+                        AppStartup.DataSheet.Cells(l_int_ErrNo1, 2).FillColor = Color.White
                         If Trim(AppStartup.DataSheet.Cells(l_int_ErrNo1, 2).DisplayText.ToString) <> "" Then
 
                             If Trim(AppStartup.DataSheet.Cells(l_int_ErrNo1, 2).DisplayText.ToString) <> "" And l_Tran_Category = "" Then

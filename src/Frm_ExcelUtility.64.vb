@@ -207,6 +207,7 @@ Partial Public Class Frm_ExcelUtility
                         ' Column C is validated only when both it and row 1 hold text. When row 1
                         ' is blank, the branch below just colours column C red and adds no error
                         ' list entry.
+                        DataSheet.Cells(rowIndex, 2).FillColor = Color.White
                         If Trim(DataSheet.Cells(rowIndex, 2).DisplayText.ToString) <> "" And firstCellText <> "" Then
                             ValidateCellRow(rowIndex, 2)
                         End If
