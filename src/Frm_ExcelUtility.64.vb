@@ -160,9 +160,10 @@ Partial Public Class Frm_ExcelUtility
                         End If
 
                     Case 16
-                        ' Column B is validated, but column C is the cell recoloured and
+                        ' Column B is validated, and column C is also recoloured and
                         ' normalised in this case.
                         DataSheet.Cells(rowIndex, 2).FillColor = Color.White
+                        DataSheet.Cells(rowIndex, columnIndex).FillColor = Color.White
 
                         If Len(Trim(DataSheet.Cells(rowIndex, columnIndex).DisplayText.ToString)) <= 0 Then
                             DataSheet.Cells(rowIndex, columnIndex).FillColor = Color.Red
@@ -172,6 +173,7 @@ Partial Public Class Frm_ExcelUtility
                         DataSheet.Cells(rowIndex, 2).SetValue(Trim(DataSheet.Cells(rowIndex, 2).DisplayText.ToString).ToUpper)
 
                     Case 17
+                        DataSheet.Cells(rowIndex, columnIndex).FillColor = Color.White
                         If Len(Trim(DataSheet.Cells(rowIndex, columnIndex).DisplayText.ToString)) <= 0 Then
                             DataSheet.Cells(rowIndex, columnIndex).FillColor = Color.Red
                             AddErrorListItem(StringDecoder.ReadString(32983), rowIndex + 1, SummarySheet.Cells(rowIndex, columnIndex).DisplayText.ToString, StringDecoder.ReadString(66151), SummarySheet.Cells(rowIndex, columnIndex).GetReferenceA1.ToString, StringDecoder.ReadString(21330))
@@ -237,6 +239,7 @@ Partial Public Class Frm_ExcelUtility
                         End If
 
                     Case 23
+                        DataSheet.Cells(rowIndex, columnIndex).FillColor = Color.White
                         If Trim(DataSheet.Cells(rowIndex, columnIndex).DisplayText.ToString) = "" Then
                             DataSheet.Cells(rowIndex, columnIndex).FillColor = Color.Red
                             AddErrorListItem(StringDecoder.ReadString(32983), rowIndex + 1, SummarySheet.Cells(rowIndex, columnIndex).DisplayText.ToString, StringDecoder.ReadString(66390), SummarySheet.Cells(rowIndex, columnIndex).GetReferenceA1.ToString(), StringDecoder.ReadString(21330))
@@ -245,6 +248,7 @@ Partial Public Class Frm_ExcelUtility
                         End If
 
                     Case 24
+                        DataSheet.Cells(rowIndex, columnIndex).FillColor = Color.White
                         If Trim(DataSheet.Cells(rowIndex, columnIndex).DisplayText.ToString) = "" Then
                             DataSheet.Cells(rowIndex, columnIndex).FillColor = Color.Red
                             AddErrorListItem(StringDecoder.ReadString(32983), rowIndex + 1, SummarySheet.Cells(rowIndex, columnIndex).DisplayText.ToString, StringDecoder.ReadString(66419), SummarySheet.Cells(rowIndex, columnIndex).GetReferenceA1.ToString(), StringDecoder.ReadString(21330))
@@ -279,6 +283,7 @@ Partial Public Class Frm_ExcelUtility
 
                     Case 27
                         DataSheet.Cells(rowIndex, columnIndex).FillColor = Color.White
+                        DataSheet.Cells(13, columnIndex).FillColor = Color.White
 
                         If CDbl(assessmentYear) > 2009 Then
                             If Trim(DataSheet.Cells(rowIndex, columnIndex).DisplayText.ToString()) = "" And Trim(DataSheet.Cells(13, columnIndex).DisplayText.ToString()) = "" Then
@@ -353,6 +358,7 @@ Partial Public Class Frm_ExcelUtility
                         PeriodText = DataSheet.Cells(rowIndex, columnIndex).DisplayText.ToString.ToUpper
                         DataSheet.Cells(rowIndex, columnIndex).SetValue(PeriodText)
                     Case 49
+                        DataSheet.Cells(rowIndex, columnIndex).FillColor = Color.White
 
                         ' This reads row 15, which Case 15 may already have replaced earlier in
                         ' this pass. The mapping therefore sees the substituted value, not what
