@@ -381,7 +381,7 @@ Partial Public Class Frm_ExcelUtility
             ' logged.
             WriteLog(StringDecoder.ReadString(66545), StringDecoder.ReadString(52074), StringDecoder.ReadString(65426))
         Catch ex As Exception
-
+            System.Windows.Forms.MessageBox.Show(ex.Message)
         End Try
 
     End Sub
