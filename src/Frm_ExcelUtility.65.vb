@@ -294,8 +294,8 @@ Partial Public Class Frm_ExcelUtility
                         If Val(AppStartup.DataSheet.Cells(rr, Col_Int1).DisplayText.ToString) <= 0 Then
                             AppStartup.DataSheet.Cells(rr, Col_Int1).Value = 0
                         End If
-                        ' A Total of 250 writes 251. A blank Total writes 1.
-                        AppStartup.DataSheet.Cells(rr, Col_Int1).Value = Val(AppStartup.Total) + 1
+                        ' Written back from the stored total.
+                        AppStartup.DataSheet.Cells(rr, Col_Int1).Value = Val(AppStartup.Total)
 
                     Case 52
                         If AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(16, Col_Int1).DisplayText.ToString)) = StringDecoder.ReadString(34644) Or AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(16, Col_Int1).DisplayText.ToString)) = StringDecoder.ReadString(34677) Then
