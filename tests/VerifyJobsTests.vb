@@ -106,6 +106,24 @@ Public Class VerifyJobsTests
         End Sub)
     End Sub
 
+    ' Verify behind the gate: a challan amount typed with a letter (1O00, read by Val as 1) is marked
+    ' red and listed as not numeric.
+    <Fact>
+    Public Sub Verify_ListsMistypedChallanAmount()
+        MainWindow.Use(Workbook(badDate:=False), "", TypeExcel, Sub(f, d)
+            Dim wasInitialized = Activation.LicenseValidator.IsInitialized
+            Activation.LicenseValidator.IsInitialized = True
+            Try
+                f.SpreadsheetControl1.Document.Worksheets(TestWorkbook.ChallanSheet).Cells(3, 2).SetValue("1O00")
+                f.VerifyData_Brasatia_ETDS()
+                Assert.Equal({TestWorkbook.ChallanSheet & "|4|1O00|" & T(65299) & "|C4|" & T(21330)}, Errors(f))
+                Assert.True(Red(f, TestWorkbook.ChallanSheet, 3, 2))
+            Finally
+                Activation.LicenseValidator.IsInitialized = wasInitialized
+            End Try
+        End Sub)
+    End Sub
+
     ' Generate the text file behind the gate (a year tier set), after a clean verification: New1DataPinFy
     ' reads the deductee rows to the end with no message (its message pump, CoWaitForMultipleHandles,
     ' runs here); GetTextdata, given the path the save dialog would give, writes the file header (the
