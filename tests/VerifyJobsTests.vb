@@ -124,6 +124,21 @@ Public Class VerifyJobsTests
         End Sub)
     End Sub
 
+    ' Verify behind the gate writes the number of deductee rows (three) into S32446 B37.
+    <Fact>
+    Public Sub Verify_WritesDeducteeCount()
+        MainWindow.Use(Workbook(badDate:=False), "", TypeExcel, Sub(f, d)
+            Dim wasInitialized = Activation.LicenseValidator.IsInitialized
+            Activation.LicenseValidator.IsInitialized = True
+            Try
+                f.VerifyData_Brasatia_ETDS()
+                Assert.Equal("3", Cell(f, T(32446), 36, 1))
+            Finally
+                Activation.LicenseValidator.IsInitialized = wasInitialized
+            End Try
+        End Sub)
+    End Sub
+
     ' Generate the text file behind the gate (a year tier set), after a clean verification: New1DataPinFy
     ' reads the deductee rows to the end with no message (its message pump, CoWaitForMultipleHandles,
     ' runs here); GetTextdata, given the path the save dialog would give, writes the file header (the
