@@ -28,18 +28,17 @@ Partial Public Class Frm_ExcelUtility
     End Function
 
     ''' <summary>
-    ''' Marks the cell red when it is empty or negative; a valid value leaves its fill unchanged.
+    ''' Marks the cell red when it is empty, not a number or negative; a valid value leaves its fill unchanged.
     ''' </summary>
     Sub CheckAmountSalary_194P(ByVal r As Double, ByVal c As Double)
         _cellText = TextHelper.ToText(AppStartup.ControlSheet.Cells(r, c).DisplayText)
 
         If (Len(_cellText) > 0) Then
-            _cellText = Val(_cellText)
-
             If IsNumeric(_cellText) = False Then
                 AppStartup.ControlSheet.Cells(r, c).FillColor = Color.Red
                 Exit Sub
             End If
+            _cellText = Val(_cellText)
 
             If Val(_cellText) < 0 Then
                 AppStartup.ControlSheet.Cells(r, c).FillColor = Color.Red
