@@ -17,6 +17,7 @@ Partial Public Class Frm_ExcelUtility
         Dim intCol As Integer = 0
         Dim strPanSnType As String = ""
         Dim blnUpdating As Boolean = False
+        Dim blnSheetOpened As Boolean = False
         Try
             ' Reset the shared and per-form totals so a repeated import starts from zero instead
             ' of adding to the last run.
@@ -28,9 +29,10 @@ Partial Public Class Frm_ExcelUtility
 
             AppStartup.SourceWorkbook = SpreadsheetControl1.Document
             AppStartup.SummarySheet = AppStartup.SourceWorkbook.Worksheets.Item(StringDecoder.ReadString(29541))
+            blnSheetOpened = True
             If AppStartup.SummarySheet.IsProtected = True Then
                 ' The cell writes below need the sheet unprotected; the same password argument is
-                ' used to protect it again after the loop.
+                ' used to protect it again after the loop, or in the Finally on the other exits.
                 AppStartup.SummarySheet.Unprotect(StringDecoder.ReadString(31643))
             End If
             AppStartup.DataSheet = AppStartup.SourceWorkbook.Worksheets.Item(StringDecoder.ReadString(31610))
@@ -193,6 +195,9 @@ Partial Public Class Frm_ExcelUtility
             MsgBox(ex.Message.ToString)
         Finally
             If blnUpdating Then AppStartup.SourceWorkbook.EndUpdate()
+            If blnSheetOpened AndAlso AppStartup.SummarySheet.IsProtected = False Then
+                AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
+            End If
         End Try
     End Sub
 
