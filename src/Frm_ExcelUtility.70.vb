@@ -141,14 +141,14 @@ Partial Public Class Frm_ExcelUtility
                newRow(StringDecoder.ReadString(56971)) = Val(AppStartup.ArchiveSheet.Cells(CInt(R), 56).DisplayText.ToString())
                newRow(StringDecoder.ReadString(57002)) = Val(AppStartup.ArchiveSheet.Cells(CInt(R), 57).DisplayText.ToString())
                newRow(StringDecoder.ReadString(57063)) = Val(AppStartup.ArchiveSheet.Cells(CInt(R), 58).DisplayText.ToString())
-               ' Only the first test upper-cases both sides. The second compares the upper-cased
-               ' cell with the decoded text as it is, and the third compares the raw cell text.
+               ' The first and third tests upper-case both sides. The second compares the
+               ' upper-cased cell with the decoded text as it is.
                ' When none match, this field is not assigned, but the row is still added.
                If AppStartup.ArchiveSheet.Cells(CInt(R), 59).DisplayText.ToString().ToUpper() = StringDecoder.ReadString(28199).ToUpper() Then
                   newRow(StringDecoder.ReadString(67032)) = StringDecoder.ReadString(34671)
                ElseIf AppStartup.ArchiveSheet.Cells(CInt(R), 59).DisplayText.ToString().ToUpper() = StringDecoder.ReadString(50190) Then
                   newRow(StringDecoder.ReadString(67032)) = StringDecoder.ReadString(34644)
-               ElseIf AppStartup.ArchiveSheet.Cells(CInt(R), 59).DisplayText.ToString() = StringDecoder.ReadString(25585) Then
+               ElseIf AppStartup.ArchiveSheet.Cells(CInt(R), 59).DisplayText.ToString().ToUpper() = StringDecoder.ReadString(25585).ToUpper() Then
                   newRow(StringDecoder.ReadString(67032)) = StringDecoder.ReadString(67057)
                End If
                ' Column 80 is read apart from the contiguous block of columns 0 to 59.
