@@ -197,14 +197,13 @@ Partial Public Class Frm_ExcelUtility
                     item(StringDecoder.ReadString(53756)) = Val(AppStartup.ArchiveSheet.Cells(CInt(rowIndex), 95).DisplayText.ToString)
 
                     ' The category comes from whichever of columns 91 or 92 matches, and the first
-                    ' branch that matches wins. The first two tests ignore case. The third
-                    ' compares text exactly as shown. If nothing matches, the category keeps the
-                    ' new row's default value.
+                    ' branch that matches wins. The three tests ignore case. If nothing matches,
+                    ' the category keeps the new row's default value.
                     If AppStartup.ArchiveSheet.Cells(CInt(rowIndex), 91).DisplayText.ToString.ToUpper = StringDecoder.ReadString(28199).ToUpper Or AppStartup.ArchiveSheet.Cells(CInt(rowIndex), 92).DisplayText.ToString.ToUpper = StringDecoder.ReadString(28199).ToUpper Then
                         item(StringDecoder.ReadString(67032)) = StringDecoder.ReadString(34671)
                     ElseIf AppStartup.ArchiveSheet.Cells(CInt(rowIndex), 91).DisplayText.ToString.ToUpper = StringDecoder.ReadString(50190) Or AppStartup.ArchiveSheet.Cells(CInt(rowIndex), 92).DisplayText.ToString.ToUpper = StringDecoder.ReadString(50190) Then
                         item(StringDecoder.ReadString(67032)) = StringDecoder.ReadString(34644)
-                    ElseIf AppStartup.ArchiveSheet.Cells(CInt(rowIndex), 91).DisplayText.ToString = StringDecoder.ReadString(25585) Or AppStartup.ArchiveSheet.Cells(CInt(rowIndex), 92).DisplayText.ToString = StringDecoder.ReadString(25585) Then
+                    ElseIf AppStartup.ArchiveSheet.Cells(CInt(rowIndex), 91).DisplayText.ToString.ToUpper = StringDecoder.ReadString(25585).ToUpper Or AppStartup.ArchiveSheet.Cells(CInt(rowIndex), 92).DisplayText.ToString.ToUpper = StringDecoder.ReadString(25585).ToUpper Then
                         item(StringDecoder.ReadString(67032)) = StringDecoder.ReadString(67057)
                     End If
 
