@@ -169,7 +169,7 @@ Partial Public Class Frm_ExcelUtility
                     ElseIf AppStartup.ArchiveSheet.Cells(i, 59).DisplayText.ToString.ToUpper = StringDecoder.ReadString(50190) Then
                         _rows(RecordIndex).PhrtText = StringDecoder.ReadString(34644)
 
-                    ElseIf AppStartup.ArchiveSheet.Cells(i, 59).DisplayText.ToString = StringDecoder.ReadString(25585) Then
+                    ElseIf AppStartup.ArchiveSheet.Cells(i, 59).DisplayText.ToString.ToUpper = StringDecoder.ReadString(25585).ToUpper Then
                         _rows(RecordIndex).PhrtText = StringDecoder.ReadString(67057)
                     End If
                     _rows(RecordIndex).EncshmntTyp = (AppStartup.ArchiveSheet.Cells(i, 80).DisplayText.ToString())
