@@ -213,7 +213,7 @@ Partial Public Class Frm_ExcelUtility
                         _rows(RecordIndex).IFSC_Code = StringDecoder.ReadString(34671)
                     ElseIf AppStartup.ArchiveSheet.Cells(col1, 91).DisplayText.ToString.ToUpper = StringDecoder.ReadString(50190) Or AppStartup.ArchiveSheet.Cells(col1, 92).DisplayText.ToString.ToUpper = StringDecoder.ReadString(50190) Then
                         _rows(RecordIndex).IFSC_Code = StringDecoder.ReadString(34644)
-                    ElseIf AppStartup.ArchiveSheet.Cells(col1, 91).DisplayText.ToString = StringDecoder.ReadString(25585) Or AppStartup.ArchiveSheet.Cells(col1, 92).DisplayText.ToString = StringDecoder.ReadString(25585) Then
+                    ElseIf AppStartup.ArchiveSheet.Cells(col1, 91).DisplayText.ToString.ToUpper = StringDecoder.ReadString(25585).ToUpper Or AppStartup.ArchiveSheet.Cells(col1, 92).DisplayText.ToString.ToUpper = StringDecoder.ReadString(25585).ToUpper Then
                         _rows(RecordIndex).IFSC_Code = StringDecoder.ReadString(67057)
                     End If
 
