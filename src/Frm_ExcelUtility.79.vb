@@ -6,8 +6,8 @@ Partial Public Class Frm_ExcelUtility
 
     ''' <summary>
     ''' Fills _rows from the archive sheet, one entry per accepted data row, reading cells by fixed
-    ''' zero-based column index. Any exception stops the import at the failing row and leaves the
-    ''' entries already read in _rows.
+    ''' zero-based column index. Any exception stops the import at the failing row, leaves the
+    ''' entries already read in _rows and is passed on to the caller.
     ''' </summary>
     Private Sub ImportSalaryRows()
         Try
@@ -229,6 +229,7 @@ Partial Public Class Frm_ExcelUtility
             AppStartup.CloseWaitMessage()
         Catch ex As Exception
             AppStartup.CloseWaitMessage()
+            Throw
 
 
         End Try
