@@ -196,4 +196,38 @@ Public Class VerifyJobsTests
             Assert.False(CType(f.SpreadsheetControl1.Document, DevExpress.Utils.IBatchUpdateable).IsUpdateLocked)
         End Sub)
     End Sub
+
+    ' Verify behind the gate, S18055 return: ValidateWorksheetData (76) leaves the user's quarter and
+    ' month-end cells (F, G, N) of Sheet2's rows as they are; with B4 blank and B5 filled it marks B4
+    ' and skips the checks. Sheet2 ends protected again either way.
+    <Fact>
+    Public Sub Verify_Sheet2KeepsCellsAndProtection()
+        Dim wb = TestWorkbook.Create(Path.Combine(TestFiles.NewDir(), "return.xlsm"))
+        Using x As New ClosedXML.Excel.XLWorkbook(wb)
+            Dim s = x.AddWorksheet("Sheet2")
+            For r = 3 To 5
+                For Each cv In {"A=" & r, "B=X", "C=ABCPE000" & r & "F", "D=NAME" & r, "F=01/04/2019", "G=30/06/2019", "N=30/04/2019"}
+                    s.Cell(r, cv.Split("="c)(0)).SetValue(cv.Split("="c)(1))
+                Next
+            Next
+            s.Protect("wbt")
+            x.AddWorksheet("Sheet10").Cell(4, 1).SetValue("1")
+            x.Save()
+        End Using
+        MainWindow.Use(wb, "", TypeExcel3, Sub(f, d)
+            Dim validate = Sub() f.GetType().GetMethod("ValidateWorksheetData", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f, Nothing)
+            Dim s2 = f.SpreadsheetControl1.Document.Worksheets("Sheet2")
+            validate()
+            For r = 2 To 4
+                Assert.Equal({"01/04/2019", "30/06/2019", "30/04/2019"}, {5, 6, 13}.Select(Function(c) s2.Cells(r, c).DisplayText))
+            Next
+            Assert.True(s2.IsProtected)
+            s2.Cells(3, 1).SetValue("")
+            validate()
+            Assert.Equal("Text", s2.Cells(3, 1).DisplayText)
+            Assert.True(s2.IsProtected)
+            Assert.Empty(d.Seen)
+        End Sub)
+    End Sub
+
 End Class
