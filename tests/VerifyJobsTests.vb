@@ -230,4 +230,20 @@ Public Class VerifyJobsTests
         End Sub)
     End Sub
 
+    ' Generate the text file behind the gate, S18055 return of 2018 or later: ImportWorksheetRows4 (72)
+    ' stops on the first row of S67152 here (a column it names in plain text is not in the table),
+    ' shows the error and still ends its batch update.
+    <Fact>
+    Public Sub Generate_StoppedImportEndsBatchUpdate()
+        Dim wb = TestWorkbook.Create(Path.Combine(TestFiles.NewDir(), "return.xlsm"))
+        Using x As New ClosedXML.Excel.XLWorkbook(wb)
+            x.AddWorksheet(T(67152)).Cell(3, 1).SetValue("1")
+            x.Save()
+        End Using
+        MainWindow.Use(wb, "", TypeExcel3, Sub(f, d)
+            f.GetType().GetMethod("ImportWorksheetRows4", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f, Nothing)
+            Assert.Contains("'ID'", d.Seen.Single())
+            Assert.False(CType(f.SpreadsheetControl1.Document, DevExpress.Utils.IBatchUpdateable).IsUpdateLocked)
+        End Sub)
+    End Sub
 End Class
