@@ -117,10 +117,9 @@ Partial Public Class Frm_ExcelUtility
                                     AppStartup.ArchiveSheet.Cells(row, col).FillColor = Color.Red
 
                                     AddErrorListItem("Details", row + 1, AppStartup.ArchiveSheet.Cells(row, col).DisplayText.ToString, "Head Office Code", AppStartup.ArchiveSheet.Cells(row, col).GetReferenceA1.ToString, "Monthly")
-                                End If
                                 ' Only these four codes are accepted, as exact text. An empty cell
-                                ' fails this test and the one above, so it gets two error entries.
-                                If (TextHelper.ToText(AppStartup.ArchiveSheet.Cells(row, col).DisplayText) = "64004" Or TextHelper.ToText(AppStartup.ArchiveSheet.Cells(row, col).DisplayText) = "64008" Or TextHelper.ToText(AppStartup.ArchiveSheet.Cells(row, col).DisplayText) = "64010") Or TextHelper.ToText(AppStartup.ArchiveSheet.Cells(row, col).DisplayText) = "64002" Then
+                                ' is listed once, by the test above.
+                                ElseIf (TextHelper.ToText(AppStartup.ArchiveSheet.Cells(row, col).DisplayText) = "64004" Or TextHelper.ToText(AppStartup.ArchiveSheet.Cells(row, col).DisplayText) = "64008" Or TextHelper.ToText(AppStartup.ArchiveSheet.Cells(row, col).DisplayText) = "64010") Or TextHelper.ToText(AppStartup.ArchiveSheet.Cells(row, col).DisplayText) = "64002" Then
 
                                 Else
 
