@@ -461,7 +461,7 @@ Partial Public Class Frm_ExcelUtility
                                                 End If
                                             End If
                                             If ResponStatus.Trim.ToUpper = StringDecoder.ReadString(34683) Then
-                                                If CDate(Trim(SummarySheet.Cells(row, 7).DisplayText.ToString)) < CDate(StringDecoder.ReadString(34517)) Then
+                                                If IsDate(Trim(SummarySheet.Cells(row, 7).DisplayText.ToString)) AndAlso CDate(Trim(SummarySheet.Cells(row, 7).DisplayText.ToString)) < CDate(StringDecoder.ReadString(34517)) Then
                                                     If TextHelper.ParseAmount(SummarySheet.Cells(row, 9).DisplayText) > 1 Then
                                                         SummarySheet.Cells(row, 9).FillColor = Color.Red
                                                         AddErrorListItem(StringDecoder.ReadString(30733), row + 1, SummarySheet.Cells(row, 9).DisplayText.ToString, "Rate Of tax Deducted Invalid", SummarySheet.Cells(row, 9).GetReferenceA1.ToString, StringDecoder.ReadString(21330))
