@@ -37,7 +37,7 @@ Partial Public Class Frm_ExcelUtility
                 End If
             Case StringDecoder.ReadString(34674)
                 ' This code has its own cutoff and message, separate from the group above.
-                If (CDate(Trim(AppStartup.SummarySheet.Cells(CInt(StartRow), 7).DisplayText.ToString())) < CDate(StringDecoder.ReadString(80875))) Then
+                If IsDate(Trim(AppStartup.SummarySheet.Cells(CInt(StartRow), 7).DisplayText.ToString())) AndAlso (CDate(Trim(AppStartup.SummarySheet.Cells(CInt(StartRow), 7).DisplayText.ToString())) < CDate(StringDecoder.ReadString(80875))) Then
                     AppStartup.SummarySheet.Cells(CInt(StartRow), CInt(StartCol)).FillColor = Color.Red
                     AddErrorListItem(StringDecoder.ReadString(79881), CInt(StartRow + 1), AppStartup.SummarySheet.Cells(CInt(StartRow), CInt(StartCol)).DisplayText.ToString(), StringDecoder.ReadString(80896), AppStartup.SummarySheet.Cells(CInt(StartRow), CInt(StartCol)).GetReferenceA1().ToString(), StringDecoder.ReadString(21330))
                 End If
