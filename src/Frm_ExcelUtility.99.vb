@@ -25,17 +25,17 @@ Partial Public Class Frm_ExcelUtility
                 AddErrorListItem(StringDecoder.ReadString(29541), Row + 1, AppStartup.SummarySheet.Cells(Row, col).DisplayText.ToString, StringDecoder.ReadString(81416), AppStartup.SummarySheet.Cells(Row, col).GetReferenceA1.ToString, StringDecoder.ReadString(21330))
             End If
         ElseIf OurColName = "REVISED CREDIT DATE" Then
-            If CDate(Trim(AppStartup.SummarySheet.Cells(Row, 6).DisplayText.ToString)) < CDate(StringDecoder.ReadString(34589)) Then
+            If Not IsDate(Trim(AppStartup.SummarySheet.Cells(Row, 6).DisplayText.ToString)) OrElse CDate(Trim(AppStartup.SummarySheet.Cells(Row, 6).DisplayText.ToString)) < CDate(StringDecoder.ReadString(34589)) Then
                 AppStartup.SummarySheet.Cells(Row, col).FillColor = Color.Red
                 AddErrorListItem(StringDecoder.ReadString(29541), Row + 1, AppStartup.SummarySheet.Cells(Row, col).DisplayText.ToString, StringDecoder.ReadString(81565), AppStartup.SummarySheet.Cells(Row, col).GetReferenceA1.ToString, StringDecoder.ReadString(21330))
             End If
         ElseIf OurColName = "REVISED DEDUCTION DATE" Then
-            If CDate(Trim(AppStartup.SummarySheet.Cells(Row, 6).DisplayText.ToString)) < CDate(StringDecoder.ReadString(81683)) Then
+            If Not IsDate(Trim(AppStartup.SummarySheet.Cells(Row, 6).DisplayText.ToString)) OrElse CDate(Trim(AppStartup.SummarySheet.Cells(Row, 6).DisplayText.ToString)) < CDate(StringDecoder.ReadString(81683)) Then
                 AppStartup.SummarySheet.Cells(Row, col).FillColor = Color.Red
                 AddErrorListItem(StringDecoder.ReadString(29541), Row + 1, AppStartup.SummarySheet.Cells(Row, col).DisplayText.ToString, StringDecoder.ReadString(81704), AppStartup.SummarySheet.Cells(Row, col).GetReferenceA1.ToString, StringDecoder.ReadString(21330))
             End If
         ElseIf OurColName = StringDecoder.ReadString(34508) Then
-            If CDate(Trim(AppStartup.SummarySheet.Cells(Row, 6).DisplayText.ToString)) < CDate(StringDecoder.ReadString(35737)) Then
+            If Not IsDate(Trim(AppStartup.SummarySheet.Cells(Row, 6).DisplayText.ToString)) OrElse CDate(Trim(AppStartup.SummarySheet.Cells(Row, 6).DisplayText.ToString)) < CDate(StringDecoder.ReadString(35737)) Then
                 AppStartup.SummarySheet.Cells(Row, col).FillColor = Color.Red
                 AddErrorListItem(StringDecoder.ReadString(29541), Row + 1, AppStartup.SummarySheet.Cells(Row, col).DisplayText.ToString, StringDecoder.ReadString(81811), AppStartup.SummarySheet.Cells(Row, col).GetReferenceA1.ToString, StringDecoder.ReadString(21330))
             End If
@@ -62,22 +62,22 @@ Partial Public Class Frm_ExcelUtility
                 AddErrorListItem(StringDecoder.ReadString(29541), Row + 1, AppStartup.SummarySheet.Cells(Row, col).DisplayText.ToString, StringDecoder.ReadString(52041), AppStartup.SummarySheet.Cells(Row, col).GetReferenceA1.ToString, StringDecoder.ReadString(21330))
             End If
         ElseIf OurColName = StringDecoder.ReadString(52427) Or OurColName = StringDecoder.ReadString(65185) Then
-            If CDate(Trim(AppStartup.SummarySheet.Cells(Row, 6).DisplayText.ToString)) < CDate(StringDecoder.ReadString(81003)) Then
+            If Not IsDate(Trim(AppStartup.SummarySheet.Cells(Row, 6).DisplayText.ToString)) OrElse CDate(Trim(AppStartup.SummarySheet.Cells(Row, 6).DisplayText.ToString)) < CDate(StringDecoder.ReadString(81003)) Then
                 AppStartup.SummarySheet.Cells(Row, col).FillColor = Color.Red
                 AddErrorListItem(StringDecoder.ReadString(29541), Row + 1, AppStartup.SummarySheet.Cells(Row, col).DisplayText.ToString, StringDecoder.ReadString(52041), AppStartup.SummarySheet.Cells(Row, col).GetReferenceA1.ToString, StringDecoder.ReadString(21330))
             End If
         ElseIf OurColName = StringDecoder.ReadString(34565) Then
-            If CDate(Trim(AppStartup.SummarySheet.Cells(Row, 6).DisplayText.ToString)) < CDate(StringDecoder.ReadString(81544)) Then
+            If Not IsDate(Trim(AppStartup.SummarySheet.Cells(Row, 6).DisplayText.ToString)) OrElse CDate(Trim(AppStartup.SummarySheet.Cells(Row, 6).DisplayText.ToString)) < CDate(StringDecoder.ReadString(81544)) Then
                 AppStartup.SummarySheet.Cells(Row, col).FillColor = Color.Red
                 AddErrorListItem(StringDecoder.ReadString(29541), Row + 1, AppStartup.SummarySheet.Cells(Row, col).DisplayText.ToString, StringDecoder.ReadString(52041), AppStartup.SummarySheet.Cells(Row, col).GetReferenceA1.ToString, StringDecoder.ReadString(21330))
             End If
         ElseIf OurColName = StringDecoder.ReadString(34556) Then
-            If CDate(Trim(AppStartup.SummarySheet.Cells(Row, 6).DisplayText.ToString)) < CDate(StringDecoder.ReadString(34610)) Then
+            If Not IsDate(Trim(AppStartup.SummarySheet.Cells(Row, 6).DisplayText.ToString)) OrElse CDate(Trim(AppStartup.SummarySheet.Cells(Row, 6).DisplayText.ToString)) < CDate(StringDecoder.ReadString(34610)) Then
                 AppStartup.SummarySheet.Cells(Row, col).FillColor = Color.Red
                 AddErrorListItem(StringDecoder.ReadString(29541), Row + 1, AppStartup.SummarySheet.Cells(Row, col).DisplayText.ToString, StringDecoder.ReadString(81309), AppStartup.SummarySheet.Cells(Row, col).GetReferenceA1.ToString, StringDecoder.ReadString(21330))
             End If
         ElseIf OurColName = StringDecoder.ReadString(34547) Or OurColName = StringDecoder.ReadString(52440) Then
-            If CDate(Trim(AppStartup.SummarySheet.Cells(Row, 6).DisplayText.ToString)) < CDate(StringDecoder.ReadString(81523)) Then
+            If Not IsDate(Trim(AppStartup.SummarySheet.Cells(Row, 6).DisplayText.ToString)) OrElse CDate(Trim(AppStartup.SummarySheet.Cells(Row, 6).DisplayText.ToString)) < CDate(StringDecoder.ReadString(81523)) Then
                 AppStartup.SummarySheet.Cells(Row, col).FillColor = Color.Red
                 AddErrorListItem(StringDecoder.ReadString(29541), Row + 1, AppStartup.SummarySheet.Cells(Row, col).DisplayText.ToString, StringDecoder.ReadString(52041), AppStartup.SummarySheet.Cells(Row, col).GetReferenceA1.ToString, StringDecoder.ReadString(21330))
             End If
