@@ -104,11 +104,10 @@ Partial Public Class Frm_ExcelUtility
                                 If TextHelper.ToText(AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText) = "" Then
                                     AppStartup.ArchiveSheet.Cells(cntRow, cntCol).FillColor = Color.Red
                                     AddErrorListItem("Main", cntRow + 1, AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText.ToString(), StringDecoder.ReadString(69614), AppStartup.ArchiveSheet.Cells(cntRow, cntCol).GetReferenceA1().ToString(), "No data")
-                                End If
                                 ' Only the exact texts "Not applicable", "N/A", "NA" and "-"
-                                ' pass, and case must match. A blank cell, already listed by
-                                ' the test above, is listed a second time here.
-                                If TextHelper.ToText(AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText) <> "Not applicable" And TextHelper.ToText(AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText) <> "N/A" And TextHelper.ToText(AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText) <> "NA" And TextHelper.ToText(AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText) <> "-" Then
+                                ' pass, and case must match. A blank cell is listed once, by
+                                ' the test above.
+                                ElseIf TextHelper.ToText(AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText) <> "Not applicable" And TextHelper.ToText(AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText) <> "N/A" And TextHelper.ToText(AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText) <> "NA" And TextHelper.ToText(AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText) <> "-" Then
                                     AppStartup.ArchiveSheet.Cells(cntRow, cntCol).FillColor = Color.Red
                                     AddErrorListItem("Main", cntRow + 1, AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText.ToString(), StringDecoder.ReadString(69614), AppStartup.ArchiveSheet.Cells(cntRow, cntCol).GetReferenceA1().ToString(), "No data")
                                 End If
