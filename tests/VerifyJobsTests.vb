@@ -139,6 +139,71 @@ Public Class VerifyJobsTests
         End Sub)
     End Sub
 
+    ''' <summary>Verify data behind the gate (IsInitialized set, as above), on a workbook first changed by edit.</summary>
+    Private Shared Sub VerifyEdited(formType As String, edit As Action(Of ClosedXML.Excel.XLWorkbook), check As Action(Of Global.ExcelTestVB.Frm_ExcelUtility, Dialogs))
+        Dim wb = Workbook(badDate:=False)
+        Using x As New ClosedXML.Excel.XLWorkbook(wb)
+            edit(x)
+            x.Save()
+        End Using
+        MainWindow.Use(wb, "", formType, Sub(f, d)
+            Dim wasInitialized = Activation.LicenseValidator.IsInitialized
+            Activation.LicenseValidator.IsInitialized = True
+            Try
+                f.VerifyData_Brasatia_ETDS()
+                check(f, d)
+            Finally
+                Activation.LicenseValidator.IsInitialized = wasInitialized
+            End Try
+        End Sub)
+    End Sub
+
+    ' A 2021-22 return whose second deductee has no date (H4): the blank date is listed and the
+    ' rows after it are still checked (H5), with no conversion error ending the run.
+    <Fact>
+    Public Sub Verify_2021BlankDate_ListsItAndGoesOn()
+        VerifyEdited(TypeExcel, Sub(x)
+                                    x.Worksheet(T(31610)).Cell(30, 2).SetValue("2021-22")
+                                    x.Worksheet(T(30733)).Cell(4, 8).SetValue("")
+                                    x.Worksheet(T(30733)).Cell(5, 8).SetValue("2019-04-05")
+                                End Sub,
+                     Sub(f, d)
+                         Assert.Equal({T(30733) & "|4||" & T(69668) & "|H4|" & T(21330), T(30733) & "|5|2019-04-05|" & T(69668) & "|H5|" & T(21330)}, Errors(f))
+                         Assert.Empty(d.Seen)
+                     End Sub)
+    End Sub
+
+    ' Form type S29157 (ValidateAndLoadSheet): a checked row with S34641 in column 20 and no date in
+    ' column 14 does not end the run, so the next row is checked too; column 18's entries carry the
+    ' row number the sheet shows (S3, S4).
+    <Fact>
+    Public Sub Verify_LoadSheet_BlankColumn14_GoesOn()
+        VerifyEdited(T(29157), Sub(x)
+                                   x.Worksheet(T(29541)).Cell(3, 28).SetValue(T(50190))
+                                   x.Worksheet(T(29541)).Cell(4, 28).SetValue(T(50190))
+                                   x.Worksheet(T(29541)).Cell(3, 21).SetValue(T(34641))
+                               End Sub,
+                     Sub(f, d)
+                         Assert.Contains(T(29541) & "|3||" & T(68788) & "|S3|" & T(21330), Errors(f))
+                         Assert.Contains(T(29541) & "|4||" & T(68788) & "|S4|" & T(21330), Errors(f))
+                         Assert.Empty(d.Seen)
+                     End Sub)
+    End Sub
+
+    ' Form type S18055 with the salary details (S15050 in B32): the bottom row of the Main sheet is
+    ' checked like the others, so its blank column A (A4) is listed.
+    <Fact>
+    Public Sub Verify_SalaryMain_ChecksBottomRow()
+        VerifyEdited(TypeExcel3, Sub(x)
+                                     x.Worksheet(T(31610)).Cell(31, 2).SetValue("2019-20")
+                                     x.Worksheet(T(31610)).Cell(32, 2).SetValue(T(15050))
+                                     Dim m = x.AddWorksheet("Main")
+                                     m.Cell(3, 1).SetValue("1") : m.Cell(3, 4).SetValue("N1")
+                                     m.Cell(4, 4).SetValue("N2")
+                                 End Sub,
+                     Sub(f, d) Assert.Contains("Main|4||" & T(69557) & "|A4|No data", Errors(f)))
+    End Sub
+
     ' Generate the text file behind the gate (a year tier set), after a clean verification: New1DataPinFy
     ' reads the deductee rows to the end with no message (its message pump, CoWaitForMultipleHandles,
     ' runs here); GetTextdata, given the path the save dialog would give, writes the file header (the
