@@ -65,9 +65,9 @@ Partial Public Class Frm_ExcelUtility
 
             While objReader001.EndOfStream = False
                 ' Field 1 is the record type: CD, DT, B or DD. Lines of any other type are
-                ' skipped. A line with fewer than two fields throws here and ends the whole import
-                ' through the outer Catch.
+                ' skipped, and so is a blank line.
                 Dim ScreenArraylist() As String = Split(objReader001.ReadLine(), StringDecoder.ReadString(206), -1, CompareMethod.Text)
+                If UBound(ScreenArraylist) < 1 Then Continue While
                 If ScreenArraylist(1) = "CD" Then
                     _validationResult.CompanyCode = ScreenArraylist(2)
                     _validationResult.HeaderDate = ScreenArraylist(4)

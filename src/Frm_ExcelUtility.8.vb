@@ -97,9 +97,10 @@ Partial Public Class Frm_ExcelUtility
                 Dim strSearchRecord As String = ""
                 strSearchRecord = fileReader.ReadLine
                 Dim columns1() As String
-                ' The record type is always field 1. A blank line splits into one empty field,
-                ' so columns1(1) throws and the import ends in the outer Catch.
+                ' The record type is always field 1. A blank line splits into one empty field
+                ' and is skipped.
                 columns1 = Split(strSearchRecord, StringDecoder.ReadString(206), -1, CompareMethod.Text)
+                If UBound(columns1) < 1 Then Continue While
                 Select Case columns1(1)
                     Case StringDecoder.ReadString(209)
                         _validationResult.CompanyCode = columns1(2)

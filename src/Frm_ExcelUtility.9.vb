@@ -75,10 +75,10 @@ Partial Public Class Frm_ExcelUtility
             Do While sr.EndOfStream = False
 
                 ' Split with CompareMethod.Text matches the separator without regard to case.
-                ' Field 1 holds the record type, so a line with fewer than two fields throws. That
-                ' exception, or any other in the loop, ends the run through the outer handler
-                ' before either file is written.
+                ' Field 1 holds the record type; a blank line is skipped. An exception in the
+                ' loop ends the run through the outer handler before either file is written.
                 Dim arRou() As String = Split(sr.ReadLine, StringDecoder.ReadString(206), , CompareMethod.Text)
+                If UBound(arRou) < 1 Then Continue Do
                 If arRou(1) = StringDecoder.ReadString(209) Then
                     _validationResult.CompanyCode = arRou(2)
                     _validationResult.HeaderDate = arRou(4)
