@@ -110,7 +110,7 @@ Public Class StartJobsTests
     End Sub
 
     ' Import a text return from the open window: BtnImport imports the start's text file again, written anew since (the
-    ' start's import has closed it), over cells changed since.
+    ' start's import has closed it) and ending in a blank line, over cells changed since.
     <Fact>
     Public Sub ImportButton_ImportsRecords()
         Dim dir = TestFiles.NewDir()
@@ -118,6 +118,7 @@ Public Class StartJobsTests
         Dim txt = ReturnFile.Sample(TypeExcel, 2, 2).Save(Path.Combine(dir, "return.txt"))
         MainWindow.Use(wb, txt, TypeExcel, Sub(f, d)
             ReturnFile.Sample(TypeExcel, 2, 2).Save(txt)
+            File.AppendAllText(txt, Environment.NewLine)
             f.SpreadsheetControl1.Document.Worksheets(TestWorkbook.ChallanSheet).Cells(3, 8).SetValue(0)
             f.SpreadsheetControl1.Document.Worksheets(T(30733)).Cells(5, 4).SetValue("")
             MainWindow.Click(f.BtnImport)
