@@ -103,13 +103,12 @@ Partial Public Class Frm_ExcelUtility
         ifValueIsZeroChallan(r, c)
         _cellText = TextHelper.ToText(ReportSheet.Cells(r, c).DisplayText)
         If Len(_cellText) > 0 Then
-            ' Val stops at the first character it cannot read, so "1,000" becomes 1 and "12abc"
-            ' becomes 12. Only the sign of the result is then tested, and "-50" turns the cell
-            ' red.
-            _cellText = Val(_cellText)
+            ' Text that is not a number, such as "12abc", turns the cell red. Otherwise Val reads
+            ' the number, and "-50" turns the cell red.
             If Not IsNumeric(_cellText) Then
                 ReportSheet.Cells(r, c).FillColor = Color.Red
             Else
+                _cellText = Val(_cellText)
                 If Val(_cellText) < 0 Then
                     ReportSheet.Cells(r, c).FillColor = Color.Red
                 End If
@@ -124,10 +123,10 @@ Partial Public Class Frm_ExcelUtility
         ifValueIsZero(r, c)
         _cellText = SummarySheet.Cells(r, c).DisplayText
         If Len(_cellText) > 0 Then
-            _cellText = Val(_cellText)
             If Not IsNumeric(_cellText) Then
                 SummarySheet.Cells(r, c).FillColor = Color.Red
             Else
+                _cellText = Val(_cellText)
                 If Val(_cellText) < 0 Then
                     SummarySheet.Cells(r, c).FillColor = Color.Red
                 End If
@@ -143,10 +142,10 @@ Partial Public Class Frm_ExcelUtility
         ifValueIsZeroSalary(r, c)
         _cellText = TextHelper.ToText(ArchiveSheet.Cells(r, c).DisplayText)
         If Len(_cellText) > 0 Then
-            _cellText = Val(_cellText)
             If Not IsNumeric(_cellText) Then
                 ArchiveSheet.Cells(r, c).FillColor = Color.Red
             Else
+                _cellText = Val(_cellText)
                 If Val(_cellText) < 0 Then
                     ArchiveSheet.Cells(r, c).FillColor = Color.Red
                 End If
@@ -169,10 +168,10 @@ Partial Public Class Frm_ExcelUtility
                 End If
             End If
         ElseIf Len(_cellText) > 0 Then
-            _cellText = Val(_cellText)
             If Not IsNumeric(_cellText) Then
                 SummarySheet.Cells(r, c).FillColor = Color.Red
             Else
+                _cellText = Val(_cellText)
                 If Val(_cellText) < 0 Then
                     SummarySheet.Cells(r, c).FillColor = Color.Red
                 End If
