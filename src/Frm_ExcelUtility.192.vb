@@ -14,6 +14,7 @@ Partial Class Frm_ExcelUtility
     ''' </summary>
     Public Sub VerifyData_Brasatia_ETDS()
 
+        Dim batchOpen As Boolean = False
         Try
 
             AppStartup.SourceWorkbook = SpreadsheetControl1.Document
@@ -82,8 +83,9 @@ Partial Class Frm_ExcelUtility
             Call LoadSheetData()
             Call AppStartup.WriteLog(StringDecoder.ReadString(33917), StringDecoder.ReadString(33917), StringDecoder.ReadString(33917))
             Call AppStartup.WriteLog(StringDecoder.ReadString(33993), StringDecoder.ReadString(33993), StringDecoder.ReadString(33993))
-            ' Workbook updates are batched from here until EndUpdate after the branches.
+            ' Workbook updates are batched from here until the EndUpdate in Finally.
             AppStartup.SourceWorkbook.BeginUpdate()
+            batchOpen = True
             If AppStartup.DownloadUrl = StringDecoder.ReadString(18055) Then
                 ' Cells is zero-based, so this reads B31; the other branches read B30. Only the
                 ' first four characters are kept as the year, e.g. "2019-20" gives "2019".
@@ -177,14 +179,14 @@ Partial Class Frm_ExcelUtility
                 Call AppStartup.WriteLog(StringDecoder.ReadString(34006), StringDecoder.ReadString(34006), StringDecoder.ReadString(34006))
                 MyHost.Forms.ActiveSession.Close()
             Else
-                ' Only this branch calls BeginUpdate on the control itself. It is paired with the
-                ' EndUpdate after ValidateEntries.
-                SpreadsheetControl1.BeginUpdate()
                 AppStartup.VersionText = Microsoft.VisualBasic.Left(AppStartup.DataSheet.Cells(29, 1).DisplayText.ToString(), 4)
                 If AppStartup.VersionText = "" Then
                     MsgBox(StringDecoder.ReadString(89306), vbOKOnly, Nothing)
                     Exit Sub
                 End If
+                ' Only this branch calls BeginUpdate on the control itself. It is paired with the
+                ' EndUpdate after ValidateEntries, or with the one in the Catch.
+                SpreadsheetControl1.BeginUpdate()
 
                 LVErrorList.Items.Clear()
                 Call ValidateAssessmentSheet()
@@ -200,12 +202,15 @@ Partial Class Frm_ExcelUtility
 
             End If
 
-            AppStartup.SourceWorkbook.EndUpdate()
         Catch ex As Exception
-            ' Closes the wait window so it does not stay open after a failure. The exception is
-            ' then logged against this form and not rethrown.
+            ' Ends the control's batch and closes the wait window so neither stays open after a
+            ' failure. The exception is then logged against this form and not rethrown.
+            Call SpreadsheetControl1.EndUpdate()
             Call AppStartup.CloseWaitMessage()
             Call AppStartup.WriteLog(ex, Me.Name, StringDecoder.ReadString(89023))
+        Finally
+            ' The workbook's batch ends on every exit once it has begun.
+            If batchOpen Then AppStartup.SourceWorkbook.EndUpdate()
         End Try
 
     End Sub
