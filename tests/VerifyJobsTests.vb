@@ -76,6 +76,11 @@ Public Class VerifyJobsTests
                 f.VerifyData_Brasatia_ETDS()
                 Assert.Empty(Errors(f))
                 Assert.Empty(d.Seen)
+                ' An empty year cell stops the check with its message and ends the batch update.
+                f.SpreadsheetControl1.Document.Worksheets(T(31610)).Cells(29, 1).SetValue("")
+                f.VerifyData_Brasatia_ETDS()
+                Assert.True(d.Saw(T(89306)), String.Join("; ", d.Seen))
+                Assert.False(CType(f.SpreadsheetControl1.Document, DevExpress.Utils.IBatchUpdateable).IsUpdateLocked)
             Finally
                 Activation.LicenseValidator.IsInitialized = wasInitialized
             End Try
