@@ -18,6 +18,7 @@ Partial Public Class Frm_ExcelUtility
         ' its fee and charge lines set, and netAmount is set by the pre-2013 archive branch.
         Dim receivedAmount, stampAmount, otherAmount4, otherAmount5, otherAmount3, taxAmount, otherAmount1, otherAmount2, otherAmount6, chargeRevised, chargeAmount, serviceAmount, serviceRevised, depositAmount, depositRevised, outstandingAmount, outstandingCharges, outstandingTax, netAmount, linesRead As Double
         Dim reader As StreamReader = Nothing
+        Dim batchOpen As Boolean = False
         Try
             ' Group numbers are remembered per call, while _rowCount and _balanceAmount are
             ' fields that persist between calls.
@@ -80,6 +81,7 @@ Partial Public Class Frm_ExcelUtility
             AppStartup.SummarySheet = AppStartup.SourceWorkbook.Worksheets(StringDecoder.ReadString(29541))
             ' All cell writes below run inside this update batch.
             DirectCast(AppStartup.SourceWorkbook, IBatchUpdateable).BeginUpdate()
+            batchOpen = True
 
             reader = New StreamReader(AppStartup.ErrorText)
 
@@ -1318,6 +1320,9 @@ SkipFormatting:
             ' Only then is FillExcelSheet run.
             reader.Close()
             reader.Dispose()
+            ' The batch ends before FillExcelSheet, as in ImportExcelFile.
+            batchOpen = False
+            DirectCast(AppStartup.SourceWorkbook, IBatchUpdateable).EndUpdate()
             _isBusy = True
             AppStartup.ShowWaitMessage(StringDecoder.ReadString(30258))
             AppStartup.WriteLog(StringDecoder.ReadString(30385), StringDecoder.ReadString(30414) & CStr(summaryRow), StringDecoder.ReadString(29104))
@@ -1327,6 +1332,7 @@ SkipFormatting:
         Catch ex As Exception
             AppStartup.WriteLog(ex.Message, Name, StringDecoder.ReadString(29104))
         Finally
+            If batchOpen Then DirectCast(AppStartup.SourceWorkbook, IBatchUpdateable).EndUpdate()
             If reader IsNot Nothing Then reader.Dispose()
         End Try
 
