@@ -38,6 +38,7 @@ Partial Module mdlregistrationcheck
             Dim dt As New DataTable()
             dt.Columns.Add("ITDPassword")
             dt.Columns.Add("TANNo")
+            If client IsNot Nothing Then client.Dispose()
             client = New HttpClient With {
                 .BaseAddress = New Uri(str_Url)
             }
@@ -74,6 +75,7 @@ Partial Module mdlregistrationcheck
             dt.Columns.Add("strUserName")
             dt.Columns.Add("strPassword")
             dt.Columns.Add("tanregno")
+            If client IsNot Nothing Then client.Dispose()
             client = New HttpClient With {
                 .BaseAddress = New Uri(str_Url)
             }
@@ -101,6 +103,7 @@ Partial Module mdlregistrationcheck
 
     Public Async Function UpdateTANRegistration(str_Url As String, userName As String, password As String, Tanno As String, userIdname As String, user_password As String, newtanno As String, updatetype As Boolean) As Task(Of Boolean)
         Try
+            If client IsNot Nothing Then client.Dispose()
             client = New HttpClient With {
                 .BaseAddress = New Uri(str_Url)
             }
