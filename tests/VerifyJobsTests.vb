@@ -100,14 +100,8 @@ Public Class VerifyJobsTests
             x.Save()
         End Using
         MainWindow.Use(wb, "", TypeExcel3, Sub(f, d)
-            Dim wasInitialized = Activation.LicenseValidator.IsInitialized
-            Activation.LicenseValidator.IsInitialized = True
-            Try
-                f.VerifyData_Brasatia_ETDS()
-                Assert.Equal("3000", TestWorkbook.Cell(f, T(31610), 34, 1))
-            Finally
-                Activation.LicenseValidator.IsInitialized = wasInitialized
-            End Try
+            VerifyBehindGate(f)
+            Assert.Equal("3000", TestWorkbook.Cell(f, T(31610), 34, 1))
         End Sub)
     End Sub
 
@@ -116,16 +110,10 @@ Public Class VerifyJobsTests
     <Fact>
     Public Sub Verify_ListsMistypedChallanAmount()
         MainWindow.Use(Workbook(badDate:=False), "", TypeExcel, Sub(f, d)
-            Dim wasInitialized = Activation.LicenseValidator.IsInitialized
-            Activation.LicenseValidator.IsInitialized = True
-            Try
-                f.SpreadsheetControl1.Document.Worksheets(TestWorkbook.ChallanSheet).Cells(3, 2).SetValue("1O00")
-                f.VerifyData_Brasatia_ETDS()
-                Assert.Equal({TestWorkbook.ChallanSheet & "|4|1O00|" & T(65299) & "|C4|" & T(21330)}, Errors(f))
-                Assert.True(Red(f, TestWorkbook.ChallanSheet, 3, 2))
-            Finally
-                Activation.LicenseValidator.IsInitialized = wasInitialized
-            End Try
+            f.SpreadsheetControl1.Document.Worksheets(TestWorkbook.ChallanSheet).Cells(3, 2).SetValue("1O00")
+            VerifyBehindGate(f)
+            Assert.Equal({TestWorkbook.ChallanSheet & "|4|1O00|" & T(65299) & "|C4|" & T(21330)}, Errors(f))
+            Assert.True(Red(f, TestWorkbook.ChallanSheet, 3, 2))
         End Sub)
     End Sub
 
@@ -133,18 +121,23 @@ Public Class VerifyJobsTests
     <Fact>
     Public Sub Verify_WritesDeducteeCount()
         MainWindow.Use(Workbook(badDate:=False), "", TypeExcel, Sub(f, d)
-            Dim wasInitialized = Activation.LicenseValidator.IsInitialized
-            Activation.LicenseValidator.IsInitialized = True
-            Try
-                f.VerifyData_Brasatia_ETDS()
-                Assert.Equal("3", Cell(f, T(32446), 36, 1))
-            Finally
-                Activation.LicenseValidator.IsInitialized = wasInitialized
-            End Try
+            VerifyBehindGate(f)
+            Assert.Equal("3", Cell(f, T(32446), 36, 1))
         End Sub)
     End Sub
 
-    ''' <summary>Verify data behind the gate (IsInitialized set, as above), on a workbook first changed by edit.</summary>
+    ''' <summary>Verify data behind the gate (IsInitialized set, as above).</summary>
+    Private Shared Sub VerifyBehindGate(f As Global.ExcelTestVB.Frm_ExcelUtility)
+        Dim wasInitialized = Activation.LicenseValidator.IsInitialized
+        Activation.LicenseValidator.IsInitialized = True
+        Try
+            f.VerifyData_Brasatia_ETDS()
+        Finally
+            Activation.LicenseValidator.IsInitialized = wasInitialized
+        End Try
+    End Sub
+
+    ''' <summary>Verify data behind the gate, on a workbook first changed by edit.</summary>
     Private Shared Sub VerifyEdited(formType As String, edit As Action(Of ClosedXML.Excel.XLWorkbook), check As Action(Of Global.ExcelTestVB.Frm_ExcelUtility, Dialogs))
         Dim wb = Workbook(badDate:=False)
         Using x As New ClosedXML.Excel.XLWorkbook(wb)
@@ -152,14 +145,8 @@ Public Class VerifyJobsTests
             x.Save()
         End Using
         MainWindow.Use(wb, "", formType, Sub(f, d)
-            Dim wasInitialized = Activation.LicenseValidator.IsInitialized
-            Activation.LicenseValidator.IsInitialized = True
-            Try
-                f.VerifyData_Brasatia_ETDS()
-                check(f, d)
-            Finally
-                Activation.LicenseValidator.IsInitialized = wasInitialized
-            End Try
+            VerifyBehindGate(f)
+            check(f, d)
         End Sub)
     End Sub
 
