@@ -25,7 +25,7 @@ Partial Public Class Frm_ExcelUtility
                 Sq_cell1 = StringDecoder.ReadString(29797) & strrw & StringDecoder.ReadString(36335) & strrw
                 ' Batching all edits means the control refreshes once, at EndUpdate. BeginUpdate
                 ' and EndUpdate must stay paired on every path through this case.
-                CType(AppStartup.SourceWorkbook, D.IBatchUpdateable).BeginUpdate()
+                AppStartup.SourceWorkbook.BeginUpdate()
                 Try
                     ' Both branches make the same edits. The protected branch first lifts protection
                     ' with the same password that is used to restore it.
@@ -33,7 +33,7 @@ Partial Public Class Frm_ExcelUtility
                         AppStartup.SummarySheet.Unprotect(StringDecoder.ReadString(31643))
                         ' This marks the row as modified. The column index is zero-based and differs
                         ' between sections, so keep it in step with that section's layout.
-                        CType(AppStartup.SummarySheet.Cells(rw, 21), Range).SetValue(StringDecoder.ReadString(28448))
+                        AppStartup.SummarySheet.Cells(rw, 21).SetValue(StringDecoder.ReadString(28448))
 
                         ' Clearing Locked only matters once the sheet is protected again. Then these
                         ' cells stay editable while the rest of the row stays locked.
@@ -48,7 +48,7 @@ Partial Public Class Frm_ExcelUtility
                         ' rest of the sheet.
                         AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
                     Else
-                        CType(AppStartup.SummarySheet.Cells(rw, 21), Range).SetValue(StringDecoder.ReadString(28448))
+                        AppStartup.SummarySheet.Cells(rw, 21).SetValue(StringDecoder.ReadString(28448))
 
                         AppStartup.SummarySheet.Range(Sq_cell).Protection.Locked = False
                         AppStartup.SummarySheet.Range(Sq_cell).FillColor = Color.Yellow
@@ -61,7 +61,7 @@ Partial Public Class Frm_ExcelUtility
                 Finally
                     ' This must follow Protect so that the protection change is part of the same
                     ' batch.
-                    CType(AppStartup.SourceWorkbook, D.IBatchUpdateable).EndUpdate()
+                    AppStartup.SourceWorkbook.EndUpdate()
                 End Try
             ' This section reuses the first two column spans of the next section and adds a third,
             ' with the marker in zero-based column 27.
@@ -69,11 +69,11 @@ Partial Public Class Frm_ExcelUtility
                 Sq_cell = StringDecoder.ReadString(34644) & strrw & StringDecoder.ReadString(49249) & strrw
                 Sq_cell1 = StringDecoder.ReadString(34674) & strrw & StringDecoder.ReadString(36612) & strrw
                 Sq_cell2 = StringDecoder.ReadString(49213) & strrw & StringDecoder.ReadString(49218) & strrw
-                CType(AppStartup.SourceWorkbook, D.IBatchUpdateable).BeginUpdate()
+                AppStartup.SourceWorkbook.BeginUpdate()
                 Try
                     If AppStartup.SummarySheet.IsProtected Then
                         Dim rtn As Boolean = AppStartup.SummarySheet.Unprotect(StringDecoder.ReadString(31643))
-                        CType(AppStartup.SummarySheet.Cells(rw, 27), Range).SetValue(StringDecoder.ReadString(28448))
+                        AppStartup.SummarySheet.Cells(rw, 27).SetValue(StringDecoder.ReadString(28448))
 
                         AppStartup.SummarySheet.Range(Sq_cell).Protection.Locked = False
                         AppStartup.SummarySheet.Range(Sq_cell).FillColor = Color.Yellow
@@ -86,7 +86,7 @@ Partial Public Class Frm_ExcelUtility
 
                         AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
                     Else
-                        CType(AppStartup.SummarySheet.Cells(rw, 27), Range).SetValue(StringDecoder.ReadString(28448))
+                        AppStartup.SummarySheet.Cells(rw, 27).SetValue(StringDecoder.ReadString(28448))
 
                         AppStartup.SummarySheet.Range(Sq_cell).Protection.Locked = False
                         AppStartup.SummarySheet.Range(Sq_cell).FillColor = Color.Yellow
@@ -100,7 +100,7 @@ Partial Public Class Frm_ExcelUtility
                         AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
                     End If
                 Finally
-                    CType(AppStartup.SourceWorkbook, D.IBatchUpdateable).EndUpdate()
+                    AppStartup.SourceWorkbook.EndUpdate()
                 End Try
             ' This section matches the one above, except for the third span.
             Case StringDecoder.ReadString(29157)
@@ -109,11 +109,11 @@ Partial Public Class Frm_ExcelUtility
                 ' This span replaces Sq_cell2 for this section only, and it uses the same marker
                 ' column 27.
                 Dim Sq_cell12 As String = StringDecoder.ReadString(49225) & strrw & StringDecoder.ReadString(49230) & strrw
-                CType(AppStartup.SourceWorkbook, D.IBatchUpdateable).BeginUpdate()
+                AppStartup.SourceWorkbook.BeginUpdate()
                 Try
                     If AppStartup.SummarySheet.IsProtected Then
                         Dim rtn As Boolean = AppStartup.SummarySheet.Unprotect(StringDecoder.ReadString(31643))
-                        CType(AppStartup.SummarySheet.Cells(rw, 27), Range).SetValue(StringDecoder.ReadString(28448))
+                        AppStartup.SummarySheet.Cells(rw, 27).SetValue(StringDecoder.ReadString(28448))
 
                         AppStartup.SummarySheet.Range(Sq_cell).Protection.Locked = False
                         AppStartup.SummarySheet.Range(Sq_cell).FillColor = Color.Yellow
@@ -126,7 +126,7 @@ Partial Public Class Frm_ExcelUtility
 
                         AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
                     Else
-                        CType(AppStartup.SummarySheet.Cells(rw, 27), Range).SetValue(StringDecoder.ReadString(28448))
+                        AppStartup.SummarySheet.Cells(rw, 27).SetValue(StringDecoder.ReadString(28448))
 
                         AppStartup.SummarySheet.Range(Sq_cell).Protection.Locked = False
                         AppStartup.SummarySheet.Range(Sq_cell).FillColor = Color.Yellow
@@ -140,7 +140,7 @@ Partial Public Class Frm_ExcelUtility
                         AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
                     End If
                 Finally
-                    CType(AppStartup.SourceWorkbook, D.IBatchUpdateable).EndUpdate()
+                    AppStartup.SourceWorkbook.EndUpdate()
                 End Try
             ' This section writes its marker to zero-based column 28, one column to the right of
             ' the two sections above.
@@ -148,11 +148,11 @@ Partial Public Class Frm_ExcelUtility
                 Sq_cell = StringDecoder.ReadString(34644) & strrw & StringDecoder.ReadString(49254) & strrw
                 Sq_cell1 = StringDecoder.ReadString(49213) & strrw & StringDecoder.ReadString(49237) & strrw
                 Dim Sq_cell11 As String = StringDecoder.ReadString(29815) & strrw & StringDecoder.ReadString(36612) & strrw
-                CType(AppStartup.SourceWorkbook, D.IBatchUpdateable).BeginUpdate()
+                AppStartup.SourceWorkbook.BeginUpdate()
                 Try
                     If AppStartup.SummarySheet.IsProtected Then
                         Dim rtn As Boolean = AppStartup.SummarySheet.Unprotect(StringDecoder.ReadString(31643))
-                        CType(AppStartup.SummarySheet.Cells(rw, 28), Range).SetValue(StringDecoder.ReadString(28448))
+                        AppStartup.SummarySheet.Cells(rw, 28).SetValue(StringDecoder.ReadString(28448))
 
                         AppStartup.SummarySheet.Range(Sq_cell).Protection.Locked = False
                         AppStartup.SummarySheet.Range(Sq_cell).FillColor = Color.Yellow
@@ -165,7 +165,7 @@ Partial Public Class Frm_ExcelUtility
 
                         AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
                     Else
-                        CType(AppStartup.SummarySheet.Cells(rw, 28), Range).SetValue(StringDecoder.ReadString(28448))
+                        AppStartup.SummarySheet.Cells(rw, 28).SetValue(StringDecoder.ReadString(28448))
 
                         AppStartup.SummarySheet.Range(Sq_cell).Protection.Locked = False
                         AppStartup.SummarySheet.Range(Sq_cell).FillColor = Color.Yellow
@@ -179,7 +179,7 @@ Partial Public Class Frm_ExcelUtility
                         AppStartup.SummarySheet.Protect(StringDecoder.ReadString(31643), WorksheetProtectionPermissions.Default)
                     End If
                 Finally
-                    CType(AppStartup.SourceWorkbook, D.IBatchUpdateable).EndUpdate()
+                    AppStartup.SourceWorkbook.EndUpdate()
                 End Try
         End Select
     End Sub

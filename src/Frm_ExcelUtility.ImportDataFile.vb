@@ -83,7 +83,7 @@ Partial Public Class Frm_ExcelUtility
 
             ' Batching keeps every SetValue below from refreshing the control one by one.
             ' Changes stay pending until the matching EndUpdate on this workbook.
-            CType(AppStartup.SourceWorkbook, IBatchUpdateable).BeginUpdate()
+            AppStartup.SourceWorkbook.BeginUpdate()
             batchOpen = True
 
             AppStartup.WriteLog(StringDecoder.ReadString(31232), StringDecoder.ReadString(29230), StringDecoder.ReadString(30708))
@@ -850,7 +850,7 @@ Partial Public Class Frm_ExcelUtility
             If fileReader IsNot Nothing Then
                 fileReader.Dispose()
             End If
-            If batchOpen Then CType(AppStartup.SourceWorkbook, IBatchUpdateable).EndUpdate()
+            If batchOpen Then AppStartup.SourceWorkbook.EndUpdate()
         End Try
 
     End Sub

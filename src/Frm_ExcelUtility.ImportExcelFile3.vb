@@ -80,7 +80,7 @@ Partial Public Class Frm_ExcelUtility
             AppStartup.ReportSheet = AppStartup.SourceWorkbook.Worksheets(StringDecoder.ReadString(29510))
             AppStartup.SummarySheet = AppStartup.SourceWorkbook.Worksheets(StringDecoder.ReadString(29541))
             ' All cell writes below run inside this update batch.
-            DirectCast(AppStartup.SourceWorkbook, IBatchUpdateable).BeginUpdate()
+            AppStartup.SourceWorkbook.BeginUpdate()
             batchOpen = True
 
             reader = New StreamReader(AppStartup.ErrorText)
@@ -1322,7 +1322,7 @@ SkipFormatting:
             reader.Dispose()
             ' The batch ends before FillExcelSheet, as in ImportExcelFile.
             batchOpen = False
-            DirectCast(AppStartup.SourceWorkbook, IBatchUpdateable).EndUpdate()
+            AppStartup.SourceWorkbook.EndUpdate()
             _isBusy = True
             AppStartup.ShowWaitMessage(StringDecoder.ReadString(30258))
             AppStartup.WriteLog(StringDecoder.ReadString(30385), StringDecoder.ReadString(30414) & CStr(summaryRow), StringDecoder.ReadString(29104))
@@ -1332,7 +1332,7 @@ SkipFormatting:
         Catch ex As Exception
             AppStartup.WriteLog(ex.Message, Name, StringDecoder.ReadString(29104))
         Finally
-            If batchOpen Then DirectCast(AppStartup.SourceWorkbook, IBatchUpdateable).EndUpdate()
+            If batchOpen Then AppStartup.SourceWorkbook.EndUpdate()
             If reader IsNot Nothing Then reader.Dispose()
         End Try
 
