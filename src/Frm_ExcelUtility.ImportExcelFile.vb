@@ -24,31 +24,31 @@ Partial Public Class Frm_ExcelUtility
                 End If
             End If
 
-            Dim _Year As Double
+            Dim excelCounter As Double
             Try
 
                 ' The value comes from a file beside the executable. If that file is missing, it
                 ' is created with a default line and 400000 is used. Any read or conversion
                 ' failure also falls back to 400000.
                 If File.Exists(Application.StartupPath & StringDecoder.ReadString(29462)) Then
-                    Dim sr_year As New StreamReader(Application.StartupPath & StringDecoder.ReadString(29462))
+                    Dim counterReader As New StreamReader(Application.StartupPath & StringDecoder.ReadString(29462))
                     Try
-                        _Year = sr_year.ReadLine()
+                        excelCounter = counterReader.ReadLine()
                     Finally
-                        sr_year.Close()
-                        sr_year.Dispose()
+                        counterReader.Close()
+                        counterReader.Dispose()
                     End Try
                 Else
-                    Dim sw_year As New StreamWriter(Application.StartupPath & StringDecoder.ReadString(29462))
-                    sw_year.WriteLine(StringDecoder.ReadString(29497))
-                    sw_year.Close()
-                    sw_year.Dispose()
-                    _Year = 400000
+                    Dim counterWriter As New StreamWriter(Application.StartupPath & StringDecoder.ReadString(29462))
+                    counterWriter.WriteLine(StringDecoder.ReadString(29497))
+                    counterWriter.Close()
+                    counterWriter.Dispose()
+                    excelCounter = 400000
                 End If
             Catch ex As Exception
-                _Year = 400000
+                excelCounter = 400000
             End Try
-            _totalTaxAmount = _Year
+            _totalTaxAmount = excelCounter
 
             Dim RR As Double = 2
             objReader001 = New StreamReader(AppStartup.ErrorText)
