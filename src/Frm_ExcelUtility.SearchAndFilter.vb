@@ -37,7 +37,7 @@ Partial Public Class Frm_ExcelUtility
                     Exit Sub
                 Else
                     ' Substring(0, Len(text)) passes the whole text unchanged.
-                    SearchDeducteebyFilter(cboDeductee.Text.Substring(0, Len(cboDeductee.Text)), "Deducteename")
+                    SearchDeducteebyFilter(cboDeductee.Text.Substring(0, Len(cboDeductee.Text)), SearchBy.DeducteeName)
                 End If
             ElseIf rdoPAN.Checked = True Then
                 If txtPAN.Text = "" Then
@@ -46,14 +46,14 @@ Partial Public Class Frm_ExcelUtility
                 Else
                     ' Only the first five characters of the upper-cased PAN are matched, so
                     ' "abcde1234f" searches for "ABCDE".
-                    SearchDeducteebyFilter(txtPAN.Text.ToUpper.Substring(0, 5), "PAN")
+                    SearchDeducteebyFilter(txtPAN.Text.ToUpper.Substring(0, 5), SearchBy.Pan)
                 End If
             ElseIf rbochallanno.Checked = True Then
                 If cboChallanNo.Text = "" Then
                     Dim WV_Msg As MsgBoxResult = MsgBox("Kindly Select Challan No !!!", MsgBoxStyle.OkOnly)
                     Exit Sub
                 Else
-                    SearchDeducteebyFilter(cboChallanNo.Text.Substring(0, Len(cboChallanNo.Text)), "Challan")
+                    SearchDeducteebyFilter(cboChallanNo.Text.Substring(0, Len(cboChallanNo.Text)), SearchBy.ChallanNo)
                 End If
             End If
         Catch ex As Exception
@@ -88,13 +88,13 @@ Partial Public Class Frm_ExcelUtility
                 Dim WV_Msg As MsgBoxResult = MsgBox("Kindly Enter Deductee PAN !!!", MsgBoxStyle.OkOnly)
                 Exit Sub
             End If
-            SearchDeducteebyFilter(txtPAN.Text.ToUpper.Substring(0, 5), "PAN")
+            SearchDeducteebyFilter(txtPAN.Text.ToUpper.Substring(0, 5), SearchBy.Pan)
         ElseIf rbochallanno.Checked = True Then
             If cboChallanNo.Text = "" Then
                 MsgBox("Kindly Select Challan No !!!", MsgBoxStyle.OkOnly)
                 Exit Sub
             End If
-            SearchDeducteebyFilter(cboChallanNo.Text.Substring(0, Len(cboChallanNo.Text)), "Challan")
+            SearchDeducteebyFilter(cboChallanNo.Text.Substring(0, Len(cboChallanNo.Text)), SearchBy.ChallanNo)
         End If
     End Sub
 
