@@ -32,7 +32,7 @@ Partial Public Class Frm_ExcelUtility
     Private RunningTotal As Double = 0
     Private RowCount As Double = 0
     ''' <summary>
-    ''' Bound 100 gives 101 note slots, 0 through 100.
+    ''' Bound 100 gives 101 slots, 0 through 100.
     ''' </summary>
     Private _notes(100) As String
 
