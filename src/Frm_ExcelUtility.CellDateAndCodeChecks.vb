@@ -9,15 +9,15 @@ Partial Public Class Frm_ExcelUtility
         On Error Resume Next
         ' A cell already holding either accepted text is left as is; only other contents are
         ' handled below.
-        If Not (Trim(CType(AppStartup.ReportSheet.Cells(CInt(r), CInt(c)), DevExpress.Spreadsheet.Range).DisplayText.ToString()) = StringDecoder.ReadString(958) Or Trim(CType(AppStartup.ReportSheet.Cells(CInt(r), CInt(c)), DevExpress.Spreadsheet.Range).DisplayText.ToString()) = StringDecoder.ReadString(955)) Then
+        If Not (Trim(AppStartup.ReportSheet.Cells(CInt(r), CInt(c)).DisplayText.ToString()) = StringDecoder.ReadString(958) Or Trim(AppStartup.ReportSheet.Cells(CInt(r), CInt(c)).DisplayText.ToString()) = StringDecoder.ReadString(955)) Then
             ' A blank mandatory cell gets the default text instead of an error entry.
-            If Trim(CType(AppStartup.ReportSheet.Cells(CInt(r), CInt(c)), DevExpress.Spreadsheet.Range).DisplayText.ToString()) = "" Then
-                CType(AppStartup.ReportSheet.Cells(CInt(r), CInt(c)), DevExpress.Spreadsheet.Range).Value = StringDecoder.ReadString(955)
+            If Trim(AppStartup.ReportSheet.Cells(CInt(r), CInt(c)).DisplayText.ToString()) = "" Then
+                AppStartup.ReportSheet.Cells(CInt(r), CInt(c)).Value = StringDecoder.ReadString(955)
             Else
-                CType(AppStartup.ReportSheet.Cells(CInt(r), CInt(c)), DevExpress.Spreadsheet.Range).FillColor = Color.Red
+                AppStartup.ReportSheet.Cells(CInt(r), CInt(c)).FillColor = Color.Red
                 ' The error list shows r + 1 because the sheet's cell index starts at zero: r = 4
                 ' is reported as row 5.
-                AddErrorListItem(StringDecoder.ReadString(29510), CInt(r + 1), CType(AppStartup.ReportSheet.Cells(CInt(r), CInt(c)), DevExpress.Spreadsheet.Range).DisplayText.ToString(), StringDecoder.ReadString(65145), CType(AppStartup.ReportSheet.Cells(CInt(r), CInt(c)), DevExpress.Spreadsheet.Range).GetReferenceA1().ToString(), StringDecoder.ReadString(21330))
+                AddErrorListItem(StringDecoder.ReadString(29510), CInt(r + 1), AppStartup.ReportSheet.Cells(CInt(r), CInt(c)).DisplayText.ToString(), StringDecoder.ReadString(65145), AppStartup.ReportSheet.Cells(CInt(r), CInt(c)).GetReferenceA1().ToString(), StringDecoder.ReadString(21330))
             End If
         End If
     End Sub
@@ -32,23 +32,23 @@ Partial Public Class Frm_ExcelUtility
 
         ' CInt rounds the Double indices to the nearest integer, with halves going to the even
         ' number, so 2.5 becomes 2.
-        _cellText = Trim(CType(AppStartup.ReportSheet.Cells(CInt(r), CInt(c)), DevExpress.Spreadsheet.Range).DisplayText.ToString())
+        _cellText = Trim(AppStartup.ReportSheet.Cells(CInt(r), CInt(c)).DisplayText.ToString())
         Try
             ' Text that is not a date only turns the cell red and leaves the Try block; no error
             ' entry is recorded.
             If (Not (IsDate(_cellText))) Then
-                CType(AppStartup.ReportSheet.Cells(CInt(r), CInt(c)), DevExpress.Spreadsheet.Range).FillColor = Color.Red
+                AppStartup.ReportSheet.Cells(CInt(r), CInt(c)).FillColor = Color.Red
                 Exit Try
             End If
             ' Marks the cell red and stops when the date is after today, or before the date built from the prefix text
             ' and VersionText, as counted in the given DateDiff interval.
             If (DateDiff(StringDecoder.ReadString(65182), System.DateTime.Today, _cellText) > 0) Or (DateDiff(StringDecoder.ReadString(65182), StringDecoder.ReadString(31773) & AppStartup.VersionText, _cellText) < 0) Then
-                CType(AppStartup.ReportSheet.Cells(CInt(r), CInt(c)), DevExpress.Spreadsheet.Range).FillColor = Color.Red
+                AppStartup.ReportSheet.Cells(CInt(r), CInt(c)).FillColor = Color.Red
                 Exit Sub
             End If
             If (blnSW026) Then
                 If (DateDiff(StringDecoder.ReadString(65182), StringDecoder.ReadString(31773) & CStr(CDbl(AppStartup.VersionText) + 1), _cellText) > 0) Or DateDiff(StringDecoder.ReadString(65182), StringDecoder.ReadString(31773) & AppStartup.VersionText, _cellText) < 0 Then
-                    CType(AppStartup.ReportSheet.Cells(CInt(r), CInt(c)), DevExpress.Spreadsheet.Range).FillColor = Color.White
+                    AppStartup.ReportSheet.Cells(CInt(r), CInt(c)).FillColor = Color.White
                 End If
             End If
         Catch ex As Exception
@@ -66,8 +66,8 @@ Partial Public Class Frm_ExcelUtility
             ' OrElse keeps a blank cell from reaching CDate. Text that is not a date makes CDate
             ' throw, and the Catch leaves the cell uncolored. A date equal to today is not marked,
             ' since Today is midnight of the current day.
-            If (Trim(CType(AppStartup.ReportSheet.Cells(CInt(r), CInt(c)), DevExpress.Spreadsheet.Range).DisplayText.ToString()) = "" OrElse CDate(CType(AppStartup.ReportSheet.Cells(CInt(r), CInt(c)), DevExpress.Spreadsheet.Range).DisplayText.ToString()) > System.DateTime.Today) Then
-                CType(AppStartup.ReportSheet.Cells(CInt(r), CInt(c)), DevExpress.Spreadsheet.Range).FillColor = Color.Red
+            If (Trim(AppStartup.ReportSheet.Cells(CInt(r), CInt(c)).DisplayText.ToString()) = "" OrElse CDate(AppStartup.ReportSheet.Cells(CInt(r), CInt(c)).DisplayText.ToString()) > System.DateTime.Today) Then
+                AppStartup.ReportSheet.Cells(CInt(r), CInt(c)).FillColor = Color.Red
             End If
         Catch ex As Exception
         End Try

@@ -399,7 +399,7 @@ Partial Public Class Frm_ExcelUtility
             cboEmployee.Items.Clear()
             ' A busy session fills the lists only while _totalTaxAmount is below 450000.
             ' Otherwise the lists stay empty and no index is selected.
-            If _isBusy = True And CDbl(_totalTaxAmount) < 450000 Then
+            If _isBusy = True And _totalTaxAmount < 450000 Then
                 FillDeducteeCombo()
                 If AppStartup.DownloadUrl = "File 26Q" Then
                     ' An empty B31 skips the employee list, because Substring(0, 4) would
@@ -460,7 +460,7 @@ Partial Public Class Frm_ExcelUtility
             ' and 450000 gate as the list filling.
             If _errorCount <> 15 Then
 
-                If _isBusy = True And CDbl(_totalTaxAmount) < 450000 Then
+                If _isBusy = True And _totalTaxAmount < 450000 Then
                     ApplySheetProtectionMode()
                 ElseIf _isBusy = False Then
                     ApplySheetProtectionMode()

@@ -62,7 +62,7 @@ Partial Public Class Frm_ExcelUtility
 
                     ' The sum of the two amounts just read from columns 8 and 9. For example, 150
                     ' and 25.5 give 175.5.
-                    newRow.Item(StringDecoder.ReadString(54790)) = CDbl(Val(newRow.Item(StringDecoder.ReadString(54734))) + Val(newRow.Item(StringDecoder.ReadString(54761))))
+                    newRow.Item(StringDecoder.ReadString(54790)) = Val(newRow.Item(StringDecoder.ReadString(54734))) + Val(newRow.Item(StringDecoder.ReadString(54761)))
 
                     newRow.Item(StringDecoder.ReadString(57301)) = Val(AppStartup.ArchiveSheet.Cells(ctr, 11).DisplayText.ToString)
                     newRow.Item(StringDecoder.ReadString(57328)) = Val(AppStartup.ArchiveSheet.Cells(ctr, 12).DisplayText.ToString)

@@ -34,7 +34,7 @@ Partial Public Class Frm_ExcelUtility
             Cond = False
         ElseIf sections = "194B" And Val(Tdsrates) < 7.5 Then
             Cond = False
-        ElseIf sections = "194J(B)" And Val(Tdsrates) < CDbl("10") Then
+        ElseIf sections = "194J(B)" And Val(Tdsrates) < 10 Then
             Cond = False
         ElseIf sections = "194J(A)" And Val(Tdsrates) < 3.75 Then
             Cond = False

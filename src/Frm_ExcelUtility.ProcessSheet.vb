@@ -102,7 +102,7 @@ Partial Public Class Frm_ExcelUtility
                     AppStartup.ReportSheet.Cells(m, kk).FillColor = Color.White
                     Select Case kk
                         Case 0
-                            _cellText = CStr(AppStartup.ReportSheet.Cells(m, kk).DisplayText.ToString())
+                            _cellText = AppStartup.ReportSheet.Cells(m, kk).DisplayText.ToString()
                             ' Val returns 0 for text with no leading number, so such a serial
                             ' passes this test. A blank one is caught by the next branch. Either
                             ' error leaves the whole method, so later cells of this row keep their
