@@ -106,7 +106,7 @@ Partial Public Class Frm_ExcelUtility
             If Activation.AppStartup.DownloadUrl = Activation.StringDecoder.ReadString(29148) Then
 
                 Activation.AppStartup.SummarySheet = Activation.AppStartup.SourceWorkbook.Worksheets(Activation.StringDecoder.ReadString(30733))
-                Dim excelapples1 = SpreadsheetControl1.Document.Worksheets(4)
+                Dim fifthSheet = SpreadsheetControl1.Document.Worksheets(4)
 
                 Dim currentRange As DevExpress.Spreadsheet.Range = Activation.AppStartup.SummarySheet.GetDataRange()
                 TotRow = 0
@@ -141,7 +141,7 @@ Partial Public Class Frm_ExcelUtility
             ElseIf Activation.AppStartup.DownloadUrl = Activation.StringDecoder.ReadString(18055) Then
 
                 Activation.AppStartup.SummarySheet = Activation.AppStartup.SourceWorkbook.Worksheets("ChallanDetails")
-                Dim excelapples1 = SpreadsheetControl1.Document.Worksheets(4)
+                Dim fifthSheet = SpreadsheetControl1.Document.Worksheets(4)
 
                 Dim currentRange As DevExpress.Spreadsheet.Range = Activation.AppStartup.SummarySheet.GetDataRange()
                 TotRow = 0
@@ -171,7 +171,7 @@ Partial Public Class Frm_ExcelUtility
                 ' Worksheets(name) throws when the sheet is absent. The exception is logged and
                 ' both combos stay unbound.
                 Activation.AppStartup.SummarySheet = Activation.AppStartup.SourceWorkbook.Worksheets("ChallanDetails")
-                Dim excelapples1 = SpreadsheetControl1.Document.Worksheets(4)
+                Dim fifthSheet = SpreadsheetControl1.Document.Worksheets(4)
 
                 Dim currentRange As DevExpress.Spreadsheet.Range = Activation.AppStartup.SummarySheet.GetDataRange()
                 TotRow = 0
@@ -247,7 +247,7 @@ Partial Public Class Frm_ExcelUtility
             If Activation.AppStartup.DownloadUrl = Activation.StringDecoder.ReadString(29148) Then
 
                 Activation.AppStartup.SummarySheet = workbook.Worksheets(Activation.StringDecoder.ReadString(30733))
-                Dim excelapples1 = SpreadsheetControl1.Document.Worksheets(4)
+                Dim fifthSheet = SpreadsheetControl1.Document.Worksheets(4)
 
                 Dim currentRange As DevExpress.Spreadsheet.Range = Activation.AppStartup.SummarySheet.GetDataRange()
                 TotRow = 0
@@ -267,7 +267,7 @@ Partial Public Class Frm_ExcelUtility
             ElseIf Activation.AppStartup.DownloadUrl = Activation.StringDecoder.ReadString(18055) Then
 
                 Activation.AppStartup.SummarySheet = workbook.Worksheets("ChallanDetails")
-                Dim excelapples1 = SpreadsheetControl1.Document.Worksheets(4)
+                Dim fifthSheet = SpreadsheetControl1.Document.Worksheets(4)
 
                 Dim currentRange As DevExpress.Spreadsheet.Range = Activation.AppStartup.SummarySheet.GetDataRange()
                 TotRow = 0
@@ -285,7 +285,7 @@ Partial Public Class Frm_ExcelUtility
                 Next
             Else
                 Activation.AppStartup.SummarySheet = workbook.Worksheets("ChallanDetails")
-                Dim excelapples1 = SpreadsheetControl1.Document.Worksheets(4)
+                Dim fifthSheet = SpreadsheetControl1.Document.Worksheets(4)
 
                 Dim currentRange As DevExpress.Spreadsheet.Range = Activation.AppStartup.SummarySheet.GetDataRange()
                 TotRow = 0

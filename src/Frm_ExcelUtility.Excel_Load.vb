@@ -55,9 +55,9 @@ Partial Public Class Frm_ExcelUtility
             ' Boolean results are captured but never checked.
             If AppStartup.IsStarted = True Then
                 SpreadsheetControl1.ActiveWorksheet.Clear(SpreadsheetControl1.ActiveWorksheet.GetDataRange())
-                Dim NEWF As Boolean = SpreadsheetControl1.CreateNewDocument()
-                Dim lADA As Boolean = SpreadsheetControl1.Document.LoadDocument(AppStartup.ActiveFilePath, DevExpress.Spreadsheet.DocumentFormat.Xlsm)
-                Dim lgdgdC As Boolean = SpreadsheetControl1.CloseCellEditor(DevExpress.XtraSpreadsheet.CellEditorEnterValueMode.Default)
+                Dim newDocumentCreated As Boolean = SpreadsheetControl1.CreateNewDocument()
+                Dim documentLoaded As Boolean = SpreadsheetControl1.Document.LoadDocument(AppStartup.ActiveFilePath, DevExpress.Spreadsheet.DocumentFormat.Xlsm)
+                Dim cellEditorClosed As Boolean = SpreadsheetControl1.CloseCellEditor(DevExpress.XtraSpreadsheet.CellEditorEnterValueMode.Default)
             End If
             AppStartup.SourceWorkbook = SpreadsheetControl1.Document
             ' BeginUpdate is called once here. The matching EndUpdate calls sit inside the

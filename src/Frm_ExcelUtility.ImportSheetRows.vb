@@ -22,7 +22,7 @@ Partial Public Class Frm_ExcelUtility
         Dim xqltext As New StringBuilder
         Dim ColNo = 0
         Dim RowNo = 0
-        Dim g As System.Threading.ManualResetEvent = Nothing
+        Dim waitEvent As System.Threading.ManualResetEvent = Nothing
 
         Try
 
@@ -43,14 +43,14 @@ Partial Public Class Frm_ExcelUtility
 
             AppStartup.ShowWaitMessage(StringDecoder.ReadString(35809))
 
-            Dim v As Integer = 0
+            Dim signaledIndex As Integer = 0
 
             ' This event is never set, so each per-row wait ends at its zero timeout. The handle
             ' array must hold exactly this one handle, and the event must stay alive until the
             ' loop ends.
-            g = New System.Threading.ManualResetEvent(False)
-            Dim h() As System.IntPtr = New System.IntPtr(0) {}
-            h(0) = g.SafeWaitHandle.DangerousGetHandle()
+            waitEvent = New System.Threading.ManualResetEvent(False)
+            Dim waitHandles() As System.IntPtr = New System.IntPtr(0) {}
+            waitHandles(0) = waitEvent.SafeWaitHandle.DangerousGetHandle()
 
             MinimumAmount = 0
 
@@ -200,9 +200,9 @@ Partial Public Class Frm_ExcelUtility
                 End If
                 ' This counts every row read before the stop, including the skipped ones.
                 _addedRowCount = _addedRowCount + 1
-                Dim t As Integer = CoWaitForMultipleHandles(0, 0, h.Length, h, v)
+                Dim waitResult As Integer = CoWaitForMultipleHandles(0, 0, waitHandles.Length, waitHandles, signaledIndex)
             Next
-            GC.KeepAlive(g)
+            GC.KeepAlive(waitEvent)
 
             ' AcceptChanges marks the imported rows as unchanged, so later revisions show as
             ' modifications against these values.
@@ -237,7 +237,7 @@ Partial Public Class Frm_ExcelUtility
             Dim response_EROR As MsgBoxResult = MsgBox(StringDecoder.ReadString(60738) & RowNo & StringDecoder.ReadString(60743) & ColNo)
             MsgBox(ex.Message.ToString)
         Finally
-            If g IsNot Nothing Then g.Dispose()
+            If waitEvent IsNot Nothing Then waitEvent.Dispose()
         End Try
 
 

@@ -27,7 +27,7 @@ Partial Public Class Frm_ExcelUtility
         Dim k As Integer = 0
         Dim sPAN As String
         Dim inUpdate As Boolean = False
-        Dim eve As Threading.ManualResetEvent = Nothing
+        Dim waitEvent As Threading.ManualResetEvent = Nothing
         Try
             _addedRowCount = 0
             AppStartup.SourceWorkbook = SpreadsheetControl1.Document
@@ -46,13 +46,13 @@ Partial Public Class Frm_ExcelUtility
             AppStartup.ShowWaitMessage(StringDecoder.ReadString(35809))
 
 
-            Dim Rst As Integer = 0
-            eve = New Threading.ManualResetEvent(False)
-            Dim handles2(0) As IntPtr
+            Dim srNo As Integer = 0
+            waitEvent = New Threading.ManualResetEvent(False)
+            Dim waitHandles(0) As IntPtr
             ' The event is never set. Its handle only gives CoWaitForMultipleHandles something to
             ' wait on.
-            handles2(0) = eve.SafeWaitHandle.DangerousGetHandle()
-            Dim nndex As Integer = 0
+            waitHandles(0) = waitEvent.SafeWaitHandle.DangerousGetHandle()
+            Dim signaledIndex As Integer = 0
 
 
             MinimumAmount = 0
@@ -98,12 +98,12 @@ Partial Public Class Frm_ExcelUtility
 
                     Dim dtRow As DataRow
                     dtRow = _sourceTable.NewRow
-                    Rst = 0
+                    srNo = 0
                     ' Val returns 0 for text that does not parse. Assigning it to an Integer
                     ' rounds, so 0.4 becomes 0 and the value falls back to column 23.
-                    Rst = Val(AppStartup.SummarySheet.Cells(R, 49).DisplayText)
-                    If Rst > 0 Then
-                        dtRow(StringDecoder.ReadString(24119)) = Rst
+                    srNo = Val(AppStartup.SummarySheet.Cells(R, 49).DisplayText)
+                    If srNo > 0 Then
+                        dtRow(StringDecoder.ReadString(24119)) = srNo
                     Else
                         dtRow(StringDecoder.ReadString(24119)) = Val(AppStartup.SummarySheet.Cells(R, 23).DisplayText)
                     End If
@@ -226,7 +226,7 @@ Partial Public Class Frm_ExcelUtility
                 _addedRowCount += 1
                 ' A zero timeout returns at once after dispatching pending messages, so the wait
                 ' message repaints during a long read.
-                CoWaitForMultipleHandles(0, 0, handles2.Length, handles2, nndex)
+                CoWaitForMultipleHandles(0, 0, waitHandles.Length, waitHandles, signaledIndex)
 
             Next
 
@@ -266,7 +266,7 @@ Partial Public Class Frm_ExcelUtility
             AppStartup.WriteLog(ex, Me.Name, StringDecoder.ReadString(60068))
             MsgBox(ex.Message.ToString)
         Finally
-            If eve IsNot Nothing Then eve.Dispose()
+            If waitEvent IsNot Nothing Then waitEvent.Dispose()
         End Try
     End Sub
 

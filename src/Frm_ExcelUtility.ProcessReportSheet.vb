@@ -409,32 +409,32 @@ Partial Public Class Frm_ExcelUtility
 
                         Case 29
 
-                            Dim ChallNofo As String
-                            Dim dataconvert As String
+                            Dim ChallanType As String
+                            Dim rowRange As String
 
 
-                            ChallNofo = AppStartup.ReportSheet.Cells(RowNo, 47).DisplayText
+                            ChallanType = AppStartup.ReportSheet.Cells(RowNo, 47).DisplayText
 
                             DescVal = AppStartup.ReportSheet.Cells(RowNo, 29).DisplayText.ToString
 
                             ' A1 row numbers are one-based, hence RowNo + 1.
-                            dataconvert = (StringDecoder.ReadString(34644) & RowNo + 1 & StringDecoder.ReadString(50084) & RowNo + 1)
+                            rowRange = (StringDecoder.ReadString(34644) & RowNo + 1 & StringDecoder.ReadString(50084) & RowNo + 1)
 
 
                             ' Uploading rows are coloured yellow, and the range used depends on
                             ' the column 47 value. Cancelled rows are coloured light green
                             ' whatever column 47 holds.
-                            If DescVal.Trim.ToUpper = StringDecoder.ReadString(28448).ToUpper And ChallNofo = StringDecoder.ReadString(29815) Then
-                                AppStartup.ReportSheet.Range(dataconvert).FillColor = Color.Yellow
+                            If DescVal.Trim.ToUpper = StringDecoder.ReadString(28448).ToUpper And ChallanType = StringDecoder.ReadString(29815) Then
+                                AppStartup.ReportSheet.Range(rowRange).FillColor = Color.Yellow
 
-                            ElseIf DescVal.Trim.ToUpper = StringDecoder.ReadString(28448).ToUpper And ChallNofo = StringDecoder.ReadString(29797) Then
-                                dataconvert = StringDecoder.ReadString(29815) & RowNo + 1 & StringDecoder.ReadString(36612) & RowNo + 1
+                            ElseIf DescVal.Trim.ToUpper = StringDecoder.ReadString(28448).ToUpper And ChallanType = StringDecoder.ReadString(29797) Then
+                                rowRange = StringDecoder.ReadString(29815) & RowNo + 1 & StringDecoder.ReadString(36612) & RowNo + 1
 
-                                AppStartup.ReportSheet.Range(dataconvert).FillColor = Color.Yellow
+                                AppStartup.ReportSheet.Range(rowRange).FillColor = Color.Yellow
 
                             ElseIf DescVal.Trim.ToUpper = StringDecoder.ReadString(28087).ToUpper Then
 
-                                AppStartup.ReportSheet.Range(dataconvert).FillColor = Color.LightGreen
+                                AppStartup.ReportSheet.Range(rowRange).FillColor = Color.LightGreen
 
                             End If
 

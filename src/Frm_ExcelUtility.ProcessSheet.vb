@@ -76,22 +76,22 @@ Partial Public Class Frm_ExcelUtility
                     Exit For
                 End If
 
-                Dim Minnumber As String
+                Dim flagText As String
                 ' The flag text is read from column 29 or column 30, depending on DownloadUrl.
                 If AppStartup.DownloadUrl = StringDecoder.ReadString(29157) Then
-                    Minnumber = AppStartup.ReportSheet.Cells(m, 29).DisplayText.ToString()
+                    flagText = AppStartup.ReportSheet.Cells(m, 29).DisplayText.ToString()
                 Else
-                    Minnumber = AppStartup.ReportSheet.Cells(m, 30).DisplayText.ToString()
+                    flagText = AppStartup.ReportSheet.Cells(m, 30).DisplayText.ToString()
                 End If
                 ' These flags are only ever set to True in this method. Once one row matches, they
                 ' stay set for all later rows.
                 If AppStartup.IsUploading = False Then
-                    If UCase(Trim(Minnumber)) = UCase(StringDecoder.ReadString(28448)) Then
+                    If UCase(Trim(flagText)) = UCase(StringDecoder.ReadString(28448)) Then
                         AppStartup.IsUploading = True
                     End If
                 End If
                 If AppStartup.IsCancelled = False Then
-                    If UCase(Trim(Minnumber)) = UCase(StringDecoder.ReadString(28087)) Then
+                    If UCase(Trim(flagText)) = UCase(StringDecoder.ReadString(28087)) Then
                         AppStartup.IsCancelled = True
                     End If
                 End If

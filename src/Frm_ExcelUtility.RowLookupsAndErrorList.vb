@@ -153,18 +153,18 @@ Partial Public Class Frm_ExcelUtility
         i = LVErrorList.Items.Count + 1
 
         Dim lvi As ListViewItem
-        Dim lvsiLoanDate As ListViewItem.ListViewSubItem, _
-           lvsiLoanDeficit As ListViewItem.ListViewSubItem, _
-           lvsiOpeningRate As ListViewItem.ListViewSubItem
+        Dim lvsiRow As ListViewItem.ListViewSubItem, _
+           lvsiRemark As ListViewItem.ListViewSubItem, _
+           lvsiAccountNo As ListViewItem.ListViewSubItem
         ' The first column holds a 1-based running number. Sub-items are added in column order:
         ' type, row, remark, name, account, IFSC.
         lvi = LVErrorList.Items.Add(i.ToString)
 
         lvi.SubItems.Add(StrErrorType)
-        lvsiLoanDate = lvi.SubItems.Add(row.ToString)
-        lvsiLoanDeficit = lvi.SubItems.Add(StrRemark)
+        lvsiRow = lvi.SubItems.Add(row.ToString)
+        lvsiRemark = lvi.SubItems.Add(StrRemark)
         lvi.SubItems.Add(BearerName)
-        lvsiOpeningRate = lvi.SubItems.Add(AccountNo)
+        lvsiAccountNo = lvi.SubItems.Add(AccountNo)
 
         lvi.SubItems.Add(IFSCCode)
 
