@@ -27,13 +27,13 @@ Partial Public Class Frm_ExcelUtility
             result = Val(ReportSheet.Cells(RowIndex1, 8).DisplayText.ToString) - (Val(ReportSheet.Cells(RowIndex1, 21).DisplayText.ToString) + Val(ReportSheet.Cells(RowIndex1, Colindex1).DisplayText.ToString))
         End If
 
-        Dim bool As Boolean
+        Dim isNegative As Boolean
         If result < 0 Then
-            bool = True
+            isNegative = True
         Else
-            bool = False
+            isNegative = False
         End If
-        IsBalanceNegative = bool
+        IsBalanceNegative = isNegative
 
     End Function
 
@@ -118,21 +118,21 @@ Partial Public Class Frm_ExcelUtility
     Private Function ContainsChallanSerial(ByVal filterText As Integer) As Boolean
         SourceWorkbook = SpreadsheetControl1.Document
         SummarySheet = SourceWorkbook.Worksheets(sheetMain)
-        Dim CrDB As Integer = ReportSheet.GetDataRange.BottomRowIndex
-        Dim ValusInPANREgFlag As Boolean
-        Dim ChallanExpenseHeadCode_Column13 = ""
+        Dim lastRow As Integer = ReportSheet.GetDataRange.BottomRowIndex
+        Dim isFound As Boolean
+        Dim column21Text = ""
         Dim i = 2
-        For i = 2 To CrDB
-            ChallanExpenseHeadCode_Column13 = SummarySheet.Cells(i, 21).DisplayText.ToString
-            If UCase(Trim(ChallanExpenseHeadCode_Column13)) = "XPA" Or UCase(Trim(ChallanExpenseHeadCode_Column13)) = "XPR" Then
+        For i = 2 To lastRow
+            column21Text = SummarySheet.Cells(i, 21).DisplayText.ToString
+            If UCase(Trim(column21Text)) = "XPA" Or UCase(Trim(column21Text)) = "XPR" Then
                 If Val(SummarySheet.Cells(i, 18).Value.ToString) = Val(filterText) Then
-                    ValusInPANREgFlag = True
+                    isFound = True
                     Exit For
                 End If
             End If
 
         Next
-        ContainsChallanSerial = ValusInPANREgFlag
+        ContainsChallanSerial = isFound
     End Function
 
     ''' <summary>
@@ -175,15 +175,15 @@ Partial Public Class Frm_ExcelUtility
 
         Dim cellRange As Range = mainSheet.GetDataRange()
 
-        Dim ChallanExpenseHeadCode_Column13 = ""
+        Dim column1Text = ""
         ' The last two rows of the data range are never counted.
         Dim BottomIndex As Integer = cellRange.BottomRowIndex - 2
 
         For r As Double = 3 To BottomIndex
 
-            ChallanExpenseHeadCode_Column13 = UCase(Trim(SummarySheet.Cells(r, 1).Value.ToString))
+            column1Text = UCase(Trim(SummarySheet.Cells(r, 1).Value.ToString))
             ' A blank column 1 or the re-credit marker ends the scan.
-            If UCase(Trim(ChallanExpenseHeadCode_Column13)) = "" Or UCase(Trim(ChallanExpenseHeadCode_Column13)) = UCase(c_ExcelReCreditFound) Then
+            If UCase(Trim(column1Text)) = "" Or UCase(Trim(column1Text)) = UCase(c_ExcelReCreditFound) Then
                 Exit For
             End If
 
