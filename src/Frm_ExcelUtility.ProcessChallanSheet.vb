@@ -12,7 +12,7 @@ Partial Public Class Frm_ExcelUtility
     ''' </summary>
     Private Sub ProcessChallanSheet()
         Dim Introw As Double = 2
-        Dim aa As Double = 1
+        Dim colNo As Double = 1
         ' Totals restart on every call, so a second run does not add to the first.
         RunningTotal = 0
         RowCount = 0
@@ -80,51 +80,51 @@ Partial Public Class Frm_ExcelUtility
 
                 ' Only rows whose AD code matches one of the two values are checked. Each cell
                 ' is first reset to white so colours from an earlier run do not remain.
-                For aa = 0 To 29
+                For colNo = 0 To 29
                     If UCase(Trim(CellValue)) = StringDecoder.ReadString(50190) Or UCase(Trim(CellValue)) = StringDecoder.ReadString(52093) Then
-                        AppStartup.ReportSheet.Cells(Introw, aa).FillColor = System.Drawing.Color.White
-                        Select Case aa
+                        AppStartup.ReportSheet.Cells(Introw, colNo).FillColor = System.Drawing.Color.White
+                        Select Case colNo
                             Case 0
-                                _cellText = AppStartup.ReportSheet.Cells(Introw, aa).DisplayText.ToString
+                                _cellText = AppStartup.ReportSheet.Cells(Introw, colNo).DisplayText.ToString
                                 ' The serial must not exceed the row count found above and
                                 ' must not be blank. Either error ends the whole pass, so
                                 ' later rows are not checked and the closing log entry is not
                                 ' written.
                                 If Val(_cellText) > CountOfTotalRows Then
-                                    AppStartup.ReportSheet.Cells(Introw, aa).FillColor = System.Drawing.Color.Red
-                                    AddErrorListItem(StringDecoder.ReadString(29510), Introw + 1, (AppStartup.ReportSheet.Cells(Introw, aa).DisplayText.ToString), StringDecoder.ReadString(51622), AppStartup.ReportSheet.Cells(Introw, aa).GetReferenceA1().ToString, StringDecoder.ReadString(21330))
+                                    AppStartup.ReportSheet.Cells(Introw, colNo).FillColor = System.Drawing.Color.Red
+                                    AddErrorListItem(StringDecoder.ReadString(29510), Introw + 1, (AppStartup.ReportSheet.Cells(Introw, colNo).DisplayText.ToString), StringDecoder.ReadString(51622), AppStartup.ReportSheet.Cells(Introw, colNo).GetReferenceA1().ToString, StringDecoder.ReadString(21330))
                                     Exit Sub
                                 ElseIf _cellText = "" Then
-                                    AppStartup.ReportSheet.Cells(Introw, aa).FillColor = System.Drawing.Color.Red
-                                    AddErrorListItem(StringDecoder.ReadString(29510), Introw + 1, (AppStartup.ReportSheet.Cells(Introw, aa).DisplayText.ToString), StringDecoder.ReadString(51622), AppStartup.ReportSheet.Cells(Introw, aa).GetReferenceA1().ToString, StringDecoder.ReadString(21330))
+                                    AppStartup.ReportSheet.Cells(Introw, colNo).FillColor = System.Drawing.Color.Red
+                                    AddErrorListItem(StringDecoder.ReadString(29510), Introw + 1, (AppStartup.ReportSheet.Cells(Introw, colNo).DisplayText.ToString), StringDecoder.ReadString(51622), AppStartup.ReportSheet.Cells(Introw, colNo).GetReferenceA1().ToString, StringDecoder.ReadString(21330))
                                     Exit Sub
                                 End If
                             Case 1
                                 ' Column B is validated and uppercased only for versions up to
                                 ' 2012.
                                 If Val(AppStartup.VersionText) <= 2012 Then
-                                    ValidateCellCode(Introw, aa)
-                                    AppStartup.ReportSheet.Cells(Introw, aa).SetValue(Trim(AppStartup.ReportSheet.Cells(Introw, aa).DisplayText.ToString).ToUpper)
+                                    ValidateCellCode(Introw, colNo)
+                                    AppStartup.ReportSheet.Cells(Introw, colNo).SetValue(Trim(AppStartup.ReportSheet.Cells(Introw, colNo).DisplayText.ToString).ToUpper)
                                 End If
                             Case 2, 3, 4, 5, 6, 7
-                                If aa = 2 Then
-                                    CheckAmountroundoff(Introw, aa)
-                                ElseIf aa = 3 Then
-                                    CheckAmountroundoff(Introw, aa)
-                                ElseIf aa = 4 Then
-                                    CheckAmountroundoff(Introw, aa)
-                                ElseIf aa = 5 Then
-                                    CheckAmountroundoff(Introw, aa)
-                                ElseIf aa = 6 Then
-                                    CheckAmountroundoff(Introw, aa)
-                                ElseIf aa = 7 Then
-                                    CheckAmountroundoff(Introw, aa)
+                                If colNo = 2 Then
+                                    CheckAmountroundoff(Introw, colNo)
+                                ElseIf colNo = 3 Then
+                                    CheckAmountroundoff(Introw, colNo)
+                                ElseIf colNo = 4 Then
+                                    CheckAmountroundoff(Introw, colNo)
+                                ElseIf colNo = 5 Then
+                                    CheckAmountroundoff(Introw, colNo)
+                                ElseIf colNo = 6 Then
+                                    CheckAmountroundoff(Introw, colNo)
+                                ElseIf colNo = 7 Then
+                                    CheckAmountroundoff(Introw, colNo)
                                 End If
 
                             Case 8 'Total Amount paid/credited Challan
-                                CheckAmountChallan(Introw, aa)
-                                WriteRowTotal(Introw, aa)
-                                RunningTotal = RunningTotal + Val(AppStartup.ReportSheet.Cells(Introw, aa).DisplayText.ToString & "")
+                                CheckAmountChallan(Introw, colNo)
+                                WriteRowTotal(Introw, colNo)
+                                RunningTotal = RunningTotal + Val(AppStartup.ReportSheet.Cells(Introw, colNo).DisplayText.ToString & "")
 
                             Case 9
                             Case 10
@@ -133,44 +133,44 @@ Partial Public Class Frm_ExcelUtility
                                 ' 2009. Other cases only get the length check.
                                 If Trim(AppStartup.ReportSheet.Cells(Introw, 12).DisplayText.ToString) = StringDecoder.ReadString(958) Then
                                     If UCase(Trim(CellValue)) = StringDecoder.ReadString(50190) Then
-                                        AppStartup.ReportSheet.Cells(Introw, aa).FillColor = System.Drawing.Color.White
-                                        If Trim(AppStartup.ReportSheet.Cells(Introw, aa).DisplayText.ToString) = "" And Trim(AppStartup.ReportSheet.Cells(Introw, 13).DisplayText.ToString) <> "" Then
+                                        AppStartup.ReportSheet.Cells(Introw, colNo).FillColor = System.Drawing.Color.White
+                                        If Trim(AppStartup.ReportSheet.Cells(Introw, colNo).DisplayText.ToString) = "" And Trim(AppStartup.ReportSheet.Cells(Introw, 13).DisplayText.ToString) <> "" Then
                                             If Val(AppStartup.VersionText) > 2009 Then
-                                                AppStartup.ReportSheet.Cells(Introw, aa).FillColor = System.Drawing.Color.Red
-                                                AddErrorListItem(StringDecoder.ReadString(29510), Introw + 1, (AppStartup.ReportSheet.Cells(Introw, aa).DisplayText.ToString), StringDecoder.ReadString(51692), AppStartup.ReportSheet.Cells(Introw, aa).GetReferenceA1().ToString, StringDecoder.ReadString(21330))
+                                                AppStartup.ReportSheet.Cells(Introw, colNo).FillColor = System.Drawing.Color.Red
+                                                AddErrorListItem(StringDecoder.ReadString(29510), Introw + 1, (AppStartup.ReportSheet.Cells(Introw, colNo).DisplayText.ToString), StringDecoder.ReadString(51692), AppStartup.ReportSheet.Cells(Introw, colNo).GetReferenceA1().ToString, StringDecoder.ReadString(21330))
                                             End If
                                         Else
-                                            HighlightCellIfLong(Introw, aa)
+                                            HighlightCellIfLong(Introw, colNo)
                                         End If
                                     Else
-                                        HighlightCellIfLong(Introw, aa)
+                                        HighlightCellIfLong(Introw, colNo)
                                     End If
                                 Else
-                                    HighlightCellIfLong(Introw, aa)
+                                    HighlightCellIfLong(Introw, colNo)
                                 End If
 
                             Case 11
-                                MarkFutureDate(Introw, aa)
-                                If ((Val(Trim(AppStartup.ReportSheet.Cells(Introw, 8).DisplayText.ToString)) > 0) And (AppStartup.ReportSheet.Cells(Introw, aa).DisplayText.ToString <> "")) Then
-                                    Call CheckDate(Introw, aa)
+                                MarkFutureDate(Introw, colNo)
+                                If ((Val(Trim(AppStartup.ReportSheet.Cells(Introw, 8).DisplayText.ToString)) > 0) And (AppStartup.ReportSheet.Cells(Introw, colNo).DisplayText.ToString <> "")) Then
+                                    Call CheckDate(Introw, colNo)
                                 End If
                             Case 12
                                 If Not ((Val(AppStartup.ReportSheet.Cells(Introw, 2).DisplayText.ToString) = 0 And Val(AppStartup.ReportSheet.Cells(Introw, 8).DisplayText.ToString) = 0) And (AppStartup.ReportSheet.Cells(Introw, 2).DisplayText.ToString = "")) Then
-                                    Call ValidateCell(Introw, aa)
+                                    Call ValidateCell(Introw, colNo)
                                 End If
                             Case 13, 14
-                                If aa = 13 Then
-                                ElseIf aa = 14 Then
+                                If colNo = 13 Then
+                                ElseIf colNo = 14 Then
                                     CellValue = AppStartup.ReportSheet.Cells(Introw, 29).DisplayText.ToString
                                     If UCase(Trim(CellValue)) = StringDecoder.ReadString(50190) Then
                                         If Trim(AppStartup.ReportSheet.Cells(Introw, 12).DisplayText.ToString) = StringDecoder.ReadString(958) Then
-                                            If Trim(AppStartup.ReportSheet.Cells(Introw, aa).DisplayText.ToString) = "" Then
+                                            If Trim(AppStartup.ReportSheet.Cells(Introw, colNo).DisplayText.ToString) = "" Then
                                                 ' CDbl throws if VersionText is not numeric. The
                                                 ' Catch below then ends the pass for all remaining
                                                 ' rows.
                                                 If CDbl(AppStartup.VersionText) >= 2009 Then
                                                     AppStartup.ReportSheet.Cells(Introw, 14).FillColor = System.Drawing.Color.Red
-                                                    AddErrorListItem(StringDecoder.ReadString(29510), Introw + 1, (AppStartup.ReportSheet.Cells(Introw, aa).DisplayText.ToString), StringDecoder.ReadString(51725), AppStartup.ReportSheet.Cells(Introw, 14).GetReferenceA1().ToString, StringDecoder.ReadString(21330))
+                                                    AddErrorListItem(StringDecoder.ReadString(29510), Introw + 1, (AppStartup.ReportSheet.Cells(Introw, colNo).DisplayText.ToString), StringDecoder.ReadString(51725), AppStartup.ReportSheet.Cells(Introw, 14).GetReferenceA1().ToString, StringDecoder.ReadString(21330))
                                                 End If
                                             End If
                                         End If
@@ -178,16 +178,16 @@ Partial Public Class Frm_ExcelUtility
                                         ' For rows with the other AD code, O must stay blank
                                         ' unless M has the fixed value, from version 2011.
                                         If Trim(AppStartup.ReportSheet.Cells(Introw, 12).DisplayText.ToString) <> StringDecoder.ReadString(958) Then
-                                            If Trim(AppStartup.ReportSheet.Cells(Introw, aa).DisplayText.ToString) <> "" Then
+                                            If Trim(AppStartup.ReportSheet.Cells(Introw, colNo).DisplayText.ToString) <> "" Then
                                                 If CDbl(AppStartup.VersionText) >= 2011 Then
                                                     AppStartup.ReportSheet.Cells(Introw, 14).FillColor = System.Drawing.Color.Red
-                                                    AddErrorListItem(StringDecoder.ReadString(29510), Introw + 1, (AppStartup.ReportSheet.Cells(Introw, aa).DisplayText.ToString), StringDecoder.ReadString(51725), AppStartup.ReportSheet.Cells(Introw, 14).GetReferenceA1().ToString, StringDecoder.ReadString(21330))
+                                                    AddErrorListItem(StringDecoder.ReadString(29510), Introw + 1, (AppStartup.ReportSheet.Cells(Introw, colNo).DisplayText.ToString), StringDecoder.ReadString(51725), AppStartup.ReportSheet.Cells(Introw, 14).GetReferenceA1().ToString, StringDecoder.ReadString(21330))
                                                 End If
                                             End If
                                         End If
                                     End If
                                 End If
-                                ValidateRow(Introw, aa)
+                                ValidateRow(Introw, colNo)
 
                             Case 15
                             Case 16
@@ -200,21 +200,21 @@ Partial Public Class Frm_ExcelUtility
                             Case 19, 20
                             Case 21
                                 Dim OLmmm As Integer = AppStartup.ReportSheet.Cells(Introw, 31).DisplayText.ToString = StringDecoder.ReadString(29800)
-                                If AppStartup.ReportSheet.Cells(Introw, aa).DisplayText.ToString = StringDecoder.ReadString(29794) Then
+                                If AppStartup.ReportSheet.Cells(Introw, colNo).DisplayText.ToString = StringDecoder.ReadString(29794) Then
                                     IsChallanInterestBlank = True
                                 End If
                                 ' Column V below column F is marked red and the user is asked
                                 ' whether to go on. The wait message is closed first so the
                                 ' question can be seen. No ends the pass without the closing
                                 ' log entry; Yes moves on to the next column.
-                                If Val(AppStartup.ReportSheet.Cells(Introw, aa).DisplayText.ToString) < Val(AppStartup.ReportSheet.Cells(Introw, 5).DisplayText.ToString) Then
+                                If Val(AppStartup.ReportSheet.Cells(Introw, colNo).DisplayText.ToString) < Val(AppStartup.ReportSheet.Cells(Introw, 5).DisplayText.ToString) Then
                                     IsInterestAmtMismatch = True
                                     AppStartup.ReportSheet.Cells(Introw, 21).FillColor = System.Drawing.Color.Red
                                     AppStartup.CloseWaitMessage()
 
-                                    ' aa + 1 and Introw + 1 give one-based column and row
+                                    ' colNo + 1 and Introw + 1 give one-based column and row
                                     ' numbers in the message.
-                                    If MsgBox(StringDecoder.ReadString(52106) & CStr(aa + 1) & StringDecoder.ReadString(52185) & CStr(Introw + 1) & StringDecoder.ReadString(52210), MsgBoxStyle.YesNo + MsgBoxStyle.Information) = vbNo Then
+                                    If MsgBox(StringDecoder.ReadString(52106) & CStr(colNo + 1) & StringDecoder.ReadString(52185) & CStr(Introw + 1) & StringDecoder.ReadString(52210), MsgBoxStyle.YesNo + MsgBoxStyle.Information) = vbNo Then
                                         Exit Sub
                                     End If
                                 End If
@@ -249,12 +249,12 @@ Partial Public Class Frm_ExcelUtility
                                 End If
 
                             Case 23
-                                HighlightOverflowCell(Introw, aa)
+                                HighlightOverflowCell(Introw, colNo)
 
                             Case 24
-                                HighlightOverflowCell(Introw, aa)
+                                HighlightOverflowCell(Introw, colNo)
                                 If UCase(Trim(CellValue)) <> StringDecoder.ReadString(50190) Then
-                                    If IsBalanceNegative(Introw, aa) Then
+                                    If IsBalanceNegative(Introw, colNo) Then
                                     End If
                                 End If
                             ' Column AV holds the challan type. Together with the AD code it
@@ -285,7 +285,7 @@ Partial Public Class Frm_ExcelUtility
         Catch ex As Exception
             ' The row and column shown here are zero-based indices, unlike the one-based
             ' numbers in the error list.
-            MsgBox(StringDecoder.ReadString(34683) & CStr(Introw) & StringDecoder.ReadString(52267) & CStr(aa))
+            MsgBox(StringDecoder.ReadString(34683) & CStr(Introw) & StringDecoder.ReadString(52267) & CStr(colNo))
             MsgBox(ex.Message.ToString)
             AppStartup.CloseWaitMessage()
         End Try
