@@ -35,7 +35,7 @@ Partial Public Class Frm_ExcelUtility
             ' only puts an upper bound on the loop. A non-numeric value makes CInt throw, which
             ' ends the run through the Catch.
             For row = 3 To lastRowIndex
-                If CStr(ReportSheet.Cells(row, 0).DisplayText) = "" Then
+                If ReportSheet.Cells(row, 0).DisplayText = "" Then
                     Exit For
                 End If
 
@@ -48,7 +48,7 @@ Partial Public Class Frm_ExcelUtility
             ' one of them filled still counts and does not stop the scan.
             For row = 1 To lastRowIndexWs.BottomRowIndex
 
-                If Trim(CStr(SummarySheet.Cells(row, 0).DisplayText.ToString)) = "" And Trim(CStr(SummarySheet.Cells(row, 4).DisplayText.ToString)) = "" Then
+                If Trim(SummarySheet.Cells(row, 0).DisplayText.ToString) = "" And Trim(SummarySheet.Cells(row, 4).DisplayText.ToString) = "" Then
                     Exit For
                 Else
                     Rcnt = Rcnt + 1
@@ -78,7 +78,7 @@ Partial Public Class Frm_ExcelUtility
             ' If B4 is blank but B5 is filled, the sheet is only marked: B4 gets the text and
             ' columns B to F of that row turn red. No row is validated, no table is built and no
             ' wait message is shown.
-            If Trim(CStr(SummarySheet.Cells(3, 1).DisplayText.ToString)) = "" And Trim(CStr(SummarySheet.Cells(4, 1).DisplayText.ToString)) <> "" Then
+            If Trim(SummarySheet.Cells(3, 1).DisplayText.ToString) = "" And Trim(SummarySheet.Cells(4, 1).DisplayText.ToString) <> "" Then
 
                 SummarySheet.Cells(3, 1).Value = "Account No."
                 For col = 1 To 5
@@ -125,7 +125,7 @@ Partial Public Class Frm_ExcelUtility
                     ' so it ends as the number of data rows read, whether the loop exits early or
                     ' runs to the end.
                     Total = row - 2
-                    If Trim(CStr(SummarySheet.Cells(row, 0).DisplayText.ToString)) = "" Then
+                    If Trim(SummarySheet.Cells(row, 0).DisplayText.ToString) = "" Then
                         Exit For
                     End If
                     Total = row - 1

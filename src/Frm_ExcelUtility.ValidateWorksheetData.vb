@@ -45,7 +45,7 @@ Partial Public Class Frm_ExcelUtility
             ' indexes, so Add cannot see a duplicate. A non-numeric cell makes CInt throw and ends
             ' the run in the Catch.
             For xlRow10 As Integer = 3 To intMaxRow
-                If CStr(AppStartup.ReportSheet.Cells.Item(xlRow10, 0).DisplayText) = "" Then Exit For
+                If AppStartup.ReportSheet.Cells.Item(xlRow10, 0).DisplayText = "" Then Exit For
                 _lookupMap.Add(xlRow10, CInt(AppStartup.ReportSheet.Cells.Item(xlRow10, 0).DisplayText))
             Next xlRow10
 
