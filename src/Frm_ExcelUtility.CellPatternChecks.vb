@@ -38,11 +38,10 @@ Partial Public Class Frm_ExcelUtility
     Private Function IsValidDate(ByVal dateTocheck As String) As Boolean
         Dim p As New Regex("^([0-9]{2})([/])([0-9]{2})([/])([0-9]{4})$")
         Dim isMatch As Boolean = p.IsMatch(dateTocheck.Trim())
-        Dim s As String = dateTocheck
         Dim dt As DateTime
         ' Parsing uses the untrimmed input with DateTimeStyles.None, so surrounding spaces fail.
         ' Day comes first: "31/02/2024" is rejected and "05/11/2024" is 5 November.
-        If Not DateTime.TryParseExact(s, "dd/MM/yyyy", New CultureInfo("en-US"), DateTimeStyles.None, dt) Then
+        If Not DateTime.TryParseExact(dateTocheck, "dd/MM/yyyy", New CultureInfo("en-US"), DateTimeStyles.None, dt) Then
             Return False
         Else
             Return True

@@ -233,7 +233,7 @@ Partial Public Class Frm_ExcelUtility
             AppStartup.CloseWaitMessage()
             AppStartup.WriteLog(ex, Me.Name, StringDecoder.ReadString(68114))
             ' The error text goes to the user after it has been logged.
-            Dim i3 As MsgBoxResult = MsgBox(ex.Message.ToString)
+            MsgBox(ex.Message.ToString)
         End Try
     End Sub
 

@@ -923,7 +923,7 @@ Partial Public Class Frm_ExcelUtility
             ' the caller carries on. Rows after the failing one are neither checked nor added,
             ' AcceptChanges is not reached, and fills and error entries made so far stay in place.
             AppStartup.CloseWaitMessage()
-            Dim jj As MsgBoxResult = MsgBox(ex.Message.ToString)
+            MsgBox(ex.Message.ToString)
         End Try
     End Sub
 End Class
