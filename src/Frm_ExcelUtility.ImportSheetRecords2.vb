@@ -21,15 +21,15 @@ Partial Public Class Frm_ExcelUtility
             ReDim _rows(RecordIndex)
             InitiateSalaryType()
             AppStartup.ArchiveSheet = SpreadsheetControl1.Document.Worksheets(StringDecoder.ReadString(29700))
-            Dim i, r2 As Integer
-            r2 = AppStartup.ArchiveSheet.GetDataRange().BottomRowIndex
-            LastRow = r2
+            Dim i, bottomRow As Integer
+            bottomRow = AppStartup.ArchiveSheet.GetDataRange().BottomRowIndex
+            LastRow = bottomRow
             AppStartup.WriteLog(StringDecoder.ReadString(69240), StringDecoder.ReadString(51845), StringDecoder.ReadString(69301))
             ' Indices are zero-based, so the first two sheet rows are never read.
-            For i = 2 To r2
+            For i = 2 To bottomRow
                 ' A blank column-3 cell ends the import, even if rows below it hold data.
                 If Trim(AppStartup.ArchiveSheet.Cells(i, 3).DisplayText.ToString()) = "" Then Exit For
-                AppStartup.ShowWaitMessage(StringDecoder.ReadString(36902) & r2 & StringDecoder.ReadString(35228) & RecordIndex)
+                AppStartup.ShowWaitMessage(StringDecoder.ReadString(36902) & bottomRow & StringDecoder.ReadString(35228) & RecordIndex)
                 If AppStartup.ArchiveSheet.Cells(i, 27).DisplayText.ToUpper() = StringDecoder.ReadString(28199).ToUpper() Or AppStartup.ArchiveSheet.Cells(i, 27).DisplayText.ToUpper() = StringDecoder.ReadString(50190) Or AppStartup.ArchiveSheet.Cells(i, 27).DisplayText.ToUpper() = StringDecoder.ReadString(60194).ToUpper() Then
                     ' Grows the array by one slot per kept row and keeps earlier records;
                     ' RecordIndex ends as the count of kept rows.

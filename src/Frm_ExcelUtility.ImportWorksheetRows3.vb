@@ -15,16 +15,16 @@ Partial Public Class Frm_ExcelUtility
         SummarySheet = SourceWorkbook.Worksheets("Sheet1")
         Dim active_range As Range = SummarySheet.GetDataRange()
         Dim row As Double
-        Dim nBlank As Integer = 0
+        Dim flagColumn As Integer = 0
         ' Doubles as the row count and the index of the next free slot. It is reset on every call,
         ' so rows from an earlier import are overwritten.
         _grossSalaryAmount = 0
-        ' nBlank is the zero-based column holding the include flag. It stays 0 for any other form
+        ' flagColumn is the zero-based column holding the include flag. It stays 0 for any other form
         ' name, which reads the flag from the first column.
         If DownloadUrl = "FORM 16A" Then
-            nBlank = 21
+            flagColumn = 21
         ElseIf DownloadUrl = "FORM 27D" Then
-            nBlank = 27
+            flagColumn = 27
         End If
         Try
             Dim idx As Double
@@ -46,7 +46,7 @@ Partial Public Class Frm_ExcelUtility
 
                     ' The flag is trimmed and upper-cased, so "yes", " Y " and "1" all count as
                     ' included.
-                    If SummarySheet.Cells(row, nBlank).DisplayText.Trim().ToUpper() = UCase("Yes") Or SummarySheet.Cells(row, nBlank).DisplayText.Trim().ToUpper() = UCase("Y") Or SummarySheet.Cells(row, nBlank).DisplayText.Trim().ToUpper() = UCase("1") Then
+                    If SummarySheet.Cells(row, flagColumn).DisplayText.Trim().ToUpper() = UCase("Yes") Or SummarySheet.Cells(row, flagColumn).DisplayText.Trim().ToUpper() = UCase("Y") Or SummarySheet.Cells(row, flagColumn).DisplayText.Trim().ToUpper() = UCase("1") Then
 
                         TaxSections(_grossSalaryAmount).Month = SummarySheet.Cells(row, 49).DisplayText
                         TaxSections(_grossSalaryAmount).Id = ItemType
@@ -225,7 +225,7 @@ Partial Public Class Frm_ExcelUtility
 
                     ' Only "No" after trimming and case folding is accepted here. "N" or "0" does
                     ' not mark a row.
-                    If SummarySheet.Cells(row, nBlank).DisplayText.Trim().ToUpper() = UCase("No") Then
+                    If SummarySheet.Cells(row, flagColumn).DisplayText.Trim().ToUpper() = UCase("No") Then
 
                         TaxSections(_grossSalaryAmount).Month = SummarySheet.Cells(row, 49).DisplayText
                         TaxSections(_grossSalaryAmount).Id = ItemType
