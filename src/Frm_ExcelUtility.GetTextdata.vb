@@ -29,13 +29,13 @@ Partial Public Class Frm_ExcelUtility
         AppStartup.ShowWaitMessage("") : AppStartup.WriteLog(StringDecoder.ReadString(64201), StringDecoder.ReadString(61095) + AppStartup.DownloadUrl, StringDecoder.ReadString(83074))
 
         'Create File Header and add into StringBuilder object
-        Dim MyString As System.Text.StringBuilder = str2.Append(CreateFileheader())
+        str2.Append(CreateFileheader())
         ' Each section goes to the log writer and is then cleared, so the file collects the whole
         ' output while str2 only holds what was appended since the last Clear.
         LicenseValidator.LogWriter.Write(str2)
 
         'Clear previous entries in StringBuilder object
-        Dim ClearLine As System.Text.StringBuilder = str2.Clear()
+        str2.Clear()
 
         AppStartup.WriteLog(StringDecoder.ReadString(64201), StringDecoder.ReadString(61095) + AppStartup.DownloadUrl, StringDecoder.ReadString(83121))
 
@@ -52,14 +52,14 @@ Partial Public Class Frm_ExcelUtility
             ' it holds 3, which is passed as "3" to the report builders.
             _totalAmount += 1
 
-            Dim MyString2 As System.Text.StringBuilder = str2.Append(CreateBatchHeader(StringDecoder.ReadString(17449), AppStartup.VersionText))
+            str2.Append(CreateBatchHeader(StringDecoder.ReadString(17449), AppStartup.VersionText))
 
             LicenseValidator.LogWriter.Write(str2)
             'Clear previous entries in StringBuilder object
-            Dim ClearLine05 As System.Text.StringBuilder = str2.Clear()
+            str2.Clear()
             ' These details are not written in this block; they stay in str2, and the next batch
             ' header is appended after them, so both are written together in order.
-            Dim MyString3 As System.Text.StringBuilder = str2.Append(CreateChallanDetails_C5(CInt(AppStartup.VersionText)))
+            str2.Append(CreateChallanDetails_C5(CInt(AppStartup.VersionText)))
 
             Dim IntCheckFirstInstance As Integer
             IntCheckFirstInstance = String.Compare(_exportFilePath, StringDecoder.ReadString(15050), False)
@@ -73,13 +73,13 @@ Partial Public Class Frm_ExcelUtility
             BatchStartCode = StringDecoder.ReadString(21832)
             _totalAmount += 1
 
-            Dim MyString2 As System.Text.StringBuilder = str2.Append(CreateBatchHeader(StringDecoder.ReadString(51265), AppStartup.VersionText))
+            str2.Append(CreateBatchHeader(StringDecoder.ReadString(51265), AppStartup.VersionText))
 
             LicenseValidator.LogWriter.Write(str2)
             'Clear previous entries in StringBuilder object
-            Dim ClearLine05 As System.Text.StringBuilder = str2.Clear()
+            str2.Clear()
 
-            Dim MyString3 As System.Text.StringBuilder = str2.Append(BuildExcelReport(AppStartup.VersionText))
+            str2.Append(BuildExcelReport(AppStartup.VersionText))
 
             boolCreated = True
         End If
@@ -100,12 +100,12 @@ Partial Public Class Frm_ExcelUtility
                     _totalAmount += 1
                     AppStartup.WriteLog(StringDecoder.ReadString(64201), StringDecoder.ReadString(61095) + AppStartup.DownloadUrl, StringDecoder.ReadString(83549))
 
-                    Dim MyString2 As System.Text.StringBuilder = str2.Append(CreateBatchHeader(StringDecoder.ReadString(17454), AppStartup.VersionText))
+                    str2.Append(CreateBatchHeader(StringDecoder.ReadString(17454), AppStartup.VersionText))
                     LicenseValidator.LogWriter.Write(str2)
                     'Clear previous entries in StringBuilder object
-                    Dim ClearLine16 As System.Text.StringBuilder = str2.Clear()
+                    str2.Clear()
                     AppStartup.WriteLog(StringDecoder.ReadString(64201), StringDecoder.ReadString(61095) + AppStartup.DownloadUrl, StringDecoder.ReadString(83606))
-                    Dim mystring3 As System.Text.StringBuilder = str2.Append(BuildReportText(AppStartup.VersionText))
+                    str2.Append(BuildReportText(AppStartup.VersionText))
 
                     boolCreated = True
                 ElseIf FindFirstMatch() = 0 And drD19DataRow.Count > 0 Then
@@ -116,13 +116,13 @@ Partial Public Class Frm_ExcelUtility
 
                     AppStartup.WriteLog(StringDecoder.ReadString(64201), StringDecoder.ReadString(61095) + AppStartup.DownloadUrl, StringDecoder.ReadString(83549))
 
-                    Dim MyString2 As System.Text.StringBuilder = str2.Append(CreateBatchHeader(StringDecoder.ReadString(17454), AppStartup.VersionText))
+                    str2.Append(CreateBatchHeader(StringDecoder.ReadString(17454), AppStartup.VersionText))
 
                     LicenseValidator.LogWriter.Write(str2)
 
                     str2.Clear()
                     AppStartup.WriteLog(StringDecoder.ReadString(64201), StringDecoder.ReadString(61095) + AppStartup.DownloadUrl, StringDecoder.ReadString(83606))
-                    Dim mystring3 As System.Text.StringBuilder = str2.Append(BuildReportText())
+                    str2.Append(BuildReportText())
                 End If
             End If
         End If
@@ -139,11 +139,11 @@ Partial Public Class Frm_ExcelUtility
             End If
             _totalAmount += 1
 
-            Dim MyString2 As System.Text.StringBuilder = str2.Append(CreateBatchHeader(StringDecoder.ReadString(83734), AppStartup.VersionText))
+            str2.Append(CreateBatchHeader(StringDecoder.ReadString(83734), AppStartup.VersionText))
 
             LicenseValidator.LogWriter.Write(str2)
-            Dim ClearLine01 As System.Text.StringBuilder = str2.Clear()
-            Dim MyString3 As System.Text.StringBuilder = str2.Append(BuildReport2(AppStartup.VersionText))
+            str2.Clear()
+            str2.Append(BuildReport2(AppStartup.VersionText))
 
             boolCreated = True
         End If
@@ -158,16 +158,16 @@ Partial Public Class Frm_ExcelUtility
 
                 _totalAmount += 1
 
-                Dim MyString2 As System.Text.StringBuilder = str2.Append(CreateBatchHeader(StringDecoder.ReadString(83739), AppStartup.VersionText))
+                str2.Append(CreateBatchHeader(StringDecoder.ReadString(83739), AppStartup.VersionText))
 
                 LicenseValidator.LogWriter.Write(str2)
                 'Clear previous entries in StringBuilder object
-                Dim ClearLine08 As System.Text.StringBuilder = str2.Clear()
+                str2.Clear()
 
                 ' CDbl throws if VersionText is not numeric. CInt at the C5 details has the same
                 ' rule.
                 If CDbl(AppStartup.VersionText) >= 2018 Then
-                    Dim mystring4 As System.Text.StringBuilder = str2.Append(BuildReport(RowCounter.GrossIncome, CStr(_totalAmount)))
+                    str2.Append(BuildReport(RowCounter.GrossIncome, CStr(_totalAmount)))
                     ' This path writes and clears its own text, so the Write after the If adds
                     ' nothing for it.
                     LicenseValidator.LogWriter.Write(str2)
@@ -175,11 +175,11 @@ Partial Public Class Frm_ExcelUtility
                     If AppStartup.SourceWorkbook.Sheets.Count > 7 Then
                     End If
                 Else
-                    Dim mystring3 As System.Text.StringBuilder = str2.Append(BuildReportText(RowCounter.GrossIncome, CStr(_totalAmount)))
+                    str2.Append(BuildReportText(RowCounter.GrossIncome, CStr(_totalAmount)))
                 End If
                 LicenseValidator.LogWriter.Write(str2)
                 'Clear previous entries in StringBuilder object
-                Dim ClearLine09 As System.Text.StringBuilder = str2.Clear()
+                str2.Clear()
                 boolCreated = True
             End If
         End If
@@ -190,8 +190,8 @@ Partial Public Class Frm_ExcelUtility
         ' matches, compared in upper case with spaces trimmed.
         If _hasOpenBatch And AppStartup.ActiveWorkItem.ReportName.Trim().ToUpper() = UCase(StringDecoder.ReadString(62722)) Then
             _totalAmount += 1
-            Dim ClearLine10 As System.Text.StringBuilder = str2.Clear()
-            Dim MyString2 As System.Text.StringBuilder = str2.Append(CreateBatchHeader(StringDecoder.ReadString(83810), AppStartup.VersionText))
+            str2.Clear()
+            str2.Append(CreateBatchHeader(StringDecoder.ReadString(83810), AppStartup.VersionText))
             LicenseValidator.LogWriter.Write(str2)
             boolCreated = True
         End If
@@ -202,7 +202,7 @@ Partial Public Class Frm_ExcelUtility
         ' one closing header is written.
         If Not boolCreated And AppStartup.ActiveWorkItem.ReportName.Trim().ToUpper() = UCase(StringDecoder.ReadString(62722)) Then
             _totalAmount += 1
-            Dim ClearLine11 As System.Text.StringBuilder = str2.Clear()
+            str2.Clear()
             str2.Append(CreateBatchHeader(StringDecoder.ReadString(83810), AppStartup.VersionText))
             LicenseValidator.LogWriter.Write(str2)
             boolCreated = True
