@@ -79,7 +79,6 @@ Partial Public Class Frm_ExcelUtility
                     AppStartup.BatchItems(_recordIndex).sTypeOfProduct = Val(W1.Cells(I, 49).DisplayText & "")
                     AppStartup.BatchItems(_recordIndex).sTypeOfProduct_IssueDate = W1.Cells(I, 46).DisplayText
                     AppStartup.BatchItems(_recordIndex).sTypeOfProduct_ExpiryDt = W1.Cells(I, 47).DisplayText
-                    '***32882-------
                     AppStartup.BatchItems(_recordIndex).sNature_Of_Rmtnce = W1.Cells(I, 20).DisplayText
                     AppStartup.BatchItems(_recordIndex).sRNGLICNo = W1.Cells(I, 21).DisplayText
 
