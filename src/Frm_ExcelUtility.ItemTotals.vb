@@ -28,8 +28,7 @@ Partial Public Class Frm_ExcelUtility
         Next
         ' Example: an M row of 100 with adjustment 10, an A row of 20 and a D row of 5 give 20 +
         ' 90 - 5 = 105. With no matching rows the result is 0.
-        Dim retVal As Double = totA + totM - totD
-        Return retVal
+        Return totA + totM - totD
     End Function
     Private Function ComputeFilteredValue1(ItemID As Double) As Double
         Dim dv As New DataView(_sourceTable)
@@ -94,8 +93,7 @@ Partial Public Class Frm_ExcelUtility
                 End If
             End If
         Next
-        Dim retVal As Double = totA + totM - totD
-        Return retVal
+        Return totA + totM - totD
     End Function
     Private Function ComputeNetTotalByRegion(ItemID As Double) As Double
 
@@ -114,8 +112,7 @@ Partial Public Class Frm_ExcelUtility
                 End If
             End If
         Next
-        Dim retVal As Double = totA + totM - totD
-        Return retVal
+        Return totA + totM - totD
     End Function
     Private Function ComputeNetTotalWithDeduction(ItemID As Double) As Double
 
@@ -134,8 +131,7 @@ Partial Public Class Frm_ExcelUtility
                 End If
             End If
         Next
-        Dim retVal As Double = totA + totM - totD
-        Return retVal
+        Return totA + totM - totD
     End Function
     ''' <summary>
     ''' Counts history rows not marked OK whose amount is above zero; the count comes back as a
