@@ -23,11 +23,11 @@ Partial Public Class Frm_ExcelUtility
     ''' </summary>
     Private Function IsValueAbsent(cStaffCodeNew As Double) As Boolean
         Dim StaffCodeDuplicate As Boolean
-        Dim xxx As Double
+        Dim rowIndex As Double
         If IsSecondaryEmpty() = False Then
-            For xxx = 0 To UBound(AppStartup.HistoryRows, 1)
+            For rowIndex = 0 To UBound(AppStartup.HistoryRows, 1)
                 ' Val compares the codes as numbers, so a stored "007" matches 7.
-                If Val(AppStartup.HistoryRows(xxx).staff_id) = cStaffCodeNew Then
+                If Val(AppStartup.HistoryRows(rowIndex).staff_id) = cStaffCodeNew Then
                     StaffCodeDuplicate = True
                     Exit For
                 End If
@@ -46,10 +46,10 @@ Partial Public Class Frm_ExcelUtility
     ''' </summary>
     Private Sub AddMissingRow(cStaffCodeNew As Double)
         If IsValueAbsentSafe(cStaffCodeNew) Then
-            Dim XYZ As Double
+            Dim batchIndex As Double
             Dim nextUBOUND_Staffvairable As Double
-            For XYZ = 0 To UBound(AppStartup.BatchItems, 1)
-                If Val(AppStartup.BatchItems(XYZ).staff_id) = cStaffCodeNew Then
+            For batchIndex = 0 To UBound(AppStartup.BatchItems, 1)
+                If Val(AppStartup.BatchItems(batchIndex).staff_id) = cStaffCodeNew Then
 
                     ' If AuditItems has never been allocated, UBound throws and execution jumps to
                     ' L0 with the index still 0, so the ReDim creates a one-element array.
@@ -60,35 +60,35 @@ Partial Public Class Frm_ExcelUtility
 L0:
                     ReDim Preserve AppStartup.AuditItems(nextUBOUND_Staffvairable)
 
-                    AppStartup.AuditItems(nextUBOUND_Staffvairable).staff_id = AppStartup.BatchItems(XYZ).staff_id
-                    AppStartup.AuditItems(nextUBOUND_Staffvairable).father_name = AppStartup.BatchItems(XYZ).father_name
-                    AppStartup.AuditItems(nextUBOUND_Staffvairable).staff_Name = AppStartup.BatchItems(XYZ).staff_Name
-                    AppStartup.AuditItems(nextUBOUND_Staffvairable).Staff_EName = AppStartup.BatchItems(XYZ).Staff_EName
-                    AppStartup.AuditItems(nextUBOUND_Staffvairable).address1 = AppStartup.BatchItems(XYZ).address1
-                    AppStartup.AuditItems(nextUBOUND_Staffvairable).address2 = AppStartup.BatchItems(XYZ).address2
-                    AppStartup.AuditItems(nextUBOUND_Staffvairable).address3 = AppStartup.BatchItems(XYZ).address3
-                    AppStartup.AuditItems(nextUBOUND_Staffvairable).address4 = AppStartup.BatchItems(XYZ).address4
-                    AppStartup.AuditItems(nextUBOUND_Staffvairable).sex = AppStartup.BatchItems(XYZ).sex
-                    AppStartup.AuditItems(nextUBOUND_Staffvairable).pan_no = AppStartup.BatchItems(XYZ).pan_no
-                    AppStartup.AuditItems(nextUBOUND_Staffvairable).designation = AppStartup.BatchItems(XYZ).designation
-                    AppStartup.AuditItems(nextUBOUND_Staffvairable).date_of_birth = AppStartup.BatchItems(XYZ).date_of_birth
-                    AppStartup.AuditItems(nextUBOUND_Staffvairable).date_of_joining = AppStartup.BatchItems(XYZ).date_of_joining
-                    AppStartup.AuditItems(nextUBOUND_Staffvairable).date_of_leaving = AppStartup.BatchItems(XYZ).date_of_leaving
-                    AppStartup.AuditItems(nextUBOUND_Staffvairable).category = AppStartup.BatchItems(XYZ).category
-                    AppStartup.AuditItems(nextUBOUND_Staffvairable).city = AppStartup.BatchItems(XYZ).city
-                    AppStartup.AuditItems(nextUBOUND_Staffvairable).state = AppStartup.BatchItems(XYZ).state
-                    AppStartup.AuditItems(nextUBOUND_Staffvairable).pin_code = AppStartup.BatchItems(XYZ).pin_code
-                    AppStartup.AuditItems(nextUBOUND_Staffvairable).phone_no = AppStartup.BatchItems(XYZ).phone_no
-                    AppStartup.AuditItems(nextUBOUND_Staffvairable).email = AppStartup.BatchItems(XYZ).email
-                    AppStartup.AuditItems(nextUBOUND_Staffvairable).department = AppStartup.BatchItems(XYZ).department
-                    AppStartup.AuditItems(nextUBOUND_Staffvairable).branch = AppStartup.BatchItems(XYZ).branch
-                    AppStartup.AuditItems(nextUBOUND_Staffvairable).bank_name = AppStartup.BatchItems(XYZ).bank_name
-                    AppStartup.AuditItems(nextUBOUND_Staffvairable).account_no = AppStartup.BatchItems(XYZ).account_no
-                    AppStartup.AuditItems(nextUBOUND_Staffvairable).ifsc_code = AppStartup.BatchItems(XYZ).ifsc_code
-                    AppStartup.AuditItems(nextUBOUND_Staffvairable).grade = AppStartup.BatchItems(XYZ).grade
-                    AppStartup.AuditItems(nextUBOUND_Staffvairable).location = AppStartup.BatchItems(XYZ).location
-                    AppStartup.AuditItems(nextUBOUND_Staffvairable).status = AppStartup.BatchItems(XYZ).status
-                    AppStartup.AuditItems(nextUBOUND_Staffvairable).remarks = AppStartup.BatchItems(XYZ).remarks
+                    AppStartup.AuditItems(nextUBOUND_Staffvairable).staff_id = AppStartup.BatchItems(batchIndex).staff_id
+                    AppStartup.AuditItems(nextUBOUND_Staffvairable).father_name = AppStartup.BatchItems(batchIndex).father_name
+                    AppStartup.AuditItems(nextUBOUND_Staffvairable).staff_Name = AppStartup.BatchItems(batchIndex).staff_Name
+                    AppStartup.AuditItems(nextUBOUND_Staffvairable).Staff_EName = AppStartup.BatchItems(batchIndex).Staff_EName
+                    AppStartup.AuditItems(nextUBOUND_Staffvairable).address1 = AppStartup.BatchItems(batchIndex).address1
+                    AppStartup.AuditItems(nextUBOUND_Staffvairable).address2 = AppStartup.BatchItems(batchIndex).address2
+                    AppStartup.AuditItems(nextUBOUND_Staffvairable).address3 = AppStartup.BatchItems(batchIndex).address3
+                    AppStartup.AuditItems(nextUBOUND_Staffvairable).address4 = AppStartup.BatchItems(batchIndex).address4
+                    AppStartup.AuditItems(nextUBOUND_Staffvairable).sex = AppStartup.BatchItems(batchIndex).sex
+                    AppStartup.AuditItems(nextUBOUND_Staffvairable).pan_no = AppStartup.BatchItems(batchIndex).pan_no
+                    AppStartup.AuditItems(nextUBOUND_Staffvairable).designation = AppStartup.BatchItems(batchIndex).designation
+                    AppStartup.AuditItems(nextUBOUND_Staffvairable).date_of_birth = AppStartup.BatchItems(batchIndex).date_of_birth
+                    AppStartup.AuditItems(nextUBOUND_Staffvairable).date_of_joining = AppStartup.BatchItems(batchIndex).date_of_joining
+                    AppStartup.AuditItems(nextUBOUND_Staffvairable).date_of_leaving = AppStartup.BatchItems(batchIndex).date_of_leaving
+                    AppStartup.AuditItems(nextUBOUND_Staffvairable).category = AppStartup.BatchItems(batchIndex).category
+                    AppStartup.AuditItems(nextUBOUND_Staffvairable).city = AppStartup.BatchItems(batchIndex).city
+                    AppStartup.AuditItems(nextUBOUND_Staffvairable).state = AppStartup.BatchItems(batchIndex).state
+                    AppStartup.AuditItems(nextUBOUND_Staffvairable).pin_code = AppStartup.BatchItems(batchIndex).pin_code
+                    AppStartup.AuditItems(nextUBOUND_Staffvairable).phone_no = AppStartup.BatchItems(batchIndex).phone_no
+                    AppStartup.AuditItems(nextUBOUND_Staffvairable).email = AppStartup.BatchItems(batchIndex).email
+                    AppStartup.AuditItems(nextUBOUND_Staffvairable).department = AppStartup.BatchItems(batchIndex).department
+                    AppStartup.AuditItems(nextUBOUND_Staffvairable).branch = AppStartup.BatchItems(batchIndex).branch
+                    AppStartup.AuditItems(nextUBOUND_Staffvairable).bank_name = AppStartup.BatchItems(batchIndex).bank_name
+                    AppStartup.AuditItems(nextUBOUND_Staffvairable).account_no = AppStartup.BatchItems(batchIndex).account_no
+                    AppStartup.AuditItems(nextUBOUND_Staffvairable).ifsc_code = AppStartup.BatchItems(batchIndex).ifsc_code
+                    AppStartup.AuditItems(nextUBOUND_Staffvairable).grade = AppStartup.BatchItems(batchIndex).grade
+                    AppStartup.AuditItems(nextUBOUND_Staffvairable).location = AppStartup.BatchItems(batchIndex).location
+                    AppStartup.AuditItems(nextUBOUND_Staffvairable).status = AppStartup.BatchItems(batchIndex).status
+                    AppStartup.AuditItems(nextUBOUND_Staffvairable).remarks = AppStartup.BatchItems(batchIndex).remarks
                     ' Only the first matching batch row is copied, so duplicate codes in the batch
                     ' add one record.
                     Exit For
@@ -103,11 +103,11 @@ L0:
     ''' </summary>
     Private Function IsValueAbsentSafe(cStaffCodeNew As Double) As Boolean
         Dim StaffCodeDuplicate As Boolean
-        Dim xxx As Double
+        Dim rowIndex As Double
         Try
             If Not IsEmptyOrDisabled() Then
-                For xxx = 0 To UBound(AppStartup.AuditItems, 1)
-                    If Val(AppStartup.AuditItems(xxx).staff_id) = Val(cStaffCodeNew) Then
+                For rowIndex = 0 To UBound(AppStartup.AuditItems, 1)
+                    If Val(AppStartup.AuditItems(rowIndex).staff_id) = Val(cStaffCodeNew) Then
                         StaffCodeDuplicate = True
                         Exit For
                     End If
