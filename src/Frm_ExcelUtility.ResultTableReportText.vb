@@ -673,8 +673,7 @@ Partial Public Class Frm_ExcelUtility
             ' the rows handled before it.
             Activation.LicenseValidator.LogWriter.Write(T)
 
-            Dim Z As System.Text.StringBuilder
-            Z = T.Clear()
+            T.Clear()
 
             BuildReportText = T.ToString()
 
