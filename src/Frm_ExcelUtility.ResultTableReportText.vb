@@ -19,7 +19,7 @@ Partial Public Class Frm_ExcelUtility
 
         Dim lineCode As Double
 
-        Dim T As New System.Text.StringBuilder
+        Dim reportLines As New System.Text.StringBuilder
 
         Dim FT As New Scripting.FileSystemObject
 
@@ -510,7 +510,7 @@ Partial Public Class Frm_ExcelUtility
                             ' and years. After joining, ReadString(83859) and ReadString(83862)
                             ' are removed from the whole line, including from cell values. The
                             ' line ends with Environment.NewLine.
-                            T.Append(Activation.AppStartup.ReplaceText(Activation.AppStartup.ReplaceText(FirstValue & SecondValue & ThirdValue & ReportTag & FourthValue & NameValue & CodeValue & TitleValue & StatusValue & AmountValue & _
+                            reportLines.Append(Activation.AppStartup.ReplaceText(Activation.AppStartup.ReplaceText(FirstValue & SecondValue & ThirdValue & ReportTag & FourthValue & NameValue & CodeValue & TitleValue & StatusValue & AmountValue & _
                                 CountValue & QuantityValue & PriceValue & TotalValue & TaxValue & SpacerValue & ScoreValue & LabelValue & BonusValue & MinValue & MaxValue & _
                                 AverageValue & MedianValue & RateValue & DiscountValue & NetValue & GrossValue & _
                                 _salaryNoteNinetyFiveText & _salaryNoteNinetySixText & _salaryNoteNinetySevenText & _salaryNoteNinetyEightText & _salaryNoteNinetyNineText & _salaryNoteHundredText & _
@@ -527,7 +527,7 @@ Partial Public Class Frm_ExcelUtility
                                 _salaryNoteHundredFiftyOneText & _salaryNoteHundredFiftyTwoText & _salaryNoteHundredFiftyThreeText & _salaryNoteHundredFiftyFourText, _
                                 Activation.StringDecoder.ReadString(83859), ""), Activation.StringDecoder.ReadString(83862), "") & Environment.NewLine)
                         Else
-                            T.Append(Activation.AppStartup.ReplaceText(Activation.AppStartup.ReplaceText(FirstValue & SecondValue & ThirdValue & ReportTag & FourthValue & NameValue & CodeValue & TitleValue & StatusValue & AmountValue & _
+                            reportLines.Append(Activation.AppStartup.ReplaceText(Activation.AppStartup.ReplaceText(FirstValue & SecondValue & ThirdValue & ReportTag & FourthValue & NameValue & CodeValue & TitleValue & StatusValue & AmountValue & _
                                 CountValue & QuantityValue & PriceValue & TotalValue & TaxValue & SpacerValue & ScoreValue & LabelValue & BonusValue & MinValue & MaxValue & _
                                 AverageValue & MedianValue & RateValue & DiscountValue & NetValue & GrossValue & _
                                 _salaryNoteNinetyFiveText & _salaryNoteNinetySixText & _salaryNoteNinetySevenText & _salaryNoteNinetyEightText & _salaryNoteNinetyNineText & _salaryNoteHundredText & _
@@ -550,9 +550,9 @@ Partial Public Class Frm_ExcelUtility
                             ' must hold the last line number used, or the next row's numbering is
                             ' off. If LastSerial is 9 after both calls, the next matched row gets
                             ' 10.
-                            T.Append(BuildReportLine(J, FNAME, ReportTag, Activation.AppStartup.StatusText, rRow))
+                            reportLines.Append(BuildReportLine(J, FNAME, ReportTag, Activation.AppStartup.StatusText, rRow))
                             J = LastSerial
-                            T.Append(BuildDataRowText(J, FNAME, ReportTag, Activation.AppStartup.StatusText, rRow))
+                            reportLines.Append(BuildDataRowText(J, FNAME, ReportTag, Activation.AppStartup.StatusText, rRow))
                             J = LastSerial
                         End If
 
@@ -628,7 +628,7 @@ Partial Public Class Frm_ExcelUtility
 
                         ' This line has the same field order and the same two removals as the line
                         ' built for later years, so every year produces the same number of fields.
-                        T.Append(Activation.AppStartup.ReplaceText(Activation.AppStartup.ReplaceText(FirstValue & SecondValue & ThirdValue & ReportTag & FourthValue & NameValue & CodeValue & TitleValue & StatusValue & AmountValue & _
+                        reportLines.Append(Activation.AppStartup.ReplaceText(Activation.AppStartup.ReplaceText(FirstValue & SecondValue & ThirdValue & ReportTag & FourthValue & NameValue & CodeValue & TitleValue & StatusValue & AmountValue & _
                             CountValue & QuantityValue & PriceValue & TotalValue & TaxValue & SpacerValue & ScoreValue & LabelValue & BonusValue & MinValue & MaxValue & _
                             AverageValue & MedianValue & RateValue & DiscountValue & NetValue & GrossValue & _
                             _salaryNoteNinetyFiveText & _salaryNoteNinetySixText & _salaryNoteNinetySevenText & _salaryNoteNinetyEightText & _salaryNoteNinetyNineText & _salaryNoteHundredText & _
@@ -646,9 +646,9 @@ Partial Public Class Frm_ExcelUtility
                             Activation.StringDecoder.ReadString(83859), ""), Activation.StringDecoder.ReadString(83862), "") & Environment.NewLine)
 
                         If rRow(Activation.StringDecoder.ReadString(53621)).ToString().ToUpper() = Activation.StringDecoder.ReadString(34644) Then
-                            T.Append(BuildReportLine(J, FNAME, ReportTag, Activation.AppStartup.StatusText, rRow))
+                            reportLines.Append(BuildReportLine(J, FNAME, ReportTag, Activation.AppStartup.StatusText, rRow))
                             J = LastSerial
-                            T.Append(BuildDataRowText(J, FNAME, ReportTag, Activation.AppStartup.StatusText, rRow))
+                            reportLines.Append(BuildDataRowText(J, FNAME, ReportTag, Activation.AppStartup.StatusText, rRow))
                             J = LastSerial
                         End If
 
@@ -671,11 +671,11 @@ Partial Public Class Frm_ExcelUtility
             ' All lines are written in one call after the loop. An exception on any row means
             ' nothing from this run reaches LogWriter, while J may already have been advanced for
             ' the rows handled before it.
-            Activation.LicenseValidator.LogWriter.Write(T)
+            Activation.LicenseValidator.LogWriter.Write(reportLines)
 
-            T.Clear()
+            reportLines.Clear()
 
-            BuildReportText = T.ToString()
+            BuildReportText = reportLines.ToString()
 
         Catch ex As Exception
             ' The error is only shown in a message box. BuildReportText is assigned only after the
