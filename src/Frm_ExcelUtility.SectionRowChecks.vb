@@ -24,70 +24,70 @@ Partial Public Class Frm_ExcelUtility
     ''' DetailValue, which are never reset here, so repeated calls keep accumulating.
     ''' </summary>
     Private Sub AppendMatchingRows(ByVal sectionId As Double)
-        Dim c, e, g As Double
+        Dim destIndex, sourceIndex, lastIndex As Double
         If IsSourceEmpty() Then
-            g = -1
+            lastIndex = -1
         ElseIf UBound(Activation.AppStartup.TaxSections, 1) = 0 Then
-            g = 0
+            lastIndex = 0
         Else
             ' The highest index, not the count: an upper bound of 4 means rows 0 to 4 are visited.
-            g = UBound(Activation.AppStartup.TaxSections, 1)
+            lastIndex = UBound(Activation.AppStartup.TaxSections, 1)
         End If
-        c = 0
-        For e = 0 To g
+        destIndex = 0
+        For sourceIndex = 0 To lastIndex
             ' Val turns a non-numeric ParentId into 0, so such rows match only when sectionId is
             ' 0.
-            If Val(Activation.AppStartup.TaxSections(CInt(e)).ParentId) = sectionId Then
+            If Val(Activation.AppStartup.TaxSections(CInt(sourceIndex)).ParentId) = sectionId Then
                 ' The slot is recomputed from the current upper bound on every match. Rows already
                 ' in SummarySections are kept and new ones are appended after them.
                 If IsResultEmpty() Then
-                    c = 0
+                    destIndex = 0
                 Else
                     ' Example: with an upper bound of 2 the new row goes to index 3, and the ReDim
                     ' below grows the array to 0..3.
-                    c = UBound(Activation.AppStartup.SummarySections, 1) + 1
+                    destIndex = UBound(Activation.AppStartup.SummarySections, 1) + 1
                 End If
                 ' Preserve keeps the earlier rows. Without it each match would wipe the summary
                 ' built so far.
-                ReDim Preserve Activation.AppStartup.SummarySections(CInt(c))
+                ReDim Preserve Activation.AppStartup.SummarySections(CInt(destIndex))
                 RowsAdded += 1
-                Activation.AppStartup.SummarySections(CInt(c)).SectionId = Activation.AppStartup.TaxSections(CInt(e)).SectionId
-                Activation.AppStartup.SummarySections(CInt(c)).Column1 = Activation.AppStartup.TaxSections(CInt(e)).Column1
-                Activation.AppStartup.SummarySections(CInt(c)).Column2 = Activation.AppStartup.TaxSections(CInt(e)).Column2
-                Activation.AppStartup.SummarySections(CInt(c)).Column3 = Activation.AppStartup.TaxSections(CInt(e)).Column3
-                Activation.AppStartup.SummarySections(CInt(c)).Column4 = Activation.AppStartup.TaxSections(CInt(e)).Column4
-                Activation.AppStartup.SummarySections(CInt(c)).Column5 = Activation.AppStartup.TaxSections(CInt(e)).Column5
-                Activation.AppStartup.SummarySections(CInt(c)).Column6 = Activation.AppStartup.TaxSections(CInt(e)).Column6
-                Activation.AppStartup.SummarySections(CInt(c)).Quantity = Activation.AppStartup.TaxSections(CInt(e)).Quantity
-                Activation.AppStartup.SummarySections(CInt(c)).Column7 = Activation.AppStartup.TaxSections(CInt(e)).Column7
-                Activation.AppStartup.SummarySections(CInt(c)).Column8 = Activation.AppStartup.TaxSections(CInt(e)).Column8
-                Activation.AppStartup.SummarySections(CInt(c)).Column9 = Activation.AppStartup.TaxSections(CInt(e)).Column9
-                Activation.AppStartup.SummarySections(CInt(c)).Column10 = Activation.AppStartup.TaxSections(CInt(e)).Column10
-                Activation.AppStartup.SummarySections(CInt(c)).Column11 = Activation.AppStartup.TaxSections(CInt(e)).Column11
-                Activation.AppStartup.SummarySections(CInt(c)).Column12 = Activation.AppStartup.TaxSections(CInt(e)).Column12
-                Activation.AppStartup.SummarySections(CInt(c)).Column13 = Activation.AppStartup.TaxSections(CInt(e)).Column13
-                Activation.AppStartup.SummarySections(CInt(c)).Amount = Activation.AppStartup.TaxSections(CInt(e)).Amount
-                Activation.AppStartup.SummarySections(CInt(c)).Column14 = Activation.AppStartup.TaxSections(CInt(e)).Column14
-                Activation.AppStartup.SummarySections(CInt(c)).Column15 = Activation.AppStartup.TaxSections(CInt(e)).Column15
-                Activation.AppStartup.SummarySections(CInt(c)).RunningTotal = Activation.AppStartup.TaxSections(CInt(e)).RunningTotal
-                Activation.AppStartup.SummarySections(CInt(c)).Column16 = Activation.AppStartup.TaxSections(CInt(e)).Column16
-                Activation.AppStartup.SummarySections(CInt(c)).Column17 = Activation.AppStartup.TaxSections(CInt(e)).Column17
-                Activation.AppStartup.SummarySections(CInt(c)).ParentId = Activation.AppStartup.TaxSections(CInt(e)).ParentId
-                Activation.AppStartup.SummarySections(CInt(c)).Column18 = Activation.AppStartup.TaxSections(CInt(e)).Column18
-                Activation.AppStartup.SummarySections(CInt(c)).Column19 = Activation.AppStartup.TaxSections(CInt(e)).Column19
-                Activation.AppStartup.SummarySections(CInt(c)).Column20 = Activation.AppStartup.TaxSections(CInt(e)).Column20
-                Activation.AppStartup.SummarySections(CInt(c)).Column21 = Activation.AppStartup.TaxSections(CInt(e)).Column21
-                Activation.AppStartup.SummarySections(CInt(c)).Column22 = Activation.AppStartup.TaxSections(CInt(e)).Column22
-                Activation.AppStartup.SummarySections(CInt(c)).Column23 = Activation.AppStartup.TaxSections(CInt(e)).Column23
-                Activation.AppStartup.SummarySections(CInt(c)).Column24 = Activation.AppStartup.TaxSections(CInt(e)).Column24
-                Activation.AppStartup.SummarySections(CInt(c)).Status = Activation.AppStartup.TaxSections(CInt(e)).Status
+                Activation.AppStartup.SummarySections(CInt(destIndex)).SectionId = Activation.AppStartup.TaxSections(CInt(sourceIndex)).SectionId
+                Activation.AppStartup.SummarySections(CInt(destIndex)).Column1 = Activation.AppStartup.TaxSections(CInt(sourceIndex)).Column1
+                Activation.AppStartup.SummarySections(CInt(destIndex)).Column2 = Activation.AppStartup.TaxSections(CInt(sourceIndex)).Column2
+                Activation.AppStartup.SummarySections(CInt(destIndex)).Column3 = Activation.AppStartup.TaxSections(CInt(sourceIndex)).Column3
+                Activation.AppStartup.SummarySections(CInt(destIndex)).Column4 = Activation.AppStartup.TaxSections(CInt(sourceIndex)).Column4
+                Activation.AppStartup.SummarySections(CInt(destIndex)).Column5 = Activation.AppStartup.TaxSections(CInt(sourceIndex)).Column5
+                Activation.AppStartup.SummarySections(CInt(destIndex)).Column6 = Activation.AppStartup.TaxSections(CInt(sourceIndex)).Column6
+                Activation.AppStartup.SummarySections(CInt(destIndex)).Quantity = Activation.AppStartup.TaxSections(CInt(sourceIndex)).Quantity
+                Activation.AppStartup.SummarySections(CInt(destIndex)).Column7 = Activation.AppStartup.TaxSections(CInt(sourceIndex)).Column7
+                Activation.AppStartup.SummarySections(CInt(destIndex)).Column8 = Activation.AppStartup.TaxSections(CInt(sourceIndex)).Column8
+                Activation.AppStartup.SummarySections(CInt(destIndex)).Column9 = Activation.AppStartup.TaxSections(CInt(sourceIndex)).Column9
+                Activation.AppStartup.SummarySections(CInt(destIndex)).Column10 = Activation.AppStartup.TaxSections(CInt(sourceIndex)).Column10
+                Activation.AppStartup.SummarySections(CInt(destIndex)).Column11 = Activation.AppStartup.TaxSections(CInt(sourceIndex)).Column11
+                Activation.AppStartup.SummarySections(CInt(destIndex)).Column12 = Activation.AppStartup.TaxSections(CInt(sourceIndex)).Column12
+                Activation.AppStartup.SummarySections(CInt(destIndex)).Column13 = Activation.AppStartup.TaxSections(CInt(sourceIndex)).Column13
+                Activation.AppStartup.SummarySections(CInt(destIndex)).Amount = Activation.AppStartup.TaxSections(CInt(sourceIndex)).Amount
+                Activation.AppStartup.SummarySections(CInt(destIndex)).Column14 = Activation.AppStartup.TaxSections(CInt(sourceIndex)).Column14
+                Activation.AppStartup.SummarySections(CInt(destIndex)).Column15 = Activation.AppStartup.TaxSections(CInt(sourceIndex)).Column15
+                Activation.AppStartup.SummarySections(CInt(destIndex)).RunningTotal = Activation.AppStartup.TaxSections(CInt(sourceIndex)).RunningTotal
+                Activation.AppStartup.SummarySections(CInt(destIndex)).Column16 = Activation.AppStartup.TaxSections(CInt(sourceIndex)).Column16
+                Activation.AppStartup.SummarySections(CInt(destIndex)).Column17 = Activation.AppStartup.TaxSections(CInt(sourceIndex)).Column17
+                Activation.AppStartup.SummarySections(CInt(destIndex)).ParentId = Activation.AppStartup.TaxSections(CInt(sourceIndex)).ParentId
+                Activation.AppStartup.SummarySections(CInt(destIndex)).Column18 = Activation.AppStartup.TaxSections(CInt(sourceIndex)).Column18
+                Activation.AppStartup.SummarySections(CInt(destIndex)).Column19 = Activation.AppStartup.TaxSections(CInt(sourceIndex)).Column19
+                Activation.AppStartup.SummarySections(CInt(destIndex)).Column20 = Activation.AppStartup.TaxSections(CInt(sourceIndex)).Column20
+                Activation.AppStartup.SummarySections(CInt(destIndex)).Column21 = Activation.AppStartup.TaxSections(CInt(sourceIndex)).Column21
+                Activation.AppStartup.SummarySections(CInt(destIndex)).Column22 = Activation.AppStartup.TaxSections(CInt(sourceIndex)).Column22
+                Activation.AppStartup.SummarySections(CInt(destIndex)).Column23 = Activation.AppStartup.TaxSections(CInt(sourceIndex)).Column23
+                Activation.AppStartup.SummarySections(CInt(destIndex)).Column24 = Activation.AppStartup.TaxSections(CInt(sourceIndex)).Column24
+                Activation.AppStartup.SummarySections(CInt(destIndex)).Status = Activation.AppStartup.TaxSections(CInt(sourceIndex)).Status
                 ' Rows whose Status equals this decoded value still count toward DetailValue but
                 ' are left out of QuantityTotal.
-                If Activation.AppStartup.TaxSections(CInt(e)).Status <> Activation.StringDecoder.ReadString(28199) Then
-                    QuantityTotal += Val(Activation.AppStartup.TaxSections(CInt(e)).Quantity)
+                If Activation.AppStartup.TaxSections(CInt(sourceIndex)).Status <> Activation.StringDecoder.ReadString(28199) Then
+                    QuantityTotal += Val(Activation.AppStartup.TaxSections(CInt(sourceIndex)).Quantity)
                 End If
-                DetailValue += Val(Activation.AppStartup.TaxSections(CInt(e)).Amount)
-                c += 1
+                DetailValue += Val(Activation.AppStartup.TaxSections(CInt(sourceIndex)).Amount)
+                destIndex += 1
             End If
         Next
     End Sub
@@ -98,17 +98,17 @@ Partial Public Class Frm_ExcelUtility
     ''' </summary>
     Private Function HasMatchingEntry(ByVal sectionId As Double) As Boolean
         Try
-            Dim e, g As Double
+            Dim itemIndex, lastIndex As Double
             If IsBatchEmpty() Then
-                g = 0
+                lastIndex = 0
             ElseIf UBound(Activation.AppStartup.BatchItems, 1) = 0 Then
-                g = 0
+                lastIndex = 0
             Else
-                g = UBound(Activation.AppStartup.BatchItems, 1)
+                lastIndex = UBound(Activation.AppStartup.BatchItems, 1)
             End If
-            For e = 0 To g
-                If Val(Activation.AppStartup.BatchItems(CInt(e)).SectionId) = sectionId Then
-                    If Activation.AppStartup.BatchItems(CInt(e)).Status.ToUpper() = Activation.StringDecoder.ReadString(50190) Then
+            For itemIndex = 0 To lastIndex
+                If Val(Activation.AppStartup.BatchItems(CInt(itemIndex)).SectionId) = sectionId Then
+                    If Activation.AppStartup.BatchItems(CInt(itemIndex)).Status.ToUpper() = Activation.StringDecoder.ReadString(50190) Then
                         Return True
                     End If
                 End If
