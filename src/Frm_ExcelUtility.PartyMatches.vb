@@ -93,7 +93,7 @@ Partial Public Class Frm_ExcelUtility
 
     Private Function HasUnmatchedRows() As Boolean
         Try
-            Dim flg As Integer = 0
+            Dim matchedCount As Integer = 0
             Dim dtParty = (From drParty As DataRow In _dataTable.AsEnumerable()
                            Where drParty("CX_FY") = AppStartup.VersionText Select drParty)
 
@@ -103,7 +103,7 @@ Partial Public Class Frm_ExcelUtility
                 If drVal IsNot Nothing AndAlso drVal.Count > 0 Then
                     For Each drRow As DataRow In drVal
                         If Val(drRow("PKID")) = Val(drParty("Col_Group")) Then
-                            flg = flg + 1
+                            matchedCount = matchedCount + 1
                             Exit For
                         End If
                     Next
@@ -112,7 +112,7 @@ Partial Public Class Frm_ExcelUtility
 
             ' True when some record for the current year has no source row whose PKID equals its
             ' group. For example, 5 records with 4 matched gives True.
-            If dtParty.Count > flg Then
+            If dtParty.Count > matchedCount Then
                 Return True
             End If
             Return False
