@@ -33,15 +33,13 @@ Partial Public Class Frm_ExcelUtility
         Dim dvAadhar As DataView = New DataView(_sourceTable)
         dvAadhar.RowFilter = "c2='" & c2 & "' and c12 >= 'E1223' and c12 <= 'E1295'"
         Dim Countrecord As Integer = dvAadhar.Count
-        Dim Count_tds As Double = Val(Countrecord)
-        Return Count_tds
+        Return Val(Countrecord)
     End Function
     Private Function CountDeducteeRowsSecond(ByVal c2 As Double) As Double
         Dim dvAadhar As DataView = New DataView(_sourceTable)
         dvAadhar.RowFilter = "c2='" & c2 & "' and c12 >= 'E1223' and c12 <= 'E1295'"
         Dim Countrecord As Integer = dvAadhar.Count
-        Dim Count_tds As Double = Val(Countrecord)
-        Return Count_tds
+        Return Val(Countrecord)
     End Function
 
     Public Function GetTotalDeducteeWithNilRecord(ByVal ChallanSerialNo As Double) As Double
@@ -71,16 +69,13 @@ Partial Public Class Frm_ExcelUtility
         Return count
     End Function
     Public Function CountofGrossIncomeForC5() As Double
-        Dim count As Double = 0
-        Return count
+        Return 0
     End Function
     Private Function GetGrossIncomeSum() As Double
-        Dim total As Double = Val(LicenseValidator.ToSafeString(_resultTable.Compute("SUM(Amount)", "Scheme_Code='C4'")))
-        Return total
+        Return Val(LicenseValidator.ToSafeString(_resultTable.Compute("SUM(Amount)", "Scheme_Code='C4'")))
     End Function
     Private Function GetGrossIncomeTotal() As Double
-        Dim total As Double = Val(LicenseValidator.ToSafeString(_resultTable.Compute("SUM(Amount)", "Scheme_Code='C4'")))
-        Return total
+        Return Val(LicenseValidator.ToSafeString(_resultTable.Compute("SUM(Amount)", "Scheme_Code='C4'")))
     End Function
     Public Function TotalChallanDepositAmount() As Double
         Dim total As Double = 0
