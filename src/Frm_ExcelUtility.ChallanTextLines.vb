@@ -47,24 +47,24 @@ Partial Public Class Frm_ExcelUtility
                         blnCheckFlag = True
                         ' Grows Sections by one slot at index InitialMatchCount. InitialMatchCount
                         ' is incremented below, so it always equals the number of stored entries.
-                        ReDim Preserve Sections(CDbl(CDbl(InitialMatchCount)))
+                        ReDim Preserve Sections(CDbl(InitialMatchCount))
                         ' Stored rows take the current serial and line counters without advancing
                         ' them. They therefore share the numbers of the next line actually
                         ' written.
-                        Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteTwentyOneText = CStr(RowCounter.GrossIncome) & TextHelper.Generate_Random_Characters()
-                        Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteTwentyTwoText = StringDecoder.ReadString(961) & TextHelper.Generate_Random_Characters()
-                        Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteTwentyThreeText = Header & TextHelper.Generate_Random_Characters()
+                        Sections(CDbl(InitialMatchCount)).SalaryNoteTwentyOneText = CStr(RowCounter.GrossIncome) & TextHelper.Generate_Random_Characters()
+                        Sections(CDbl(InitialMatchCount)).SalaryNoteTwentyTwoText = StringDecoder.ReadString(961) & TextHelper.Generate_Random_Characters()
+                        Sections(CDbl(InitialMatchCount)).SalaryNoteTwentyThreeText = Header & TextHelper.Generate_Random_Characters()
                         ' The revision text is used as passed in, with no suffix appended, unlike
                         ' the other fields.
-                        Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteTwentyFourText = _salaryRevisionText
-                        Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteTwentyFiveText = CStr(intUpperRange) & TextHelper.Generate_Random_Characters()
-                        Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteTwentySixText = StringDecoder.ReadString(29881) & TextHelper.Generate_Random_Characters()
-                        Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteTwentySevenText = "" & TextHelper.Generate_Random_Characters()
-                        Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteTwentyEightText = Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 1).DisplayText) & TextHelper.Generate_Random_Characters()
-                        Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteTwentyNineText = "" & TextHelper.Generate_Random_Characters()
-                        Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteThirtyText = Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 2).DisplayText) & TextHelper.Generate_Random_Characters()
-                        Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteThirtyOneText = "" & TextHelper.Generate_Random_Characters()
-                        Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteThirtyTwoText = AppStartup.FormatAmountToWidth(Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 3).DisplayText), 10) & TextHelper.Generate_Random_Characters()
+                        Sections(CDbl(InitialMatchCount)).SalaryNoteTwentyFourText = _salaryRevisionText
+                        Sections(CDbl(InitialMatchCount)).SalaryNoteTwentyFiveText = CStr(intUpperRange) & TextHelper.Generate_Random_Characters()
+                        Sections(CDbl(InitialMatchCount)).SalaryNoteTwentySixText = StringDecoder.ReadString(29881) & TextHelper.Generate_Random_Characters()
+                        Sections(CDbl(InitialMatchCount)).SalaryNoteTwentySevenText = "" & TextHelper.Generate_Random_Characters()
+                        Sections(CDbl(InitialMatchCount)).SalaryNoteTwentyEightText = Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 1).DisplayText) & TextHelper.Generate_Random_Characters()
+                        Sections(CDbl(InitialMatchCount)).SalaryNoteTwentyNineText = "" & TextHelper.Generate_Random_Characters()
+                        Sections(CDbl(InitialMatchCount)).SalaryNoteThirtyText = Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 2).DisplayText) & TextHelper.Generate_Random_Characters()
+                        Sections(CDbl(InitialMatchCount)).SalaryNoteThirtyOneText = "" & TextHelper.Generate_Random_Characters()
+                        Sections(CDbl(InitialMatchCount)).SalaryNoteThirtyTwoText = AppStartup.FormatAmountToWidth(Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 3).DisplayText), 10) & TextHelper.Generate_Random_Characters()
                         ' Splits column 4 after removing three decoded strings, with no limit on
                         ' the number of parts. The comparison ignores case.
                         PartStr = Split(AppStartup.ReplaceText(AppStartup.ReplaceText(AppStartup.ReplaceText(Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 4).DisplayText), StringDecoder.ReadString(83859), ""), StringDecoder.ReadString(85778), ""), StringDecoder.ReadString(83862), ""), StringDecoder.ReadString(29794), -1, CompareMethod.Text)
@@ -78,75 +78,75 @@ Partial Public Class Frm_ExcelUtility
                         Next
                         strSinglePart = Trim(strSinglePart)
 
-                        Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteThirtyThreeText = AppStartup.ReplaceText(AppStartup.ReplaceText(AppStartup.ReplaceText(Trim(strSinglePart), StringDecoder.ReadString(83859), ""), StringDecoder.ReadString(85778), ""), StringDecoder.ReadString(83862), "") & TextHelper.Generate_Random_Characters()
+                        Sections(CDbl(InitialMatchCount)).SalaryNoteThirtyThreeText = AppStartup.ReplaceText(AppStartup.ReplaceText(AppStartup.ReplaceText(Trim(strSinglePart), StringDecoder.ReadString(83859), ""), StringDecoder.ReadString(85778), ""), StringDecoder.ReadString(83862), "") & TextHelper.Generate_Random_Characters()
                         ' This branch reads most amount columns one position to the right of the
                         ' matched-row branch below (11 to 14 and 16 here, 10 to 13 and 15 there).
                         ' A change to one mapping does not carry over to the other.
-                        Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteThirtyFourText = FormatNumber(Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 11).DisplayText), 2, TriState.True, TriState.False, TriState.False) & TextHelper.Generate_Random_Characters()
-                        Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteThirtyFiveText = FormatNumber(Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 12).DisplayText), 2, TriState.True, TriState.False, TriState.False) & TextHelper.Generate_Random_Characters()
-                        Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteThirtySixText = FormatNumber(Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 13).DisplayText), 2, TriState.True, TriState.False, TriState.False) & TextHelper.Generate_Random_Characters()
-                        Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteThirtySevenText = FormatNumber(Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 14).DisplayText), 2, TriState.True, TriState.False, TriState.False) & TextHelper.Generate_Random_Characters()
-                        Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteThirtyEightText = "" & TextHelper.Generate_Random_Characters()
-                        Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteThirtyNineText = FormatNumber(Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 16).DisplayText), 2, TriState.True, TriState.False, TriState.False) & TextHelper.Generate_Random_Characters()
-                        Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteFortyText = "" & TextHelper.Generate_Random_Characters()
-                        Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteFortyOneText = FormatNumber(Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 5).DisplayText), 2, TriState.True, TriState.False, TriState.False) & TextHelper.Generate_Random_Characters()
-                        Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteFortyTwoText = FormatNumber(Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 6).DisplayText), 2, TriState.True, TriState.False, TriState.False) & TextHelper.Generate_Random_Characters()
+                        Sections(CDbl(InitialMatchCount)).SalaryNoteThirtyFourText = FormatNumber(Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 11).DisplayText), 2, TriState.True, TriState.False, TriState.False) & TextHelper.Generate_Random_Characters()
+                        Sections(CDbl(InitialMatchCount)).SalaryNoteThirtyFiveText = FormatNumber(Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 12).DisplayText), 2, TriState.True, TriState.False, TriState.False) & TextHelper.Generate_Random_Characters()
+                        Sections(CDbl(InitialMatchCount)).SalaryNoteThirtySixText = FormatNumber(Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 13).DisplayText), 2, TriState.True, TriState.False, TriState.False) & TextHelper.Generate_Random_Characters()
+                        Sections(CDbl(InitialMatchCount)).SalaryNoteThirtySevenText = FormatNumber(Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 14).DisplayText), 2, TriState.True, TriState.False, TriState.False) & TextHelper.Generate_Random_Characters()
+                        Sections(CDbl(InitialMatchCount)).SalaryNoteThirtyEightText = "" & TextHelper.Generate_Random_Characters()
+                        Sections(CDbl(InitialMatchCount)).SalaryNoteThirtyNineText = FormatNumber(Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 16).DisplayText), 2, TriState.True, TriState.False, TriState.False) & TextHelper.Generate_Random_Characters()
+                        Sections(CDbl(InitialMatchCount)).SalaryNoteFortyText = "" & TextHelper.Generate_Random_Characters()
+                        Sections(CDbl(InitialMatchCount)).SalaryNoteFortyOneText = FormatNumber(Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 5).DisplayText), 2, TriState.True, TriState.False, TriState.False) & TextHelper.Generate_Random_Characters()
+                        Sections(CDbl(InitialMatchCount)).SalaryNoteFortyTwoText = FormatNumber(Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 6).DisplayText), 2, TriState.True, TriState.False, TriState.False) & TextHelper.Generate_Random_Characters()
                         ' CDate parses the displayed text using the current culture. An empty or
                         ' unreadable column 7 throws, which aborts the whole build.
                         strTransDate = CDate(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 7).DisplayText).ToString(StringDecoder.ReadString(83842))
-                        Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteFortyThreeText = AppStartup.ReplaceText(AppStartup.ReplaceText(AppStartup.ReplaceText(strTransDate, StringDecoder.ReadString(356), ""), StringDecoder.ReadString(17030), ""), StringDecoder.ReadString(21327), "") & TextHelper.Generate_Random_Characters()
+                        Sections(CDbl(InitialMatchCount)).SalaryNoteFortyThreeText = AppStartup.ReplaceText(AppStartup.ReplaceText(AppStartup.ReplaceText(strTransDate, StringDecoder.ReadString(356), ""), StringDecoder.ReadString(17030), ""), StringDecoder.ReadString(21327), "") & TextHelper.Generate_Random_Characters()
                         ' The second date is optional here. An empty column 15 gives an empty
                         ' field instead of a CDate failure.
                         If AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 15).DisplayText.ToString <> "" Then
                             strLastTransDate = CDate(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 15).DisplayText).ToString(StringDecoder.ReadString(83842))
-                            Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteFortyFourText = AppStartup.ReplaceText(AppStartup.ReplaceText(AppStartup.ReplaceText(strLastTransDate, StringDecoder.ReadString(356), ""), StringDecoder.ReadString(17030), ""), StringDecoder.ReadString(21327), "") & TextHelper.Generate_Random_Characters()
+                            Sections(CDbl(InitialMatchCount)).SalaryNoteFortyFourText = AppStartup.ReplaceText(AppStartup.ReplaceText(AppStartup.ReplaceText(strLastTransDate, StringDecoder.ReadString(356), ""), StringDecoder.ReadString(17030), ""), StringDecoder.ReadString(21327), "") & TextHelper.Generate_Random_Characters()
                         Else
-                            Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteFortyFourText = "" & TextHelper.Generate_Random_Characters()
+                            Sections(CDbl(InitialMatchCount)).SalaryNoteFortyFourText = "" & TextHelper.Generate_Random_Characters()
                         End If
-                        Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteFortyFiveText = "" & TextHelper.Generate_Random_Characters()
+                        Sections(CDbl(InitialMatchCount)).SalaryNoteFortyFiveText = "" & TextHelper.Generate_Random_Characters()
                         ' Column 9 keeps four decimals. For example, "12" becomes "12.0000".
-                        Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteFortySixText = FormatNumber(Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 9).DisplayText), 4, TriState.True, TriState.False, TriState.False) & TextHelper.Generate_Random_Characters()
-                        Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteFortySevenText = "" & TextHelper.Generate_Random_Characters()
+                        Sections(CDbl(InitialMatchCount)).SalaryNoteFortySixText = FormatNumber(Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 9).DisplayText), 4, TriState.True, TriState.False, TriState.False) & TextHelper.Generate_Random_Characters()
+                        Sections(CDbl(InitialMatchCount)).SalaryNoteFortySevenText = "" & TextHelper.Generate_Random_Characters()
                         ' AppStartup.VersionText must parse as a number, or CDbl throws. For
                         ' values above 2012 this field is left blank.
                         If CDbl(AppStartup.VersionText) > 2012 Then
-                            Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteFortyEightText = "" & TextHelper.Generate_Random_Characters()
+                            Sections(CDbl(InitialMatchCount)).SalaryNoteFortyEightText = "" & TextHelper.Generate_Random_Characters()
                         Else
-                            Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteFortyEightText = Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 8).DisplayText) & TextHelper.Generate_Random_Characters()
+                            Sections(CDbl(InitialMatchCount)).SalaryNoteFortyEightText = Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 8).DisplayText) & TextHelper.Generate_Random_Characters()
                         End If
-                        Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteFortyNineText = "" & TextHelper.Generate_Random_Characters()
-                        Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteFiftyText = Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 20).DisplayText) & TextHelper.Generate_Random_Characters()
-                        Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteFiftyOneText = "" & TextHelper.Generate_Random_Characters()
-                        Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteFiftyTwoText = "" & TextHelper.Generate_Random_Characters()
+                        Sections(CDbl(InitialMatchCount)).SalaryNoteFortyNineText = "" & TextHelper.Generate_Random_Characters()
+                        Sections(CDbl(InitialMatchCount)).SalaryNoteFiftyText = Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 20).DisplayText) & TextHelper.Generate_Random_Characters()
+                        Sections(CDbl(InitialMatchCount)).SalaryNoteFiftyOneText = "" & TextHelper.Generate_Random_Characters()
+                        Sections(CDbl(InitialMatchCount)).SalaryNoteFiftyTwoText = "" & TextHelper.Generate_Random_Characters()
                         _salaryNoteFiftyThreeText = ""
                         ' DefaultSectionName gets column 0 with no suffix appended. The other
                         ' fields carry the suffix.
-                        Sections(CDbl(CDbl(InitialMatchCount))).DefaultSectionName = Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 0).DisplayText) & ""
+                        Sections(CDbl(InitialMatchCount)).DefaultSectionName = Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 0).DisplayText) & ""
                         If CDbl(AppStartup.VersionText) > 2012 Then
-                            Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteFiftyThreeText = Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 0).DisplayText) & TextHelper.Generate_Random_Characters()
-                            Sections(CDbl(CDbl(InitialMatchCount))).SectionTitle = Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 21).DisplayText) & TextHelper.Generate_Random_Characters()
-                            Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteFiftyFiveText = "" & TextHelper.Generate_Random_Characters()
-                            Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteFiftySixText = "" & TextHelper.Generate_Random_Characters()
-                            Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteFiftySevenText = "" & TextHelper.Generate_Random_Characters()
-                            Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteFiftyEightText = "" & TextHelper.Generate_Random_Characters()
-                            Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteFiftyNineText = "" & TextHelper.Generate_Random_Characters()
-                            Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteSixtyText = "" & TextHelper.Generate_Random_Characters()
-                            Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteSixtyOneText = "" & TextHelper.Generate_Random_Characters()
-                            Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteSixtyTwoText = "" & TextHelper.Generate_Random_Characters()
+                            Sections(CDbl(InitialMatchCount)).SalaryNoteFiftyThreeText = Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 0).DisplayText) & TextHelper.Generate_Random_Characters()
+                            Sections(CDbl(InitialMatchCount)).SectionTitle = Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 21).DisplayText) & TextHelper.Generate_Random_Characters()
+                            Sections(CDbl(InitialMatchCount)).SalaryNoteFiftyFiveText = "" & TextHelper.Generate_Random_Characters()
+                            Sections(CDbl(InitialMatchCount)).SalaryNoteFiftySixText = "" & TextHelper.Generate_Random_Characters()
+                            Sections(CDbl(InitialMatchCount)).SalaryNoteFiftySevenText = "" & TextHelper.Generate_Random_Characters()
+                            Sections(CDbl(InitialMatchCount)).SalaryNoteFiftyEightText = "" & TextHelper.Generate_Random_Characters()
+                            Sections(CDbl(InitialMatchCount)).SalaryNoteFiftyNineText = "" & TextHelper.Generate_Random_Characters()
+                            Sections(CDbl(InitialMatchCount)).SalaryNoteSixtyText = "" & TextHelper.Generate_Random_Characters()
+                            Sections(CDbl(InitialMatchCount)).SalaryNoteSixtyOneText = "" & TextHelper.Generate_Random_Characters()
+                            Sections(CDbl(InitialMatchCount)).SalaryNoteSixtyTwoText = "" & TextHelper.Generate_Random_Characters()
                         End If
                         ' For a whole-number VersionText, exactly one of these two blocks runs.
                         ' Both blocks fill the same set of fields.
                         If CDbl(AppStartup.VersionText) < 2013 Then
-                            Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteFiftyThreeText = "" & TextHelper.Generate_Random_Characters()
-                            Sections(CDbl(CDbl(InitialMatchCount))).SectionTitle = "" & TextHelper.Generate_Random_Characters()
-                            Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteFiftyFiveText = "" & TextHelper.Generate_Random_Characters()
-                            Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteFiftySixText = "" & TextHelper.Generate_Random_Characters()
-                            Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteFiftySevenText = "" & TextHelper.Generate_Random_Characters()
-                            Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteFiftyEightText = "" & TextHelper.Generate_Random_Characters()
-                            Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteFiftyNineText = "" & TextHelper.Generate_Random_Characters()
-                            Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteSixtyText = "" & TextHelper.Generate_Random_Characters()
-                            Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteSixtyOneText = "" & TextHelper.Generate_Random_Characters()
-                            Sections(CDbl(CDbl(InitialMatchCount))).SalaryNoteSixtyTwoText = "" & TextHelper.Generate_Random_Characters()
+                            Sections(CDbl(InitialMatchCount)).SalaryNoteFiftyThreeText = "" & TextHelper.Generate_Random_Characters()
+                            Sections(CDbl(InitialMatchCount)).SectionTitle = "" & TextHelper.Generate_Random_Characters()
+                            Sections(CDbl(InitialMatchCount)).SalaryNoteFiftyFiveText = "" & TextHelper.Generate_Random_Characters()
+                            Sections(CDbl(InitialMatchCount)).SalaryNoteFiftySixText = "" & TextHelper.Generate_Random_Characters()
+                            Sections(CDbl(InitialMatchCount)).SalaryNoteFiftySevenText = "" & TextHelper.Generate_Random_Characters()
+                            Sections(CDbl(InitialMatchCount)).SalaryNoteFiftyEightText = "" & TextHelper.Generate_Random_Characters()
+                            Sections(CDbl(InitialMatchCount)).SalaryNoteFiftyNineText = "" & TextHelper.Generate_Random_Characters()
+                            Sections(CDbl(InitialMatchCount)).SalaryNoteSixtyText = "" & TextHelper.Generate_Random_Characters()
+                            Sections(CDbl(InitialMatchCount)).SalaryNoteSixtyOneText = "" & TextHelper.Generate_Random_Characters()
+                            Sections(CDbl(InitialMatchCount)).SalaryNoteSixtyTwoText = "" & TextHelper.Generate_Random_Characters()
                         End If
                         InitialMatchCount = InitialMatchCount + 1
                     End If

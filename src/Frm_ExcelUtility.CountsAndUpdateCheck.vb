@@ -50,7 +50,7 @@ Partial Public Class Frm_ExcelUtility
         Else
             AppStartup.SummarySheet = wk.Worksheets("TDS_Deposited")
         End If
-        Dim salar_last As Integer = CInt(AppStartup.SummarySheet.GetDataRange.BottomRowIndex)
+        Dim salar_last As Integer = AppStartup.SummarySheet.GetDataRange.BottomRowIndex
 
         If AppStartup.DownloadUrl = "24Q" Then
         ElseIf AppStartup.DownloadUrl = "27Q" Then

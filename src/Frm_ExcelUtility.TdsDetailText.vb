@@ -242,7 +242,7 @@ Partial Public Class Frm_ExcelUtility
 
                     ' Only rows whose column 11 equals CurrentQtr produce output. A blank column
                     ' 11 reads as 0 and matches only when CurrentQtr is 0.
-                    If Val(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 11).DisplayText & "") = CInt(CurrentQtr) Then
+                    If Val(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 11).DisplayText & "") = CurrentQtr Then
 
                         ' The message shows the quarter parsed from Form281Date and the line
                         ' number about to be written.
