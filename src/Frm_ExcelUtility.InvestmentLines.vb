@@ -14,14 +14,14 @@ Partial Public Class Frm_ExcelUtility
     ''' Builds one tab-separated line for each AuditSections entry whose Code263 equals the first
     ''' argument, and returns them joined. If nothing matches, the result is an empty string.
     ''' </summary>
-    Private Function BuildExportText(ByVal NewCode171 As Double, ByVal NewCode263 As Double) As String
+    Private Function BuildExportText(ByVal matchCode As Double, ByVal ordinal As Double) As String
         Dim NewLine As String
         Dim sTable As StringBuilder = New StringBuilder()
         Dim objFSO As Scripting.FileSystemObject = New Scripting.FileSystemObject()
         Try
             Dim i As Double
             For i = 0 To UBound(AppStartup.AuditSections)
-                If AppStartup.AuditSections(i).Code263 = NewCode171 Then
+                If AppStartup.AuditSections(i).Code263 = matchCode Then
                     NewLine = ""
                     ' GrossIncome is not reset here, so serials continue from earlier builds. For
                     ' example, two earlier rows followed by three matches give serials 3, 4 and 5.
@@ -34,7 +34,7 @@ Partial Public Class Frm_ExcelUtility
                     _currentChallan.Code = CStr(_totalAmount)
                     NewLine = NewLine & _currentChallan.Code & TextHelper.myTabMain
                     ' The second argument goes into the fourth column as it stands, through CStr.
-                    _currentChallan.Ordinal = CStr(NewCode263)
+                    _currentChallan.Ordinal = CStr(ordinal)
                     NewLine = NewLine & _currentChallan.Ordinal & TextHelper.myTabMain
                     _currentChallan.Quantity = AppStartup.AuditSections(i).IncomeDesc
                     NewLine = NewLine & _currentChallan.Quantity & TextHelper.myTabMain
