@@ -21,12 +21,12 @@ Partial Public Class Frm_ExcelUtility
 
     ''' <summary>
     ''' Builds one export line for each row whose column 8 is positive and whose column 18 equals
-    ''' RunningNumber. The scan starts at row index 2 and runs until totalrow or the first blank
+    ''' challanSerial. The scan starts at row index 2 and runs until totalrow or the first blank
     ''' row. Rows with column 8 zero or less are never exported; subject to the _isConsolidated and
     ''' PanMissing test, they are appended to Sections instead. Each returned line ends with
     ''' Environment.NewLine.
     ''' </summary>
-    Private Function BuildExportText(ByVal RunningNumber As Integer, ByVal Token As String, ByVal ProjectID As Integer, Optional ByVal ProjectName As String = "", Optional ByVal AdvanceTaxFlag As Boolean = False, Optional ByVal ExportFlag As Boolean = False) As String
+    Private Function BuildExportText(ByVal challanSerial As Integer, ByVal Token As String, ByVal lastLineNumber As Integer, Optional ByVal ProjectName As String = "", Optional ByVal AdvanceTaxFlag As Boolean = False, Optional ByVal ExportFlag As Boolean = False) As String
         Dim strExcelOut As String
         Dim FinancialYear As Double
         Dim IntSerialNo As Integer
@@ -39,8 +39,8 @@ Partial Public Class Frm_ExcelUtility
             Dim CleanText As String
             Dim STRTokenNumber As New System.Text.StringBuilder
             FinancialYear = 1
-            ' A ProjectID of 4 gives 5 as the first line number.
-            RowCounter.GrossIncome = ProjectID + 1
+            ' A lastLineNumber of 4 gives 5 as the first line number.
+            RowCounter.GrossIncome = lastLineNumber + 1
             IntSerialNo = CInt(RowCounter.GrossIncome)
             Dim fs As New Scripting.FileSystemObject
             Dim WordIndex As Double
@@ -79,7 +79,7 @@ Partial Public Class Frm_ExcelUtility
                             ' This uses the current RowCounter.GrossIncome, which advances only
                             ' for exported lines, so the entry carries the number the next
                             ' exported line will get. IntSerialNo, shown in the message above,
-                            ' advances per zero-tax row instead. With ProjectID 4, two zero-tax
+                            ' advances per zero-tax row instead. With lastLineNumber 4, two zero-tax
                             ' rows and then an exported row, the messages show 5 and 6, both
                             ' entries hold "5", and the exported line is numbered 5.
                             Sections(InitialMatchCount)._salaryNoteTwentyOneText = CStr(RowCounter.GrossIncome) & TextHelper.getdatacode()
@@ -208,9 +208,9 @@ Partial Public Class Frm_ExcelUtility
                         Exit For
                     End If
 
-                    ' Val of an empty column 18 is 0, so a RunningNumber of 0 selects rows whose
+                    ' Val of an empty column 18 is 0, so a challanSerial of 0 selects rows whose
                     ' column 18 is blank.
-                    If Val(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 18).DisplayText & "") = RunningNumber Then
+                    If Val(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 18).DisplayText & "") = challanSerial Then
 
                         ' These form-level fields are shared by every exported row. Each row
                         ' overwrites them, and only the concatenated line below keeps their
@@ -302,7 +302,7 @@ Partial Public Class Frm_ExcelUtility
                         ' over the whole line, including the name text already stripped above.
                         STRTokenNumber.Append(AppStartup.ReplaceText(AppStartup.ReplaceText(AppStartup.ReplaceText(_salaryNoteTwentyOneText & _salaryNoteTwentyTwoText & _salaryNoteTwentyThreeText & _salaryNoteTwentyFourText & _salaryNoteTwentyFiveText & _salaryNoteTwentySixText & _salaryNoteTwentySevenText & _salaryNoteTwentyEightText & _salaryNoteTwentyNineText & _salaryNoteThirtyText & _salaryNoteThirtyOneText & _salaryNoteThirtyTwoText & _salaryNoteThirtyThreeText & _salaryNoteThirtyFourText & _salaryNoteThirtyFiveText & _salaryNoteThirtySixText & _salaryNoteThirtySevenText & _salaryNoteThirtyEightText & _salaryNoteThirtyNineText & _salaryNoteFortyText & _salaryNoteFortyOneText & _salaryNoteFortyTwoText & _salaryNoteFortyThreeText & _salaryNoteFortyFourText & _salaryNoteFortyFiveText & _salaryNoteFortySixText & _salaryNoteFortySevenText & _salaryNoteFortyEightText & _salaryNoteFortyNineText & _salaryNoteFiftyText & _salaryNoteFiftyOneText & _salaryNoteFiftyTwoText & _salaryNoteFiftyThreeText & SectionTitle & _salaryNoteFiftyFiveText & _salaryNoteFiftySixText & _salaryNoteFiftySevenText & _salaryNoteFiftyEightText & _salaryNoteFiftyNineText & _salaryNoteSixtyText & _salaryNoteSixtyOneText & _salaryNoteSixtyTwoText, StringDecoder.ReadString(83859), ""), StringDecoder.ReadString(85778), ""), StringDecoder.ReadString(83862), "") & System.Environment.NewLine)
 
-                        ' Line numbers run consecutively from ProjectID + 1, one per exported
+                        ' Line numbers run consecutively from lastLineNumber + 1, one per exported
                         ' line. FinancialYear counts exported lines starting from 1, and
                         ' _excessAmount ends as that count plus one, so after three lines both
                         ' hold 4.

@@ -4,10 +4,10 @@ Partial Public Class Frm_ExcelUtility
     Inherits System.Windows.Forms.Form
     ''' <summary>
     ''' Builds one text line per spreadsheet row that has a positive amount and whose column 18
-    ''' equals inCust, numbering lines from FCount + 1. Rows with no positive amount go into
+    ''' equals challanSerial, numbering lines from lastLineNumber + 1. Rows with no positive amount go into
     ''' Sections instead. Returns the joined lines, or Nothing if any cell fails to convert.
     ''' </summary>
-    Private Function BuildReportText3(inCust As Integer, inDateTo As String, FCount As Integer, _
+    Private Function BuildReportText3(challanSerial As Integer, inDateTo As String, lastLineNumber As Integer, _
                                   Optional inDateFrom As String = "", _
                                   Optional istrTANFrom As Boolean = False, _
                                   Optional istrCheckMonthYear As Boolean = False) As String
@@ -23,9 +23,9 @@ Partial Public Class Frm_ExcelUtility
             Dim strWords As String
             Dim str As New System.Text.StringBuilder()
             blnShow = 1
-            ' Record numbers continue after FCount earlier records, so the first written row is
-            ' numbered FCount + 1.
-            RowCounter.GrossIncome = FCount + 1
+            ' Record numbers continue after lastLineNumber earlier records, so the first written row is
+            ' numbered lastLineNumber + 1.
+            RowCounter.GrossIncome = lastLineNumber + 1
             Dim FSO As New Scripting.FileSystemObject
             Dim intWord As Double
             ' Reading starts at row index 2 and ends at the last row of the data range. The
@@ -53,7 +53,7 @@ Partial Public Class Frm_ExcelUtility
                     ReDim Preserve Sections(InitialMatchCount)
                     ' A collected row takes the current record number but does not advance it, so
                     ' it carries the same number as the next row written to the output. With
-                    ' FCount = 5 and a collected row before the first written row, both show 6.
+                    ' lastLineNumber = 5 and a collected row before the first written row, both show 6.
                     Sections(InitialMatchCount)._salaryNoteTwentyOneText = CStr(RowCounter.GrossIncome) & TextHelper.FieldSeparator()
                     Sections(InitialMatchCount)._salaryNoteTwentyTwoText = StringDecoder.ReadString(961) & TextHelper.FieldSeparator()
                     Sections(InitialMatchCount)._salaryNoteTwentyThreeText = inDateTo & TextHelper.FieldSeparator()
@@ -198,9 +198,9 @@ Partial Public Class Frm_ExcelUtility
                     If Trim(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 0).DisplayText) = "" Then
                         Exit For
                     End If
-                    ' Only rows whose column 18 matches inCust are written; other rows with an
+                    ' Only rows whose column 18 matches challanSerial are written; other rows with an
                     ' amount are neither written nor collected.
-                    If Val(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 18).DisplayText & "") = inCust Then
+                    If Val(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 18).DisplayText & "") = challanSerial Then
 
                         _salaryNoteTwentyOneText = CStr(RowCounter.GrossIncome) & TextHelper.FieldSeparator()
                         _salaryNoteTwentyTwoText = StringDecoder.ReadString(961) & TextHelper.FieldSeparator()
@@ -285,7 +285,7 @@ Partial Public Class Frm_ExcelUtility
                             _salaryNoteFiftyEightText & _salaryNoteFiftyNineText & _salaryNoteSixtyText & _salaryNoteSixtyOneText & _salaryNoteSixtyTwoText, _
                             StringDecoder.ReadString(83859), ""), StringDecoder.ReadString(85778), ""), StringDecoder.ReadString(83862), "") & Environment.NewLine)
                         ' The record number and the entry count move together and only for written
-                        ' rows. After three written rows with FCount = 5, GrossIncome is 9 and
+                        ' rows. After three written rows with lastLineNumber = 5, GrossIncome is 9 and
                         ' blnShow is 4.
                         RowCounter.GrossIncome = RowCounter.GrossIncome + 1
                         blnShow = blnShow + 1 'This is the count of the total entries

@@ -14,10 +14,10 @@ Partial Public Class Frm_ExcelUtility
 #Region "  Download V 2.2 Format Solve New Edition"
     ''' <summary>
     ''' Builds one text record per SummarySheet row whose column 8 is above zero and whose column 18
-    ''' matches lngComp. Zero-deduction rows are collected into Sections instead and never reach the
+    ''' matches challanSerial. Zero-deduction rows are collected into Sections instead and never reach the
     ''' returned text. If no row qualifies, the result is an empty string.
     ''' </summary>
-    Private Function BuildExportText2(ByVal lngComp As Integer, ByVal CommonFilter As String, ByVal CommonPeriod As Integer, Optional ByVal Remark As String = "", Optional ByVal blnZeroFill2 As Boolean = False, Optional ByVal chkHoldZeroPers As Boolean = False) As String
+    Private Function BuildExportText2(ByVal challanSerial As Integer, ByVal CommonFilter As String, ByVal lastLineNumber As Integer, Optional ByVal Remark As String = "", Optional ByVal blnZeroFill2 As Boolean = False, Optional ByVal chkHoldZeroPers As Boolean = False) As String
 
         Try
 
@@ -27,9 +27,9 @@ Partial Public Class Frm_ExcelUtility
             Dim boolZeroTDS As Boolean = False
             Dim sb As New System.Text.StringBuilder()
             IntNo = 1
-            ' Line numbers start one past CommonPeriod and are reset on every call. For example, 4
+            ' Line numbers start one past lastLineNumber and are reset on every call. For example, 4
             ' gives 5, 6 and 7 for three exported rows.
-            RowCounter.GrossIncome = CommonPeriod + 1
+            RowCounter.GrossIncome = lastLineNumber + 1
             Dim FSO As New Scripting.FileSystemObject
             Dim i As Double
 
@@ -205,7 +205,7 @@ Partial Public Class Frm_ExcelUtility
 
                     ' Val reads only the leading number, so "12A" in column 18 matches company 12
                     ' and a blank cell matches company 0.
-                    If Val(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 18).DisplayText) = lngComp Then
+                    If Val(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 18).DisplayText) = challanSerial Then
 
                         _salaryNoteTwentyOneText = CStr(RowCounter.GrossIncome) & TextHelper.NewLineConst
                         _salaryNoteTwentyTwoText = StringDecoder.ReadString(961) & TextHelper.NewLineConst
@@ -330,8 +330,8 @@ Partial Public Class Frm_ExcelUtility
                         sb.Append(AppStartup.ReplaceText(AppStartup.ReplaceText(AppStartup.ReplaceText(_salaryNoteTwentyOneText & _salaryNoteTwentyTwoText & _salaryNoteTwentyThreeText & _salaryNoteTwentyFourText & _salaryNoteTwentyFiveText & _salaryNoteTwentySixText & _salaryNoteTwentySevenText & _salaryNoteTwentyEightText & _salaryNoteTwentyNineText & _salaryNoteThirtyText & _salaryNoteThirtyOneText & _salaryNoteThirtyTwoText & _salaryNoteThirtyThreeText & _salaryNoteThirtyFourText & _salaryNoteThirtyFiveText & _salaryNoteThirtySixText & _salaryNoteThirtySevenText & _salaryNoteThirtyEightText & _salaryNoteThirtyNineText & _salaryNoteFortyText & _salaryNoteFortyOneText & _salaryNoteFortyTwoText & _salaryNoteFortyThreeText & _salaryNoteFortyFourText & _salaryNoteFortyFiveText & _salaryNoteFortySixText & _salaryNoteFortySevenText & _salaryNoteFortyEightText & _salaryNoteFortyNineText & _salaryNoteFiftyText & _salaryNoteFiftyOneText & _salaryNoteFiftyTwoText & _salaryNoteFiftyThreeText & SectionTitle & _salaryNoteFiftyFiveText & _salaryNoteFiftySixText & _salaryNoteFiftySevenText & _salaryNoteFiftyEightText & _salaryNoteFiftyNineText & _salaryNoteSixtyText & _salaryNoteSixtyOneText & _salaryNoteSixtyTwoText, StringDecoder.ReadString(83859), ""), StringDecoder.ReadString(85778), ""), StringDecoder.ReadString(83862), "") & Environment.NewLine)
 
                         ' ErrorFlag counts exported rows only when the version is above 2012 and
-                        ' lngComp equals TaxRate minus 2.
-                        If CDbl(AppStartup.VersionText) > 2012 And lngComp = AppStartup.TaxRate - 2 Then
+                        ' challanSerial equals TaxRate minus 2.
+                        If CDbl(AppStartup.VersionText) > 2012 And challanSerial = AppStartup.TaxRate - 2 Then
                             RowCounter.ErrorFlag += 1
                         End If
                         ' IntNo and the line number advance only for exported rows. After three

@@ -6,10 +6,10 @@ Partial Public Class Frm_ExcelUtility
 
     ''' <summary>
     ''' Builds one delimited line for each summary row whose column 8 amount is positive and whose
-    ''' column 18 value equals amt. The lines are returned joined together. If anything throws, the
+    ''' column 18 value equals challanSerial. The lines are returned joined together. If anything throws, the
     ''' lines built so far are dropped and the function returns Nothing.
     ''' </summary>
-    Private Function BuildReportText2(ByVal amt As Integer, ByVal totamount As String, ByVal RowEffected As Integer, Optional ByVal Invfilenm As String = "", Optional ByVal matchdeducteecode As Boolean = False, Optional ByVal ChkAllzero As Boolean = False) As String
+    Private Function BuildReportText2(ByVal challanSerial As Integer, ByVal totamount As String, ByVal lastLineNumber As Integer, Optional ByVal Invfilenm As String = "", Optional ByVal matchdeducteecode As Boolean = False, Optional ByVal ChkAllzero As Boolean = False) As String
         Dim i As Int32 = 0
         Try
 
@@ -22,8 +22,8 @@ Partial Public Class Frm_ExcelUtility
 
             bankAmt = 1
 
-            ' GrossIncome is the running line number across calls and starts one past RowEffected.
-            RowCounter.GrossIncome = RowEffected + 1
+            ' GrossIncome is the running line number across calls and starts one past lastLineNumber.
+            RowCounter.GrossIncome = lastLineNumber + 1
 
             Dim FSO As Scripting.FileSystemObject
             FSO = New Scripting.FileSystemObject
@@ -80,7 +80,7 @@ Partial Public Class Frm_ExcelUtility
                     If Trim(AppStartup.SummarySheet.Cells(i, 0).DisplayText) = "" Then
                         Exit For
                     Else
-                        If Val(AppStartup.SummarySheet.Cells(i, 18).DisplayText & "") = amt Then
+                        If Val(AppStartup.SummarySheet.Cells(i, 18).DisplayText & "") = challanSerial Then
 
                             AppStartup.ShowWaitMessage(StringDecoder.ReadString(86221) & totamountnew & StringDecoder.ReadString(86244) & RowCounter.GrossIncome)
 

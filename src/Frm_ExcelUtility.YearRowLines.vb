@@ -5,12 +5,12 @@ Partial Public Class Frm_ExcelUtility
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Builds one text line per sheet row whose column 18 equals FinYear and whose column 8 is
+    ''' Builds one text line per sheet row whose column 18 equals challanSerial and whose column 8 is
     ''' positive, then appends a summary block when the year and template state call for one. Any
     ''' exception shows a message box, and the return value is then Nothing, so lines already built
     ''' are lost.
     ''' </summary>
-    Private Function BuildReport2(ByVal FinYear As Integer, ByVal Header As String, ByVal RowNo As Integer, Optional ByVal _salaryRevisionText As String = "", Optional ByVal _hasHeader As Boolean = False, Optional ByVal _isConsolidated As Boolean = False) As String
+    Private Function BuildReport2(ByVal challanSerial As Integer, ByVal Header As String, ByVal RowNo As Integer, Optional ByVal _salaryRevisionText As String = "", Optional ByVal _hasHeader As Boolean = False, Optional ByVal _isConsolidated As Boolean = False) As String
         Dim neededcodes As Integer
         Dim ctr As Double
         Dim checkNoCheq As Boolean
@@ -80,7 +80,7 @@ Partial Public Class Frm_ExcelUtility
                         Exit For
                     End If
 
-                    If Val(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 18).DisplayText & "") = FinYear Then
+                    If Val(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 18).DisplayText & "") = challanSerial Then
 
                         AppStartup.ShowWaitMessage(StringDecoder.ReadString(86221) & neededcodes & StringDecoder.ReadString(86244) & RowCounter.GrossIncome)
 
@@ -220,7 +220,7 @@ Partial Public Class Frm_ExcelUtility
 
                         ' Counts emitted rows only for the year TaxRate - 2; the summary test
                         ' below relies on this count.
-                        If CDbl(AppStartup.VersionText) > 2012 And FinYear = AppStartup.TaxRate - 2 Then
+                        If CDbl(AppStartup.VersionText) > 2012 And challanSerial = AppStartup.TaxRate - 2 Then
                             RowCounter.ErrorFlag += 1
                         End If
 
@@ -232,7 +232,7 @@ Partial Public Class Frm_ExcelUtility
                 End If
             Next
 
-            If _isTemplateLoaded And CDbl(AppStartup.VersionText) > 2012 And FinYear = AppStartup.TaxRate - 2 Then
+            If _isTemplateLoaded And CDbl(AppStartup.VersionText) > 2012 And challanSerial = AppStartup.TaxRate - 2 Then
                 If RowCounter.ErrorFlag = 0 Then
                     ' With no counted rows the summary is given 1 instead of the leftover counter.
                     _excessAmount = 1
