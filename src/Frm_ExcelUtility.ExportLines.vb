@@ -316,7 +316,7 @@ Partial Public Class Frm_ExcelUtility
         Catch ex As Exception
             ' Any failing conversion in any row ends the whole run here. strExcelOut is then never
             ' assigned, so the function returns Nothing rather than the lines built so far.
-            Dim msgresult As MsgBoxResult = MsgBox(ex.Message.ToString)
+            MsgBox(ex.Message.ToString)
         End Try
         Return strExcelOut
     End Function

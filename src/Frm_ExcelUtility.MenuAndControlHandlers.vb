@@ -99,7 +99,7 @@ Partial Public Class Frm_ExcelUtility
                             End If
                         Next foundCell
                         CType(AppStartup.SourceWorkbook, DevExpress.Utils.IBatchUpdateable).EndUpdate()
-                        Dim mssg As MsgBoxResult = MsgBox("Data deleted Sucessfully !", MsgBoxStyle.OkOnly)
+                        MsgBox("Data deleted Sucessfully !", MsgBoxStyle.OkOnly)
                     End If
                 ElseIf AppStartup.DownloadUrl = "SERVICE" Then
                     CType(AppStartup.SummarySheet.AutoFilter, DevExpress.Spreadsheet.AutoFilterBase).Disable()
@@ -151,7 +151,7 @@ Partial Public Class Frm_ExcelUtility
                     End If
                     CType(AppStartup.SourceWorkbook, DevExpress.Utils.IBatchUpdateable).EndUpdate()
                     updateStarted = False
-                    Dim mssg As MsgBoxResult = MsgBox("Data deleted Sucessfully !", MsgBoxStyle.OkOnly)
+                    MsgBox("Data deleted Sucessfully !", MsgBoxStyle.OkOnly)
                 End If
             Catch ex As Exception
                 MsgBox(ex.Message)
@@ -179,7 +179,7 @@ Partial Public Class Frm_ExcelUtility
     Private Sub CloseCellEditorOnClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles SpreadsheetControl2.Leave
         ' When focus leaves the second control, any open cell edit is committed in the default
         ' mode.
-        Dim discardChanges As Boolean = SpreadsheetControl2.CloseCellEditor(DevExpress.XtraSpreadsheet.CellEditorEnterValueMode.[Default])
+        SpreadsheetControl2.CloseCellEditor(DevExpress.XtraSpreadsheet.CellEditorEnterValueMode.[Default])
     End Sub
 
     ''' <summary>

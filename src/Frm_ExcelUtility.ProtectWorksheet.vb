@@ -44,7 +44,7 @@ Partial Public Class Frm_ExcelUtility
                         ' through this branch must reach it.
                         AppStartup.SourceWorkbook.BeginUpdate()
                         If AppStartup.ReportSheet.IsProtected = True Then
-                            Dim status As Boolean = AppStartup.ReportSheet.Unprotect(StringDecoder.ReadString(31643))
+                            AppStartup.ReportSheet.Unprotect(StringDecoder.ReadString(31643))
                             ' Locked only takes effect while the sheet is protected. Protecting
                             ' again afterwards leaves this range editable and keeps other locked
                             ' cells closed.
@@ -90,7 +90,7 @@ Partial Public Class Frm_ExcelUtility
                         AppStartup.SourceWorkbook.BeginUpdate()
 
                         If AppStartup.ReportSheet.IsProtected = True Then
-                            Dim sta As Boolean = AppStartup.ReportSheet.Unprotect(StringDecoder.ReadString(31643))
+                            AppStartup.ReportSheet.Unprotect(StringDecoder.ReadString(31643))
                             AppStartup.ReportSheet.Range(synNextRow).Protection.Locked = False
                             AppStartup.ReportSheet.Range(synNextRow).FillColor = Color.LightGreen
                             AppStartup.ReportSheet.Protect(StringDecoder.ReadString(31643), DevExpress.Spreadsheet.WorksheetProtectionPermissions.Default)
@@ -108,7 +108,7 @@ Partial Public Class Frm_ExcelUtility
             AppStartup.WriteLog(StringDecoder.ReadString(31538), StringDecoder.ReadString(92594), StringDecoder.ReadString(30708))
         Catch ex As Exception
             ' Any failure is only shown to the user, and the closing log line is skipped.
-            Dim ans As Microsoft.VisualBasic.MsgBoxResult = MsgBox(ex.Message.ToString)
+            MsgBox(ex.Message.ToString)
         End Try
     End Sub
 

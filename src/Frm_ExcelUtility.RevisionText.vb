@@ -346,7 +346,7 @@ Partial Public Class Frm_ExcelUtility
 
             ' Control falls out of the Try with no Return, so the function returns Nothing after
             ' the message.
-            Dim MSG As MsgBoxResult = MsgBox(ex.Message.ToString)
+            MsgBox(ex.Message.ToString)
         End Try
 
     End Function

@@ -127,7 +127,7 @@ Partial Public Class Frm_ExcelUtility
                 AppStartup.WriteLog(StringDecoder.ReadString(90619) + _deducteePanText, "", "")
                 StartInfo.FileName = _deducteePanText
                 StartInfo.WindowStyle = ProcessWindowStyle.Normal
-                Dim newProc As Process = Process.Start(StartInfo)
+                Process.Start(StartInfo)
             Else
                 StartInfo.FileName = _employeePanText
                 StartInfo.WindowStyle = ProcessWindowStyle.Normal

@@ -164,12 +164,12 @@ Partial Public Class Frm_ExcelUtility
                     AppStartup.CloseWaitMessage()
                 End Try
                 _lastSaveSucceeded = True
-                Dim result As MsgBoxResult = MsgBox("Data Save succesfully...")
+                MsgBox("Data Save succesfully...")
             End If
 
         Catch ex As Exception
 
-            Dim result As MsgBoxResult = MsgBox(ex.Message.ToString)
+            MsgBox(ex.Message.ToString)
         End Try
     End Sub
 

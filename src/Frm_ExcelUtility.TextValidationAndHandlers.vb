@@ -122,7 +122,7 @@ Partial Public Class Frm_ExcelUtility
                     AppStartup.ErrorText = oFile1.FileName
                 End If
                 If Len(AppStartup.ErrorText) <= 0 Then
-                    Dim Result As MsgBoxResult = MsgBox("You have not selected the CPJ file!!!.", MsgBoxStyle.OkOnly)
+                    MsgBox("You have not selected the CPJ file!!!.", MsgBoxStyle.OkOnly)
                     Exit Sub
                 Else
                     ' The chosen CPJ path is written into the sheet so it is kept with the
@@ -209,7 +209,7 @@ Partial Public Class Frm_ExcelUtility
         AppStartup.WriteLog("Loading Template Document", StringDecoder.ReadString(29042), StringDecoder.ReadString(90972))
 
         ' The load result is not checked, and the template is always read as macro-enabled xlsx.
-        Dim abc As Boolean = SpreadsheetControl1.Document.LoadDocument(AppStartup.ActiveFilePath, DevExpress.Spreadsheet.DocumentFormat.Xlsm)
+        SpreadsheetControl1.Document.LoadDocument(AppStartup.ActiveFilePath, DevExpress.Spreadsheet.DocumentFormat.Xlsm)
         GC.Collect()
 
         AppStartup.WriteLog("Loaded Template Document", StringDecoder.ReadString(29042), StringDecoder.ReadString(90972))
@@ -303,9 +303,8 @@ Partial Public Class Frm_ExcelUtility
     ''' the About dialog modally.
     ''' </summary>
     Private Sub ShowAboutForm(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Click
-        Dim MsgBoxResult As DialogResult
         AppStartup.AboutForm = New FormAbout()
-        MsgBoxResult = AppStartup.AboutForm.ShowDialog()
+        AppStartup.AboutForm.ShowDialog()
 
     End Sub
 #End Region
