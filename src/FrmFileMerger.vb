@@ -65,7 +65,7 @@ Public Class FrmFileMerger
             FN1 = txtFile1.Text
             FN2 = txtFile2.Text
             If FN1 = "" Or FN2 = "" Then
-                Dim X As MsgBoxResult = MsgBox("Please Select File 1 Or File 2", MsgBoxStyle.Information)
+                MsgBox("Please Select File 1 Or File 2", MsgBoxStyle.Information)
                 Exit Sub
             End If
 
@@ -151,7 +151,7 @@ Public Class FrmFileMerger
             txtFile1.Text = ""
             txtFile2.Text = ""
             AppStartup.CloseWaitMessage()
-            Dim XXX As MsgBoxResult = MsgBox("Merge Successfully Completed " & vbCrLf & strRemark, MsgBoxStyle.Information)
+            MsgBox("Merge Successfully Completed " & vbCrLf & strRemark, MsgBoxStyle.Information)
             If System.IO.File.Exists(My.Application.Info.DirectoryPath & "\toCopy.Key") Then
                 FileCopy(My.Application.Info.DirectoryPath & "\toCopy.Key", p1 & "\toCopy.Key")
             End If
@@ -204,7 +204,7 @@ Public Class FrmFileMerger
         End If
 
         If oDlg.FileName = "" Then
-            Dim X As MsgBoxResult = MsgBox("No File Selected")
+            MsgBox("No File Selected")
             Exit Sub
         End If
 
@@ -920,7 +920,7 @@ Public Class FrmFileMerger
             TDSFileName_Step2 = "wscript.exe " & Chr(34) & RowCounter.ReplaceStr(strScript) & Chr(34)
         End If
 
-        Dim Z As Integer = Shell(TDSFileName_Step2, AppWinStyle.NormalFocus)
+        Shell(TDSFileName_Step2, AppWinStyle.NormalFocus)
         ' DeleteAllFiles and Timer1 derive the INP name from this value.
         strInputFile = strOUTPUT
 
@@ -950,7 +950,7 @@ Public Class FrmFileMerger
 
         strmread1.Close()
 
-        Dim Msg As MsgBoxResult = MsgBox(IntCount)
+        MsgBox(IntCount)
 
     End Function
 

@@ -47,7 +47,7 @@ Public Class FrmVideo
                         IO.File.Delete(FileName1)
                         Activation.AppStartup.DownloadVideoForm = New Frm_DownloadVideo
                         Activation.AppStartup.DownloadVideoForm.SetOption(Language)
-                        Dim Ress3 As DialogResult = Activation.AppStartup.DownloadVideoForm.ShowDialog
+                        Activation.AppStartup.DownloadVideoForm.ShowDialog()
                         Activation.AppStartup.DownloadVideoForm.Close()
                     Catch ex As Exception
                         MessageBox.Show("Error in deleting file")
@@ -129,7 +129,7 @@ Public Class FrmVideo
             Me.Close()
 
         Catch ex As Exception
-            Dim Ress4 As MsgBoxResult = MsgBox(ex.Message.ToString)
+            MsgBox(ex.Message.ToString)
         End Try
     End Sub
 

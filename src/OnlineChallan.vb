@@ -45,7 +45,7 @@ Public Class OnlineChallan
             Dim strDomain As String = ""
 
             ' Read Setting from Xml 
-            Dim returnSucess = ReadProxySettings(Application.StartupPath, strProxyName, intPortNo, strUser, strPass)
+            ReadProxySettings(Application.StartupPath, strProxyName, intPortNo, strUser, strPass)
             If (strProxyName.Trim.Length > 0) Then
                 Dim strSProxy As String = IIf(strProxyName.ToLower.StartsWith("http://"), "", "http://") & strProxyName & IIf(intPortNo > 0, ":" & intPortNo.ToString(), "")
 
@@ -362,7 +362,7 @@ Public Class OnlineChallan
             Dim strDomain As String = ""
 
             ' Read Setting from Xml 
-            Dim returnSucess = ReadProxySettings(Application.StartupPath, strProxyName, intPortNo, strUser, strPass)
+            ReadProxySettings(Application.StartupPath, strProxyName, intPortNo, strUser, strPass)
             If (strProxyName.Trim.Length > 0) Then
                 Dim strSProxy As String = IIf(strProxyName.ToLower.StartsWith("http://"), "", "http://") & strProxyName & IIf(intPortNo > 0, ":" & intPortNo.ToString(), "")
 
@@ -542,7 +542,7 @@ Public Class OnlineChallan
                 ' when IsLocalCSIExist accepts it. downlComplete stays False on this path.
                 If Not (IsLocalCSIExist(strtan)) Or AppStartup.RetryCount < 4 Then
 
-                    Dim DR5 As DialogResult = MessageBox.Show("Limit exceeded for downloading CSI.Please try after 2 hours.", "Download Csi file", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    MessageBox.Show("Limit exceeded for downloading CSI.Please try after 2 hours.", "Download Csi file", MessageBoxButtons.OK, MessageBoxIcon.Error)
 
                     Return
                 Else
