@@ -927,9 +927,7 @@ L0:
     ''' becomes "Q12020Return".
     ''' </summary>
     Function glb_validfilename(ByVal fname As String) As String
-        Dim retval As String
-        retval = Replace(Replace(Replace(Replace(Replace(Replace(Replace(Replace(Replace(Replace(Replace(fname, ":", ""), "?", ""), "/", ""), ">", ""), "<", ""), "*", ""), "!", ""), "_", ""), "^", ""), "\", ""), " ", "")
-        Return retval
+        Return Replace(Replace(Replace(Replace(Replace(Replace(Replace(Replace(Replace(Replace(Replace(fname, ":", ""), "?", ""), "/", ""), ">", ""), "<", ""), "*", ""), "!", ""), "_", ""), "^", ""), "\", ""), " ", "")
     End Function
 
     ''' <summary>

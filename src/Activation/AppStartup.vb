@@ -139,8 +139,7 @@ Module AppStartup
     End Sub
 
     Public Function GetBuildVersion() As Double
-        Dim value As Double = 2.176
-        Return value
+        Return 2.176
     End Function
 
     Public Function ReadDefaultPath() As String
@@ -702,8 +701,7 @@ L0:
     End Function
 
     Public Function RemoveInvalidChars(ByVal text As String) As String
-        Dim cleaned As String = Replace(Replace(Replace(Replace(Replace(Replace(Replace(Replace(Replace(Replace(Replace(text, StringDecoder.ReadString(6524), ""), StringDecoder.ReadString(96721), ""), StringDecoder.ReadString(356), ""), StringDecoder.ReadString(96724), ""), StringDecoder.ReadString(96727), ""), StringDecoder.ReadString(20720), ""), StringDecoder.ReadString(96730), ""), StringDecoder.ReadString(96733), ""), StringDecoder.ReadString(206), ""), StringDecoder.ReadString(17030), ""), StringDecoder.ReadString(29794), "")
-        Return cleaned
+        Return Replace(Replace(Replace(Replace(Replace(Replace(Replace(Replace(Replace(Replace(Replace(text, StringDecoder.ReadString(6524), ""), StringDecoder.ReadString(96721), ""), StringDecoder.ReadString(356), ""), StringDecoder.ReadString(96724), ""), StringDecoder.ReadString(96727), ""), StringDecoder.ReadString(20720), ""), StringDecoder.ReadString(96730), ""), StringDecoder.ReadString(96733), ""), StringDecoder.ReadString(206), ""), StringDecoder.ReadString(17030), ""), StringDecoder.ReadString(29794), "")
     End Function
 
     Public Function GetWindowsVersionName() As String
@@ -756,8 +754,7 @@ L0:
     End Function
 
     Public Function ReplaceText(ByRef text As String, ByRef findText As String, ByRef replacement As String) As Object
-        Dim result As Object = Replace(text, findText, replacement, 1, -1, CompareMethod.Text)
-        Return result
+        Return Replace(text, findText, replacement, 1, -1, CompareMethod.Text)
     End Function
 
     Public Function PadLeftTo(ByVal text As String, ByVal width As Integer) As String
