@@ -192,7 +192,7 @@ Public Class FrmFileMerger
             Exit Sub
         End If
 
-        txtFile1.Text = oDlg.FileName.ToString
+        txtFile1.Text = oDlg.FileName
 
     End Sub
 
@@ -208,7 +208,7 @@ Public Class FrmFileMerger
             Exit Sub
         End If
 
-        txtFile2.Text = oDlg.FileName.ToString
+        txtFile2.Text = oDlg.FileName
     End Sub
 
     ''' <summary>

@@ -129,7 +129,7 @@ Public Class FrmVideo
             Me.Close()
 
         Catch ex As Exception
-            MsgBox(ex.Message.ToString)
+            MsgBox(ex.Message)
         End Try
     End Sub
 
@@ -139,7 +139,7 @@ Public Class FrmVideo
             Me.Close()
 
         Catch ex As Exception
-            MsgBox(ex.Message.ToString)
+            MsgBox(ex.Message)
         End Try
     End Sub
 End Class

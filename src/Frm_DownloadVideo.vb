@@ -70,7 +70,7 @@ Public Class Frm_DownloadVideo
             ' empty proxy.xml leads to ResetProxy.
             If proxyname.Length > 0 And port > 0 Then
                 ' The password is not written to the log.
-                Activation.AppStartup.WriteLog("proxy name port", Me.Name, "proxy name:" & proxyname.ToString & " Port:  " & port.ToString & " ID: " & ID)
+                Activation.AppStartup.WriteLog("proxy name port", Me.Name, "proxy name:" & proxyname & " Port:  " & port.ToString & " ID: " & ID)
                 proxy.setProxy(proxyname, port, ID, pass)
             Else
                 proxy.ResetProxy()
@@ -119,7 +119,7 @@ Public Class Frm_DownloadVideo
 
             getproxySetting(Windows.Forms.Application.StartupPath, proxyname, port, ID, pass)
             If proxyname.Length > 0 And port > 0 Then
-                Activation.AppStartup.WriteLog("proxy name port", Me.Name, "proxy name:" & proxyname.ToString & " Port:  " & port.ToString & " ID: " & ID)
+                Activation.AppStartup.WriteLog("proxy name port", Me.Name, "proxy name:" & proxyname & " Port:  " & port.ToString & " ID: " & ID)
                 proxy.setProxy(proxyname, port, ID, pass)
             Else
                 proxy.ResetProxy()

@@ -238,7 +238,7 @@ Module MdlMain
             ' error message. That is why it is checked with File.Exists before use.
             Dim JavaPath As String = GetCommandOutputNew("cmd", "/c where java")
 
-            CreateLog("JavaPath =" + JavaPath.ToString, "MdlMain", "ValidateFVU")
+            CreateLog("JavaPath =" + JavaPath, "MdlMain", "ValidateFVU")
             If Not File.Exists(JavaPath) Then
                 FinishWaiting()
                 MessageBox.Show("Java may not installed in your system.Please install and try again.")
@@ -251,7 +251,7 @@ Module MdlMain
             ' single arguments.
             si.Arguments = "-jar  """ & JarUtilityPath & """ """ & TextFilepath & """ """ & errpath & """ """ & fvuFilePath & """ ""0"" """ & GetFVUVersion() & """" & " ""0"" """ & TDSCSIFile & """ """ & Consolidatefile & """"
             si.WindowStyle = ProcessWindowStyle.Hidden
-            CreateLog("Argument =" + si.Arguments.ToString, "MdlMain", "ValidateFVU")
+            CreateLog("Argument =" + si.Arguments, "MdlMain", "ValidateFVU")
             Dim p As New Process() With {.StartInfo = si}
             p.Start()
             p.WaitForExit()
@@ -261,7 +261,7 @@ Module MdlMain
             p.Dispose()
         Catch ex As Exception
             FinishWaiting()
-            CreateLog("Exception=" + ex.Message.ToString, "MdlMain", "ValidateFVU")
+            CreateLog("Exception=" + ex.Message, "MdlMain", "ValidateFVU")
         End Try
         Return IsValidate
     End Function
@@ -290,7 +290,7 @@ Module MdlMain
             Try
                 Result = proc.StandardOutput.ReadLine()
             Catch ex As Exception
-                CreateLog("StandardError Exception = " & ex.Message.ToString, "mdl_GlobalFunction", "GetCommandOutputNew")
+                CreateLog("StandardError Exception = " & ex.Message, "mdl_GlobalFunction", "GetCommandOutputNew")
                 Result = proc.StandardError.ReadLine()
             End Try
 
@@ -299,7 +299,7 @@ Module MdlMain
             End If
         Catch ex As Exception
             FinishWaiting()
-            CreateLog("Exception = " & ex.Message.ToString, "mdl_GlobalFunction", "GetCommandOutputNew")
+            CreateLog("Exception = " & ex.Message, "mdl_GlobalFunction", "GetCommandOutputNew")
             Result = ex.Message
         End Try
         Return IIf(Result Is Nothing, String.Empty, Result).ToString
@@ -396,7 +396,7 @@ Module MdlMain
 
             End If
         Catch ex As Exception
-            MsgBox(ex.Message.ToString)
+            MsgBox(ex.Message)
         End Try
 
     End Sub
@@ -585,7 +585,7 @@ Module MdlMain
         Try
             FinishWaiting()
         Catch ex As Exception
-            MsgBox(ex.Message.ToString)
+            MsgBox(ex.Message)
         End Try
 
     End Sub
@@ -597,7 +597,7 @@ Module MdlMain
     ''' </summary>
     Private Sub compareXML()
 
-        Dim TmpFirstPath As String = CStr(Application.StartupPath + "\" & "Config\WebeTDSExcel.xml")
+        Dim TmpFirstPath As String = Application.StartupPath + "\" & "Config\WebeTDSExcel.xml"
         Dim SecondPath As String = Nothing
         Try
             ' When PortTransfer.dll exists, SecondPath stays Nothing, the load below fails,
@@ -617,8 +617,8 @@ Module MdlMain
             Try
                 objxmlDoc.Load(SecondPath)
             Catch ex As Exception
-                If File.Exists(CStr(Application.StartupPath + "\" & "Direct.txt")) Then
-                    File.Delete(CStr(Application.StartupPath + "\" & "Direct.txt"))
+                If File.Exists(Application.StartupPath + "\" & "Direct.txt") Then
+                    File.Delete(Application.StartupPath + "\" & "Direct.txt")
                 End If
                 Exit Sub
             End Try
@@ -630,8 +630,8 @@ Module MdlMain
                 End If
 
             Catch ex As Exception
-                If File.Exists(CStr(Application.StartupPath + "\" & "Direct.txt")) Then
-                    File.Delete(CStr(Application.StartupPath + "\" & "Direct.txt"))
+                If File.Exists(Application.StartupPath + "\" & "Direct.txt") Then
+                    File.Delete(Application.StartupPath + "\" & "Direct.txt")
                 End If
                 Exit Sub
             End Try
@@ -655,12 +655,12 @@ Module MdlMain
             glb_ver = varclient
             ' A staged ExcelLiveupdate1.exe replaces the updater here, before any prompt, so the
             ' copy that runs later is the newest one.
-            If (File.Exists(CStr(Application.StartupPath + "\" & "ExcelLiveupdate1.exe"))) Then
-                If (File.Exists(CStr(Application.StartupPath + "\" & "ExcelLiveupdate.exe"))) Then
-                    File.Delete(CStr(Application.StartupPath + "\" & "ExcelLiveupdate.exe"))
+            If (File.Exists(Application.StartupPath + "\" & "ExcelLiveupdate1.exe")) Then
+                If (File.Exists(Application.StartupPath + "\" & "ExcelLiveupdate.exe")) Then
+                    File.Delete(Application.StartupPath + "\" & "ExcelLiveupdate.exe")
                 End If
-                File.Copy((CStr(Application.StartupPath + "\" & "ExcelLiveupdate1.exe")), (CStr(Application.StartupPath + "\" & "ExcelLiveupdate.exe")))
-                File.Delete(CStr(Application.StartupPath + "\" & "ExcelLiveupdate1.exe"))
+                File.Copy((Application.StartupPath + "\" & "ExcelLiveupdate1.exe"), (Application.StartupPath + "\" & "ExcelLiveupdate.exe"))
+                File.Delete(Application.StartupPath + "\" & "ExcelLiveupdate1.exe")
             End If
             If IsUpdateNeeded Then
                 Dim dr As DialogResult
@@ -673,7 +673,7 @@ Module MdlMain
                 If dr = System.Windows.Forms.DialogResult.Yes Then
                     ' Direct.txt is written empty as a marker before the updater starts. The
                     ' failure paths above delete it.
-                    SW = New StreamWriter(CStr(Application.StartupPath + "\" & "Direct.txt"), False)
+                    SW = New StreamWriter(Application.StartupPath + "\" & "Direct.txt", False)
                     SW.Close()
                     SW = Nothing
                     Dim FN1 As String = Path.GetDirectoryName(FileName)
@@ -713,15 +713,15 @@ Module MdlMain
                         End If
                     End If
 
-                    If (File.Exists(CStr(Application.StartupPath + "\" & "ExcelLiveupdate1.exe"))) Then
-                        If (File.Exists(CStr(Application.StartupPath + "\" & "ExcelLiveupdate.exe"))) Then
-                            File.Delete(CStr(Application.StartupPath + "\" & "ExcelLiveupdate.exe"))
+                    If (File.Exists(Application.StartupPath + "\" & "ExcelLiveupdate1.exe")) Then
+                        If (File.Exists(Application.StartupPath + "\" & "ExcelLiveupdate.exe")) Then
+                            File.Delete(Application.StartupPath + "\" & "ExcelLiveupdate.exe")
                         End If
-                        File.Copy((CStr(Application.StartupPath + "\" & "ExcelLiveupdate1.exe")), (CStr(Application.StartupPath + "\" & "ExcelLiveupdate.exe")))
-                        File.Delete(CStr(Application.StartupPath + "\" & "ExcelLiveupdate1.exe"))
+                        File.Copy((Application.StartupPath + "\" & "ExcelLiveupdate1.exe"), (Application.StartupPath + "\" & "ExcelLiveupdate.exe"))
+                        File.Delete(Application.StartupPath + "\" & "ExcelLiveupdate1.exe")
                     End If
 
-                    If (File.Exists(CStr(Application.StartupPath + "\" & "ExcelLiveupdate.exe"))) Then
+                    If (File.Exists(Application.StartupPath + "\" & "ExcelLiveupdate.exe")) Then
                         Dim MyProcess() As Process
                         ' Any running updater is killed first so that only the instance started
                         ' below runs against the replaced exe.
@@ -729,11 +729,11 @@ Module MdlMain
                         For i As Integer = 0 To MyProcess.Length - 1
                             MyProcess(i).Kill()
                         Next
-                        If Not File.Exists(CStr(Application.StartupPath + "\" & "Direct.txt")) Then
-                            File.Create(CStr(Application.StartupPath + "\" & "Direct.txt"))
+                        If Not File.Exists(Application.StartupPath + "\" & "Direct.txt") Then
+                            File.Create(Application.StartupPath + "\" & "Direct.txt")
                         End If
 
-                        Process.Start(CStr(Application.StartupPath + "\" & "ExcelLiveupdate.exe"))
+                        Process.Start(Application.StartupPath + "\" & "ExcelLiveupdate.exe")
                         IsStartLiveUpdate = True
                         ' IsStartLiveUpdate records that the exit was caused by the update, not by
                         ' the user.
@@ -743,7 +743,7 @@ Module MdlMain
                 End If
             End If
         Catch ex As Exception
-            MsgBox(ex.Message.ToString)
+            MsgBox(ex.Message)
         End Try
 
 
@@ -753,19 +753,19 @@ Module MdlMain
 
             Dim SW As StreamWriter
 
-            SW = New StreamWriter(CStr(Application.StartupPath + "\" & "Direct.txt"), False)
+            SW = New StreamWriter(Application.StartupPath + "\" & "Direct.txt", False)
             SW.Close()
             SW = Nothing
-            If (File.Exists(CStr(Application.StartupPath + "\" & "TDSLiveUpdate1.exe"))) Then
-                If (File.Exists(CStr(Application.StartupPath + "\" & "TDSLiveUpdate.exe"))) Then
-                    File.Delete(CStr(Application.StartupPath + "\" & "TDSLiveUpdate.exe"))
+            If (File.Exists(Application.StartupPath + "\" & "TDSLiveUpdate1.exe")) Then
+                If (File.Exists(Application.StartupPath + "\" & "TDSLiveUpdate.exe")) Then
+                    File.Delete(Application.StartupPath + "\" & "TDSLiveUpdate.exe")
                 End If
-                File.Copy((CStr(Application.StartupPath + "\" & "TDSLiveUpdate1.exe")), (CStr(Application.StartupPath + "\" & "TDSLiveUpdate.exe")))
-                File.Delete(CStr(Application.StartupPath + "\" & "TDSLiveUpdate1.exe"))
+                File.Copy((Application.StartupPath + "\" & "TDSLiveUpdate1.exe"), (Application.StartupPath + "\" & "TDSLiveUpdate.exe"))
+                File.Delete(Application.StartupPath + "\" & "TDSLiveUpdate1.exe")
             End If
 
 
-            If (File.Exists(CStr(Application.StartupPath + "\" & "TDSLiveUpdate.exe"))) Then
+            If (File.Exists(Application.StartupPath + "\" & "TDSLiveUpdate.exe")) Then
                 Dim MyProcess() As Process
                 MyProcess = Process.GetProcessesByName("TDSLiveUpdate")
                 For i As Integer = 0 To MyProcess.Length - 1
@@ -774,11 +774,11 @@ Module MdlMain
                 ' End stops the process at once, skipping the normal form shutdown, so the updater
                 ' can replace the running files. If no updater exe is present this returns
                 ' normally.
-                Process.Start(CStr(Application.StartupPath + "\" & "TDSLiveUpdate.exe"))
+                Process.Start(Application.StartupPath + "\" & "TDSLiveUpdate.exe")
                 End
             End If
         Catch ex As Exception
-            CreateLog("Error : " + ex.Message.ToString, "mdlMain", "StartLiveUpdate")
+            CreateLog("Error : " + ex.Message, "mdlMain", "StartLiveUpdate")
         End Try
     End Sub
 
@@ -795,7 +795,7 @@ Module MdlMain
             Process.Start(patchUpdate)
             End
         Catch ex As Exception
-            CreateLog("Error : " + ex.Message.ToString, "mdlMain", "StartPatchDounloader")
+            CreateLog("Error : " + ex.Message, "mdlMain", "StartPatchDounloader")
         End Try
     End Sub
     ''' <summary>

@@ -141,7 +141,7 @@ Public Class OnlineChallan
             Return imgCaptcha
         Catch ex As Exception
             AppStartup.CloseWaitMessage()
-            status = ex.Message.ToString()
+            status = ex.Message
         End Try
         Return Nothing
 
@@ -274,7 +274,7 @@ Public Class OnlineChallan
             Me.HttpReq.KeepAlive = False
             ' Form body with the user-typed captcha, the TAN and the date parts. The captcha must
             ' come from the LoadCaptcha call that created _cookieContn.
-            Me.strURL = System.Convert.ToString(System.Convert.ToString(System.Convert.ToString(System.Convert.ToString(System.Convert.ToString(System.Convert.ToString(System.Convert.ToString(System.Convert.ToString(System.Convert.ToString(System.Convert.ToString(System.Convert.ToString(System.Convert.ToString(StringDecoder.ReadString(7546)) & CSICaptcha & StringDecoder.ReadString(7571)) & strTanNo & StringDecoder.ReadString(7588)) & strChallanMonthFromDate & StringDecoder.ReadString(7621)) & strChallanDateFromDate & StringDecoder.ReadString(7654)) & strChallanYearFromDate & StringDecoder.ReadString(7687)) & strChallanDateToDate & StringDecoder.ReadString(7716)) & strChallanMonthToDate & StringDecoder.ReadString(7745)) & strChallanYearToDate & StringDecoder.ReadString(7774)) & strChallanMonthFromDate & StringDecoder.ReadString(7821)) & strChallanDateFromDate & StringDecoder.ReadString(7868)) & strChallanDateToDate & StringDecoder.ReadString(7911)) & strChallanMonthToDate & StringDecoder.ReadString(7954)
+            Me.strURL = StringDecoder.ReadString(7546) & CSICaptcha & StringDecoder.ReadString(7571) & strTanNo & StringDecoder.ReadString(7588) & strChallanMonthFromDate & StringDecoder.ReadString(7621) & strChallanDateFromDate & StringDecoder.ReadString(7654) & strChallanYearFromDate & StringDecoder.ReadString(7687) & strChallanDateToDate & StringDecoder.ReadString(7716) & strChallanMonthToDate & StringDecoder.ReadString(7745) & strChallanYearToDate & StringDecoder.ReadString(7774) & strChallanMonthFromDate & StringDecoder.ReadString(7821) & strChallanDateFromDate & StringDecoder.ReadString(7868) & strChallanDateToDate & StringDecoder.ReadString(7911) & strChallanMonthToDate & StringDecoder.ReadString(7954)
             AppStartup.WriteLog("Posting Data : " & Me.strURL, StringDecoder.ReadString(6450), StringDecoder.ReadString(7201))
             Application.DoEvents()
 
@@ -431,7 +431,7 @@ Public Class OnlineChallan
                 Me.HttpReq.Proxy = web_proxy
             End If
             Me.HttpReq.KeepAlive = False
-            Me.strURL = System.Convert.ToString(System.Convert.ToString(System.Convert.ToString(System.Convert.ToString(System.Convert.ToString(System.Convert.ToString(System.Convert.ToString(System.Convert.ToString(System.Convert.ToString(System.Convert.ToString(System.Convert.ToString(System.Convert.ToString(StringDecoder.ReadString(7546)) & CSICaptcha & StringDecoder.ReadString(7571)) & strTanNo & StringDecoder.ReadString(7588)) & strChallanMonthFromDate & StringDecoder.ReadString(7621)) & strChallanDateFromDate & StringDecoder.ReadString(7654)) & strChallanYearFromDate & StringDecoder.ReadString(7687)) & strChallanDateToDate & StringDecoder.ReadString(7716)) & strChallanMonthToDate & StringDecoder.ReadString(7745)) & strChallanYearToDate & StringDecoder.ReadString(7774)) & strChallanMonthFromDate & StringDecoder.ReadString(7821)) & strChallanDateFromDate & StringDecoder.ReadString(7868)) & strChallanDateToDate & StringDecoder.ReadString(7911)) & strChallanMonthToDate & StringDecoder.ReadString(8119)
+            Me.strURL = StringDecoder.ReadString(7546) & CSICaptcha & StringDecoder.ReadString(7571) & strTanNo & StringDecoder.ReadString(7588) & strChallanMonthFromDate & StringDecoder.ReadString(7621) & strChallanDateFromDate & StringDecoder.ReadString(7654) & strChallanYearFromDate & StringDecoder.ReadString(7687) & strChallanDateToDate & StringDecoder.ReadString(7716) & strChallanMonthToDate & StringDecoder.ReadString(7745) & strChallanYearToDate & StringDecoder.ReadString(7774) & strChallanMonthFromDate & StringDecoder.ReadString(7821) & strChallanDateFromDate & StringDecoder.ReadString(7868) & strChallanDateToDate & StringDecoder.ReadString(7911) & strChallanMonthToDate & StringDecoder.ReadString(8119)
             AppStartup.WriteLog("Posting Data : " & Me.strURL, StringDecoder.ReadString(6450), StringDecoder.ReadString(7201))
             Application.DoEvents()
 
@@ -496,7 +496,7 @@ Public Class OnlineChallan
             Dim str_content As IO.StreamReader
             str_content = New IO.StreamReader(str_filepath)
             Dim data As String
-            data = str_content.ReadToEnd.ToString()
+            data = str_content.ReadToEnd
             str_content.Close()
 
             If data.Contains("You do not have permission to access this page.") Then

@@ -267,7 +267,7 @@ Module AppStartup
                 End If
             End If
         Catch ex As Exception
-            MsgBox(ex.Message.ToString)
+            MsgBox(ex.Message)
         End Try
     End Sub
 
@@ -416,7 +416,7 @@ Module AppStartup
             ApplyDownloadedUpdate()
             CloseWaitMessage()
         Catch ex As Exception
-            MsgBox(ex.Message.ToString)
+            MsgBox(ex.Message)
         End Try
     End Sub
 
@@ -525,7 +525,7 @@ Module AppStartup
                 End If
             End If
         Catch ex As Exception
-            MsgBox(ex.Message.ToString)
+            MsgBox(ex.Message)
         End Try
     End Sub
 
@@ -548,7 +548,7 @@ Module AppStartup
                 End
             End If
         Catch ex As Exception
-            WriteLog(StringDecoder.ReadString(96249) + ex.Message.ToString, StringDecoder.ReadString(95195), StringDecoder.ReadString(96266))
+            WriteLog(StringDecoder.ReadString(96249) + ex.Message, StringDecoder.ReadString(95195), StringDecoder.ReadString(96266))
         End Try
     End Sub
 
@@ -557,7 +557,7 @@ Module AppStartup
             Process.Start(New ProcessStartInfo() With {.FileName = Application.StartupPath + StringDecoder.ReadString(96297), .Arguments = StringDecoder.ReadString(96338), .WindowStyle = ProcessWindowStyle.Normal})
             End
         Catch ex As Exception
-            WriteLog(StringDecoder.ReadString(96249) + ex.Message.ToString, StringDecoder.ReadString(95195), StringDecoder.ReadString(96357))
+            WriteLog(StringDecoder.ReadString(96249) + ex.Message, StringDecoder.ReadString(95195), StringDecoder.ReadString(96357))
         End Try
     End Sub
 
