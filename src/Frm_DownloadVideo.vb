@@ -190,8 +190,7 @@ Public Class Frm_DownloadVideo
             ' Waits up to 3000 ms, and status 0 is IPStatus.Success. A thrown exception, such as a
             ' failed name lookup, falls through to the web download check.
             Dim reply As Net.NetworkInformation.PingReply = isconnect.Send(HostName, 3000)
-            Dim intpingStatus As Integer = CInt(reply.Status)
-            If intpingStatus = 0 Then
+            If reply.Status = Net.NetworkInformation.IPStatus.Success Then
                 blnval = True
             End If
         Catch
