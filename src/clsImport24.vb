@@ -28,12 +28,12 @@ Public Class clsImport24
     ''' </summary>
     Public Function Newconsolfile() As Boolean
         Dim Hederrec As String
-        Dim WideSeperator As Int64
+        Dim firstDigit As Int64
         Hederrec = lastRowValue
         ' Left returns text that Val converts to Int64. A first character that is not a digit
         ' gives 0, so the character itself is also compared with "0".
-        WideSeperator = Val(Microsoft.VisualBasic.Left(Hederrec, 1))
-        If Len(Hederrec) = 15 And WideSeperator = 0 And Microsoft.VisualBasic.Left(Hederrec, 1) = "0" Then
+        firstDigit = Val(Microsoft.VisualBasic.Left(Hederrec, 1))
+        If Len(Hederrec) = 15 And firstDigit = 0 And Microsoft.VisualBasic.Left(Hederrec, 1) = "0" Then
             Newconsolfile = True
         Else : Newconsolfile = False
         End If

@@ -188,52 +188,52 @@ Module AppStartup
                 If File.Exists(Left(systemPath, 2) + StringDecoder.ReadString(95340)) Then
                     value = 12
                 Else
-                    Dim installPath As Object = CallByName(CreateObject(StringDecoder.ReadString(13661)), StringDecoder.ReadString(13688), CallType.Get, StringDecoder.ReadString(95393))
-                    If installPath = StringDecoder.ReadString(95454) Then
+                    Dim registeredVersion As Object = CallByName(CreateObject(StringDecoder.ReadString(13661)), StringDecoder.ReadString(13688), CallType.Get, StringDecoder.ReadString(95393))
+                    If registeredVersion = StringDecoder.ReadString(95454) Then
                         value = 11
-                    ElseIf installPath = StringDecoder.ReadString(95493) Then
+                    ElseIf registeredVersion = StringDecoder.ReadString(95493) Then
                         value = 8
-                    ElseIf installPath = StringDecoder.ReadString(95532) Then
+                    ElseIf registeredVersion = StringDecoder.ReadString(95532) Then
                         value = 9
-                    ElseIf installPath = StringDecoder.ReadString(95571) Then
+                    ElseIf registeredVersion = StringDecoder.ReadString(95571) Then
                         value = 10
-                    ElseIf installPath = StringDecoder.ReadString(95612) Then
+                    ElseIf registeredVersion = StringDecoder.ReadString(95612) Then
                         value = 11
-                    ElseIf installPath = StringDecoder.ReadString(95653) Then
+                    ElseIf registeredVersion = StringDecoder.ReadString(95653) Then
                         value = 12
-                    ElseIf installPath = StringDecoder.ReadString(95694) Then
+                    ElseIf registeredVersion = StringDecoder.ReadString(95694) Then
                         value = 14
-                    ElseIf installPath = StringDecoder.ReadString(95735) Then
+                    ElseIf registeredVersion = StringDecoder.ReadString(95735) Then
                         value = 15
-                    ElseIf installPath = StringDecoder.ReadString(95776) Then
+                    ElseIf registeredVersion = StringDecoder.ReadString(95776) Then
                         value = 16
-                    ElseIf installPath = StringDecoder.ReadString(95817) Then
+                    ElseIf registeredVersion = StringDecoder.ReadString(95817) Then
                         value = 17
                     End If
                 End If
             ElseIf File.Exists(systemPath + StringDecoder.ReadString(95858)) Then
                 value = 12
             Else
-                Dim installPath As Object = CallByName(CreateObject(StringDecoder.ReadString(13661)), StringDecoder.ReadString(13688), CallType.Get, StringDecoder.ReadString(95393))
-                If installPath = StringDecoder.ReadString(95454) Then
+                Dim registeredVersion As Object = CallByName(CreateObject(StringDecoder.ReadString(13661)), StringDecoder.ReadString(13688), CallType.Get, StringDecoder.ReadString(95393))
+                If registeredVersion = StringDecoder.ReadString(95454) Then
                     value = 11
-                ElseIf installPath = StringDecoder.ReadString(95493) Then
+                ElseIf registeredVersion = StringDecoder.ReadString(95493) Then
                     value = 8
-                ElseIf installPath = StringDecoder.ReadString(95532) Then
+                ElseIf registeredVersion = StringDecoder.ReadString(95532) Then
                     value = 9
-                ElseIf installPath = StringDecoder.ReadString(95571) Then
+                ElseIf registeredVersion = StringDecoder.ReadString(95571) Then
                     value = 10
-                ElseIf installPath = StringDecoder.ReadString(95612) Then
+                ElseIf registeredVersion = StringDecoder.ReadString(95612) Then
                     value = 11
-                ElseIf installPath = StringDecoder.ReadString(95653) Then
+                ElseIf registeredVersion = StringDecoder.ReadString(95653) Then
                     value = 12
-                ElseIf installPath = StringDecoder.ReadString(95694) Then
+                ElseIf registeredVersion = StringDecoder.ReadString(95694) Then
                     value = 14
-                ElseIf installPath = StringDecoder.ReadString(95735) Then
+                ElseIf registeredVersion = StringDecoder.ReadString(95735) Then
                     value = 15
-                ElseIf installPath = StringDecoder.ReadString(95776) Then
+                ElseIf registeredVersion = StringDecoder.ReadString(95776) Then
                     value = 16
-                ElseIf installPath = StringDecoder.ReadString(95817) Then
+                ElseIf registeredVersion = StringDecoder.ReadString(95817) Then
                     value = 17
                 End If
             End If
