@@ -1,4 +1,4 @@
-' The program's settings (My.MySettings); Frm_ExcelUtility.167 reads dbc367, the name of the
+' The program's settings (My.MySettings); Frm_ExcelUtility.BuildRecordText reads dbc367, the name of the
 ' data table's column that its row filter looks at.
 Namespace My
     <Global.System.Configuration.SettingsProvider(GetType(Global.System.Configuration.LocalFileSettingsProvider))>
