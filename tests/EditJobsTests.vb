@@ -38,7 +38,7 @@ Public Class EditJobsTests
         Return ws
     End Function
 
-    ''' <summary>A function key released on the window: the form's KeyUp handler (Frm.ExcelUtility.vb).</summary>
+    ''' <summary>A function key released on the window: the form's KeyUp handler (Frm_ExcelUtility.HandleKeyUp.vb).</summary>
     Private Shared Sub Key(f As Frm, k As Keys)
         Raise(f, "OnKeyUp", New KeyEventArgs(k))
     End Sub
