@@ -84,9 +84,9 @@ Public Class EditJobsTests
                End Sub)
     End Sub
 
-    ' Add rows: F2 on the salary sheet of the year (UpdateWorksheetByYear 26), then the Add menu item on
+    ' Add rows: F2 on the salary sheet of the year (UpdateWorksheetByYear), then the Add menu item on
     ' "Deductee List": each adds a numbered row, its input cells unlocked and light green, the FY column
-    ' unlocked, and the sheet protected again. F2 on the deductee sheet (FillNumberedRows 29) marks the
+    ' unlocked, and the sheet protected again. F2 on the deductee sheet (FillNumberedRows) marks the
     ' new row, then stops on its hidden range address (S36612), shows the error and ends its batch update
     ' (the sheet repaints again). F2 on the challan sheet (RefreshReportSheet
     ' 34) refuses unless B16 is S34644/S34677 and the year 2012 or earlier.
@@ -124,9 +124,9 @@ Public Class EditJobsTests
         End Sub, "1")
     End Sub
 
-    ' Modify a row: F3 on the deductee sheet (HighlightEditableCells 30) marks the row modified (S28448
-    ' in column AC) and ends its batch update; F3 on a salary row that was not added (FillNextRowFromTemplate 28) only shows S48966.
-    ' Modify on the challan sheet (UpdateRowLockState 35) stops with an error here, and still ends its
+    ' Modify a row: F3 on the deductee sheet (HighlightEditableCells) marks the row modified (S28448
+    ' in column AC) and ends its batch update; F3 on a salary row that was not added (FillNextRowFromTemplate) only shows S48966.
+    ' Modify on the challan sheet (UpdateRowLockState) stops with an error here, and still ends its
     ' batch update and leaves the sheet protected.
     <Fact>
     Public Sub ModifyRow_F3()
@@ -147,7 +147,7 @@ Public Class EditJobsTests
         End Sub)
     End Sub
 
-    ' Delete a row: F4 on the deductee sheet (DeleteRowOnClick 31) deletes an added row (marker S28087 in
+    ' Delete a row: F4 on the deductee sheet (DeleteRowOnClick) deletes an added row (marker S28087 in
     ' column AC) and protects the sheet; a row without the marker is refused with S49259.
     <Fact>
     Public Sub DeleteRow_F4()
@@ -165,7 +165,7 @@ Public Class EditJobsTests
         End Sub)
     End Sub
 
-    ' Mark a row: F5 on a salary row (AppendDataRowByYear 205) marks it old (S28199 in column CO);
+    ' Mark a row: F5 on a salary row (AppendDataRowByYear) marks it old (S28199 in column CO);
     ' F5 on an added row (S28087) is refused with S48861.
     ' (Here the append's range addresses are made of hidden-string tokens, which are no A1 addresses, so
     ' the append then fails and the key handler shows that error; the row is marked and not refused.)
@@ -185,7 +185,7 @@ Public Class EditJobsTests
 
     ' PAN modify: F6 on the deductee sheet opens GroupBox5 with the row's PAN and the names holding it;
     ' BtnOK writes the new PAN into those rows and closes it; BtnPanClose closes it unchanged. F6 on
-    ' the salary sheet (DeleteRowOnSheet 36) deletes the row of "Deductee List" marked TRUE.
+    ' the salary sheet (DeleteRowOnSheet) deletes the row of "Deductee List" marked TRUE.
     <Fact>
     Public Sub PanModify_F6()
         WithWindow(TypeExcel, Sub(f, a)
@@ -213,7 +213,7 @@ Public Class EditJobsTests
         End Sub)
     End Sub
 
-    ' Delete blank added rows: F7 (DeleteBlankAddedRecordMenuItem, RemoveMatchingEmptyRows 37) for the
+    ' Delete blank added rows: F7 (DeleteBlankAddedRecordMenuItem, RemoveMatchingEmptyRows) for the
     ' type compared in plain text: added rows ("-Kolkata", AC "Searchstring") with column E blank go;
     ' the rest stay.
     <Fact>
@@ -239,11 +239,11 @@ Public Class EditJobsTests
         End Sub)
     End Sub
 
-    ' Delete all within a challan: the main menu's item (FilterAndHighlightMatches 207) for SERVICE:
+    ' Delete all within a challan: the main menu's item (FilterAndHighlightMatches) for SERVICE:
     ' rows with the challan number lose their amounts, get yellow K:M and E:F and "NO" in AC. F8
     ' (HandleKeyDown) for the token type asks for the challan, switches to S29541, stops on a hidden
     ' range address and ends its batch update; the challan
-    ' menu's item (ApplyFilterFromInput 67) for AORTDS likewise.
+    ' menu's item (ApplyFilterFromInput) for AORTDS likewise.
     <Fact>
     Public Sub DeleteAllWithinChallan_F8()
         WithWindow("SERVICE", Sub(f, a)
@@ -344,7 +344,7 @@ Public Class EditJobsTests
         End Sub)
     End Sub
 
-    ' Sheet behaviour: a right click opens the sheet's context menu (OnSheetMouseUp 206); a left click none.
+    ' Sheet behaviour: a right click opens the sheet's context menu (OnSheetMouseUp); a left click none.
     <Fact>
     Public Sub RightClick_OpensSheetMenu()
         WithWindow(TypeExcel, Sub(f, a)
@@ -359,7 +359,7 @@ Public Class EditJobsTests
         End Sub)
     End Sub
 
-    ' Sheet behaviour: ActiveSheetChanged (201) lays out the window for the sheet.
+    ' Sheet behaviour: ActiveSheetChanged lays out the window for the sheet.
     <Fact>
     Public Sub ActiveSheetChanged_LaysOut()
         WithWindow(TypeExcel, Sub(f, a)
@@ -376,7 +376,7 @@ Public Class EditJobsTests
         End Sub)
     End Sub
 
-    ' Sheet behaviour: CellValueChanged (198) protects an open S29541 sheet after an edit.
+    ' Sheet behaviour: CellValueChanged protects an open S29541 sheet after an edit.
     <Fact>
     Public Sub CellValueChanged_ProtectsSheet()
         WithWindow(TypeExcel3, Sub(f, a)
@@ -394,7 +394,7 @@ Public Class EditJobsTests
         End Sub)
     End Sub
 
-    ' Sheet behaviour: KeyPress (203) on the "Data" sheet of type "sal": Tab goes back to column B of the row
+    ' Sheet behaviour: KeyPress on the "Data" sheet of type "sal": Tab goes back to column B of the row
     ' (row 3 at least); a lowercase "n" is not typed.
     <Fact>
     Public Sub KeyPressTab_GoesToColumnB()

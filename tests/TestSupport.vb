@@ -34,8 +34,8 @@ End Module
 
 ''' <summary>
 ''' The workbook a user starts from, in its plainest working form: every sheet the start, import
-''' and layout code looks up (Excel_Load 38, ImportExcelFile3 4, ImportExcelFile 6, ImportDataFile 8,
-''' FillDeducteeCombo 39, ApplySheetProtectionMode 197, FillReportSheet 19) for every form type, with
+''' and layout code looks up (Excel_Load, ImportExcelFile3, ImportExcelFile, ImportDataFile,
+''' FillDeducteeCombo, ApplySheetProtectionMode, FillReportSheet) for every form type, with
 ''' the deductor's details and a few challan and deductee rows. More than five sheets, because
 ''' FillDeducteeCombo reads Worksheets(4).
 ''' </summary>
@@ -48,7 +48,7 @@ Public Module TestWorkbook
     ''' S30733 (ImportExcelFile, Excel_Load default branch), DedRecSumm, ChallanDetails (FillDeducteeCombo).</summary>
     Public ReadOnly Property DeducteeSheets As String() = {T(29541), T(30733), "DedRecSumm", "ChallanDetails"}
     ''' <summary>Archive sheets ImportExcelFile3 shows or hides by year, the sheet S31610, and SALES_REGISTER, which
-    ''' every key press in the sheet protects again (OnKeyDownProtectSheet 207).</summary>
+    ''' every key press in the sheet protects again (OnKeyDownProtectSheet).</summary>
     Public ReadOnly Property OtherSheets As String() = {T(29630), T(29663), T(29700), T(31610), "SALES_REGISTER"}
 
     Public Function Create(path As String, Optional challans As Integer = 2, Optional deductees As Integer = 3) As String
@@ -107,7 +107,7 @@ End Module
 ''' <summary>
 ''' A text return file in the layout the importers split: one record a line, field 0 the line
 ''' number, field 1 the record type, each field followed by TextHelper's separator (the last one
-''' too), as CreateBatchHeader (140) writes its lines.
+''' too), as CreateBatchHeader writes its lines.
 ''' </summary>
 Public Class ReturnFile
     Private ReadOnly _lines As New List(Of String)
@@ -343,7 +343,7 @@ Public Module MainWindow
     Public Function Open(workbook As String, textFile As String, formType As String) As Global.ExcelTestVB.Frm_ExcelUtility
         Dim f As New Global.ExcelTestVB.Frm_ExcelUtility()
         f.SendOption(workbook, textFile, formType)
-        ' OnFormLoad (41) starts Timer1; its first tick (195) turns it off, loads the workbook,
+        ' OnFormLoad starts Timer1; its first tick turns it off, loads the workbook,
         ' imports when a text file is given, and lays out the sheets.
         f.Show()
         Ui.PumpUntil(Function() Not f.Timer1.Enabled)

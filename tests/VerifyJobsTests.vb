@@ -254,7 +254,7 @@ Public Class VerifyJobsTests
         End Sub)
     End Sub
 
-    ' Verify behind the gate, S18055 return: ValidateWorksheetData (76) leaves the user's quarter and
+    ' Verify behind the gate, S18055 return: ValidateWorksheetData leaves the user's quarter and
     ' month-end cells (F, G, N) of Sheet2's rows as they are; with B4 blank and B5 filled it marks B4
     ' and skips the checks. Sheet2 ends protected again either way.
     <Fact>
@@ -287,7 +287,7 @@ Public Class VerifyJobsTests
         End Sub)
     End Sub
 
-    ' Generate the text file behind the gate, S18055 return of 2018 or later: ImportWorksheetRows4 (72)
+    ' Generate the text file behind the gate, S18055 return of 2018 or later: ImportWorksheetRows4
     ' stops on the first row of S67152 here (a column it names in plain text is not in the table),
     ' shows the error and still ends its batch update.
     <Fact>
