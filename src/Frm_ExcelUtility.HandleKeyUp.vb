@@ -182,7 +182,7 @@ Partial Public Class Frm_ExcelUtility
                         AppStartup.SourceWorkbook.EndUpdate()
 
                         ' Shown even when no row matched.
-                        Dim dr As MsgBoxResult = MsgBox(StringDecoder.ReadString(66903), , )
+                        MsgBox(StringDecoder.ReadString(66903), , )
 
                     End If
 
@@ -383,7 +383,7 @@ Partial Public Class Frm_ExcelUtility
 
                         AppStartup.SourceWorkbook.EndUpdate()
 
-                        Dim dr As MsgBoxResult = MsgBox(StringDecoder.ReadString(66903), , )
+                        MsgBox(StringDecoder.ReadString(66903), , )
 
                     Else
                         AppStartup.SourceWorkbook.EndUpdate()
