@@ -59,7 +59,7 @@ Public Class VerifyJobsTests
     End Sub
 
     ' Verify data behind the gate (IsInitialized set, so VerifyData_Brasatia_ETDS asks for no licence): the
-    ' wrongly written date is marked red and listed; once mended, the sheet verifies with no errors
+    ' wrongly written date is marked red and listed; once corrected, the sheet verifies with no errors
     ' (the red fill stays: the date check only ever sets it).
     ' (The offer to write the text file follows inline in BtnVerify_Click, after the gate.)
     <Fact>
