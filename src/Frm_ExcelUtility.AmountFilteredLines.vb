@@ -430,7 +430,7 @@ Partial Public Class Frm_ExcelUtility
             ' loop, in which case the message shows blanks. The counter was raised before the line
             ' was built, so it gives the number of the failing line.
             MsgBox(StringDecoder.ReadString(85633) & CStr(RowCounter.GrossIncome) & StringDecoder.ReadString(76794) & If(row Is Nothing, "", row(StringDecoder.ReadString(57820))) & StringDecoder.ReadString(76829) & If(row Is Nothing, "", row(StringDecoder.ReadString(57719))) & StringDecoder.ReadString(76854) & ex.Message, MsgBoxStyle.OkOnly)
-            AppStartup.WriteLog(ex.Message.ToString(), StringDecoder.ReadString(85437) & AppStartup.DownloadUrl, StringDecoder.ReadString(85706))
+            AppStartup.WriteLog(ex.Message, StringDecoder.ReadString(85437) & AppStartup.DownloadUrl, StringDecoder.ReadString(85706))
         End Try
 
     End Function

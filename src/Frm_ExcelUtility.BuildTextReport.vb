@@ -522,7 +522,7 @@ Partial Public Class Frm_ExcelUtility
             ' That Rate may belong to the previous row if the failure came early in the current
             ' one.
             MsgBox(LicenseValidator.CharIndex & StringDecoder.ReadString(85393) & RowCounter.GrossIncome & StringDecoder.ReadString(85410) & _currentDeductee.Rate, MsgBoxStyle.OkOnly)
-            AppStartup.WriteLog(ex.Message.ToString, StringDecoder.ReadString(85437) & AppStartup.DownloadUrl, StringDecoder.ReadString(85450))
+            AppStartup.WriteLog(ex.Message, StringDecoder.ReadString(85437) & AppStartup.DownloadUrl, StringDecoder.ReadString(85450))
         End Try
     End Function
 

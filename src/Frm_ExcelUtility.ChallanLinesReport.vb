@@ -237,7 +237,7 @@ Partial Public Class Frm_ExcelUtility
             ' SerialValue may still hold the previous row's value if the failure came before
             ' it was set.
             MsgBox(CStr(LicenseValidator.CharIndex) & StringDecoder.ReadString(85393) & CStr(RowCounter.GrossIncome) & StringDecoder.ReadString(85410) & _currentDeductee.SerialValue)
-            AppStartup.WriteLog(ex.Message.ToString, StringDecoder.ReadString(85437) & AppStartup.DownloadUrl, StringDecoder.ReadString(85450))
+            AppStartup.WriteLog(ex.Message, StringDecoder.ReadString(85437) & AppStartup.DownloadUrl, StringDecoder.ReadString(85450))
 
         End Try
 

@@ -389,7 +389,7 @@ Partial Public Class Frm_ExcelUtility
             CreateChallanDetails = b.ToString
         Catch ex As Exception
             ' Any exception in the run shows only its message, and the function returns Nothing.
-            MsgBox(ex.Message.ToString)
+            MsgBox(ex.Message)
         End Try
     End Function
 

@@ -244,7 +244,7 @@ Partial Public Class Frm_ExcelUtility
             CreateChallanDetails_C5_old = strResult.ToString()
 
         Catch ex As Exception
-            MsgBox(ex.Message.ToString)
+            MsgBox(ex.Message)
 
         End Try
     End Function

@@ -505,7 +505,7 @@ Partial Public Class Frm_ExcelUtility
             ' The message shows the serial counter and the current Amount so the row that failed
             ' can be located. The log entry records the active DownloadUrl.
             MsgBox(LicenseValidator.CharIndex & StringDecoder.ReadString(85393) & RowCounter.GrossIncome & StringDecoder.ReadString(85410) & _currentDeductee.Amount)
-            AppStartup.WriteLog(ex.Message.ToString, StringDecoder.ReadString(85437) & AppStartup.DownloadUrl, StringDecoder.ReadString(85450))
+            AppStartup.WriteLog(ex.Message, StringDecoder.ReadString(85437) & AppStartup.DownloadUrl, StringDecoder.ReadString(85450))
         End Try
 
     End Function

@@ -379,7 +379,7 @@ Partial Public Class Frm_ExcelUtility
             ' the caller gets Nothing and all lines built so far are dropped.
             AppStartup.CloseWaitMessage()
             MsgBox(StringDecoder.ReadString(85633) & CStr(RowCounter.GrossIncome) & StringDecoder.ReadString(76794) & If(I >= 0 AndAlso I <= UBound(AppStartup.HistorySections), AppStartup.HistorySections(I).DeducteeName, "") & StringDecoder.ReadString(76829) & If(I >= 0 AndAlso I <= UBound(AppStartup.HistorySections), AppStartup.HistorySections(I).Pan, "") & StringDecoder.ReadString(76854) & ex.Message)
-            AppStartup.WriteLog(ex.Message.ToString(), StringDecoder.ReadString(85437) & AppStartup.DownloadUrl, StringDecoder.ReadString(85706))
+            AppStartup.WriteLog(ex.Message, StringDecoder.ReadString(85437) & AppStartup.DownloadUrl, StringDecoder.ReadString(85706))
         End Try
 
         Return Result_str

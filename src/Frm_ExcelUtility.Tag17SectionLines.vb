@@ -286,7 +286,7 @@ Partial Public Class Frm_ExcelUtility
             ' The message shows the serial and count of the row being built when the error
             ' occurred.
             MsgBox(LicenseValidator.CharIndex & "Here Error !!!" & RowCounter.GrossIncome & " Sr No : " & strdeductorscount20)
-            AppStartup.WriteLog(ex.Message.ToString, "  " & AppStartup.DownloadUrl, "")
+            AppStartup.WriteLog(ex.Message, "  " & AppStartup.DownloadUrl, "")
         End Try
     End Function
 End Class
