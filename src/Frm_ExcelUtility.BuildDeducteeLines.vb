@@ -296,7 +296,7 @@ Partial Public Class Frm_ExcelUtility
         Catch ex As Exception
             ' The message shows the running record number and the in-group count reached by the
             ' failing row. The function then returns Nothing.
-            Dim result As MsgBoxResult = MsgBox(errorValue & " Error is" & RowCounter.GrossIncome & " Row No is ===>" & _currentChallan.Quantity)
+            MsgBox(errorValue & " Error is" & RowCounter.GrossIncome & " Row No is ===>" & _currentChallan.Quantity)
         End Try
 
         Return output

@@ -284,7 +284,7 @@ Partial Public Class Frm_ExcelUtility
         Catch ex As Exception
             ' The error is only displayed and is not rethrown. Callers see Nothing rather than an
             ' exception.
-            Dim mg As MsgBoxResult = MsgBox(ex.Message)
+            MsgBox(ex.Message)
         End Try
     End Function
 

@@ -9,16 +9,11 @@ Partial Public Class Frm_ExcelUtility
         ' CDR becomes text in the invariant number format, which the filter expression
         ' can parse.
         DV.RowFilter = "Challan" & " = " & CDR.ToString(System.Globalization.CultureInfo.InvariantCulture) & Activation.StringDecoder.ReadString(50406)
-        Dim ErrorCount As Integer = DV.Count
-        Dim TempcountError As Double = Val(ErrorCount)
-        Return TempcountError
+        Return DV.Count
     End Function
     Private Function FormatDateKey(ByVal sDate As Date) As String
-        Dim l As String = CStr(sDate)
-        Dim n As String
         ' Only colons and slashes are removed; spaces and other culture-dependent separators
         ' remain in the key.
-        n = Replace(Replace(CStr(sDate), ":", ""), "/", "")
-        Return n
+        Return Replace(Replace(CStr(sDate), ":", ""), "/", "")
     End Function
 End Class

@@ -430,7 +430,7 @@ Partial Public Class Frm_ExcelUtility
             AppStartup.CloseWaitMessage()
             ' writeCount is the number of lines in the current batch, and it is used here as the
             ' index into HistorySections.
-            Dim mesg As MsgBoxResult = MsgBox("Error on mProcessAllowed " & RowCounter.GrossIncome & "Challan No " & AppStartup.HistorySections(CInt(writeCount)).ChallanNo & "Challan Date " & AppStartup.HistorySections(CInt(writeCount)).ChallanDate & " Pls reprocess this month after closing revision form. Error : " & ex.Message)
+            MsgBox("Error on mProcessAllowed " & RowCounter.GrossIncome & "Challan No " & AppStartup.HistorySections(CInt(writeCount)).ChallanNo & "Challan Date " & AppStartup.HistorySections(CInt(writeCount)).ChallanDate & " Pls reprocess this month after closing revision form. Error : " & ex.Message)
         End Try
     End Function
 End Class
