@@ -65,10 +65,10 @@ Partial Public Class Frm_ExcelUtility
     End Function
     Private Function SumUnmatchedRows() As Double
         Dim Tot As Double = 0
-        Dim f2672 As DataRow() = _dataTable.Select(StringDecoder.ReadString(84917))
-        For Each row As DataRow In f2672
-            Dim amrt = (From rows In _sourceTable Where rows("DeductCode").ToString = row("C_Code_id") Select rows)
-            If amrt.Count = 0 Then
+        Dim dataRows As DataRow() = _dataTable.Select(StringDecoder.ReadString(84917))
+        For Each row As DataRow In dataRows
+            Dim matchingRows = (From rows In _sourceTable Where rows("DeductCode").ToString = row("C_Code_id") Select rows)
+            If matchingRows.Count = 0 Then
                 ' Val returns 0 for non-numeric text, so such rows add nothing.
                 Tot += Val(row(StringDecoder.ReadString(52835)))
             End If
@@ -78,9 +78,9 @@ Partial Public Class Frm_ExcelUtility
     End Function
     Private Function SumFilteredValues() As Double
         Dim CTDS As Double = 0
-        Dim f17569 As DataRow() = _dataTable.Select(StringDecoder.ReadString(84221))
-        For Each rThree As DataRow In f17569
-            CTDS += Val(rThree(StringDecoder.ReadString(52835)))
+        Dim filteredRows As DataRow() = _dataTable.Select(StringDecoder.ReadString(84221))
+        For Each filteredRow As DataRow In filteredRows
+            CTDS += Val(filteredRow(StringDecoder.ReadString(52835)))
         Next
         SumFilteredValues = CTDS
     End Function

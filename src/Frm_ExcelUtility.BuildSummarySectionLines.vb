@@ -15,15 +15,15 @@ Partial Public Class Frm_ExcelUtility
     ''' equals c_posnext, in array order. It returns Nothing if any entry fails, not a partial text.
     ''' </summary>
     Private Function BuildReport5(ByVal c_posnext As Double, ByVal c_posnow As Double, ByVal LoadYear As String, ByVal CurrentClientCode As Double) As String
-        Dim localBuildReport5 As String = Nothing
+        Dim lines As String = Nothing
         Dim strtoform As New System.Text.StringBuilder
 
-        Dim oPsFtrot As New Scripting.FileSystemObject
+        Dim fso As New Scripting.FileSystemObject
 
         ' This lookup is outside the Try, so a missing sheet goes straight to the caller with no
         ' message box.
         AppStartup.SummarySheet = AppStartup.SourceWorkbook.Worksheets(StringDecoder.ReadString(29541))
-        Dim ers4xl_Sheet2_datarange As DevExpress.Spreadsheet.Range = AppStartup.SummarySheet.GetDataRange
+        Dim dataRange As DevExpress.Spreadsheet.Range = AppStartup.SummarySheet.GetDataRange
         ' This flag is cleared on every call, even when the build later fails.
         _isTemplateLoaded = False
         Dim str_form As String
@@ -212,7 +212,7 @@ Partial Public Class Frm_ExcelUtility
                 End If
             Next
             ' The result is set only after every entry has succeeded.
-            localBuildReport5 = strtoform.ToString
+            lines = strtoform.ToString
         Catch ex As Exception
             ' The message shows the failing loop index, the running line number and the last
             ' quantity. GrossIncome stays advanced for the rows already processed, and the
@@ -220,6 +220,6 @@ Partial Public Class Frm_ExcelUtility
             MsgBox(CStr(loop_counter) + StringDecoder.ReadString(85501) + CStr(RowCounter.GrossIncome) + StringDecoder.ReadString(85520) + _currentChallan.Quantity)
         End Try
 
-        Return localBuildReport5
+        Return lines
     End Function
 End Class
