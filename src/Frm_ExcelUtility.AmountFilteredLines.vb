@@ -33,26 +33,26 @@ Partial Public Class Frm_ExcelUtility
         ' summary for this one.
         _isTemplateLoaded = False
 
-        Dim str5 As String
-        Dim cnt5 As Double
+        Dim lineText As String
+        Dim batchCount As Double
         Dim ctr As Integer = 0
 
         ctr = 0
 
         Dim row As DataRow
-        Dim IE As IEnumerable(Of DataRow)
-        Dim OE1 As IEnumerable(Of DataRow)
+        Dim orderedRows As IEnumerable(Of DataRow)
+        Dim zeroAmountRows As IEnumerable(Of DataRow)
         Dim OE As Double
 
         Try
             ' The query is deferred and runs when the loop below reads it. Rows come sorted by
             ' serial number, then by ordinal, so output order does not depend on table order.
-            IE = _sourceTable.AsEnumerable().Where(New Func(Of DataRow, Boolean)(AddressOf amountFilter.Matches)).OrderBy(New Func(Of DataRow, Integer)(AddressOf DelegateCache.Instance.ReadSerialNumber)).ThenBy(New Func(Of DataRow, Integer)(AddressOf DelegateCache.Instance.ReadOrdinal)).Select(New Func(Of DataRow, DataRow)(AddressOf DelegateCache.Instance.DeliverRow))
+            orderedRows = _sourceTable.AsEnumerable().Where(New Func(Of DataRow, Boolean)(AddressOf amountFilter.Matches)).OrderBy(New Func(Of DataRow, Integer)(AddressOf DelegateCache.Instance.ReadSerialNumber)).ThenBy(New Func(Of DataRow, Integer)(AddressOf DelegateCache.Instance.ReadOrdinal)).Select(New Func(Of DataRow, DataRow)(AddressOf DelegateCache.Instance.DeliverRow))
 
-            OE1 = _sourceTable.AsEnumerable().Where(New Func(Of DataRow, Boolean)(AddressOf DelegateCache.Instance.IsKindOneOrTwoZeroAmount)).Select(New Func(Of DataRow, DataRow)(AddressOf DelegateCache.Instance.LeadRow))
+            zeroAmountRows = _sourceTable.AsEnumerable().Where(New Func(Of DataRow, Boolean)(AddressOf DelegateCache.Instance.IsKindOneOrTwoZeroAmount)).Select(New Func(Of DataRow, DataRow)(AddressOf DelegateCache.Instance.LeadRow))
 
             ' One row with both columns zero is enough, and the loop stops there.
-            For Each r As DataRow In OE1
+            For Each r As DataRow In zeroAmountRows
                 If r(StringDecoder.ReadString(15639)) = 0 And r(StringDecoder.ReadString(58298)) = 0 Then
                     _isTemplateLoaded = True
                     Exit For
@@ -63,26 +63,26 @@ Partial Public Class Frm_ExcelUtility
             ' section.
             OE = Val(LicenseValidator.ToSafeString(_sourceTable.Compute(StringDecoder.ReadString(85555), StringDecoder.ReadString(85596))))
 
-            For Each row In IE
+            For Each row In orderedRows
                 ' Rows whose amount column differs from CustomerWiseCNo produce no line and
                 ' advance neither the row number nor the batch count.
                 If row(StringDecoder.ReadString(58298)) = CustomerWiseCNo Then
-                    str5 = ""
+                    lineText = ""
 
                     ' The counter is shared and not reset here, so line numbers continue from
                     ' earlier calls.
                     RowCounter.GrossIncome += 1
                     _currentChallan.RowNumber = CStr(RowCounter.GrossIncome)
-                    str5 = str5 & _currentChallan.RowNumber & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.RowNumber & TextHelper.Separator()
 
                     _currentChallan.Header = StringDecoder.ReadString(961)
-                    str5 = str5 & _currentChallan.Header & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Header & TextHelper.Separator()
 
                     _currentChallan.Code = CStr(_totalAmount)
-                    str5 = str5 & _currentChallan.Code & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Code & TextHelper.Separator()
 
                     _currentChallan.Ordinal = CStr(section)
-                    str5 = str5 & _currentChallan.Ordinal & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Ordinal & TextHelper.Separator()
 
                     If row(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
                         ' For this kind the quantity comes from IncrementRowCounter with the
@@ -100,36 +100,36 @@ Partial Public Class Frm_ExcelUtility
                     If RowCounter.GrossIncome = 154 Then
                         ctr = CInt(Val(_currentChallan.Quantity))
                     End If
-                    str5 = str5 & _currentChallan.Quantity & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Quantity & TextHelper.Separator()
 
                     If row(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(52093) Then
                         _currentChallan.StatusText = StringDecoder.ReadString(29815)
-                        str5 = str5 & _currentChallan.StatusText & TextHelper.Separator()
+                        lineText = lineText & _currentChallan.StatusText & TextHelper.Separator()
                     ElseIf row(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
                         _currentChallan.StatusText = StringDecoder.ReadString(34671)
-                        str5 = str5 & _currentChallan.StatusText & TextHelper.Separator()
+                        lineText = lineText & _currentChallan.StatusText & TextHelper.Separator()
                     ElseIf row(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
                         _currentChallan.StatusText = StringDecoder.ReadString(34644)
-                        str5 = str5 & _currentChallan.StatusText & TextHelper.Separator()
+                        lineText = lineText & _currentChallan.StatusText & TextHelper.Separator()
                     Else
                         _currentChallan.StatusText = ""
-                        str5 = str5 & _currentChallan.StatusText & TextHelper.Separator()
+                        lineText = lineText & _currentChallan.StatusText & TextHelper.Separator()
                     End If
 
                     _currentChallan.ShortCode = ""
-                    str5 = str5 & _currentChallan.ShortCode & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.ShortCode & TextHelper.Separator()
 
                     If row(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
                         _currentChallan.Description = ""
-                        str5 = str5 & _currentChallan.Description & TextHelper.Separator()
+                        lineText = lineText & _currentChallan.Description & TextHelper.Separator()
                     Else
                         _currentChallan.Description = Trim("" & row(StringDecoder.ReadString(57694)))
-                        str5 = str5 & _currentChallan.Description & TextHelper.Separator()
+                        lineText = lineText & _currentChallan.Description & TextHelper.Separator()
                     End If
 
                     If row(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
                         _currentChallan.Name2 = ""
-                        str5 = str5 & _currentChallan.Name2 & TextHelper.Separator()
+                        lineText = lineText & _currentChallan.Name2 & TextHelper.Separator()
                     Else
                         ' Falls back to the second name column when the first value is not found.
                         If RowExists(CStr(row(StringDecoder.ReadString(57719)))) Then
@@ -137,7 +137,7 @@ Partial Public Class Frm_ExcelUtility
                         Else
                             _currentChallan.Name2 = StripDisallowedChars(CStr(row(StringDecoder.ReadString(58553)))).Trim().ToUpper()
                         End If
-                        str5 = str5 & _currentChallan.Name2 & TextHelper.Separator()
+                        lineText = lineText & _currentChallan.Name2 & TextHelper.Separator()
                     End If
 
                     If row(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
@@ -145,14 +145,14 @@ Partial Public Class Frm_ExcelUtility
                     Else
                         _currentChallan.Owner = StripDisallowedChars(CStr(row(StringDecoder.ReadString(57719)))).Replace(StringDecoder.ReadString(29794), "").Trim().ToUpper()
                     End If
-                    str5 = str5 & _currentChallan.Owner & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Owner & TextHelper.Separator()
 
                     If row(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
                         _currentChallan.Notes = ""
                     Else
                         _currentChallan.Notes = AppStartup.FormatAmountToWidth(CStr(row(StringDecoder.ReadString(57781))), 10)
                     End If
-                    str5 = str5 & _currentChallan.Notes & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Notes & TextHelper.Separator()
 
                     ' Two kinds always take the tag from the same column. The third kind takes it
                     ' only when its other amount column is non-empty. Any other kind takes it only
@@ -170,79 +170,79 @@ Partial Public Class Frm_ExcelUtility
                     Else
                         _currentChallan.Tag = ""
                     End If
-                    str5 = str5 & _currentChallan.Tag & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Tag & TextHelper.Separator()
 
                     If row(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
                         _currentChallan.Reference = ""
-                        str5 = str5 & _currentChallan.Reference & TextHelper.Separator()
+                        lineText = lineText & _currentChallan.Reference & TextHelper.Separator()
                     Else
                         _currentChallan.Reference = StripDisallowedChars("" & row(StringDecoder.ReadString(57820)))
-                        str5 = str5 & _currentChallan.Reference & TextHelper.Separator()
+                        lineText = lineText & _currentChallan.Reference & TextHelper.Separator()
                     End If
 
                     ' Two decimals, leading zero, no parentheses, no grouping: 1234.5 becomes
                     ' "1234.50" and 0.5 becomes "0.50". Val reads non-numeric text as 0, so an
                     ' empty cell gives "0.00".
                     _currentChallan.Weight = FormatNumber(Val("" & row(StringDecoder.ReadString(15639))), 2, TriState.True, TriState.False, TriState.False)
-                    str5 = str5 & _currentChallan.Weight & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Weight & TextHelper.Separator()
 
                     _currentChallan.Width2 = FormatNumber(Val("" & row(StringDecoder.ReadString(23733))), 2, TriState.True, TriState.False, TriState.False)
-                    str5 = str5 & _currentChallan.Width2 & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Width2 & TextHelper.Separator()
 
                     _currentChallan.Height = FormatNumber(Val("" & row(StringDecoder.ReadString(52717))), 2, TriState.True, TriState.False, TriState.False)
-                    str5 = str5 & _currentChallan.Height & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Height & TextHelper.Separator()
 
                     _currentChallan.Total = FormatNumber(Val("" & row(StringDecoder.ReadString(58095))), 2, TriState.True, TriState.False, TriState.False)
-                    str5 = str5 & _currentChallan.Total & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Total & TextHelper.Separator()
 
                     If row(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
                         _currentChallan.Discount = ""
-                        str5 = str5 & _currentChallan.Discount & TextHelper.Separator()
+                        lineText = lineText & _currentChallan.Discount & TextHelper.Separator()
                     Else
                         _currentChallan.Discount = FormatNumber(Val("" & row(StringDecoder.ReadString(58588))), 2, TriState.True, TriState.False, TriState.False)
-                        str5 = str5 & _currentChallan.Discount & TextHelper.Separator()
+                        lineText = lineText & _currentChallan.Discount & TextHelper.Separator()
                     End If
 
                     If row(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
                         _currentChallan.Tax = FormatNumber(Val("" & row(StringDecoder.ReadString(23811))), 2, TriState.True, TriState.False, TriState.False)
-                        str5 = str5 & _currentChallan.Tax & TextHelper.Separator()
+                        lineText = lineText & _currentChallan.Tax & TextHelper.Separator()
                     Else
                         _currentChallan.Tax = FormatNumber(Val("" & row(StringDecoder.ReadString(23811))), 2, TriState.True, TriState.False, TriState.False)
-                        str5 = str5 & _currentChallan.Tax & TextHelper.Separator()
+                        lineText = lineText & _currentChallan.Tax & TextHelper.Separator()
                     End If
 
                     If row(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
                         _currentChallan.Subtotal = ""
-                        str5 = str5 & _currentChallan.Subtotal & TextHelper.Separator()
+                        lineText = lineText & _currentChallan.Subtotal & TextHelper.Separator()
                     Else
                         _currentChallan.Subtotal = FormatNumber(Val("" & row(StringDecoder.ReadString(53457))), 2, TriState.True, TriState.False, TriState.False)
-                        str5 = str5 & _currentChallan.Subtotal & TextHelper.Separator()
+                        lineText = lineText & _currentChallan.Subtotal & TextHelper.Separator()
                     End If
 
                     _currentChallan.Remarks = ""
-                    str5 = str5 & _currentChallan.Remarks & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Remarks & TextHelper.Separator()
 
                     If row(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
                         _currentChallan.Rate = ""
-                        str5 = str5 & _currentChallan.Rate & TextHelper.Separator()
+                        lineText = lineText & _currentChallan.Rate & TextHelper.Separator()
                     Else
                         _currentChallan.Rate = FormatNumber(Val("" & row(StringDecoder.ReadString(57849))), 2, TriState.True, TriState.False, TriState.False)
-                        str5 = str5 & _currentChallan.Rate & TextHelper.Separator()
+                        lineText = lineText & _currentChallan.Rate & TextHelper.Separator()
                     End If
 
                     If row(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
                         _currentChallan.DueDate = ""
-                        str5 = str5 & _currentChallan.DueDate & TextHelper.Separator()
+                        lineText = lineText & _currentChallan.DueDate & TextHelper.Separator()
                     Else
                         ' CDate throws on empty or unparsable text, and the catch then reports
                         ' this row.
                         _currentChallan.DueDate = FormatDateKey(CDate("" & row(StringDecoder.ReadString(57935))))
-                        str5 = str5 & _currentChallan.DueDate & TextHelper.Separator()
+                        lineText = lineText & _currentChallan.DueDate & TextHelper.Separator()
                     End If
 
                     If row(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
                         _currentChallan.StartDate = ""
-                        str5 = str5 & _currentChallan.StartDate & TextHelper.Separator()
+                        lineText = lineText & _currentChallan.StartDate & TextHelper.Separator()
                     Else
                         ' The start date is read only when the formatted total is above zero.
                         ' Otherwise the cell stays empty even if a date is present.
@@ -251,40 +251,40 @@ Partial Public Class Frm_ExcelUtility
                         Else
                             _currentChallan.StartDate = ""
                         End If
-                        str5 = str5 & _currentChallan.StartDate & TextHelper.Separator()
+                        lineText = lineText & _currentChallan.StartDate & TextHelper.Separator()
                     End If
 
                     _currentChallan.EndDate = ""
-                    str5 = str5 & _currentChallan.EndDate & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.EndDate & TextHelper.Separator()
 
                     If row(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
                         _currentChallan.Category = ""
-                        str5 = str5 & _currentChallan.Category & TextHelper.Separator()
+                        lineText = lineText & _currentChallan.Category & TextHelper.Separator()
                     Else
                         ' Four decimals here, unlike the two used for amounts. FormatNumber
                         ' receives the raw text, so non-numeric content throws.
                         _currentChallan.Category = FormatNumber("" & row(StringDecoder.ReadString(58011)), 4, TriState.True, TriState.False, TriState.False)
-                        str5 = str5 & _currentChallan.Category & TextHelper.Separator()
+                        lineText = lineText & _currentChallan.Category & TextHelper.Separator()
                     End If
 
                     _currentChallan.Channel = ""
-                    str5 = str5 & _currentChallan.Channel & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Channel & TextHelper.Separator()
 
                     ' Region is filled only for years up to 2012, and phone and email below only
                     ' for later years. CDbl throws if Fye is not numeric.
                     If CDbl(Fye) > 2012 Then
                         _currentChallan.Region = ""
-                        str5 = str5 & _currentChallan.Region & TextHelper.Separator()
+                        lineText = lineText & _currentChallan.Region & TextHelper.Separator()
                     ElseIf row(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
                         _currentChallan.Region = ""
-                        str5 = str5 & _currentChallan.Region & TextHelper.Separator()
+                        lineText = lineText & _currentChallan.Region & TextHelper.Separator()
                     Else
                         _currentChallan.Region = "" & row(StringDecoder.ReadString(57978))
-                        str5 = str5 & _currentChallan.Region & TextHelper.Separator()
+                        lineText = lineText & _currentChallan.Region & TextHelper.Separator()
                     End If
 
                     _currentChallan.Prefix = ""
-                    str5 = str5 & _currentChallan.Prefix & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Prefix & TextHelper.Separator()
 
                     If _currentChallan.StatusText = StringDecoder.ReadString(34671) Then
                         ' The same late-bound call runs up to three times on the same value. A
@@ -297,13 +297,13 @@ Partial Public Class Frm_ExcelUtility
                     Else
                         _currentChallan.Unit = "" & row(StringDecoder.ReadString(58329))
                     End If
-                    str5 = str5 & _currentChallan.Unit & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Unit & TextHelper.Separator()
 
                     _currentChallan.Suffix = ""
-                    str5 = str5 & _currentChallan.Suffix & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Suffix & TextHelper.Separator()
 
                     _currentChallan.Comment = ""
-                    str5 = str5 & _currentChallan.Comment & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Comment & TextHelper.Separator()
 
                     If CDbl(Fye) > 2012 Then
                         If row(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
@@ -317,16 +317,16 @@ Partial Public Class Frm_ExcelUtility
                         _currentChallan.Phone = ""
                         _currentChallan.Email = ""
                     End If
-                    str5 = str5 & _currentChallan.Phone & TextHelper.Separator()
-                    str5 = str5 & _currentChallan.Email & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Phone & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Email & TextHelper.Separator()
 
                     _currentChallan.Street = ""
                     _currentChallan.City = ""
                     _currentChallan.Zip = ""
                     _currentChallan.Country = ""
-                    str5 = str5 & _currentChallan.Street & TextHelper.Separator()
-                    str5 = str5 & _currentChallan.City & TextHelper.Separator()
-                    str5 = str5 & _currentChallan.Zip & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Street & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.City & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Zip & TextHelper.Separator()
 
                     _currentChallan.Note = ""
                     _currentChallan.Fax = ""
@@ -358,36 +358,36 @@ Partial Public Class Frm_ExcelUtility
 
                     ' Column order follows these appends, not the assignments above, so Country
                     ' comes after Zip even though it was set earlier.
-                    str5 = str5 & _currentChallan.Country & TextHelper.Separator()
-                    str5 = str5 & _currentChallan.Note & TextHelper.Separator()
-                    str5 = str5 & _currentChallan.Fax & TextHelper.Separator()
-                    str5 = str5 & _currentChallan.Website & TextHelper.Separator()
-                    str5 = str5 & _currentChallan.Mobile & TextHelper.Separator()
-                    str5 = str5 & _currentChallan.Landline & TextHelper.Separator()
-                    str5 = str5 & _currentChallan.Department & TextHelper.Separator()
-                    str5 = str5 & _currentChallan.Title & TextHelper.Separator()
-                    str5 = str5 & _currentChallan.Salutation & TextHelper.Separator()
-                    str5 = str5 & _currentChallan.Nickname & TextHelper.Separator()
-                    str5 = str5 & _currentChallan.Alias & TextHelper.Separator()
-                    str5 = str5 & _currentChallan.Gender & TextHelper.Separator()
-                    str5 = str5 & _currentChallan.Nationality & TextHelper.Separator()
-                    str5 = str5 & _currentChallan.Occupation & TextHelper.Separator()
-                    str5 = str5 & _currentChallan.Employer & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Country & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Note & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Fax & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Website & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Mobile & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Landline & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Department & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Title & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Salutation & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Nickname & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Alias & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Gender & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Nationality & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Occupation & TextHelper.Separator()
+                    lineText = lineText & _currentChallan.Employer & TextHelper.Separator()
                     ' The transform runs on the whole line, trailing separator included. Every
                     ' field, the last one too, ends with a separator.
-                    str5 = xplaceHidetxt(str5 & _currentChallan.Memo & TextHelper.Separator()) & Environment.NewLine
+                    lineText = xplaceHidetxt(lineText & _currentChallan.Memo & TextHelper.Separator()) & Environment.NewLine
 
-                    sb.Append(str5)
+                    sb.Append(lineText)
 
                     ' The count is checked before it is raised, so the first write happens after
                     ' 50,001 lines and each later one after 50,000 more. Writing in batches keeps
                     ' the buffer from growing with the whole return.
-                    If cnt5 = 50000 Then
-                        cnt5 = 0
+                    If batchCount = 50000 Then
+                        batchCount = 0
                         LicenseValidator.LogWriter.Write(sb)
                         sb.Clear()
                     End If
-                    cnt5 = cnt5 + 1
+                    batchCount = batchCount + 1
                 End If
             Next
 
@@ -399,10 +399,10 @@ Partial Public Class Frm_ExcelUtility
                     _excessAmount = 1
                 End If
                 ' Pending detail lines are written before the summary is appended, so the summary
-                ' follows them in the output. Resetting cnt5 lets the final block below write the
+                ' follows them in the output. Resetting batchCount lets the final block below write the
                 ' summary as well.
-                If cnt5 < 50000 Then
-                    cnt5 = 0
+                If batchCount < 50000 Then
+                    batchCount = 0
                     LicenseValidator.LogWriter.Write(sb)
                     sb.Clear()
                 End If
@@ -412,8 +412,8 @@ Partial Public Class Frm_ExcelUtility
             ' When the loop ends with the count at exactly 50,000, this block does not write, and
             ' the buffered lines go back to the caller in the return value instead of to the log
             ' writer.
-            If cnt5 < 50000 Then
-                cnt5 = 0
+            If batchCount < 50000 Then
+                batchCount = 0
                 If sb.Length > 0 Then
                     LicenseValidator.LogWriter.Write(sb)
                     sb.Clear()

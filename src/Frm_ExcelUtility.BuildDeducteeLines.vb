@@ -17,7 +17,7 @@ Partial Public Class Frm_ExcelUtility
     ''' </summary>
     Private Function BuildReport6(autoId As Double, branchNo As Double, financialYear As String, extraValue As Double) As String
         Dim sw As New System.Text.StringBuilder()
-        Dim FSO8 As New FileSystemObject
+        Dim fso As New FileSystemObject
         Dim output As String
 
         AppStartup.SummarySheet = AppStartup.SourceWorkbook.Worksheets("Detailed Reconciliation")

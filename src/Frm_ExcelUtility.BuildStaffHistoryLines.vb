@@ -11,13 +11,13 @@ Partial Public Class Frm_ExcelUtility
     ''' </summary>
     Private Function BuildReport3(ByVal ibdrID As Double, ByVal CardNumber As Double, ByVal FinancialYear As String, ByVal taxyear As Double) As String
         Dim result As String
-        Dim dbsqltext As New System.Text.StringBuilder
+        Dim lines As New System.Text.StringBuilder
         Dim FSO As New Scripting.FileSystemObject
         AppStartup.SummarySheet = AppStartup.SourceWorkbook.Worksheets(StringDecoder.ReadString(29541))
         Dim rowText, address As String
         Dim i, j As Double
         Dim sectionCode As String
-        Dim xlRghtreporting As DevExpress.Spreadsheet.Range = AppStartup.SummarySheet.GetDataRange()
+        Dim dataRange As DevExpress.Spreadsheet.Range = AppStartup.SummarySheet.GetDataRange()
         ' The flag is reset on every call so that a flag from an earlier card does not carry over.
         _isTemplateLoaded = False
         Dim rno As Integer = 0
@@ -26,7 +26,7 @@ Partial Public Class Frm_ExcelUtility
             ' Worksheet.Cells takes zero-based row and column indices, so the scan starts at the
             ' third sheet row. The scan ends at the end-marker row or at the first blank cell in
             ' column index 2. Only the first flagged row is needed, so the loop exits there.
-            For j = 2 To xlRghtreporting.BottomRowIndex
+            For j = 2 To dataRange.BottomRowIndex
                 sectionCode = UCase(Trim(AppStartup.SummarySheet.Cells(j, 27).DisplayText))
 
                 If UCase(Trim(AppStartup.SummarySheet.Cells(j, 1).DisplayText)) = UCase(StringDecoder.ReadString(51556)) Or
@@ -371,7 +371,7 @@ Partial Public Class Frm_ExcelUtility
                     ' The whole line is passed to xplaceHidetxt, including its trailing separator,
                     ' before the newline is added.
                     rowText = xplaceHidetxt(rowText + _currentChallan.Nickname + TextHelper.Separator()) + Environment.NewLine
-                    dbsqltext.Append(rowText)
+                    lines.Append(rowText)
                 End If
             Next
             ' The footer is added only on the call whose CardNumber equals the SerialNo of the
@@ -383,9 +383,9 @@ Partial Public Class Frm_ExcelUtility
                 If RowCounter.ErrorFlag = 0 Then
                     _excessAmount = 1
                 End If
-                dbsqltext.Append(BuildReportText2(ibdrID, CardNumber, FinancialYear, rno))
+                lines.Append(BuildReportText2(ibdrID, CardNumber, FinancialYear, rno))
             End If
-            result = dbsqltext.ToString()
+            result = lines.ToString()
         Catch ex As Exception
             AppStartup.CloseWaitMessage()
             ' The message names the line counter, party name and PAN of the section being

@@ -18,7 +18,7 @@ Partial Public Class Frm_ExcelUtility
             Dim b As New StringBuilder
             Dim x As Double
             Dim swft As Integer = 0
-            Dim check94c0r16 As Double = 0
+            Dim nilRecordTotal As Double = 0
 
             x = 2
             Dim tblCreated As Boolean = False
@@ -58,9 +58,9 @@ Partial Public Class Frm_ExcelUtility
                     ' is And, not AndAlso, CDbl(VersionText) is always evaluated, and non-numeric
                     ' text throws into the Catch.
                     If CDbl(AppStartup.VersionText) > 2012 And countpageN = tnc Then
-                        check94c0r16 = GetTotalDeducteeWithNilRecord(countpageN)
-                        b.Append(check94c0r16 & TextHelper.LineEnd())
-                        Val(Replace(check94c0r16, StringDecoder.ReadString(206), ""))
+                        nilRecordTotal = GetTotalDeducteeWithNilRecord(countpageN)
+                        b.Append(nilRecordTotal & TextHelper.LineEnd())
+                        Val(Replace(nilRecordTotal, StringDecoder.ReadString(206), ""))
                     Else
                         b.Append((AppStartup.ReportSheet.Cells(x, 16).DisplayText) & TextHelper.LineEnd())
                     End If
@@ -254,9 +254,9 @@ Partial Public Class Frm_ExcelUtility
                     _salaryRevisionText = countpageN & TextHelper.LineEnd()
                     b.Append(countpageN & TextHelper.LineEnd())
                     If CDbl(AppStartup.VersionText) > 2012 And countpageN = tnc Then
-                        check94c0r16 = GetTotalDeducteeWithNilRecord(countpageN)
-                        b.Append(check94c0r16 & TextHelper.LineEnd())
-                        Val(Replace(check94c0r16, StringDecoder.ReadString(206), ""))
+                        nilRecordTotal = GetTotalDeducteeWithNilRecord(countpageN)
+                        b.Append(nilRecordTotal & TextHelper.LineEnd())
+                        Val(Replace(nilRecordTotal, StringDecoder.ReadString(206), ""))
                     Else
                         b.Append((AppStartup.ReportSheet.Cells(x, 17).DisplayText) & TextHelper.LineEnd())
                     End If

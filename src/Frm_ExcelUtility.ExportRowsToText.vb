@@ -35,18 +35,18 @@ Partial Public Class Frm_ExcelUtility
         Dim lineCount As Double
         Dim trcount As Integer = 0
         trcount = 0
-        Dim AzRw As DataRow
-        Dim strRw As IEnumerable(Of DataRow)
-        Dim azxRw As IEnumerable(Of DataRow)
+        Dim matchRow As DataRow
+        Dim matchingRows As IEnumerable(Of DataRow)
+        Dim zeroAmountRows As IEnumerable(Of DataRow)
         Dim crntdte As Double
 
         Try
             ' Both queries are deferred. The filter, the ordering and the projection run only when
             ' the loops below enumerate them, so any error they raise is caught inside this Try.
-            strRw = _sourceTable.AsEnumerable().Where(New Func(Of DataRow, Boolean)(AddressOf amountFilter.Matches)).OrderBy(New Func(Of DataRow, Integer)(AddressOf DelegateCache.Instance.ReadSerialCode)).Select(New Func(Of DataRow, DataRow)(AddressOf DelegateCache.Instance.BearRow))
-            azxRw = _sourceTable.AsEnumerable().Where(New Func(Of DataRow, Boolean)(AddressOf DelegateCache.Instance.IsOtherKindZeroAmount)).Select(New Func(Of DataRow, DataRow)(AddressOf DelegateCache.Instance.TraceRow))
+            matchingRows = _sourceTable.AsEnumerable().Where(New Func(Of DataRow, Boolean)(AddressOf amountFilter.Matches)).OrderBy(New Func(Of DataRow, Integer)(AddressOf DelegateCache.Instance.ReadSerialCode)).Select(New Func(Of DataRow, DataRow)(AddressOf DelegateCache.Instance.BearRow))
+            zeroAmountRows = _sourceTable.AsEnumerable().Where(New Func(Of DataRow, Boolean)(AddressOf DelegateCache.Instance.IsOtherKindZeroAmount)).Select(New Func(Of DataRow, DataRow)(AddressOf DelegateCache.Instance.TraceRow))
 
-            For Each zeroRow As DataRow In azxRw
+            For Each zeroRow As DataRow In zeroAmountRows
                 ' One match is enough, so the loop stops at the first one.
                 If zeroRow(StringDecoder.ReadString(15639)) = 0 Then
                     _isTemplateLoaded = True
@@ -58,10 +58,10 @@ Partial Public Class Frm_ExcelUtility
             ' result into 0. The value is used only in the comparison with refno at the end.
             crntdte = Val(LicenseValidator.ToSafeString(_sourceTable.Compute(StringDecoder.ReadString(85555), StringDecoder.ReadString(85596))))
 
-            For Each AzRw In strRw
+            For Each matchRow In matchingRows
                 ' Rows reaching here are still compared with acntno, and only matching rows
                 ' produce a line and advance the counters.
-                If AzRw(StringDecoder.ReadString(58298)) = acntno Then
+                If matchRow(StringDecoder.ReadString(58298)) = acntno Then
                     str = ""
                     ' This shared counter is never reset in this method, so row numbers continue
                     ' across calls. It is raised before the line is built, so the error message
@@ -78,23 +78,23 @@ Partial Public Class Frm_ExcelUtility
                     ReportLine.Ordinal = CStr(refno)
                     str = str & ReportLine.Ordinal & TextHelper.FieldSeparator()
 
-                    If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
-                        ReportLine.Quantity = CStr(IncrementRowCounter(CDbl(AzRw(StringDecoder.ReadString(58298)))))
+                    If matchRow(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
+                        ReportLine.Quantity = CStr(IncrementRowCounter(CDbl(matchRow(StringDecoder.ReadString(58298)))))
                     Else
-                        ReportLine.Quantity = CStr(AzRw(StringDecoder.ReadString(24119)))
+                        ReportLine.Quantity = CStr(matchRow(StringDecoder.ReadString(24119)))
                     End If
                     ' Val gives 0 for text that does not start with a number. trcount keeps only
                     ' the value from the last row written.
                     trcount = CInt(Val(ReportLine.Quantity))
                     str = str & ReportLine.Quantity & TextHelper.FieldSeparator()
 
-                    If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(52093) Then
+                    If matchRow(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(52093) Then
                         ReportLine.StatusText = StringDecoder.ReadString(29815)
                         str = str & ReportLine.StatusText & TextHelper.FieldSeparator()
-                    ElseIf AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
+                    ElseIf matchRow(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
                         ReportLine.StatusText = StringDecoder.ReadString(34671)
                         str = str & ReportLine.StatusText & TextHelper.FieldSeparator()
-                    ElseIf AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
+                    ElseIf matchRow(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
                         ReportLine.StatusText = StringDecoder.ReadString(34644)
                         str = str & ReportLine.StatusText & TextHelper.FieldSeparator()
                     Else
@@ -107,66 +107,66 @@ Partial Public Class Frm_ExcelUtility
                     ReportLine.ShortCode = ""
                     str = str & ReportLine.ShortCode & TextHelper.FieldSeparator()
 
-                    If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
+                    If matchRow(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
                         ReportLine.Description = ""
                         str = str & ReportLine.Description & TextHelper.FieldSeparator()
                     Else
-                        ReportLine.Description = Trim("" & AzRw(StringDecoder.ReadString(57694)))
+                        ReportLine.Description = Trim("" & matchRow(StringDecoder.ReadString(57694)))
                         str = str & ReportLine.Description & TextHelper.FieldSeparator()
                     End If
 
-                    If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
+                    If matchRow(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
                         ReportLine.Name2 = ""
                         str = str & ReportLine.Name2 & TextHelper.FieldSeparator()
                     Else
                         ' CallByName reads two properties by name at run time, so a missing member
                         ' raises and ends in the Catch. CStr on an empty (DBNull) cell also
                         ' raises, whereas the "" & form used elsewhere yields an empty string.
-                        If RowExists(CStr(AzRw(StringDecoder.ReadString(57719)))) Then
-                            ReportLine.Name2 = CStr(CallByName(CallByName(AzRw(StringDecoder.ReadString(57719)), StringDecoder.ReadString(83865), CallType.Get), StringDecoder.ReadString(83881), CallType.Get))
+                        If RowExists(CStr(matchRow(StringDecoder.ReadString(57719)))) Then
+                            ReportLine.Name2 = CStr(CallByName(CallByName(matchRow(StringDecoder.ReadString(57719)), StringDecoder.ReadString(83865), CallType.Get), StringDecoder.ReadString(83881), CallType.Get))
                         Else
-                            ReportLine.Name2 = CStr(CallByName(CallByName(AzRw(StringDecoder.ReadString(58553)), StringDecoder.ReadString(83865), CallType.Get), StringDecoder.ReadString(83881), CallType.Get))
+                            ReportLine.Name2 = CStr(CallByName(CallByName(matchRow(StringDecoder.ReadString(58553)), StringDecoder.ReadString(83865), CallType.Get), StringDecoder.ReadString(83881), CallType.Get))
                         End If
                         str = str & ReportLine.Name2 & TextHelper.FieldSeparator()
                     End If
 
-                    If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
-                        ReportLine.Owner = CStr(CallByName(CallByName(AzRw(StringDecoder.ReadString(57719)), StringDecoder.ReadString(83865), CallType.Get), StringDecoder.ReadString(83881), CallType.Get))
+                    If matchRow(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
+                        ReportLine.Owner = CStr(CallByName(CallByName(matchRow(StringDecoder.ReadString(57719)), StringDecoder.ReadString(83865), CallType.Get), StringDecoder.ReadString(83881), CallType.Get))
                     Else
-                        ReportLine.Owner = CStr(CallByName(CallByName(AzRw(StringDecoder.ReadString(57719)), StringDecoder.ReadString(83865), CallType.Get), StringDecoder.ReadString(83881), CallType.Get))
+                        ReportLine.Owner = CStr(CallByName(CallByName(matchRow(StringDecoder.ReadString(57719)), StringDecoder.ReadString(83865), CallType.Get), StringDecoder.ReadString(83881), CallType.Get))
                     End If
                     str = str & ReportLine.Owner & TextHelper.FieldSeparator()
 
-                    If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
+                    If matchRow(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
                         ReportLine.Notes = ""
                     Else
-                        ReportLine.Notes = AppStartup.FormatAmountToWidth(CStr(AzRw(StringDecoder.ReadString(57781))), 10)
+                        ReportLine.Notes = AppStartup.FormatAmountToWidth(CStr(matchRow(StringDecoder.ReadString(57781))), 10)
                     End If
                     str = str & ReportLine.Notes & TextHelper.FieldSeparator()
 
                     ' Two kinds take the first amount column. The third kind takes the second
                     ' column only when it is not empty. Every other kind takes the first column
                     ' only when the second is not blank.
-                    If (AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190)) Or (AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(52093)) Then
-                        ReportLine.Tag = AppStartup.FormatAmountToWidth(CStr(AzRw(StringDecoder.ReadString(57764))), 10)
-                    ElseIf AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
-                        If Len(AzRw(StringDecoder.ReadString(57781))) > 0 Then
-                            ReportLine.Tag = AppStartup.FormatAmountToWidth(CStr(AzRw(StringDecoder.ReadString(57781))), 10)
+                    If (matchRow(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190)) Or (matchRow(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(52093)) Then
+                        ReportLine.Tag = AppStartup.FormatAmountToWidth(CStr(matchRow(StringDecoder.ReadString(57764))), 10)
+                    ElseIf matchRow(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
+                        If Len(matchRow(StringDecoder.ReadString(57781))) > 0 Then
+                            ReportLine.Tag = AppStartup.FormatAmountToWidth(CStr(matchRow(StringDecoder.ReadString(57781))), 10)
                         Else
                             ReportLine.Tag = ""
                         End If
-                    ElseIf Len(Trim(CStr(AzRw(StringDecoder.ReadString(57781))))) > 0 Then
-                        ReportLine.Tag = AppStartup.FormatAmountToWidth(CStr(AzRw(StringDecoder.ReadString(57764))), 10)
+                    ElseIf Len(Trim(CStr(matchRow(StringDecoder.ReadString(57781))))) > 0 Then
+                        ReportLine.Tag = AppStartup.FormatAmountToWidth(CStr(matchRow(StringDecoder.ReadString(57764))), 10)
                     Else
                         ReportLine.Tag = ""
                     End If
                     str = str & ReportLine.Tag & TextHelper.FieldSeparator()
 
-                    If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
+                    If matchRow(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
                         ReportLine.Reference = ""
                         str = str & ReportLine.Reference & TextHelper.FieldSeparator()
                     Else
-                        ReportLine.Reference = StripDisallowedChars("" & AzRw(StringDecoder.ReadString(57820)))
+                        ReportLine.Reference = StripDisallowedChars("" & matchRow(StringDecoder.ReadString(57820)))
                         str = str & ReportLine.Reference & TextHelper.FieldSeparator()
                     End If
 
@@ -174,64 +174,64 @@ Partial Public Class Frm_ExcelUtility
                     ' grouping. 1234.5 gives "1234.50", 0.5 gives "0.50" and -3 gives "-3.00". No
                     ' thousands separator enters the field. Val turns an empty cell into 0, which
                     ' gives "0.00".
-                    ReportLine.Weight = FormatNumber(Val("" & AzRw(StringDecoder.ReadString(15639))), 2, TriState.True, TriState.False, TriState.False)
+                    ReportLine.Weight = FormatNumber(Val("" & matchRow(StringDecoder.ReadString(15639))), 2, TriState.True, TriState.False, TriState.False)
                     str = str & ReportLine.Weight & TextHelper.FieldSeparator()
-                    ReportLine.Width2 = FormatNumber(Val("" & AzRw(StringDecoder.ReadString(23733))), 2, TriState.True, TriState.False, TriState.False)
+                    ReportLine.Width2 = FormatNumber(Val("" & matchRow(StringDecoder.ReadString(23733))), 2, TriState.True, TriState.False, TriState.False)
                     str = str & ReportLine.Width2 & TextHelper.FieldSeparator()
-                    ReportLine.Height = FormatNumber(Val("" & AzRw(StringDecoder.ReadString(52717))), 2, TriState.True, TriState.False, TriState.False)
+                    ReportLine.Height = FormatNumber(Val("" & matchRow(StringDecoder.ReadString(52717))), 2, TriState.True, TriState.False, TriState.False)
                     str = str & ReportLine.Height & TextHelper.FieldSeparator()
-                    ReportLine.Total = FormatNumber(Val("" & AzRw(StringDecoder.ReadString(58095))), 2, TriState.True, TriState.False, TriState.False)
+                    ReportLine.Total = FormatNumber(Val("" & matchRow(StringDecoder.ReadString(58095))), 2, TriState.True, TriState.False, TriState.False)
                     str = str & ReportLine.Total & TextHelper.FieldSeparator()
 
-                    If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
+                    If matchRow(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
                         ReportLine.Discount = ""
                         str = str & ReportLine.Discount & TextHelper.FieldSeparator()
                     Else
-                        ReportLine.Discount = FormatNumber(Val("" & AzRw(StringDecoder.ReadString(58588))), 2, TriState.True, TriState.False, TriState.False)
+                        ReportLine.Discount = FormatNumber(Val("" & matchRow(StringDecoder.ReadString(58588))), 2, TriState.True, TriState.False, TriState.False)
                         str = str & ReportLine.Discount & TextHelper.FieldSeparator()
                     End If
 
-                    If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
-                        ReportLine.Tax = FormatNumber(Val("" & AzRw(StringDecoder.ReadString(23811))), 2, TriState.True, TriState.False, TriState.False)
+                    If matchRow(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
+                        ReportLine.Tax = FormatNumber(Val("" & matchRow(StringDecoder.ReadString(23811))), 2, TriState.True, TriState.False, TriState.False)
                         str = str & ReportLine.Tax & TextHelper.FieldSeparator()
                     Else
                         ' Unlike the Val form above, the cell text goes straight to FormatNumber.
                         ' An empty or non-numeric cell therefore raises and ends the export
                         ' through the Catch. The same holds for Subtotal, Rate and Category.
-                        ReportLine.Tax = FormatNumber("" & AzRw(StringDecoder.ReadString(23811)), 2, TriState.True, TriState.False, TriState.False)
+                        ReportLine.Tax = FormatNumber("" & matchRow(StringDecoder.ReadString(23811)), 2, TriState.True, TriState.False, TriState.False)
                         str = str & ReportLine.Tax & TextHelper.FieldSeparator()
                     End If
 
-                    If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
+                    If matchRow(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
                         ReportLine.Subtotal = ""
                         str = str & ReportLine.Subtotal & TextHelper.FieldSeparator()
                     Else
-                        ReportLine.Subtotal = FormatNumber("" & AzRw(StringDecoder.ReadString(53457)), 2, TriState.True, TriState.False, TriState.False)
+                        ReportLine.Subtotal = FormatNumber("" & matchRow(StringDecoder.ReadString(53457)), 2, TriState.True, TriState.False, TriState.False)
                         str = str & ReportLine.Subtotal & TextHelper.FieldSeparator()
                     End If
 
                     ReportLine.Remarks = ""
                     str = str & ReportLine.Remarks & TextHelper.FieldSeparator()
 
-                    If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
+                    If matchRow(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
                         ReportLine.Rate = ""
                         str = str & ReportLine.Rate & TextHelper.FieldSeparator()
                     Else
-                        ReportLine.Rate = FormatNumber("" & AzRw(StringDecoder.ReadString(57849)), 2, TriState.True, TriState.False, TriState.False)
+                        ReportLine.Rate = FormatNumber("" & matchRow(StringDecoder.ReadString(57849)), 2, TriState.True, TriState.False, TriState.False)
                         str = str & ReportLine.Rate & TextHelper.FieldSeparator()
                     End If
 
-                    If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
+                    If matchRow(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
                         ReportLine.DueDate = ""
                         str = str & ReportLine.DueDate & TextHelper.FieldSeparator()
                     Else
                         ' CDate parses using the current culture and raises on an empty cell; that
                         ' also lands in the Catch.
-                        ReportLine.DueDate = FormatDateKey(CDate(AzRw(StringDecoder.ReadString(57935))))
+                        ReportLine.DueDate = FormatDateKey(CDate(matchRow(StringDecoder.ReadString(57935))))
                         str = str & ReportLine.DueDate & TextHelper.FieldSeparator()
                     End If
 
-                    If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
+                    If matchRow(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
                         ReportLine.StartDate = ""
                         str = str & ReportLine.StartDate & TextHelper.FieldSeparator()
                     Else
@@ -239,7 +239,7 @@ Partial Public Class Frm_ExcelUtility
                         ' negative one gives no start date, and the date cell is then not read at
                         ' all.
                         If Val(ReportLine.Total) > 0 Then
-                            ReportLine.StartDate = FormatDateKey(CDate("" & AzRw(StringDecoder.ReadString(58144))))
+                            ReportLine.StartDate = FormatDateKey(CDate("" & matchRow(StringDecoder.ReadString(58144))))
                         Else
                             ReportLine.StartDate = ""
                         End If
@@ -249,12 +249,12 @@ Partial Public Class Frm_ExcelUtility
                     ReportLine.EndDate = ""
                     str = str & ReportLine.EndDate & TextHelper.FieldSeparator()
 
-                    If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
+                    If matchRow(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
                         ReportLine.Category = ""
                         str = str & ReportLine.Category & TextHelper.FieldSeparator()
                     Else
                         ' Four decimals are used here, so 2.5 gives "2.5000".
-                        ReportLine.Category = FormatNumber("" & AzRw(StringDecoder.ReadString(58011)), 4, TriState.True, TriState.False, TriState.False)
+                        ReportLine.Category = FormatNumber("" & matchRow(StringDecoder.ReadString(58011)), 4, TriState.True, TriState.False, TriState.False)
                         str = str & ReportLine.Category & TextHelper.FieldSeparator()
                     End If
 
@@ -268,11 +268,11 @@ Partial Public Class Frm_ExcelUtility
                     If CDbl(acess) > 2012 Then
                         ReportLine.Region = ""
                         str = str & ReportLine.Region & TextHelper.FieldSeparator()
-                    ElseIf AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
+                    ElseIf matchRow(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
                         ReportLine.Region = ""
                         str = str & ReportLine.Region & TextHelper.FieldSeparator()
                     Else
-                        ReportLine.Region = "" & AzRw(StringDecoder.ReadString(57978))
+                        ReportLine.Region = "" & matchRow(StringDecoder.ReadString(57978))
                         str = str & ReportLine.Region & TextHelper.FieldSeparator()
                     End If
 
@@ -283,13 +283,13 @@ Partial Public Class Frm_ExcelUtility
                         ' The late-bound Strings call runs up to three times on the same text.
                         ' Unit is blanked only when StatusText has this one value and the result
                         ' matches one of the three values.
-                        If (NewLateBinding.LateGet(Nothing, GetType(Strings), StringDecoder.ReadString(264), New Object() {"" & AzRw(StringDecoder.ReadString(58329))}, Nothing, Nothing, Nothing) = StringDecoder.ReadString(34644)) Or (NewLateBinding.LateGet(Nothing, GetType(Strings), StringDecoder.ReadString(264), New Object() {"" & AzRw(StringDecoder.ReadString(58329))}, Nothing, Nothing, Nothing) = StringDecoder.ReadString(34641)) Or (NewLateBinding.LateGet(Nothing, GetType(Strings), StringDecoder.ReadString(264), New Object() {"" & AzRw(StringDecoder.ReadString(58329))}, Nothing, Nothing, Nothing) = StringDecoder.ReadString(958)) Then
+                        If (NewLateBinding.LateGet(Nothing, GetType(Strings), StringDecoder.ReadString(264), New Object() {"" & matchRow(StringDecoder.ReadString(58329))}, Nothing, Nothing, Nothing) = StringDecoder.ReadString(34644)) Or (NewLateBinding.LateGet(Nothing, GetType(Strings), StringDecoder.ReadString(264), New Object() {"" & matchRow(StringDecoder.ReadString(58329))}, Nothing, Nothing, Nothing) = StringDecoder.ReadString(34641)) Or (NewLateBinding.LateGet(Nothing, GetType(Strings), StringDecoder.ReadString(264), New Object() {"" & matchRow(StringDecoder.ReadString(58329))}, Nothing, Nothing, Nothing) = StringDecoder.ReadString(958)) Then
                             ReportLine.Unit = ""
                         Else
-                            ReportLine.Unit = "" & AzRw(StringDecoder.ReadString(58329))
+                            ReportLine.Unit = "" & matchRow(StringDecoder.ReadString(58329))
                         End If
                     Else
-                        ReportLine.Unit = "" & AzRw(StringDecoder.ReadString(58329))
+                        ReportLine.Unit = "" & matchRow(StringDecoder.ReadString(58329))
                     End If
                     str = str & ReportLine.Unit & TextHelper.FieldSeparator()
 
@@ -299,12 +299,12 @@ Partial Public Class Frm_ExcelUtility
                     str = str & ReportLine.Comment & TextHelper.FieldSeparator()
 
                     If CDbl(acess) > 2012 Then
-                        If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
+                        If matchRow(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
                             ReportLine.Phone = ""
                             ReportLine.Email = ""
                         Else
-                            ReportLine.Phone = getSectionCode27(Trim(CStr(AzRw(StringDecoder.ReadString(52677)))))
-                            ReportLine.Email = "" & AzRw(StringDecoder.ReadString(58709))
+                            ReportLine.Phone = getSectionCode27(Trim(CStr(matchRow(StringDecoder.ReadString(52677)))))
+                            ReportLine.Email = "" & matchRow(StringDecoder.ReadString(58709))
                         End If
                     Else
                         ReportLine.Phone = ""
@@ -314,16 +314,16 @@ Partial Public Class Frm_ExcelUtility
                     str = str & ReportLine.Email & TextHelper.FieldSeparator()
 
                     If CDbl(acess) > 2012 Then
-                        If AzRw(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
+                        If matchRow(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(28199) Then
                             ReportLine.Street = ""
                             ReportLine.City = ""
                             ReportLine.Zip = ""
                             ReportLine.Country = ""
                         Else
-                            ReportLine.Street = Trim("" & AzRw(StringDecoder.ReadString(58775)))
-                            ReportLine.City = RowCounter.NormalizeCity(Trim("" & AzRw(StringDecoder.ReadString(58790))))
-                            ReportLine.Zip = Trim("" & AzRw(StringDecoder.ReadString(58819)))
-                            ReportLine.Country = RowCounter.NormalizeCountry("" & AzRw(StringDecoder.ReadString(58846)))
+                            ReportLine.Street = Trim("" & matchRow(StringDecoder.ReadString(58775)))
+                            ReportLine.City = RowCounter.NormalizeCity(Trim("" & matchRow(StringDecoder.ReadString(58790))))
+                            ReportLine.Zip = Trim("" & matchRow(StringDecoder.ReadString(58819)))
+                            ReportLine.Country = RowCounter.NormalizeCountry("" & matchRow(StringDecoder.ReadString(58846)))
                         End If
                     Else
                         ReportLine.Street = ""
@@ -340,38 +340,38 @@ Partial Public Class Frm_ExcelUtility
                     ' empty part still adds its separator, so the number of parts stays fixed.
                     If CDbl(acess) >= 2016 Then
                         stri = ""
-                        stri = Trim("" & AzRw(StringDecoder.ReadString(58869)))
+                        stri = Trim("" & matchRow(StringDecoder.ReadString(58869)))
                         stri = Trim(stri)
-                        stri = stri & StringDecoder.ReadString(29794) & Trim("" & AzRw(StringDecoder.ReadString(58898)))
+                        stri = stri & StringDecoder.ReadString(29794) & Trim("" & matchRow(StringDecoder.ReadString(58898)))
                         stri = Trim(stri)
-                        stri = stri & StringDecoder.ReadString(29794) & Trim("" & AzRw(StringDecoder.ReadString(58927)))
+                        stri = stri & StringDecoder.ReadString(29794) & Trim("" & matchRow(StringDecoder.ReadString(58927)))
                         stri = Trim(stri)
-                        stri = stri & StringDecoder.ReadString(29794) & Trim("" & AzRw(StringDecoder.ReadString(58952)))
+                        stri = stri & StringDecoder.ReadString(29794) & Trim("" & matchRow(StringDecoder.ReadString(58952)))
                         stri = Trim(stri)
-                        stri = stri & StringDecoder.ReadString(29794) & Trim("" & AzRw(StringDecoder.ReadString(58985)))
+                        stri = stri & StringDecoder.ReadString(29794) & Trim("" & matchRow(StringDecoder.ReadString(58985)))
                         stri = Trim(stri)
                         ' A zero or non-numeric sixth part adds only the separator, so "0" is
                         ' never written there.
-                        If Val(AzRw(StringDecoder.ReadString(58996))) = 0 Then
+                        If Val(matchRow(StringDecoder.ReadString(58996))) = 0 Then
                             stri = stri & StringDecoder.ReadString(29794)
                         Else
-                            stri = stri & StringDecoder.ReadString(29794) & Trim("" & AzRw(StringDecoder.ReadString(58996)))
+                            stri = stri & StringDecoder.ReadString(29794) & Trim("" & matchRow(StringDecoder.ReadString(58996)))
                         End If
                         stri = Trim(stri)
 
                         ' Note, Fax, Website and Mobile come from the row only for these three
                         ' codes and are blank for every other code. Landline and Gender are filled
                         ' the same way in both branches.
-                        If CDbl(acess) >= 2016 And (Trim(CStr(AzRw(StringDecoder.ReadString(57719)))) = StringDecoder.ReadString(34445) Or Trim(CStr(AzRw(StringDecoder.ReadString(57719)))) = StringDecoder.ReadString(34466) Or Trim(CStr(AzRw(StringDecoder.ReadString(57719)))) = StringDecoder.ReadString(34487)) Then
-                            ReportLine.Note = Trim(StripDisallowedChars("" & AzRw(StringDecoder.ReadString(59003))) & "")
-                            ReportLine.Fax = Trim(StripDisallowedChars("" & AzRw(StringDecoder.ReadString(59018))) & "")
+                        If CDbl(acess) >= 2016 And (Trim(CStr(matchRow(StringDecoder.ReadString(57719)))) = StringDecoder.ReadString(34445) Or Trim(CStr(matchRow(StringDecoder.ReadString(57719)))) = StringDecoder.ReadString(34466) Or Trim(CStr(matchRow(StringDecoder.ReadString(57719)))) = StringDecoder.ReadString(34487)) Then
+                            ReportLine.Note = Trim(StripDisallowedChars("" & matchRow(StringDecoder.ReadString(59003))) & "")
+                            ReportLine.Fax = Trim(StripDisallowedChars("" & matchRow(StringDecoder.ReadString(59018))) & "")
                             ReportLine.Website = StripDisallowedChars(stri)
-                            ReportLine.Mobile = Trim("" & AzRw(StringDecoder.ReadString(59037)))
+                            ReportLine.Mobile = Trim("" & matchRow(StringDecoder.ReadString(59037)))
                             ' Landline is filled only when this cell equals that code. If the
                             ' amount cell is empty, a fixed text is written instead of a number.
-                            If AzRw(StringDecoder.ReadString(52677)) = StringDecoder.ReadString(34556) Then
-                                If ("" & AzRw(StringDecoder.ReadString(58398))) <> "" Then
-                                    ReportLine.Landline = FormatNumber("" & AzRw(StringDecoder.ReadString(58398)), 2, TriState.True, TriState.False, TriState.False)
+                            If matchRow(StringDecoder.ReadString(52677)) = StringDecoder.ReadString(34556) Then
+                                If ("" & matchRow(StringDecoder.ReadString(58398))) <> "" Then
+                                    ReportLine.Landline = FormatNumber("" & matchRow(StringDecoder.ReadString(58398)), 2, TriState.True, TriState.False, TriState.False)
                                 Else
                                     ReportLine.Landline = StringDecoder.ReadString(1013)
                                 End If
@@ -384,7 +384,7 @@ Partial Public Class Frm_ExcelUtility
                             ReportLine.Nickname = ""
                             ReportLine.[Alias] = ""
                             If CDbl(acess) >= 2023 Then
-                                ReportLine.Gender = Trim("" & AzRw(StringDecoder.ReadString(59263)))
+                                ReportLine.Gender = Trim("" & matchRow(StringDecoder.ReadString(59263)))
                             Else
                                 ReportLine.Gender = ""
                             End If
@@ -415,9 +415,9 @@ Partial Public Class Frm_ExcelUtility
                             ReportLine.Website = ""
                             ReportLine.Mobile = ""
                             ReportLine.Mobile = ""
-                            If AzRw(StringDecoder.ReadString(52677)) = StringDecoder.ReadString(34556) Then
-                                If ("" & AzRw(StringDecoder.ReadString(58398))) <> "" Then
-                                    ReportLine.Landline = FormatNumber("" & AzRw(StringDecoder.ReadString(58398)), 2, TriState.True, TriState.False, TriState.False)
+                            If matchRow(StringDecoder.ReadString(52677)) = StringDecoder.ReadString(34556) Then
+                                If ("" & matchRow(StringDecoder.ReadString(58398))) <> "" Then
+                                    ReportLine.Landline = FormatNumber("" & matchRow(StringDecoder.ReadString(58398)), 2, TriState.True, TriState.False, TriState.False)
                                 Else
                                     ReportLine.Landline = StringDecoder.ReadString(1013)
                                 End If
@@ -430,7 +430,7 @@ Partial Public Class Frm_ExcelUtility
                             ReportLine.Nickname = ""
                             ReportLine.[Alias] = ""
                             If CDbl(acess) >= 2023 Then
-                                ReportLine.Gender = Trim("" & AzRw(StringDecoder.ReadString(59263)))
+                                ReportLine.Gender = Trim("" & matchRow(StringDecoder.ReadString(59263)))
                             Else
                                 ReportLine.Gender = ""
                             End If
@@ -460,9 +460,9 @@ Partial Public Class Frm_ExcelUtility
                         ReportLine.Website = ""
                         ReportLine.Mobile = ""
                         ReportLine.Mobile = ""
-                        If ("" & AzRw(StringDecoder.ReadString(52677))) = StringDecoder.ReadString(34556) Then
-                            If ("" & AzRw(StringDecoder.ReadString(58398))) <> "" Then
-                                ReportLine.Landline = FormatNumber("" & AzRw(StringDecoder.ReadString(58398)), 2, TriState.True, TriState.False, TriState.False)
+                        If ("" & matchRow(StringDecoder.ReadString(52677))) = StringDecoder.ReadString(34556) Then
+                            If ("" & matchRow(StringDecoder.ReadString(58398))) <> "" Then
+                                ReportLine.Landline = FormatNumber("" & matchRow(StringDecoder.ReadString(58398)), 2, TriState.True, TriState.False, TriState.False)
                             Else
                                 ReportLine.Landline = StringDecoder.ReadString(1013)
                             End If
@@ -475,7 +475,7 @@ Partial Public Class Frm_ExcelUtility
                         ReportLine.Nickname = ""
                         ReportLine.[Alias] = ""
                         If CDbl(acess) >= 2023 Then
-                            ReportLine.Gender = Trim("" & AzRw(StringDecoder.ReadString(59263)))
+                            ReportLine.Gender = Trim("" & matchRow(StringDecoder.ReadString(59263)))
                         Else
                             ReportLine.Gender = ""
                         End If
@@ -547,7 +547,7 @@ Partial Public Class Frm_ExcelUtility
             ' Batches written before the error stay written. The method then returns Nothing,
             ' because strResult is never assigned on this path.
             AppStartup.CloseWaitMessage()
-            MsgBox(StringDecoder.ReadString(85633) & CStr(RowCounter.GrossIncome) & StringDecoder.ReadString(76794) & If(AzRw Is Nothing, "", AzRw(StringDecoder.ReadString(57820))) & StringDecoder.ReadString(85753) & If(AzRw Is Nothing, "", AzRw(StringDecoder.ReadString(57719))) & StringDecoder.ReadString(76854) & ex.Message, MsgBoxStyle.OkOnly)
+            MsgBox(StringDecoder.ReadString(85633) & CStr(RowCounter.GrossIncome) & StringDecoder.ReadString(76794) & If(matchRow Is Nothing, "", matchRow(StringDecoder.ReadString(57820))) & StringDecoder.ReadString(85753) & If(matchRow Is Nothing, "", matchRow(StringDecoder.ReadString(57719))) & StringDecoder.ReadString(76854) & ex.Message, MsgBoxStyle.OkOnly)
         End Try
 
         Return strResult

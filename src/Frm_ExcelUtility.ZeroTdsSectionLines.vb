@@ -12,7 +12,7 @@ Partial Public Class Frm_ExcelUtility
     Private Function BuildReportText2(ByVal Rindx As Double, ByVal Panindx As Double, ByVal strYear As String, ByVal j As Double) As String
         Dim sbselected As New StringBuilder
         Dim objfile As New Scripting.FileSystemObject
-        Dim ds28ach As String
+        Dim address As String
         Dim I As Double
         Dim JJ As Double = j
 
@@ -303,19 +303,19 @@ Partial Public Class Frm_ExcelUtility
                 selrow = selrow & _currentChallan.Zip & TextHelper.FieldSeparator()
 
                 If CDbl(strYear) >= 2016 Then
-                    ds28ach = ""
-                    ds28ach = Trim(AppStartup.HistorySections(I).Address1)
-                    ds28ach = Trim(ds28ach)
-                    ds28ach = ds28ach & StringDecoder.ReadString(29794) & Trim(AppStartup.HistorySections(I).Address2)
-                    ds28ach = Trim(ds28ach)
-                    ds28ach = ds28ach & StringDecoder.ReadString(29794) & Trim(AppStartup.HistorySections(I).Address3)
-                    ds28ach = Trim(ds28ach)
-                    ds28ach = ds28ach & StringDecoder.ReadString(29794) & Trim(AppStartup.HistorySections(I).Address4)
-                    ds28ach = Trim(ds28ach)
-                    ds28ach = ds28ach & StringDecoder.ReadString(29794) & Trim(AppStartup.HistorySections(I).Address5)
-                    ds28ach = Trim(ds28ach)
-                    ds28ach = ds28ach & StringDecoder.ReadString(29794) & Trim(AppStartup.HistorySections(I).Address6)
-                    ds28ach = Trim(ds28ach)
+                    address = ""
+                    address = Trim(AppStartup.HistorySections(I).Address1)
+                    address = Trim(address)
+                    address = address & StringDecoder.ReadString(29794) & Trim(AppStartup.HistorySections(I).Address2)
+                    address = Trim(address)
+                    address = address & StringDecoder.ReadString(29794) & Trim(AppStartup.HistorySections(I).Address3)
+                    address = Trim(address)
+                    address = address & StringDecoder.ReadString(29794) & Trim(AppStartup.HistorySections(I).Address4)
+                    address = Trim(address)
+                    address = address & StringDecoder.ReadString(29794) & Trim(AppStartup.HistorySections(I).Address5)
+                    address = Trim(address)
+                    address = address & StringDecoder.ReadString(29794) & Trim(AppStartup.HistorySections(I).Address6)
+                    address = Trim(address)
 
                     If CDbl(strYear) >= 2016 _
                             And (Trim(AppStartup.HistorySections(I).PanNo) = StringDecoder.ReadString(34445) Or
@@ -323,7 +323,7 @@ Partial Public Class Frm_ExcelUtility
                                  Trim(AppStartup.HistorySections(I).PanNo) = StringDecoder.ReadString(34487)) Then
                         _currentChallan.Note = Trim(AppStartup.HistorySections(I).DeducteeEmail)
                         _currentChallan.Fax = Trim(AppStartup.HistorySections(I).ContactNo)
-                        _currentChallan.Website = ds28ach
+                        _currentChallan.Website = address
                         _currentChallan.Mobile = Trim(AppStartup.HistorySections(I).TaxIdNo)
                         If AppStartup.HistorySections(I).SectionCode = StringDecoder.ReadString(34556) Then
                             If AppStartup.HistorySections(I).GainAmount <> "" Then

@@ -14,7 +14,7 @@ Partial Public Class Frm_ExcelUtility
 
         Dim table1RowCount As Double
         Dim sb As New System.Text.StringBuilder()
-        Dim DBScriptingObj As New Scripting.FileSystemObject()
+        Dim fso As New Scripting.FileSystemObject()
         Dim lineStr As String
         Dim addressStr As String
         Dim serialNo As Double = fileNo
