@@ -10,7 +10,7 @@ Partial Public Class Frm_ExcelUtility
     ''' </summary>
     Private Function BuildTextReport(ByVal fVFinYear As String) As String
         Try
-            Dim FileReadSys As New Scripting.FileSystemObject
+            Dim fso As New Scripting.FileSystemObject
             Dim Dt As String
             Dim StrRecord As String
 

@@ -21,8 +21,8 @@ Partial Public Class Frm_ExcelUtility
         Dim FSO As New Scripting.FileSystemObject
         Dim dcc As Double
         Try
-            Dim dv4 As New DataView(_sourceTable)
-            dv4.RowFilter = " Quarter = " & QtrNo & ""
+            Dim quarterView As New DataView(_sourceTable)
+            quarterView.RowFilter = " Quarter = " & QtrNo & ""
             Dim dr As DataRow
             ' Sorting by SrNo fixes the order in which rows receive their running numbers.
             For Each dr In _sourceTable.Select(" Quarter = " & QtrNo & "", "SrNo")

@@ -11,7 +11,7 @@ Partial Public Class Frm_ExcelUtility
     ''' </summary>
     Private Function BuildReportText2(fileversion As String) As String
         Dim i As Double
-        Dim strSectionCode16 As New StringBuilder
+        Dim lines As New StringBuilder
         Dim fso As Scripting.FileSystemObject
         fso = New Scripting.FileSystemObject
 
@@ -272,11 +272,11 @@ Partial Public Class Frm_ExcelUtility
                 ' The whole line, including that trailing separator, goes through xplaceHidetxt
                 ' before the Windows line break is added.
                 myLine = xplaceHidetxt(myLine & _currentDeductee.tdsEdlBalanceAtTheEndOfReturnPeriodColumn484950Outstanding) & Environment.NewLine
-                strSectionCode16.Append(myLine)
+                lines.Append(myLine)
             End If
         Next
         ' Every line in the result ends with Environment.NewLine, including the last one.
-        Return strSectionCode16.ToString()
+        Return lines.ToString()
     End Function
 
 End Class

@@ -28,7 +28,7 @@ Partial Public Class Frm_ExcelUtility
         Dim row As DataRow
         Dim deducteeRows As IEnumerable(Of DataRow)
         Dim flagRows As IEnumerable(Of DataRow)
-        Dim size_DeduCode3listScheme As Double
+        Dim unitCount As Double
         Try
             ' Rows are ordered by UnitId read as an integer. A UnitId that CInt cannot convert
             ' throws during enumeration, which is caught below.
@@ -45,7 +45,7 @@ Partial Public Class Frm_ExcelUtility
             Next
             ' This counts non-null UnitId values across the entire table, not just this deductee's
             ' rows. Val turns a blank result into 0.
-            size_DeduCode3listScheme = Val(LicenseValidator.ToSafeString(_sourceTable.Compute("count(UnitId)", "")))
+            unitCount = Val(LicenseValidator.ToSafeString(_sourceTable.Compute("count(UnitId)", "")))
             For Each row In deducteeRows
                 If row("DeducteeCode") = targetCode Then
                     sWrite = ""
@@ -398,7 +398,7 @@ Partial Public Class Frm_ExcelUtility
 
             ' The closing record is added only when a row with UnitId 0 or 1 has zero Salary, the
             ' year is after 2012, and the whole table's UnitId count equals recordCount.
-            If _isTemplateLoaded = True And CDbl(yearText) > 2012 And size_DeduCode3listScheme = recordCount Then
+            If _isTemplateLoaded = True And CDbl(yearText) > 2012 And unitCount = recordCount Then
                 ' _excessAmount is set only when no error was flagged. It is never cleared in this
                 ' method.
                 If RowCounter.ErrorFlag = 0 Then
