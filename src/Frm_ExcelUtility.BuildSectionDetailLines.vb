@@ -374,7 +374,7 @@ Partial Public Class Frm_ExcelUtility
                     ' is added.
                     tdsRule = xplaceHidetxt(tdsRule & _currentChallan.Memo & TextHelper.Separator()) & Environment.NewLine
 
-                    Dim strDataBuilder As StringBuilder = strBuilder.Append(tdsRule)
+                    strBuilder.Append(tdsRule)
                     ' This check runs after the append and before the increment. The first
                     ' write therefore carries 50,001 lines and later ones carry 50,000 each,
                     ' which keeps the builder from holding the whole file.

@@ -426,7 +426,7 @@ Partial Public Class Frm_ExcelUtility
                     If pendingCount = 10000 Then
                         pendingCount = 0
                         LicenseValidator.LogWriter.Write(output)
-                        Dim cleared As System.Text.StringBuilder = output.Clear
+                        output.Clear()
                     End If
 
                 End With
@@ -435,7 +435,7 @@ Partial Public Class Frm_ExcelUtility
             If pendingCount < 10000 Then
                 pendingCount = 0
                 LicenseValidator.LogWriter.Write(output)
-                Dim cleared As System.Text.StringBuilder = output.Clear
+                output.Clear()
             End If
 
             ' Because output is cleared after each write, the returned text holds only lines that
