@@ -16,7 +16,7 @@ Partial Public Class Frm_ExcelUtility
     ''' Adds one row after the last used row of the report sheet. Which report type applies is
     ''' picked by DownloadUrl; if no branch matches, nothing is changed and no message is shown.
     ''' </summary>
-    Private Sub RefreshReportSheet(sender As Object, e As EventArgs) Handles AddChallanMenuItem1.Click
+    Private Sub AddChallanRow(sender As Object, e As EventArgs) Handles AddChallanMenuItem1.Click
         AppStartup.SourceWorkbook = SpreadsheetControl1.Document
         AppStartup.ReportSheet = AppStartup.SourceWorkbook.Worksheets(StringDecoder.ReadString(29510))
         Dim workTitle As Range

@@ -36,7 +36,7 @@ Partial Public Class Frm_ExcelUtility
         AppStartup.SourceWorkbook = SpreadsheetControl1.Document
         ' Routing is by exact sheet name. A sheet with any other name gets no action.
         If AppStartup.SourceWorkbook.Worksheets.ActiveWorksheet.Name = "Challan List" Then
-            RefreshReportSheet(sender, e)
+            AddChallanRow(sender, e)
         ElseIf AppStartup.SourceWorkbook.Worksheets.ActiveWorksheet.Name = "Deductee List" Then
             UpdateWorksheetByYear(sender, e)
             _handledClearFlag = True

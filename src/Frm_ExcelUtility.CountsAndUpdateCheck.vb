@@ -123,10 +123,10 @@ Partial Public Class Frm_ExcelUtility
         Next
     End Function
     Private Sub PrepareTempFolder()
-        _selectedFilePath = "https://updates.example/tds/"
+        _updateServerUrl = "https://updates.example/tds/"
         Dim serverFile As String = Nothing
         Dim localFile As String = Nothing
-        serverFile = _selectedFilePath & "Web-eTDS.xml"
+        serverFile = _updateServerUrl & "Web-eTDS.xml"
         Try
             If Directory.Exists(System.Windows.Forms.Application.StartupPath & "\" & "downloadfile") Then
                 Try

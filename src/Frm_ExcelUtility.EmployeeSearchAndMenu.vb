@@ -55,7 +55,7 @@ Partial Public Class Frm_ExcelUtility
         End Try
     End Sub
 
-    Private Sub ForwardToUpdate(sender As Object, e As EventArgs) Handles UnFreezePanesToolStripMenuItem.Click
+    Private Sub OnUnfreezePanesClick(sender As Object, e As EventArgs) Handles UnFreezePanesToolStripMenuItem.Click
         UnfreezeActiveSheetPanes()
     End Sub
 

@@ -456,9 +456,9 @@ Partial Public Class Frm_ExcelUtility
             Else
                 AppStartup.SourceWorkbook.Worksheets.ActiveWorksheet = AppStartup.SourceWorkbook.Worksheets("deductorandfinyear")
             End If
-            ' Protection is applied unless _errorCount is exactly 15. It uses the same busy
+            ' Protection is applied unless _officeVersionCode is exactly 15. It uses the same busy
             ' and 450000 gate as the list filling.
-            If _errorCount <> 15 Then
+            If _officeVersionCode <> 15 Then
 
                 If _isBusy = True And _totalTaxAmount < 450000 Then
                     ApplySheetProtectionMode()

@@ -9,8 +9,8 @@ Partial Public Class Frm_ExcelUtility
     Private MinimumAmount As Integer = 0
     Private _isBusy2 As Boolean = False
     Private _isFileSaved As Boolean = False
-    Private _selectedFilePath As String = String.Empty
-    Private _errorCount As Integer = 0
+    Private _updateServerUrl As String = String.Empty
+    Private _officeVersionCode As Integer = 0
     Private _isExcelLoaded As Boolean = False
     Private _recordCounter As Integer = 0
     Private _handledClearFlag As Boolean = False
@@ -34,7 +34,7 @@ Partial Public Class Frm_ExcelUtility
     ''' <summary>
     ''' Bound 100 gives 101 slots, 0 through 100.
     ''' </summary>
-    Private _notes(100) As String
+    Private _stateNames(100) As String
 
     Public Sub New()
         InitializeComponent()

@@ -25,7 +25,7 @@ Partial Public Class Frm_ExcelUtility
                     ' A set _handledClearFlag suppresses exactly one F2 action. The flag is
                     ' cleared on every F2 on these sheets, whether or not the action ran.
                     If _handledClearFlag = False Then
-                        RefreshReportSheet(sender, e)
+                        AddChallanRow(sender, e)
                     End If
                     _handledClearFlag = False
                 ElseIf AppStartup.SourceWorkbook.Worksheets.ActiveWorksheet.Name = StringDecoder.ReadString(29630) Or AppStartup.SourceWorkbook.Worksheets.ActiveWorksheet.Name = StringDecoder.ReadString(29663) Or AppStartup.SourceWorkbook.Worksheets.ActiveWorksheet.Name = StringDecoder.ReadString(29700) Then

@@ -66,7 +66,7 @@ Partial Public Class Frm_ExcelUtility
         rdoPAN.Checked = True
     End Sub
 
-    Private Sub OnNoOpClick(ByVal sender As Object, ByVal e As EventArgs) Handles cboDeductee.SelectedIndexChanged
+    Private Sub OnDeducteeSelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cboDeductee.SelectedIndexChanged
 
     End Sub
 
@@ -101,7 +101,7 @@ Partial Public Class Frm_ExcelUtility
     ''' <summary>
     ''' Left empty, so this menu item has no effect.
     ''' </summary>
-    Private Sub OnNoOpChanged(ByVal sender As Object, ByVal e As EventArgs) Handles SearchDeducteeToolStripMenuItem.Click
+    Private Sub OnSearchDeducteeMenuClick(ByVal sender As Object, ByVal e As EventArgs) Handles SearchDeducteeToolStripMenuItem.Click
 
     End Sub
 
@@ -284,7 +284,7 @@ Partial Public Class Frm_ExcelUtility
     ''' Commits any edit left open by the F2 sent above once the spreadsheet loses focus. The result
     ''' of CloseCellEditor is ignored.
     ''' </summary>
-    Private Sub OnCloseCellEditorClick(ByVal sender As Object, ByVal e As EventArgs) Handles SpreadsheetControl1.Leave
+    Private Sub OnSpreadsheetLeave(ByVal sender As Object, ByVal e As EventArgs) Handles SpreadsheetControl1.Leave
         Dim strstatus As Boolean = SpreadsheetControl1.CloseCellEditor(DevExpress.XtraSpreadsheet.CellEditorEnterValueMode.Default)
 
     End Sub

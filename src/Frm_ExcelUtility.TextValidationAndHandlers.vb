@@ -221,7 +221,7 @@ Partial Public Class Frm_ExcelUtility
 
         _isBusy = False
 
-        _errorCount = AppStartup.GetOfficeVersionCode()
+        _officeVersionCode = AppStartup.GetOfficeVersionCode()
 
         AppStartup.WriteLog("Loading List Of Validations to be performed", StringDecoder.ReadString(29042), StringDecoder.ReadString(90972))
 

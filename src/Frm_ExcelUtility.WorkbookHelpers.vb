@@ -30,15 +30,15 @@ Partial Public Class Frm_ExcelUtility
     End Function
 
     Private Sub NormalizeRecordValues(ByVal gettdsdetails As Activation.RowCounter.HeaderRecord)
-        InitializeMessages()
+        LoadStateNames()
 
         Dim dbl_itemCtr As Double
         dbl_itemCtr = 1
         Do
-            ' The state code doubles as the index into _notes, so code 7 becomes the upper-cased
-            ' _notes(7); codes outside 1 to 99 leave the field unchanged.
+            ' The state code doubles as the index into _stateNames, so code 7 becomes the upper-cased
+            ' _stateNames(7); codes outside 1 to 99 leave the field unchanged.
             If gettdsdetails.DetailStateNameAlt = dbl_itemCtr Then
-                gettdsdetails.DetailStateNameAlt = UCase(_notes(dbl_itemCtr))
+                gettdsdetails.DetailStateNameAlt = UCase(_stateNames(dbl_itemCtr))
                 Exit Do
             End If
             dbl_itemCtr = dbl_itemCtr + 1
@@ -48,7 +48,7 @@ Partial Public Class Frm_ExcelUtility
         dbl_itemCtr = 1
         Do
             If gettdsdetails.DetailStateName = dbl_itemCtr Then
-                gettdsdetails.DetailStateName = UCase(_notes(dbl_itemCtr))
+                gettdsdetails.DetailStateName = UCase(_stateNames(dbl_itemCtr))
                 Exit Do
             End If
             dbl_itemCtr = dbl_itemCtr + 1

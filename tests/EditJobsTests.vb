@@ -88,7 +88,7 @@ Public Class EditJobsTests
     ' "Deductee List": each adds a numbered row, its input cells unlocked and light green, the FY column
     ' unlocked, and the sheet protected again. F2 on the deductee sheet (FillNumberedRows) marks the
     ' new row, then stops on its hidden range address (S36612), shows the error and ends its batch update
-    ' (the sheet repaints again). F2 on the challan sheet (RefreshReportSheet
+    ' (the sheet repaints again). F2 on the challan sheet (AddChallanRow
     ' 34) refuses unless B16 is S34644/S34677 and the year 2012 or earlier.
     <Fact>
     Public Sub AddRows_F2AndMenu()
