@@ -362,18 +362,18 @@ Partial Public Class Frm_ExcelUtility
                                 ElseIf AppStartup.DownloadUrl = StringDecoder.ReadString(29164) Then
                                     AppStartup.WriteLog(StringDecoder.ReadString(88459), StringDecoder.ReadString(88661), StringDecoder.ReadString(88557))
                                     ImportSheetRows()
-                                    ImportSheetRows2()
+                                    ImportChallanRows()
                                     AppStartup.WriteLog(StringDecoder.ReadString(88598), StringDecoder.ReadString(88661), StringDecoder.ReadString(88557))
 
                                 ElseIf AppStartup.DownloadUrl = StringDecoder.ReadString(29157) Then
                                     AppStartup.WriteLog(StringDecoder.ReadString(88459), StringDecoder.ReadString(88692), StringDecoder.ReadString(88557))
                                     LoadSpreadsheetRows2()
-                                    ImportSheetRows2()
+                                    ImportChallanRows()
                                     AppStartup.WriteLog(StringDecoder.ReadString(88598), StringDecoder.ReadString(88692), StringDecoder.ReadString(88557))
                                 ElseIf AppStartup.DownloadUrl = StringDecoder.ReadString(29148) Then
                                     AppStartup.WriteLog(StringDecoder.ReadString(88459), StringDecoder.ReadString(88723), StringDecoder.ReadString(88557))
                                     New1DataPinFy()
-                                    ImportSheetRows2()
+                                    ImportChallanRows()
                                     AppStartup.WriteLog(StringDecoder.ReadString(88598), StringDecoder.ReadString(88723), StringDecoder.ReadString(88557))
                                 End If
                             End If

@@ -20,7 +20,7 @@ Partial Public Class Frm_ExcelUtility
     ''' is swallowed, so a failure part-way leaves the new table holding only the columns added
     ''' before it, and the caller gets no signal.
     ''' </summary>
-    Private Sub BuildExcelTable2()
+    Private Sub BuildSourceTable()
         Try
 
             _sourceTable = Nothing

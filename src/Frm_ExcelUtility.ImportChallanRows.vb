@@ -11,7 +11,7 @@ Partial Public Class Frm_ExcelUtility
     ''' sheet rows are never read. On error it shows the failing row index and keeps any rows
     ''' already added.
     ''' </summary>
-    Private Sub ImportSheetRows2()
+    Private Sub ImportChallanRows()
         Dim sql As New StringBuilder
         Call InitializeTable()
 

@@ -17,7 +17,7 @@ Partial Public Class Frm_ExcelUtility
     ''' </summary>
     Private Sub ImportSheetRows()
 
-        Call BuildExcelTable2()
+        Call BuildSourceTable()
 
         Dim xqltext As New StringBuilder
         Dim ColNo = 0

@@ -11,7 +11,7 @@ Partial Public Class Frm_ExcelUtility
     ''' and skips rows whose column 21 is blank.
     ''' </summary>
     Private Sub ImportSheetRows3()
-        BuildExcelTable2()
+        BuildSourceTable()
         Dim strFile As New StringBuilder
         Dim drExcel As DataRow
         Dim intCol As Integer = 0

@@ -13,7 +13,7 @@ Partial Public Class Frm_ExcelUtility
     ''' section code in column 27. It also sets the mode flags and the sec94IB count.
     ''' </summary>
     Private Sub LoadSpreadsheetRows2()
-        Call BuildExcelTable2()
+        Call BuildSourceTable()
         Dim sbLogs As New StringBuilder
         Dim iCnt As Integer = 0
         Dim updateStarted As Boolean = False

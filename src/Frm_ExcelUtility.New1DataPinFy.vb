@@ -22,7 +22,7 @@ Partial Public Class Frm_ExcelUtility
     ''' indexes are zero-based.
     ''' </summary>
     Private Sub New1DataPinFy()
-        BuildExcelTable2()
+        BuildSourceTable()
         Dim exQry As New System.Text.StringBuilder
         Dim k As Integer = 0
         Dim sPAN As String

@@ -9,7 +9,7 @@ Partial Public Class Frm_ExcelUtility
     ''' error list with the summary sheet's label, its A1 reference and a one-based row number.
     ''' Bal_year must be numeric, because rows 26 and 27 pass it to CDbl.
     ''' </summary>
-    Private Sub FormattingNoteMK(ByVal Bal_year As String)
+    Private Sub ValidateHeaderBlock(ByVal Bal_year As String)
         Dim l_int_ErrNo1 As Integer
 
         ' Sets the shared AppStartup.DataSheet, which every later step in this method reads
