@@ -3,7 +3,7 @@ Imports System.Globalization
 Partial Public Class Frm_ExcelUtility
     Inherits Form
 
-    Private Function MatchesPrimaryPattern(ByVal cellValue As String) As Boolean
+    Private Function IsUnsignedDecimal(ByVal cellValue As String) As Boolean
         ' Unsigned digits with an optional fractional part: "12.50" passes, while "-5", ".5",
         ' "1,000" and "" fail.
         If Regex.IsMatch(cellValue, "^[0-9]+([.][0-9]+)?$") Then
@@ -13,7 +13,7 @@ Partial Public Class Frm_ExcelUtility
         End If
     End Function
 
-    Private Function IsPlaceholderOrMatch(ByVal cellValue As String) As Boolean
+    Private Function IsNaOrSevenDigits(ByVal cellValue As String) As Boolean
         ' Only these exact spellings count as placeholders. Any other value needs exactly seven
         ' digits.
         If cellValue = "NA" Or cellValue = "0" Or cellValue = "na" Then
@@ -27,7 +27,7 @@ Partial Public Class Frm_ExcelUtility
         End If
     End Function
 
-    Private Function MatchesSecondPattern(ByVal cellValue As String) As Boolean
+    Private Function IsThreeDigits(ByVal cellValue As String) As Boolean
         If Regex.IsMatch(cellValue, "^([0-9]{3})$") Then
             Return True
         Else

@@ -17,8 +17,8 @@ Partial Public Class Frm_ExcelUtility
     ''' AppStartup.DownloadUrl. A failing cell is filled red and the result is False. The result
     ''' starts as True, so any path that marks nothing passes.
     ''' </summary>
-    Private Function ValidateCell2(ByVal ro As Double, ByVal co As Double) As Boolean
-        ValidateCell2 = True
+    Private Function CheckCodeAgainstFormCutOffs(ByVal ro As Double, ByVal co As Double) As Boolean
+        CheckCodeAgainstFormCutOffs = True
         ' Check DATE
         Dim xCondition As String
         ' Only three forms are checked. For any other value of DownloadUrl the cell is left
@@ -36,17 +36,17 @@ Partial Public Class Frm_ExcelUtility
                     ' date equal to the cut-off passes.
                     If CDate(Trim(AppStartup.SettingsSheet.Cells(ro, 6).DisplayText.ToString)) < CDate(StringDecoder.ReadString(34650)) Then
                         AppStartup.SettingsSheet.Cells(ro, co).FillColor = Color.Red
-                        ValidateCell2 = False
+                        CheckCodeAgainstFormCutOffs = False
                     End If
                 Case StringDecoder.ReadString(34538)
                     If CDate(Trim(AppStartup.SettingsSheet.Cells(ro, 6).DisplayText.ToString)) < CDate(StringDecoder.ReadString(34589)) Then
                         AppStartup.SettingsSheet.Cells(ro, co).FillColor = Color.Red
-                        ValidateCell2 = False
+                        CheckCodeAgainstFormCutOffs = False
                     End If
                 Case StringDecoder.ReadString(34508)
                     If CDate(Trim(AppStartup.SettingsSheet.Cells(ro, 6).DisplayText.ToString)) < CDate(StringDecoder.ReadString(35737)) Then
                         AppStartup.SettingsSheet.Cells(ro, co).FillColor = Color.Red
-                        ValidateCell2 = False
+                        CheckCodeAgainstFormCutOffs = False
                     End If
                 Case StringDecoder.ReadString(52462), StringDecoder.ReadString(52481), StringDecoder.ReadString(34700), StringDecoder.ReadString(34717)
                     ' Val reads the leading number of the year text and gives 0 when there is
@@ -54,43 +54,43 @@ Partial Public Class Frm_ExcelUtility
                     ' here. For example, "2019-20" gives 2019, which fails this check.
                     If Val(AppStartup.VersionText) < 2020 Then
                         AppStartup.SettingsSheet.Cells(ro, co).FillColor = Color.Red
-                        ValidateCell2 = False
+                        CheckCodeAgainstFormCutOffs = False
                     End If
                 Case StringDecoder.ReadString(51427)
                     If Val(AppStartup.VersionText) < 2013 Then
                         AppStartup.SettingsSheet.Cells(ro, co).FillColor = Color.Red
-                        ValidateCell2 = False
+                        CheckCodeAgainstFormCutOffs = False
                     End If
                 Case StringDecoder.ReadString(65196)
                     If Val(AppStartup.VersionText) < 2017 Then
                         AppStartup.SettingsSheet.Cells(ro, co).FillColor = Color.Red
-                        ValidateCell2 = False
+                        CheckCodeAgainstFormCutOffs = False
                     End If
                 Case StringDecoder.ReadString(52453)
                     If Val(AppStartup.VersionText) < 2020 Then
                         AppStartup.SettingsSheet.Cells(ro, co).FillColor = Color.Red
-                        ValidateCell2 = False
+                        CheckCodeAgainstFormCutOffs = False
                     End If
                 Case StringDecoder.ReadString(52427), StringDecoder.ReadString(65185)
                     If CDate(Trim(AppStartup.SettingsSheet.Cells(ro, 6).DisplayText.ToString)) < CDate(StringDecoder.ReadString(81003)) Then
                         AppStartup.SettingsSheet.Cells(ro, co).FillColor = Color.Red
-                        ValidateCell2 = False
+                        CheckCodeAgainstFormCutOffs = False
                     End If
                 Case StringDecoder.ReadString(34565)
                     If CDate(Trim(AppStartup.SettingsSheet.Cells(ro, 6).DisplayText.ToString)) < CDate(StringDecoder.ReadString(81544)) Then
                         AppStartup.SettingsSheet.Cells(ro, co).FillColor = Color.Red
-                        ValidateCell2 = False
+                        CheckCodeAgainstFormCutOffs = False
                     End If
 
                 Case StringDecoder.ReadString(34556)
                     If CDate(Trim(AppStartup.SettingsSheet.Cells(ro, 6).DisplayText.ToString)) < CDate(StringDecoder.ReadString(34610)) Then
                         AppStartup.SettingsSheet.Cells(ro, co).FillColor = Color.Red
-                        ValidateCell2 = False
+                        CheckCodeAgainstFormCutOffs = False
                     End If
                 Case StringDecoder.ReadString(34547), StringDecoder.ReadString(52440)
                     If CDate(Trim(AppStartup.SettingsSheet.Cells(ro, 6).DisplayText.ToString)) < CDate(StringDecoder.ReadString(81523)) Then
                         AppStartup.SettingsSheet.Cells(ro, co).FillColor = Color.Red
-                        ValidateCell2 = False
+                        CheckCodeAgainstFormCutOffs = False
                     End If
                 Case Else
                     ' From 2020 one code always fails, and two others are accepted and whitened.
@@ -99,7 +99,7 @@ Partial Public Class Frm_ExcelUtility
                     If Val(AppStartup.VersionText) >= 2020 Then
                         If xCondition = StringDecoder.ReadString(1397) Then
                             AppStartup.SettingsSheet.Cells(ro, co).FillColor = Color.Red
-                            ValidateCell2 = False
+                            CheckCodeAgainstFormCutOffs = False
                             Exit Function
                         ElseIf xCondition = StringDecoder.ReadString(34689) Or xCondition = StringDecoder.ReadString(34734) Then
                             AppStartup.SettingsSheet.Cells(ro, co).FillColor = Color.White
@@ -108,7 +108,7 @@ Partial Public Class Frm_ExcelUtility
                     ElseIf Val(AppStartup.VersionText) < 2020 Then
                         If xCondition = StringDecoder.ReadString(34689) Or xCondition = StringDecoder.ReadString(34734) Then
                             AppStartup.SettingsSheet.Cells(ro, co).FillColor = Color.Red
-                            ValidateCell2 = False
+                            CheckCodeAgainstFormCutOffs = False
                             Exit Function
                         End If
                     End If
@@ -116,7 +116,7 @@ Partial Public Class Frm_ExcelUtility
                     ' Codes outside this list are coloured red, and the result is set to False.
                     If Not (xCondition = StringDecoder.ReadString(1381) Or xCondition = StringDecoder.ReadString(34689) Or xCondition = StringDecoder.ReadString(34734) Or xCondition = StringDecoder.ReadString(34745) Or xCondition = StringDecoder.ReadString(34752) Or xCondition = StringDecoder.ReadString(1233) Or xCondition = StringDecoder.ReadString(1249) Or xCondition = StringDecoder.ReadString(1265) Or xCondition = StringDecoder.ReadString(1283) Or xCondition = StringDecoder.ReadString(1299) Or xCondition = StringDecoder.ReadString(1315) Or xCondition = StringDecoder.ReadString(1333) Or xCondition = StringDecoder.ReadString(1349) Or xCondition = StringDecoder.ReadString(1365) Or xCondition = StringDecoder.ReadString(1397) Or xCondition = StringDecoder.ReadString(52453) Or xCondition = StringDecoder.ReadString(34759) Or xCondition = StringDecoder.ReadString(34770) Or xCondition = StringDecoder.ReadString(1413) Or xCondition = StringDecoder.ReadString(34556) Or xCondition = StringDecoder.ReadString(52453) And xCondition <> "") Then
                         AppStartup.SettingsSheet.Cells(ro, co).FillColor = Color.Red
-                        ValidateCell2 = False
+                        CheckCodeAgainstFormCutOffs = False
                     End If
 
                     ' This code is in the allowed list above, but it is rejected for years after
@@ -124,7 +124,7 @@ Partial Public Class Frm_ExcelUtility
                     If xCondition = StringDecoder.ReadString(1381) Then
                         If Val(AppStartup.VersionText) > 2012 Then
                             AppStartup.SettingsSheet.Cells(ro, co).FillColor = Color.Red
-                            ValidateCell2 = False
+                            CheckCodeAgainstFormCutOffs = False
                         End If
                     End If
             End Select
@@ -137,38 +137,38 @@ Partial Public Class Frm_ExcelUtility
                 Case StringDecoder.ReadString(52427)
                     If CDate(UCase(TextHelper.ToText(AppStartup.SettingsSheet.Cells(ro, 6).DisplayText))) < CDate(StringDecoder.ReadString(81003)) Then
                         AppStartup.SettingsSheet.Cells(ro, co).FillColor = Color.Red
-                        ValidateCell2 = False
+                        CheckCodeAgainstFormCutOffs = False
                     End If
 
                 Case StringDecoder.ReadString(35289)
                     If CDate(UCase(TextHelper.ToText(AppStartup.SettingsSheet.Cells(ro, 6).DisplayText))) < CDate(StringDecoder.ReadString(81288)) Then
                         AppStartup.SettingsSheet.Cells(ro, co).FillColor = Color.Red
-                        ValidateCell2 = False
+                        CheckCodeAgainstFormCutOffs = False
                     End If
                 Case StringDecoder.ReadString(34556)
                     If CDate(Trim(AppStartup.SettingsSheet.Cells(ro, 6).DisplayText.ToString)) < CDate(StringDecoder.ReadString(34610)) Then
                         AppStartup.SettingsSheet.Cells(ro, co).FillColor = Color.Red
-                        ValidateCell2 = False
+                        CheckCodeAgainstFormCutOffs = False
                     End If
                 Case StringDecoder.ReadString(34578), StringDecoder.ReadString(65255)
                     If CDate(Trim(AppStartup.SettingsSheet.Cells(ro, 6).DisplayText.ToString)) < CDate(StringDecoder.ReadString(34650)) Then
                         AppStartup.SettingsSheet.Cells(ro, co).FillColor = Color.Red
-                        ValidateCell2 = False
+                        CheckCodeAgainstFormCutOffs = False
                     End If
                 Case StringDecoder.ReadString(52440)
                     If CDate(UCase(TextHelper.ToText(AppStartup.SettingsSheet.Cells(ro, 6).DisplayText))) < CDate(StringDecoder.ReadString(81523)) Then
                         AppStartup.SettingsSheet.Cells(ro, co).FillColor = Color.Red
-                        ValidateCell2 = False
+                        CheckCodeAgainstFormCutOffs = False
                     End If
                 Case StringDecoder.ReadString(34565)
                     If CDate(UCase(TextHelper.ToText(AppStartup.SettingsSheet.Cells(ro, 6).DisplayText))) < CDate(StringDecoder.ReadString(81544)) Then
                         AppStartup.SettingsSheet.Cells(ro, co).FillColor = Color.Red
-                        ValidateCell2 = False
+                        CheckCodeAgainstFormCutOffs = False
                     End If
                 Case StringDecoder.ReadString(34547)
                     If CDate(UCase(TextHelper.ToText(AppStartup.SettingsSheet.Cells(ro, 6).DisplayText))) < CDate(StringDecoder.ReadString(81523)) Then
                         AppStartup.SettingsSheet.Cells(ro, co).FillColor = Color.Red
-                        ValidateCell2 = False
+                        CheckCodeAgainstFormCutOffs = False
                     End If
 
                 Case Else
@@ -176,7 +176,7 @@ Partial Public Class Frm_ExcelUtility
                     ' fails.
                     If Not (xCondition = StringDecoder.ReadString(34578) Or xCondition = StringDecoder.ReadString(35261) Or xCondition = StringDecoder.ReadString(52416) Or xCondition = StringDecoder.ReadString(34556) Or xCondition = StringDecoder.ReadString(52405) Or xCondition = StringDecoder.ReadString(52378) Or xCondition = StringDecoder.ReadString(42386) Or xCondition = StringDecoder.ReadString(65352) Or xCondition = StringDecoder.ReadString(52387) Or xCondition = StringDecoder.ReadString(52396) Or xCondition = StringDecoder.ReadString(35306)) Then
                         AppStartup.SettingsSheet.Cells(ro, co).FillColor = Color.Red
-                        ValidateCell2 = False
+                        CheckCodeAgainstFormCutOffs = False
                     End If
 
             End Select
@@ -189,14 +189,14 @@ Partial Public Class Frm_ExcelUtility
             If CLB41 = StringDecoder.ReadString(29837) Or CLB41 = StringDecoder.ReadString(35637) Or CLB41 = StringDecoder.ReadString(29881) Or CLB41 = StringDecoder.ReadString(34683) Then
                 If CDate(Trim(AppStartup.SettingsSheet.Cells(ro, 7).DisplayText.ToString)) < CDate(StringDecoder.ReadString(35737)) Then
                     AppStartup.SettingsSheet.Cells(ro, co).FillColor = Color.Red
-                    ValidateCell2 = False
+                    CheckCodeAgainstFormCutOffs = False
                 End If
             ElseIf UCase(TextHelper.ToText(AppStartup.SettingsSheet.Cells(ro, co).DisplayText)) = StringDecoder.ReadString(30862) Then
                 ' CDbl, unlike Val in the first form, raises an error when the year text is blank
                 ' or not a number.
                 If CDbl(AppStartup.VersionText) > 2012 Then
                     AppStartup.SettingsSheet.Cells(ro, co).FillColor = Color.Red
-                    ValidateCell2 = False
+                    CheckCodeAgainstFormCutOffs = False
                 End If
             ElseIf Len(Trim(TextHelper.ToText(AppStartup.SettingsSheet.Cells(ro, co).DisplayText))) = 1 Then
                 ' From 2013 a single-character code must be one of the listed values. Before 2013
@@ -207,12 +207,12 @@ Partial Public Class Frm_ExcelUtility
                     _cellText = UCase(TextHelper.ToText(AppStartup.SettingsSheet.Cells(ro, co).DisplayText))
                     If Not (UCase(Trim(_cellText)) = StringDecoder.ReadString(34644) Or UCase(Trim(_cellText)) = StringDecoder.ReadString(34641) Or UCase(Trim(_cellText)) = StringDecoder.ReadString(34647) Or UCase(Trim(_cellText)) = StringDecoder.ReadString(34671) Or UCase(Trim(_cellText)) = StringDecoder.ReadString(34686) Or UCase(Trim(_cellText)) = StringDecoder.ReadString(35727) Or UCase(Trim(_cellText)) = StringDecoder.ReadString(34823) Or UCase(Trim(_cellText)) = StringDecoder.ReadString(34826) Or UCase(Trim(_cellText)) = StringDecoder.ReadString(35315) Or UCase(Trim(_cellText)) = StringDecoder.ReadString(49374) Or UCase(Trim(_cellText)) = StringDecoder.ReadString(49354) Or UCase(Trim(_cellText)) = StringDecoder.ReadString(955) Or UCase(Trim(_cellText)) = StringDecoder.ReadString(29797) Or UCase(Trim(_cellText)) = StringDecoder.ReadString(59294) Or UCase(Trim(_cellText)) = StringDecoder.ReadString(29837) Or UCase(Trim(_cellText)) = StringDecoder.ReadString(29881) Or UCase(Trim(_cellText)) = StringDecoder.ReadString(35637) Or UCase(Trim(_cellText)) = StringDecoder.ReadString(34683)) Then
                         AppStartup.SettingsSheet.Cells(ro, co).FillColor = Color.Red
-                        ValidateCell2 = False
+                        CheckCodeAgainstFormCutOffs = False
                     End If
 
                 Else
                     AppStartup.SettingsSheet.Cells(ro, co).FillColor = Color.Red
-                    ValidateCell2 = False
+                    CheckCodeAgainstFormCutOffs = False
                 End If
 
             ElseIf UCase(TextHelper.ToText(AppStartup.SettingsSheet.Cells(ro, co).DisplayText)) = "" Then
@@ -220,7 +220,7 @@ Partial Public Class Frm_ExcelUtility
                     AppStartup.SettingsSheet.Cells(ro, co).SetValue(StringDecoder.ReadString(30862))
                 Else
                     AppStartup.SettingsSheet.Cells(ro, co).FillColor = Color.Red
-                    ValidateCell2 = False
+                    CheckCodeAgainstFormCutOffs = False
                 End If
             Else
                 ' Any other text, such as a code of two or more characters not named above,

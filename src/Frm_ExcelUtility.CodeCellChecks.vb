@@ -6,7 +6,7 @@ Imports Activation
 Partial Public Class Frm_ExcelUtility
     Inherits System.Windows.Forms.Form
 
-    Private Sub ValidateCell3(ByVal row As Double, ByVal column As Double)
+    Private Sub CheckValueIsOneOrTwo(ByVal row As Double, ByVal column As Double)
         Dim AmtApplTds_date As Integer
         ' Val reads leading digits and yields 0 for non-numeric text, which fails the check below.
         ' The fraction is rounded when stored in the Integer, so "1.4" passes as 1.

@@ -17,7 +17,7 @@ Partial Public Class Frm_ExcelUtility
     ''' index is not reset here, so repeated calls add to the records already held. DownloadUrl
     ''' picks the column layout, and if no branch matches, nothing is read.
     ''' </summary>
-    Private Sub ImportWorksheetRows2()
+    Private Sub ImportBatchItems()
 
         ' The sheet lookup runs outside the Try block, so a failure here reaches the caller
         ' instead of being logged below.

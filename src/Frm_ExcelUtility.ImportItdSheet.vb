@@ -9,7 +9,7 @@ Imports Activation.AppStartup
 Partial Public Class Frm_ExcelUtility
     Inherits Form
 
-    Private Sub ImportSpreadsheet2()
+    Private Sub ImportItdSheet()
 
         ' These lines sit outside the Try, so a failure while reading the tab reaches the caller.
         SourceWorkbook = SpreadsheetControl1.Document

@@ -178,7 +178,7 @@ Partial Public Class Frm_ExcelUtility
                                     AppStartup.SummarySheet.Cells(i, ExcelCol).FillColor = System.Drawing.Color.White
 
                                     ' From version 2023, column 1 is derived from the section code
-                                    ' in column 2 instead of being checked by ValidateCell3.
+                                    ' in column 2 instead of being checked by CheckValueIsOneOrTwo.
                                     ' Column 2 is read straight from the cell because its Case
                                     ' runs after this one, so strSectionCode would still hold the
                                     ' previous row's value.
@@ -205,7 +205,7 @@ Partial Public Class Frm_ExcelUtility
                                         End Select
 
                                     Else
-                                        ValidateCell3(i, ExcelCol)
+                                        CheckValueIsOneOrTwo(i, ExcelCol)
                                     End If
                                 Case 2
                                     AppStartup.SummarySheet.Cells(i, ExcelCol).FillColor = System.Drawing.Color.White
@@ -214,7 +214,7 @@ Partial Public Class Frm_ExcelUtility
                                     ' comparing. The cell itself is rewritten upper-case at the
                                     ' end of this case.
                                     strSectionCode = AppStartup.SummarySheet.Cells(i, ExcelCol).DisplayText.ToString
-                                    If Not IsPlaceholderOrMatch(Strings.UCase(TextHelper.ToText(AppStartup.SummarySheet.Cells(i, ExcelCol).DisplayText))) Then
+                                    If Not IsNaOrSevenDigits(Strings.UCase(TextHelper.ToText(AppStartup.SummarySheet.Cells(i, ExcelCol).DisplayText))) Then
                                         AppStartup.SummarySheet.Cells(i, ExcelCol).FillColor = System.Drawing.Color.Red
                                         AddErrorListItem(StringDecoder.ReadString(29541), i + 1, AppStartup.SummarySheet.Cells(i, ExcelCol).DisplayText.ToString, StringDecoder.ReadString(68722), AppStartup.SummarySheet.Cells(i, ExcelCol).GetReferenceA1.ToString, StringDecoder.ReadString(21330))
                                     End If

@@ -43,7 +43,7 @@ Partial Public Class Frm_ExcelUtility
                 ' to white. Some of them are checked from another row's Case instead.
                 Select Case l_int_ErrNo1
                     Case Is = 0
-                        If Not MatchesPrimaryPattern(AppStartup.DataSheet.Cells(l_int_ErrNo1, l_int_ErrRow).DisplayText.ToString) Then
+                        If Not IsUnsignedDecimal(AppStartup.DataSheet.Cells(l_int_ErrNo1, l_int_ErrRow).DisplayText.ToString) Then
                             AppStartup.DataSheet.Cells(l_int_ErrNo1, l_int_ErrRow).FillColor = Color.Red
                             ' The reported row is l_int_ErrNo1 + 1, so row index 0 is reported
                             ' as row 1, matching the row numbers Excel shows.
@@ -55,10 +55,10 @@ Partial Public Class Frm_ExcelUtility
                         AppStartup.DataSheet.Cells(l_int_ErrNo1, l_int_ErrRow).SetValue(AppStartup.PeriodText)
                     Case Is = 1
                         ' A blank cell or one specific value skips the pattern check. Any
-                        ' other text must pass IsPlaceholderOrMatch.
+                        ' other text must pass IsNaOrSevenDigits.
                         If Not (UCase(Trim(AppStartup.DataSheet.Cells(l_int_ErrNo1, l_int_ErrRow).DisplayText.ToString)) = "" Or UCase(Trim(AppStartup.DataSheet.Cells(l_int_ErrNo1, l_int_ErrRow).DisplayText.ToString)) = StringDecoder.ReadString(65482)) Then
                             If Trim(AppStartup.DataSheet.Cells(l_int_ErrNo1, l_int_ErrRow).DisplayText.ToString) <> "" Then
-                                If Not IsPlaceholderOrMatch(AppStartup.DataSheet.Cells(l_int_ErrNo1, l_int_ErrRow).DisplayText.ToString) Then
+                                If Not IsNaOrSevenDigits(AppStartup.DataSheet.Cells(l_int_ErrNo1, l_int_ErrRow).DisplayText.ToString) Then
                                     AppStartup.DataSheet.Cells(l_int_ErrNo1, l_int_ErrRow).FillColor = Color.Red
                                     AddErrorListItem(StringDecoder.ReadString(32983), l_int_ErrNo1 + 1, AppStartup.SummarySheet.Cells(l_int_ErrNo1, l_int_ErrRow).DisplayText.ToString, StringDecoder.ReadString(65503), AppStartup.SummarySheet.Cells(l_int_ErrNo1, l_int_ErrRow).GetReferenceA1().ToString, StringDecoder.ReadString(21330))
                                 End If
@@ -162,10 +162,10 @@ Partial Public Class Frm_ExcelUtility
                             AddErrorListItem(StringDecoder.ReadString(32983), l_int_ErrNo1 + 1, AppStartup.SummarySheet.Cells(l_int_ErrNo1, l_int_ErrRow).DisplayText.ToString, StringDecoder.ReadString(66151), AppStartup.SummarySheet.Cells(l_int_ErrNo1, l_int_ErrRow).GetReferenceA1().ToString, StringDecoder.ReadString(21330))
                         End If
 
-                        ' Row 17 also checks column C with IsPlaceholderOrMatch and then
+                        ' Row 17 also checks column C with IsNaOrSevenDigits and then
                         ' writes that cell back trimmed and upper-cased.
                         AppStartup.DataSheet.Cells(l_int_ErrNo1, 2).FillColor = Color.White
-                        If Not IsPlaceholderOrMatch(AppStartup.DataSheet.Cells(l_int_ErrNo1, 2).DisplayText.ToString) Then
+                        If Not IsNaOrSevenDigits(AppStartup.DataSheet.Cells(l_int_ErrNo1, 2).DisplayText.ToString) Then
                             AppStartup.DataSheet.Cells(l_int_ErrNo1, 2).FillColor = Color.Red
                             AddErrorListItem(StringDecoder.ReadString(32983), l_int_ErrNo1 + 1, AppStartup.SummarySheet.Cells(l_int_ErrNo1, 2).DisplayText.ToString, StringDecoder.ReadString(66244), AppStartup.SummarySheet.Cells(l_int_ErrNo1, 2).GetReferenceA1().ToString, StringDecoder.ReadString(21330))
                         End If
@@ -263,13 +263,13 @@ Partial Public Class Frm_ExcelUtility
                         If CDbl(Bal_year) > 2009 Then
 
                             ' At least one of row 27 and row 13 must be filled. Row 13 must
-                            ' also pass MatchesSecondPattern and is reported as row 14. Both
+                            ' also pass IsThreeDigits and is reported as row 14. Both
                             ' messages use the same text.
                             If Trim(AppStartup.DataSheet.Cells(l_int_ErrNo1, l_int_ErrRow).DisplayText.ToString) = "" And Trim(AppStartup.DataSheet.Cells(13, l_int_ErrRow).DisplayText.ToString) = "" Then
                                 AppStartup.DataSheet.Cells(l_int_ErrNo1, l_int_ErrRow).FillColor = Color.Red
                                 AddErrorListItem(StringDecoder.ReadString(32983), l_int_ErrNo1 + 1, AppStartup.SummarySheet.Cells(l_int_ErrNo1, l_int_ErrRow).DisplayText.ToString, StringDecoder.ReadString(66518), AppStartup.SummarySheet.Cells(l_int_ErrNo1, l_int_ErrRow).GetReferenceA1().ToString, StringDecoder.ReadString(21330))
                             End If
-                            If Not MatchesSecondPattern(AppStartup.DataSheet.Cells(13, l_int_ErrRow).DisplayText.ToString) Then
+                            If Not IsThreeDigits(AppStartup.DataSheet.Cells(13, l_int_ErrRow).DisplayText.ToString) Then
                                 AppStartup.DataSheet.Cells(13, l_int_ErrRow).FillColor = Color.Red
                                 AddErrorListItem(StringDecoder.ReadString(32983), 14, AppStartup.SummarySheet.Cells(13, l_int_ErrRow).DisplayText.ToString, StringDecoder.ReadString(66518), AppStartup.SummarySheet.Cells(13, l_int_ErrRow).GetReferenceA1().ToString, StringDecoder.ReadString(21330))
                             End If

@@ -36,7 +36,7 @@ Partial Public Class Frm_ExcelUtility
                         ' the last run loses its red mark.
                         DataSheet.Cells(rowIndex, columnIndex).FillColor = Color.White
 
-                        If MatchesPrimaryPattern(DataSheet.Cells(rowIndex, columnIndex).DisplayText.ToString()) = False Then
+                        If IsUnsignedDecimal(DataSheet.Cells(rowIndex, columnIndex).DisplayText.ToString()) = False Then
                             DataSheet.Cells(rowIndex, columnIndex).FillColor = Color.Red
                             ' The reported row is rowIndex + 1 because the error list counts rows
                             ' from 1.
@@ -57,7 +57,7 @@ Partial Public Class Frm_ExcelUtility
                         If Not (UCase(Trim(DataSheet.Cells(rowIndex, columnIndex).DisplayText.ToString)) = "" Or UCase(Trim(DataSheet.Cells(rowIndex, columnIndex).DisplayText.ToString)) = StringDecoder.ReadString(65482)) Then
 
                             If Trim(DataSheet.Cells(rowIndex, columnIndex).DisplayText.ToString) <> "" Then
-                                If IsPlaceholderOrMatch(DataSheet.Cells(rowIndex, columnIndex).DisplayText.ToString) = False Then
+                                If IsNaOrSevenDigits(DataSheet.Cells(rowIndex, columnIndex).DisplayText.ToString) = False Then
                                     DataSheet.Cells(rowIndex, columnIndex).FillColor = Color.Red
                                     AddErrorListItem(StringDecoder.ReadString(32983), rowIndex + 1, SummarySheet.Cells(rowIndex, columnIndex).DisplayText.ToString(), StringDecoder.ReadString(65503), SummarySheet.Cells(rowIndex, columnIndex).GetReferenceA1.ToString(), StringDecoder.ReadString(21330))
                                 End If
@@ -182,7 +182,7 @@ Partial Public Class Frm_ExcelUtility
 
                         ' Column C is set back to white only when it passes. A failing value stays
                         ' red with an error entry.
-                        If IsPlaceholderOrMatch(DataSheet.Cells(rowIndex, 2).DisplayText.ToString) = False Then
+                        If IsNaOrSevenDigits(DataSheet.Cells(rowIndex, 2).DisplayText.ToString) = False Then
                             DataSheet.Cells(rowIndex, 2).FillColor = Color.Red
                             AddErrorListItem(StringDecoder.ReadString(32983), rowIndex + 1, SummarySheet.Cells(rowIndex, 2).DisplayText.ToString, StringDecoder.ReadString(66244), SummarySheet.Cells(rowIndex, 2).GetReferenceA1.ToString, StringDecoder.ReadString(21330))
                         Else
@@ -292,7 +292,7 @@ Partial Public Class Frm_ExcelUtility
                             End If
 
                             ' Row 13 is checked here rather than in a Case of its own.
-                            If MatchesSecondPattern(DataSheet.Cells(13, columnIndex).DisplayText.ToString()) = False Then
+                            If IsThreeDigits(DataSheet.Cells(13, columnIndex).DisplayText.ToString()) = False Then
                                 DataSheet.Cells(13, columnIndex).FillColor = Color.Red
                                 ' Row 13 is reported as 14 for the same 1-based reason. Its
                                 ' pattern check runs whenever the year passes, whether or not the
