@@ -12,7 +12,7 @@ Partial Public Class Frm_ExcelUtility
     ''' the text joined together. After each line it appends the text from BuildReportText and
     ''' BuildSummaryText. ack is the running record number carried from row to row.
     ''' </summary>
-    Private Function UploadQ94(ByVal ack As Double, _
+    Private Function BuildSalaryDetailText(ByVal ack As Double, _
                                ByVal tanNo As String, _
                                ByVal fvu As String, _
                                ByVal Tdsby26q As Double) As String

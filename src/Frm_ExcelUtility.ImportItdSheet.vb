@@ -342,9 +342,9 @@ Partial Public Class Frm_ExcelUtility
             ' batch holding a single item with RevRecordNo 0. In either case the whole sheet is
             ' imported as well, provided at least one row was collected.
             If ((BatchItems.Length = 0) And (_grossSalaryAmount > 0)) Then
-                ImportSheet2()
+                LoadLastIndocRecord()
             ElseIf BatchItems.Length = 1 And (BatchItems(0).RevRecordNo = 0) And (_grossSalaryAmount > 0) Then
-                ImportSheet2()
+                LoadLastIndocRecord()
             End If
         Catch ex As Exception
             ShowWaitMessage("")

@@ -445,7 +445,7 @@ Partial Public Class Frm_ExcelUtility
             ' Reached only when both passes and the sort finish without an exception.
             AppStartup.SourceWorkbook.EndUpdate()
             aUpdating = False
-            ' With zero records read, no import is attempted and LoadRecords2 is not called.
+            ' With zero records read, no import is attempted and LoadLastDeducteeRecord is not called.
             If _grossSalaryAmount > 0 Then
                 For aRow = 0 To _grossSalaryAmount - 1
                     aReturnTrue = False
@@ -478,9 +478,9 @@ Partial Public Class Frm_ExcelUtility
             ' BatchItems.Length is read after the import loop. The record list is refreshed only
             ' when the batch holds zero or one item and at least one record was read.
             If AppStartup.BatchItems.Length = 0 And _grossSalaryAmount > 0 Then
-                LoadRecords2()
+                LoadLastDeducteeRecord()
             ElseIf AppStartup.BatchItems.Length = 1 And _grossSalaryAmount > 0 Then
-                LoadRecords2()
+                LoadLastDeducteeRecord()
             End If
         Catch ex As Exception
             If aUpdating Then AppStartup.SourceWorkbook.EndUpdate()

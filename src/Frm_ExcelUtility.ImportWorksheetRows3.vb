@@ -293,7 +293,7 @@ Partial Public Class Frm_ExcelUtility
             ' This runs after the storing loop, so it sees BatchItems as StoreMatchingRow left it.
             ' Records are loaded only if at least one row was read.
             If BatchItems.Length = 0 And _grossSalaryAmount > 0 Then
-                LoadRecords()
+                LoadLastRecord()
             ElseIf BatchItems.Length = 1 And _grossSalaryAmount > 0 Then
             End If
 

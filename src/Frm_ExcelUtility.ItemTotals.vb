@@ -137,7 +137,7 @@ Partial Public Class Frm_ExcelUtility
     ''' Counts history rows not marked OK whose amount is above zero; the count comes back as a
     ''' Double.
     ''' </summary>
-    Private Function CountPositiveEntries2() As Double
+    Private Function CountPositiveRowsNotOk() As Double
         Dim ICt As Double
         ' UBound of an empty array is -1, so the loop body never runs and 0 is returned.
         For i As Double = 0 To UBound(AppStartup.HistoryRows, 1)

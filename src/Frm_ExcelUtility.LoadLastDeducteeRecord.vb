@@ -3,7 +3,7 @@ Imports Activation
 Partial Public Class Frm_ExcelUtility
     Inherits System.Windows.Forms.Form
 
-    Private Sub LoadRecords2()
+    Private Sub LoadLastDeducteeRecord()
         AppStartup.ReportSheet = SpreadsheetControl1.Document.Worksheets.Item(StringDecoder.ReadString(29510))
         Dim range As DevExpress.Spreadsheet.Range = AppStartup.ReportSheet.GetDataRange
         Dim rowIndex As Double

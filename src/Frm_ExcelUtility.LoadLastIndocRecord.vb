@@ -9,7 +9,7 @@ Partial Public Class Frm_ExcelUtility
     ''' Finds the index number in column 0 of the last block of rows, then copies the first row with
     ''' that index into BatchItems at _recordIndex.
     ''' </summary>
-    Private Sub ImportSheet2()
+    Private Sub LoadLastIndocRecord()
 
         AppStartup.ReportSheet = SpreadsheetControl1.Document.Worksheets.Item(StringDecoder.ReadString(29510))
         Dim workbookRange5 As DevExpress.Spreadsheet.Range = AppStartup.ReportSheet.GetDataRange()

@@ -21,7 +21,7 @@ Partial Public Class Frm_ExcelUtility
     ''' Finds the serial number of the last record in the report sheet and copies the first row
     ''' carrying that serial into BatchItems. At most one record is copied per call.
     ''' </summary>
-    Private Sub LoadRecords()
+    Private Sub LoadLastRecord()
         Activation.AppStartup.ReportSheet = SpreadsheetControl1.Document.Worksheets(Activation.StringDecoder.ReadString(29510))
         Dim dataRange As DevExpress.Spreadsheet.Range = Activation.AppStartup.ReportSheet.GetDataRange()
         _recordIndex = 0
