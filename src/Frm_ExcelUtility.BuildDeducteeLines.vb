@@ -15,7 +15,7 @@ Partial Public Class Frm_ExcelUtility
     ''' each line with a separator and a newline. The position of each field in the line is fixed
     ''' only by the order of the appends below.
     ''' </summary>
-    Private Function BuildReport6(autoId As Double, branchNo As Double, financialYear As String, extraValue As Double) As String
+    Private Function BuildDeducteeLines(autoId As Double, branchNo As Double, financialYear As String, extraValue As Double) As String
         Dim sw As New System.Text.StringBuilder()
         Dim fso As New FileSystemObject
         Dim output As String

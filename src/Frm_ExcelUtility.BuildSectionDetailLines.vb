@@ -10,7 +10,7 @@ Partial Public Class Frm_ExcelUtility
     ''' and again at the end, so the returned string holds only what was not written there. On
     ''' an error the return value is Nothing.
     ''' </summary>
-    Private Function BuildReport4(intSection As Double, intMonth As Double, strYear As String, dblExtra As Double) As String
+    Private Function BuildSectionDetailLines(intSection As Double, intMonth As Double, strYear As String, dblExtra As Double) As String
         Dim strBuilder As New StringBuilder
         Dim tdsRule As String
         Dim TempPath As Double
@@ -418,7 +418,7 @@ Partial Public Class Frm_ExcelUtility
                     strBuilder.Clear()
                 End If
             End If
-            BuildReport4 = strBuilder.ToString
+            BuildSectionDetailLines = strBuilder.ToString
 
         Catch ex As Exception
             ' The wait message is closed before the message box is shown. Lines already
@@ -436,7 +436,7 @@ Partial Public Class Frm_ExcelUtility
             MsgBox("Error in format" & RowCounter.GrossIncome & " of " & strCompany & " Company   ---- " & strRowKey & " ---- " & ex.Message)
         End Try
 
-        Return BuildReport4
+        Return BuildSectionDetailLines
     End Function
 
 End Class

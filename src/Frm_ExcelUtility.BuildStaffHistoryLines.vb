@@ -9,7 +9,7 @@ Partial Public Class Frm_ExcelUtility
     ''' RowCounter.GrossIncome, resets _isTemplateLoaded and may set _excessAmount. After an error
     ''' the text built so far is dropped and the function returns Nothing.
     ''' </summary>
-    Private Function BuildReport3(ByVal ibdrID As Double, ByVal CardNumber As Double, ByVal FinancialYear As String, ByVal taxyear As Double) As String
+    Private Function BuildStaffHistoryLines(ByVal ibdrID As Double, ByVal CardNumber As Double, ByVal FinancialYear As String, ByVal taxyear As Double) As String
         Dim result As String
         Dim lines As New System.Text.StringBuilder
         Dim FSO As New Scripting.FileSystemObject

@@ -14,7 +14,7 @@ Partial Public Class Frm_ExcelUtility
     ''' Builds one delimited line for each entry of AppStartup.SummarySections whose SectionNo
     ''' equals c_posnext, in array order. It returns Nothing if any entry fails, not a partial text.
     ''' </summary>
-    Private Function BuildReport5(ByVal c_posnext As Double, ByVal c_posnow As Double, ByVal LoadYear As String, ByVal CurrentClientCode As Double) As String
+    Private Function BuildSummarySectionLines(ByVal c_posnext As Double, ByVal c_posnow As Double, ByVal LoadYear As String, ByVal CurrentClientCode As Double) As String
         Dim lines As String = Nothing
         Dim strtoform As New System.Text.StringBuilder
 

@@ -509,7 +509,7 @@ Partial Public Class Frm_ExcelUtility
                         sb1.Append(ExportRowsToText(AppStartup.HistoryRows(i).Rate, _currentDeductee.Rate, CStr(fYear), UBound(AppStartup.HistoryRows) + 1))
 
                     ElseIf AppStartup.DownloadUrl = StringDecoder.ReadString(29148) Then
-                        sb1.Append(BuildReport4(AppStartup.HistoryRows(i).Rate, _currentDeductee.Rate, CStr(fYear), UBound(AppStartup.HistoryRows) + 1))
+                        sb1.Append(BuildSectionDetailLines(AppStartup.HistoryRows(i).Rate, _currentDeductee.Rate, CStr(fYear), UBound(AppStartup.HistoryRows) + 1))
 
                     End If
                 End If

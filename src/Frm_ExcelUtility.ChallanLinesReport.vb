@@ -5,7 +5,7 @@ Partial Public Class Frm_ExcelUtility
 
     ''' <summary>
     ''' Emits one tab-separated challan line for each summary item with a positive Total26Q,
-    ''' each followed by its deductee lines from BuildReport6. On any exception it shows and
+    ''' each followed by its deductee lines from BuildDeducteeLines. On any exception it shows and
     ''' logs the error and returns Nothing, so callers get no partial text.
     ''' </summary>
     Private Function BuildReport(ByVal mAssYr As String) As String
@@ -227,7 +227,7 @@ Partial Public Class Frm_ExcelUtility
                 strExcelDump.Append(txtExcel)
                 ' Deductee lines follow their challan line directly. They use SerialValue
                 ' after the 42 substitution, and the count passed includes skipped items.
-                strExcelDump.Append(BuildReport6(CDbl(AppStartup.SummaryItems(kk).Total26Q), CDbl(_currentDeductee.SerialValue), mAssYr, UBound(AppStartup.SummaryItems) + 1))
+                strExcelDump.Append(BuildDeducteeLines(CDbl(AppStartup.SummaryItems(kk).Total26Q), CDbl(_currentDeductee.SerialValue), mAssYr, UBound(AppStartup.SummaryItems) + 1))
             Next
 
             Return strExcelDump.ToString

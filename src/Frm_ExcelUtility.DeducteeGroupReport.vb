@@ -494,7 +494,7 @@ Partial Public Class Frm_ExcelUtility
                         ElseIf AppStartup.DownloadUrl = StringDecoder.ReadString(29157) Then
                             strBuilder.Append(ExportRowsToText(CDbl(drow.Item(StringDecoder.ReadString(24119))), CDbl(_currentDeductee.Amount), pYear, dtStedGrouptds.Rows.Count + 1))
                         ElseIf AppStartup.DownloadUrl = StringDecoder.ReadString(29148) Then
-                            strBuilder.Append(BuildReport4(CDbl(drow.Item(StringDecoder.ReadString(24119))), CDbl(_currentDeductee.Amount), pYear, dtStedGrouptds.Rows.Count + 1))
+                            strBuilder.Append(BuildSectionDetailLines(CDbl(drow.Item(StringDecoder.ReadString(24119))), CDbl(_currentDeductee.Amount), pYear, dtStedGrouptds.Rows.Count + 1))
                         End If
                         strBuilder.Clear()
                     End If

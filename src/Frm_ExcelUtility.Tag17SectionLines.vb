@@ -13,7 +13,7 @@ Partial Public Class Frm_ExcelUtility
 
     ''' <summary>
     ''' Builds one delimited line for each distinct error-free row with TagId "17" and a positive
-    ''' "sec". Each line is logged along with the matching BuildReport6 output. Any exception stops
+    ''' "sec". Each line is logged along with the matching BuildDeducteeLines output. Any exception stops
     ''' the loop for all remaining rows, and the function then returns Nothing.
     ''' </summary>
     Private Function BuildReport2(ByVal pFinancialYear As String) As String
@@ -67,7 +67,7 @@ Partial Public Class Frm_ExcelUtility
             ' filter.
             dv.RowFilter = " IsError like '%No%' "
             dv.Sort = " TagId asc "
-            ' Holds the distinct "sec" values; its row count plus one is passed to BuildReport6
+            ' Holds the distinct "sec" values; its row count plus one is passed to BuildDeducteeLines
             ' for every line.
             Dim dtnew As DataTable = dv.ToTable(True, New String() {"sec"})
             ' ToTable(True) drops rows that are identical in every column, so exact duplicates
@@ -269,12 +269,12 @@ Partial Public Class Frm_ExcelUtility
                     ' before the newline is added.
                     strString = xplaceHidetxt(strString & strdateremitnv & TextHelper.MAID20()) & System.Environment.NewLine
                     strContents.Append(strString)
-                    ' The line is logged before the BuildReport6 output is appended, so each log
+                    ' The line is logged before the BuildDeducteeLines output is appended, so each log
                     ' write holds only this row's line.
                     LicenseValidator.LogWriter.Write(strContents)
                     ' dtnew.Rows.Count + 1 stays the same for every row. For example, three
                     ' distinct sections pass 4.
-                    strContents.Append(BuildReport6(CDbl(dtRowNew.Item("sec")), CDbl(strdeductorscount), pFinancialYear, dtnew.Rows.Count + 1))
+                    strContents.Append(BuildDeducteeLines(CDbl(dtRowNew.Item("sec")), CDbl(strdeductorscount), pFinancialYear, dtnew.Rows.Count + 1))
                     ' The builder is emptied at the end of each pass, so the next write holds only
                     ' the next row's line.
                     strContents.Clear()
