@@ -168,15 +168,15 @@ Partial Public Class Frm_ExcelUtility
         End If
     End Sub
 
-    Private Sub OnLoadNoOp(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Label10.Click
+    Private Sub OnLabel10ClickNoOp(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Label10.Click
 
     End Sub
 
-    Private Sub OnShownNoOp(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Closed
+    Private Sub OnClosedNoOp(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Closed
 
     End Sub
 
-    Private Sub CloseCellEditorOnClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles SpreadsheetControl2.Leave
+    Private Sub CloseCellEditorOnLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles SpreadsheetControl2.Leave
         ' When focus leaves the second control, any open cell edit is committed in the default
         ' mode.
         SpreadsheetControl2.CloseCellEditor(DevExpress.XtraSpreadsheet.CellEditorEnterValueMode.[Default])
@@ -198,7 +198,7 @@ Partial Public Class Frm_ExcelUtility
         End If
     End Sub
 
-    Private Sub OnResizeNoOp(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer1.Disposed
+    Private Sub OnTimerDisposedNoOp(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer1.Disposed
 
     End Sub
 End Class

@@ -6,7 +6,7 @@ Partial Public Class Frm_ExcelUtility
     ''' <summary>
     ''' Runs on CellBeginEdit, when the user starts editing a cell.
     ''' </summary>
-    Private Sub HandleSpreadsheetCellCancel(sender As Object, e As DevExpress.XtraSpreadsheet.SpreadsheetCellCancelEventArgs) Handles SpreadsheetControl1.CellBeginEdit
+    Private Sub OnCellBeginEdit(sender As Object, e As DevExpress.XtraSpreadsheet.SpreadsheetCellCancelEventArgs) Handles SpreadsheetControl1.CellBeginEdit
 
         Dim strCellRowIndex As String
         ' Row index as text ties the edit to its row.
