@@ -160,7 +160,7 @@ Public Class Frm_DownloadVideo
         Catch ex As Exception
         End Try
     End Sub
-    Private Function chkIntrenetAvbl() As Integer
+    Private Function ReadRetryCount() As Integer
         ' The proxy flag returns 1 without reading the file.
         If blnIsProxy = True Then
             Return 1

@@ -71,8 +71,8 @@ Partial Public Class Frm_ExcelUtility
 
                     ' The counter is shared and not reset here, so line numbers continue from
                     ' earlier calls.
-                    RowCounter.GrossIncome += 1
-                    _currentChallan.RowNumber = CStr(RowCounter.GrossIncome)
+                    RowCounter.RecordNumber += 1
+                    _currentChallan.RowNumber = CStr(RowCounter.RecordNumber)
                     lineText = lineText & _currentChallan.RowNumber & TextHelper.Separator()
 
                     _currentChallan.Header = StringDecoder.ReadString(961)
@@ -94,10 +94,10 @@ Partial Public Class Frm_ExcelUtility
                     ' ctr keeps the quantity of the last line built and is passed on to the
                     ' summary.
                     ctr = CInt(Val(_currentChallan.Quantity))
-                    If RowCounter.GrossIncome = 3617 Then
+                    If RowCounter.RecordNumber = 3617 Then
                         ctr = CInt(Val(_currentChallan.Quantity))
                     End If
-                    If RowCounter.GrossIncome = 154 Then
+                    If RowCounter.RecordNumber = 154 Then
                         ctr = CInt(Val(_currentChallan.Quantity))
                     End If
                     lineText = lineText & _currentChallan.Quantity & TextHelper.Separator()
@@ -429,7 +429,7 @@ Partial Public Class Frm_ExcelUtility
             ' row holds the last row the loop reached, or Nothing if the failure came before the
             ' loop, in which case the message shows blanks. The counter was raised before the line
             ' was built, so it gives the number of the failing line.
-            MsgBox(StringDecoder.ReadString(85633) & CStr(RowCounter.GrossIncome) & StringDecoder.ReadString(76794) & If(row Is Nothing, "", row(StringDecoder.ReadString(57820))) & StringDecoder.ReadString(76829) & If(row Is Nothing, "", row(StringDecoder.ReadString(57719))) & StringDecoder.ReadString(76854) & ex.Message, MsgBoxStyle.OkOnly)
+            MsgBox(StringDecoder.ReadString(85633) & CStr(RowCounter.RecordNumber) & StringDecoder.ReadString(76794) & If(row Is Nothing, "", row(StringDecoder.ReadString(57820))) & StringDecoder.ReadString(76829) & If(row Is Nothing, "", row(StringDecoder.ReadString(57719))) & StringDecoder.ReadString(76854) & ex.Message, MsgBoxStyle.OkOnly)
             AppStartup.WriteLog(ex.Message, StringDecoder.ReadString(85437) & AppStartup.DownloadUrl, StringDecoder.ReadString(85706))
         End Try
 

@@ -41,10 +41,10 @@ Partial Public Class Frm_ExcelUtility
                 ' three matching rows are numbered 1, 2 and 3.
                 rowInGroup = rowInGroup + 1
 
-                ' RowCounter.GrossIncome is not reset here, so record numbers carry on from
+                ' RowCounter.RecordNumber is not reset here, so record numbers carry on from
                 ' earlier calls.
-                RowCounter.GrossIncome = RowCounter.GrossIncome + 1
-                _currentChallan.RowNumber = RowCounter.GrossIncome
+                RowCounter.RecordNumber = RowCounter.RecordNumber + 1
+                _currentChallan.RowNumber = RowCounter.RecordNumber
                 lineText &= _currentChallan.RowNumber & TextHelper.FieldSeparator() 'recno
 
                 _currentChallan.Header = "DeductorType"
@@ -296,7 +296,7 @@ Partial Public Class Frm_ExcelUtility
         Catch ex As Exception
             ' The message shows the running record number and the in-group count reached by the
             ' failing row. The function then returns Nothing.
-            MsgBox(errorValue & " Error is" & RowCounter.GrossIncome & " Row No is ===>" & _currentChallan.Quantity)
+            MsgBox(errorValue & " Error is" & RowCounter.RecordNumber & " Row No is ===>" & _currentChallan.Quantity)
         End Try
 
         Return output

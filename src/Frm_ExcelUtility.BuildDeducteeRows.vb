@@ -23,11 +23,11 @@ Partial Public Class Frm_ExcelUtility
             For r = 0 To UBound(AppStartup.HistorySections)
                 If CDbl(AppStartup.HistorySections(r).seq) = rowSeq Then
                     str = ""
-                    ' RowCounter.GrossIncome is not reset here. Line numbers therefore continue
+                    ' RowCounter.RecordNumber is not reset here. Line numbers therefore continue
                     ' across calls, and the error message uses the same count to identify the
                     ' failing line.
-                    RowCounter.GrossIncome += 1
-                    ReportLine.RowNumber = CStr(RowCounter.GrossIncome)
+                    RowCounter.RecordNumber += 1
+                    ReportLine.RowNumber = CStr(RowCounter.RecordNumber)
                     str = str & ReportLine.RowNumber & TextHelper.FieldSeparator()
 
                     ReportLine.Header = StringDecoder.ReadString(961)
@@ -384,9 +384,9 @@ Partial Public Class Frm_ExcelUtility
             ' is never assigned on this path.
             AppStartup.CloseWaitMessage()
             If AppStartup.HistorySections IsNot Nothing AndAlso r <= UBound(AppStartup.HistorySections) Then
-                MsgBox(StringDecoder.ReadString(85781) & CStr(RowCounter.GrossIncome) & StringDecoder.ReadString(85856) & AppStartup.HistorySections(r).DeducteeName & StringDecoder.ReadString(76829) & AppStartup.HistorySections(r).Deducteepan & StringDecoder.ReadString(76854) & ex.Message)
+                MsgBox(StringDecoder.ReadString(85781) & CStr(RowCounter.RecordNumber) & StringDecoder.ReadString(85856) & AppStartup.HistorySections(r).DeducteeName & StringDecoder.ReadString(76829) & AppStartup.HistorySections(r).Deducteepan & StringDecoder.ReadString(76854) & ex.Message)
             Else
-                MsgBox(StringDecoder.ReadString(85781) & CStr(RowCounter.GrossIncome) & StringDecoder.ReadString(76854) & ex.Message)
+                MsgBox(StringDecoder.ReadString(85781) & CStr(RowCounter.RecordNumber) & StringDecoder.ReadString(76854) & ex.Message)
             End If
         End Try
         Return result

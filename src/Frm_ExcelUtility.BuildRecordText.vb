@@ -37,10 +37,10 @@ Partial Public Class Frm_ExcelUtility
             If Val("" & row9.Item(StringDecoder.ReadString(15639))) <= 0 Then
                 str2 = ""
 
-                ' RowCounter.GrossIncome is shared and never reset here, so line numbers carry on
+                ' RowCounter.RecordNumber is shared and never reset here, so line numbers carry on
                 ' across calls.
-                RowCounter.GrossIncome += 1
-                _currentChallan.RowNumber = CStr(RowCounter.GrossIncome)
+                RowCounter.RecordNumber += 1
+                _currentChallan.RowNumber = CStr(RowCounter.RecordNumber)
                 str2 = str2 & _currentChallan.RowNumber & TextHelper.FieldSeparator()
                 _currentChallan.Header = StringDecoder.ReadString(961)
                 str2 = str2 & _currentChallan.Header & TextHelper.FieldSeparator()

@@ -45,13 +45,13 @@ Partial Public Class Frm_ExcelUtility
             For Each datRow In dtOrdered
                 If datRow(7) = intSection Then
                     tdsRule = ""
-                    ' RowCounter.GrossIncome is not reset in this method, so numbering
+                    ' RowCounter.RecordNumber is not reset in this method, so numbering
                     ' continues across calls and sections.
-                    RowCounter.GrossIncome += 1
-                    If RowCounter.GrossIncome = 192893 Then
+                    RowCounter.RecordNumber += 1
+                    If RowCounter.RecordNumber = 192893 Then
                         tdsRule = ""
                     End If
-                    _currentChallan.RowNumber = RowCounter.GrossIncome
+                    _currentChallan.RowNumber = RowCounter.RecordNumber
                     tdsRule = tdsRule & _currentChallan.RowNumber & TextHelper.Separator()
 
                     _currentChallan.Header = "961"
@@ -388,7 +388,7 @@ Partial Public Class Frm_ExcelUtility
                 End If
             Next
 
-            If RowCounter.GrossIncome = 192893 Then
+            If RowCounter.RecordNumber = 192893 Then
                 tdsRule = ""
             End If
             ' The summary is added only when the flag is set, the year is after 2012, and the
@@ -433,7 +433,7 @@ Partial Public Class Frm_ExcelUtility
             If datRow IsNot Nothing Then
                 strRowKey = "" & datRow.Item(40)
             End If
-            MsgBox("Error in format" & RowCounter.GrossIncome & " of " & strCompany & " Company   ---- " & strRowKey & " ---- " & ex.Message)
+            MsgBox("Error in format" & RowCounter.RecordNumber & " of " & strCompany & " Company   ---- " & strRowKey & " ---- " & ex.Message)
         End Try
 
         Return BuildSectionDetailLines

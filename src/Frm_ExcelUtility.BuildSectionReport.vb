@@ -44,9 +44,9 @@ Partial Public Class Frm_ExcelUtility
             ' Rows are numbered from 1, and strsection is read at rowIndex - 1, so it needs at
             ' least LastRow entries. If LastRow is below 1, no rows are built.
             For rowIndex = 1 To LastRow
-                Activation.RowCounter.GrossIncome += 1
+                Activation.RowCounter.RecordNumber += 1
 
-                field01 = CStr(Activation.RowCounter.GrossIncome) & Activation.TextHelper.Suffix()
+                field01 = CStr(Activation.RowCounter.RecordNumber) & Activation.TextHelper.Suffix()
                 field02 = Activation.StringDecoder.ReadString(927) & Activation.TextHelper.Suffix()
                 field03 = Activation.StringDecoder.ReadString(45674) & Activation.TextHelper.Suffix()
                 field04 = Activation.StringDecoder.ReadString(45674) & Activation.TextHelper.Suffix()
@@ -80,14 +80,14 @@ Partial Public Class Frm_ExcelUtility
                     ' one of two values, picked by whether the status code of cell (15, 1) matches
                     ' any of the eight listed values.
                     If CDbl(Activation.AppStartup.VersionText) < 2013 Then
-                        field21 = IIf((Trim(Activation.AppStartup.MapToStatusCode(Trim(Activation.AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = Activation.StringDecoder.ReadString(49354)) Or
-                                      (Trim(Activation.AppStartup.MapToStatusCode(Trim(Activation.AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = Activation.StringDecoder.ReadString(29797)) Or
-                                      (Trim(Activation.AppStartup.MapToStatusCode(Trim(Activation.AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = Activation.StringDecoder.ReadString(29837)) Or
-                                      (Trim(Activation.AppStartup.MapToStatusCode(Trim(Activation.AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = Activation.StringDecoder.ReadString(34674)) Or
-                                      (Trim(Activation.AppStartup.MapToStatusCode(Trim(Activation.AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = Activation.StringDecoder.ReadString(49374)) Or
-                                      (Trim(Activation.AppStartup.MapToStatusCode(Trim(Activation.AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = Activation.StringDecoder.ReadString(34641)) Or
-                                      (Trim(Activation.AppStartup.MapToStatusCode(Trim(Activation.AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = Activation.StringDecoder.ReadString(35637)) Or
-                                      (Trim(Activation.AppStartup.MapToStatusCode(Trim(Activation.AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = Activation.StringDecoder.ReadString(35727)),
+                        field21 = IIf((Trim(Activation.AppStartup.GetDeductorTypeCode(Trim(Activation.AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = Activation.StringDecoder.ReadString(49354)) Or
+                                      (Trim(Activation.AppStartup.GetDeductorTypeCode(Trim(Activation.AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = Activation.StringDecoder.ReadString(29797)) Or
+                                      (Trim(Activation.AppStartup.GetDeductorTypeCode(Trim(Activation.AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = Activation.StringDecoder.ReadString(29837)) Or
+                                      (Trim(Activation.AppStartup.GetDeductorTypeCode(Trim(Activation.AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = Activation.StringDecoder.ReadString(34674)) Or
+                                      (Trim(Activation.AppStartup.GetDeductorTypeCode(Trim(Activation.AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = Activation.StringDecoder.ReadString(49374)) Or
+                                      (Trim(Activation.AppStartup.GetDeductorTypeCode(Trim(Activation.AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = Activation.StringDecoder.ReadString(34641)) Or
+                                      (Trim(Activation.AppStartup.GetDeductorTypeCode(Trim(Activation.AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = Activation.StringDecoder.ReadString(35637)) Or
+                                      (Trim(Activation.AppStartup.GetDeductorTypeCode(Trim(Activation.AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = Activation.StringDecoder.ReadString(35727)),
                                       Activation.StringDecoder.ReadString(59304), Activation.StringDecoder.ReadString(59297)) & Activation.TextHelper.Suffix()
                     Else
                         field21 = Activation.TextHelper.Suffix() & ""

@@ -6,7 +6,7 @@ Partial Public Class Frm_ExcelUtility
     ''' <summary>
     ''' Builds one text line for each history section whose StaffID equals ibdrID, and returns all
     ''' of them joined. Side effects: it overwrites _currentChallan, advances
-    ''' RowCounter.GrossIncome, resets _isTemplateLoaded and may set _excessAmount. After an error
+    ''' RowCounter.RecordNumber, resets _isTemplateLoaded and may set _excessAmount. After an error
     ''' the text built so far is dropped and the function returns Nothing.
     ''' </summary>
     Private Function BuildStaffHistoryLines(ByVal ibdrID As Double, ByVal CardNumber As Double, ByVal FinancialYear As String, ByVal taxyear As Double) As String
@@ -42,8 +42,8 @@ Partial Public Class Frm_ExcelUtility
                     rowText = ""
                     ' This counter is shared across calls, so line numbers keep rising from card
                     ' to card. The error message below also uses it to identify the failing line.
-                    RowCounter.GrossIncome += 1
-                    _currentChallan.RowNumber = CStr(RowCounter.GrossIncome)
+                    RowCounter.RecordNumber += 1
+                    _currentChallan.RowNumber = CStr(RowCounter.RecordNumber)
                     ' Every field is followed by the separator, including the last one. The line
                     ' therefore ends with a separator.
                     rowText = rowText + _currentChallan.RowNumber + TextHelper.Separator()
@@ -392,7 +392,7 @@ Partial Public Class Frm_ExcelUtility
             ' processed when the error occurred, or of the last section after the loop; none
             ' when there are no sections.
             i = Math.Min(i, UBound(AppStartup.HistorySections))
-            MsgBox(StringDecoder.ReadString(85633) & CStr(RowCounter.GrossIncome) & StringDecoder.ReadString(76794) & If(i >= 0, AppStartup.HistorySections(i).PartyName, "") & StringDecoder.ReadString(76829) & If(i >= 0, AppStartup.HistorySections(i).PanNumber, "") & StringDecoder.ReadString(76854) & ex.Message, MsgBoxStyle.OkOnly)
+            MsgBox(StringDecoder.ReadString(85633) & CStr(RowCounter.RecordNumber) & StringDecoder.ReadString(76794) & If(i >= 0, AppStartup.HistorySections(i).PartyName, "") & StringDecoder.ReadString(76829) & If(i >= 0, AppStartup.HistorySections(i).PanNumber, "") & StringDecoder.ReadString(76854) & ex.Message, MsgBoxStyle.OkOnly)
         End Try
         Return result
     End Function

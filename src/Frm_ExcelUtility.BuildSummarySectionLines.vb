@@ -36,11 +36,11 @@ Partial Public Class Frm_ExcelUtility
                 If CDbl(AppStartup.SummarySections(loop_counter).SectionNo) = c_posnext Then
                     str_form = ""
                     ' arr_counter1 restarts at zero on each call, so Quantity numbers the matching
-                    ' rows within this section from 1. RowCounter.GrossIncome is never reset here,
+                    ' rows within this section from 1. RowCounter.RecordNumber is never reset here,
                     ' so line numbers keep rising across calls.
                     arr_counter1 += 1
-                    RowCounter.GrossIncome += 1
-                    _currentChallan.RowNumber = CStr(RowCounter.GrossIncome)
+                    RowCounter.RecordNumber += 1
+                    _currentChallan.RowNumber = CStr(RowCounter.RecordNumber)
                     ' Every field is followed by a delimiter, even when it is empty. Position is
                     ' the only thing that identifies a field, so adding, dropping or reordering an
                     ' append shifts every later column.
@@ -215,9 +215,9 @@ Partial Public Class Frm_ExcelUtility
             lines = strtoform.ToString
         Catch ex As Exception
             ' The message shows the failing loop index, the running line number and the last
-            ' quantity. GrossIncome stays advanced for the rows already processed, and the
+            ' quantity. RecordNumber stays advanced for the rows already processed, and the
             ' function returns Nothing.
-            MsgBox(CStr(loop_counter) + StringDecoder.ReadString(85501) + CStr(RowCounter.GrossIncome) + StringDecoder.ReadString(85520) + _currentChallan.Quantity)
+            MsgBox(CStr(loop_counter) + StringDecoder.ReadString(85501) + CStr(RowCounter.RecordNumber) + StringDecoder.ReadString(85520) + _currentChallan.Quantity)
         End Try
 
         Return lines

@@ -35,11 +35,11 @@ Partial Public Class Frm_ExcelUtility
                     Dt = ""
 
                     ' The counter is not reset here, so serial numbers continue from the value
-                    ' RowCounter.GrossIncome holds on entry, and skipped rows take no number. For
+                    ' RowCounter.RecordNumber holds on entry, and skipped rows take no number. For
                     ' example, entering at 0 with rows 2 and 5 skipped out of 6 gives serials 1 to
                     ' 4.
-                    RowCounter.GrossIncome = RowCounter.GrossIncome + 1
-                    _currentDeductee.SerialNo = RowCounter.GrossIncome
+                    RowCounter.RecordNumber = RowCounter.RecordNumber + 1
+                    _currentDeductee.SerialNo = RowCounter.RecordNumber
 
                     ' Columns are positional. Every field, even an empty one, is followed by the
                     ' separator, so adding, removing or reordering an append shifts every later
@@ -521,7 +521,7 @@ Partial Public Class Frm_ExcelUtility
             ' The message shows the serial number reached and the Rate of the last record built.
             ' That Rate may belong to the previous row if the failure came early in the current
             ' one.
-            MsgBox(LicenseValidator.CharIndex & StringDecoder.ReadString(85393) & RowCounter.GrossIncome & StringDecoder.ReadString(85410) & _currentDeductee.Rate, MsgBoxStyle.OkOnly)
+            MsgBox(LicenseValidator.CharIndex & StringDecoder.ReadString(85393) & RowCounter.RecordNumber & StringDecoder.ReadString(85410) & _currentDeductee.Rate, MsgBoxStyle.OkOnly)
             AppStartup.WriteLog(ex.Message, StringDecoder.ReadString(85437) & AppStartup.DownloadUrl, StringDecoder.ReadString(85450))
         End Try
     End Function

@@ -28,8 +28,8 @@ Partial Public Class Frm_ExcelUtility
                 ' The counter only advances for rows that are written and is not reset here,
                 ' so numbering continues from its value on entry. Example: 5 on entry gives
                 ' rows 6, 7 and so on.
-                RowCounter.GrossIncome = RowCounter.GrossIncome + 1
-                _currentDeductee.SrNo = CStr(RowCounter.GrossIncome)
+                RowCounter.RecordNumber = RowCounter.RecordNumber + 1
+                _currentDeductee.SrNo = CStr(RowCounter.RecordNumber)
                 txtExcel = txtExcel & _currentDeductee.SrNo & TextHelper.Separator()
                 _currentDeductee.TanNo = StringDecoder.ReadString(927)
                 txtExcel = txtExcel & _currentDeductee.TanNo & TextHelper.Separator()
@@ -236,7 +236,7 @@ Partial Public Class Frm_ExcelUtility
             ' The counter was already advanced for the failing row, so it identifies that row.
             ' SerialValue may still hold the previous row's value if the failure came before
             ' it was set.
-            MsgBox(CStr(LicenseValidator.CharIndex) & StringDecoder.ReadString(85393) & CStr(RowCounter.GrossIncome) & StringDecoder.ReadString(85410) & _currentDeductee.SerialValue)
+            MsgBox(CStr(LicenseValidator.CharIndex) & StringDecoder.ReadString(85393) & CStr(RowCounter.RecordNumber) & StringDecoder.ReadString(85410) & _currentDeductee.SerialValue)
             AppStartup.WriteLog(ex.Message, StringDecoder.ReadString(85437) & AppStartup.DownloadUrl, StringDecoder.ReadString(85450))
 
         End Try

@@ -27,7 +27,7 @@ Partial Public Class Frm_ExcelUtility
 
             ' Output lines are numbered from RowPos + 1, so the caller passes the last line number
             ' already used.
-            RowCounter.GrossIncome = RowPos + 1
+            RowCounter.RecordNumber = RowPos + 1
 
 
             Dim FS As New Scripting.FileSystemObject
@@ -64,7 +64,7 @@ Partial Public Class Frm_ExcelUtility
                         ' ReDim Preserve keeps earlier entries and grows the array by one. The
                         ' index always equals the number of rows stored so far.
                         ReDim Preserve Sections(CInt(InitialMatchCount))
-                        Sections(CInt(InitialMatchCount)).SalaryNoteTwentyOneText = RowCounter.GrossIncome & TextHelper.NewLine
+                        Sections(CInt(InitialMatchCount)).SalaryNoteTwentyOneText = RowCounter.RecordNumber & TextHelper.NewLine
                         Sections(CInt(InitialMatchCount)).SalaryNoteTwentyTwoText = StringDecoder.ReadString(961) + TextHelper.NewLine
                         Sections(CInt(InitialMatchCount)).SalaryNoteTwentyThreeText = chnNo
                         Sections(CInt(InitialMatchCount)).SalaryNoteTwentyFourText = chnDt
@@ -191,11 +191,11 @@ Partial Public Class Frm_ExcelUtility
                             Exit For
                         ElseIf Val(AppStartup.SummarySheet.Cells(row, 19).DisplayText & "") = FID Then
 
-                            AppStartup.ShowWaitMessage(StringDecoder.ReadString(86221) & T & StringDecoder.ReadString(86244) & RowCounter.GrossIncome)
+                            AppStartup.ShowWaitMessage(StringDecoder.ReadString(86221) & T & StringDecoder.ReadString(86244) & RowCounter.RecordNumber)
 
                             ' These are form-level fields, so after the call they still hold the
                             ' last row written.
-                            _salaryNoteTwentyOneText = RowCounter.GrossIncome & TextHelper.NewLine
+                            _salaryNoteTwentyOneText = RowCounter.RecordNumber & TextHelper.NewLine
                             _salaryNoteTwentyTwoText = StringDecoder.ReadString(961) + TextHelper.NewLine
                             _salaryNoteTwentyThreeText = chnNo + TextHelper.NewLine
                             _salaryNoteTwentyFourText = chnDt
@@ -338,7 +338,7 @@ Partial Public Class Frm_ExcelUtility
                             End If
                             ' The line number advances only for written lines. Stored-section rows
                             ' reuse the next number without consuming it.
-                            RowCounter.GrossIncome = RowCounter.GrossIncome + 1
+                            RowCounter.RecordNumber = RowCounter.RecordNumber + 1
                             crrec = crrec + 1                               ' sequance number record
 
                             ' crrec has already been advanced, so this is one more than the
@@ -362,8 +362,8 @@ Partial Public Class Frm_ExcelUtility
                 If RowCounter.ErrorFlag = 0 Then
                     _excessAmount = 1
                 End If
-                ' GrossIncome is passed as the next free line number for the closing section.
-                NewsBuilder.Append(BuildSheetReport(_excessAmount, 11111, chnNo, chnDt, RowCounter.GrossIncome, approve, prchallan))
+                ' RecordNumber is passed as the next free line number for the closing section.
+                NewsBuilder.Append(BuildSheetReport(_excessAmount, 11111, chnNo, chnDt, RowCounter.RecordNumber, approve, prchallan))
             End If
             BuildReport = NewsBuilder.ToString
         Catch ex As Exception

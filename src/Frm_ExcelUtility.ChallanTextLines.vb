@@ -24,7 +24,7 @@ Partial Public Class Frm_ExcelUtility
             ' zero-amount row records the value it has at that point.
             Dim intUpperRange As Double = 1
 
-            RowCounter.GrossIncome = intLastSlno + 1
+            RowCounter.RecordNumber = intLastSlno + 1
             Dim wbNImp As New Scripting.FileSystemObject()
             ' BottomRowIndex is zero-based, so the inclusive loop reads up to the last row of the
             ' used range. The loop also starts at 2, which skips rows 0 and 1.
@@ -51,7 +51,7 @@ Partial Public Class Frm_ExcelUtility
                         ' Stored rows take the current serial and line counters without advancing
                         ' them. They therefore share the numbers of the next line actually
                         ' written.
-                        Sections(CDbl(InitialMatchCount)).SalaryNoteTwentyOneText = CStr(RowCounter.GrossIncome) & TextHelper.Generate_Random_Characters()
+                        Sections(CDbl(InitialMatchCount)).SalaryNoteTwentyOneText = CStr(RowCounter.RecordNumber) & TextHelper.Generate_Random_Characters()
                         Sections(CDbl(InitialMatchCount)).SalaryNoteTwentyTwoText = StringDecoder.ReadString(961) & TextHelper.Generate_Random_Characters()
                         Sections(CDbl(InitialMatchCount)).SalaryNoteTwentyThreeText = Header & TextHelper.Generate_Random_Characters()
                         ' The revision text is used as passed in, with no suffix appended, unlike
@@ -171,7 +171,7 @@ Partial Public Class Frm_ExcelUtility
                     ' Only rows belonging to the requested challan produce output. Rows for other
                     ' challans are passed over without any counter changing.
                     If Val(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 18).DisplayText & "") = intChallanSlno Then
-                        _salaryNoteTwentyOneText = CStr(RowCounter.GrossIncome) & TextHelper.Generate_Random_Characters()
+                        _salaryNoteTwentyOneText = CStr(RowCounter.RecordNumber) & TextHelper.Generate_Random_Characters()
                         _salaryNoteTwentyTwoText = StringDecoder.ReadString(961) & TextHelper.Generate_Random_Characters()
                         _salaryNoteTwentyThreeText = Header & TextHelper.Generate_Random_Characters()
                         _salaryNoteTwentyFourText = _salaryRevisionText
@@ -266,8 +266,8 @@ Partial Public Class Frm_ExcelUtility
                             _salaryNoteFiftySevenText & _salaryNoteFiftyEightText & _salaryNoteFiftyNineText & _salaryNoteSixtyText &
                             _salaryNoteSixtyOneText & _salaryNoteSixtyTwoText, StringDecoder.ReadString(83859), ""), StringDecoder.ReadString(85778), ""), StringDecoder.ReadString(83862), "") & Environment.NewLine)
                         ' Both counters advance only when a line is written. After three lines,
-                        ' RowCounter.GrossIncome is intLastSlno + 4 and intUpperRange is 4.
-                        RowCounter.GrossIncome = RowCounter.GrossIncome + 1
+                        ' RowCounter.RecordNumber is intLastSlno + 4 and intUpperRange is 4.
+                        RowCounter.RecordNumber = RowCounter.RecordNumber + 1
                         intUpperRange = intUpperRange + 1
                         ' _excessAmount is set to one more than the number of lines written so far
                         ' for this challan.

@@ -21,8 +21,8 @@ Partial Public Class Frm_ExcelUtility
             ' The shared line counter is bumped before its value is written, so this header takes
             ' the next line number. For one type and export path it is overwritten at the end of
             ' this method.
-            Activation.RowCounter.GrossIncome += 1
-            sb.Append(CStr(Activation.RowCounter.GrossIncome) & TextHelper.GetSeparator())
+            Activation.RowCounter.RecordNumber += 1
+            sb.Append(CStr(Activation.RowCounter.RecordNumber) & TextHelper.GetSeparator())
             sb.Append(StringDecoder.ReadString(234) & TextHelper.GetSeparator())
             sb.Append(CStr(_totalAmount) & TextHelper.GetSeparator())
 
@@ -189,7 +189,7 @@ Partial Public Class Frm_ExcelUtility
 
             ' B10 is mapped to a category code and formatted to width 2. The same value is written
             ' again further on for some codes.
-            sb.Append(StripDisallowedChars(AppStartup.FormatAmountToWidth(AppStartup.MapToCategoryCode(Trim(Trim(AppStartup.DataSheet.Cells(9, 1).Value.ToString()))), 2)) & TextHelper.GetSeparator())
+            sb.Append(StripDisallowedChars(AppStartup.FormatAmountToWidth(AppStartup.GetStateCode(Trim(Trim(AppStartup.DataSheet.Cells(9, 1).Value.ToString()))), 2)) & TextHelper.GetSeparator())
 
             If strType = StringDecoder.ReadString(17449) Or strType = StringDecoder.ReadString(83734) Or strType = StringDecoder.ReadString(83739) Or strType = StringDecoder.ReadString(84702) Then
                 sb.Append("" & TextHelper.GetSeparator())
@@ -232,7 +232,7 @@ Partial Public Class Frm_ExcelUtility
                 sb.Append(StripDisallowedChars(AppStartup.ActiveWorkItem.Approver) & TextHelper.GetSeparator())
                 sb.Append(StripDisallowedChars(AppStartup.ActiveWorkItem.Comment) & TextHelper.GetSeparator())
                 sb.Append(StripDisallowedChars(AppStartup.ActiveWorkItem.Summary) & TextHelper.GetSeparator())
-                sb.Append(AppStartup.FormatAmountToWidth(AppStartup.MapToCategoryCode(Trim(AppStartup.DataSheet.Cells(23, 1).Value.ToString())), 2) & TextHelper.GetSeparator())
+                sb.Append(AppStartup.FormatAmountToWidth(AppStartup.GetStateCode(Trim(AppStartup.DataSheet.Cells(23, 1).Value.ToString())), 2) & TextHelper.GetSeparator())
                 sb.Append(AppStartup.ActiveWorkItem.Notes & TextHelper.GetSeparator())
                 sb.Append(AppStartup.ActiveWorkItem.Period & TextHelper.GetSeparator())
             Else
@@ -371,7 +371,7 @@ Partial Public Class Frm_ExcelUtility
                 If AppStartup.ActiveWorkItem.Code = StringDecoder.ReadString(34677) Or AppStartup.ActiveWorkItem.Code = StringDecoder.ReadString(34686) Or AppStartup.ActiveWorkItem.Code = StringDecoder.ReadString(34826) Or AppStartup.ActiveWorkItem.Code = StringDecoder.ReadString(955) Then
                     ' This repeats the B10 category code written earlier, and only for these four
                     ' codes.
-                    sb.Append(AppStartup.FormatAmountToWidth(AppStartup.MapToCategoryCode(Trim(Trim(AppStartup.DataSheet.Cells(9, 1).Value.ToString()))), 2) & TextHelper.GetSeparator())
+                    sb.Append(AppStartup.FormatAmountToWidth(AppStartup.GetStateCode(Trim(Trim(AppStartup.DataSheet.Cells(9, 1).Value.ToString()))), 2) & TextHelper.GetSeparator())
                 Else
                     sb.Append("" & TextHelper.GetSeparator())
                 End If
@@ -514,7 +514,7 @@ Partial Public Class Frm_ExcelUtility
             If strType = StringDecoder.ReadString(84702) And _exportFilePath = StringDecoder.ReadString(15050) Then
                 ' For this type and export path the shared counter is replaced by LastSerial, so
                 ' the increment made at the start does not carry on to later lines.
-                Activation.RowCounter.GrossIncome = LastSerial
+                Activation.RowCounter.RecordNumber = LastSerial
             End If
 
             strBatchHead = sb.ToString()

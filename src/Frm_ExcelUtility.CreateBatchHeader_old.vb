@@ -14,8 +14,8 @@ Partial Public Class Frm_ExcelUtility
 
         ' The shared counter is advanced before it is written. Every call uses up a number, even
         ' if a later step throws.
-        RowCounter.GrossIncome += 1
-        bh.Append(RowCounter.GrossIncome & TextHelper.NewLine())
+        RowCounter.RecordNumber += 1
+        bh.Append(RowCounter.RecordNumber & TextHelper.NewLine())
         bh.Append(StringDecoder.ReadString(234) & TextHelper.NewLine())
         bh.Append(_totalAmount & TextHelper.NewLine())
 
@@ -166,7 +166,7 @@ Partial Public Class Frm_ExcelUtility
 
         ' The category code from the cell in row 9 is mapped and formatted to width 2. The same
         ' expression is written again later for certain Code values.
-        bh.Append(AppStartup.FormatAmountToWidth(AppStartup.MapToCategoryCode(Trim(Trim(AppStartup.DataSheet.Cells(9, 1).Value.ToString()))), 2) & TextHelper.NewLine())
+        bh.Append(AppStartup.FormatAmountToWidth(AppStartup.GetStateCode(Trim(Trim(AppStartup.DataSheet.Cells(9, 1).Value.ToString()))), 2) & TextHelper.NewLine())
 
         If strType = StringDecoder.ReadString(17449) Or strType = StringDecoder.ReadString(83734) Or strType = StringDecoder.ReadString(83739) Then
             bh.Append("" & TextHelper.NewLine())
@@ -211,7 +211,7 @@ Partial Public Class Frm_ExcelUtility
             bh.Append(StripDisallowedChars(AppStartup.ActiveWorkItem.Approver) & TextHelper.NewLine())
             bh.Append(StripDisallowedChars(AppStartup.ActiveWorkItem.Comment) & TextHelper.NewLine())
             bh.Append(StripDisallowedChars(AppStartup.ActiveWorkItem.Summary) & TextHelper.NewLine())
-            bh.Append(AppStartup.FormatAmountToWidth(AppStartup.MapToCategoryCode(Trim(AppStartup.DataSheet.Cells(23, 1).Value.ToString())), 2) & TextHelper.NewLine())
+            bh.Append(AppStartup.FormatAmountToWidth(AppStartup.GetStateCode(Trim(AppStartup.DataSheet.Cells(23, 1).Value.ToString())), 2) & TextHelper.NewLine())
             bh.Append(AppStartup.ActiveWorkItem.Notes & TextHelper.NewLine())
             bh.Append(AppStartup.ActiveWorkItem.Period & TextHelper.NewLine())
         Else
@@ -349,7 +349,7 @@ Partial Public Class Frm_ExcelUtility
         ElseIf AppStartup.ActiveWorkItem.ReportName = StringDecoder.ReadString(62722) Then
             ' The category code is written again only for these four Code values.
             If AppStartup.ActiveWorkItem.Code = StringDecoder.ReadString(34677) Or AppStartup.ActiveWorkItem.Code = StringDecoder.ReadString(34686) Or AppStartup.ActiveWorkItem.Code = StringDecoder.ReadString(34826) Or AppStartup.ActiveWorkItem.Code = StringDecoder.ReadString(955) Then
-                bh.Append(AppStartup.FormatAmountToWidth(AppStartup.MapToCategoryCode(Trim(Trim(AppStartup.DataSheet.Cells(9, 1).Value.ToString()))), 2) & TextHelper.NewLine())
+                bh.Append(AppStartup.FormatAmountToWidth(AppStartup.GetStateCode(Trim(Trim(AppStartup.DataSheet.Cells(9, 1).Value.ToString()))), 2) & TextHelper.NewLine())
             Else
                 bh.Append("" & TextHelper.NewLine())
             End If

@@ -30,7 +30,7 @@ Partial Public Class Frm_ExcelUtility
             totRows = AppStartup.ReportSheet.GetDataRange().BottomRowIndex
             ' The running line number is raised once here and not advanced per row in this method.
             ' Any further numbering depends on what the builder calls do with it.
-            RowCounter.GrossIncome = RowCounter.GrossIncome + 1
+            RowCounter.RecordNumber = RowCounter.RecordNumber + 1
             ' The two branches read the same fields, but the second branch's sheet has every
             ' column one place to the right (date 10 vs 11, amounts 1..5,7 vs 2..6,8). A field
             ' change must be made in both branches, keeping that offset.
@@ -48,7 +48,7 @@ Partial Public Class Frm_ExcelUtility
 
                     ' The first field is the running line number, then two constant fields, then
                     ' the 1-based challan serial countpageN.
-                    b.Append(RowCounter.GrossIncome & TextHelper.LineEnd())
+                    b.Append(RowCounter.RecordNumber & TextHelper.LineEnd())
                     b.Append(StringDecoder.ReadString(927) & TextHelper.LineEnd())
                     b.Append(StringDecoder.ReadString(45674) & TextHelper.LineEnd())
                     _salaryRevisionText = countpageN & TextHelper.LineEnd()
@@ -128,14 +128,14 @@ Partial Public Class Frm_ExcelUtility
                     ' listed set.
                     If CDbl(AppStartup.VersionText) > 2012 Then
                         b.Append(TextHelper.LineEnd() & "")
-                    ElseIf Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34644) Or
-                           Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34677) Or
-                           Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34671) Or
-                           Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34686) Or
-                           Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34823) Or
-                           Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34826) Or
-                           Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(59294) Or
-                           Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(955) Then
+                    ElseIf Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34644) Or
+                           Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34677) Or
+                           Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34671) Or
+                           Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34686) Or
+                           Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34823) Or
+                           Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34826) Or
+                           Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(59294) Or
+                           Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(955) Then
                         b.Append(StringDecoder.ReadString(59297) & TextHelper.LineEnd())
                     Else
                         b.Append(StringDecoder.ReadString(59304) & TextHelper.LineEnd())
@@ -167,14 +167,14 @@ Partial Public Class Frm_ExcelUtility
                         If Trim(AppStartup.ReportSheet.Cells(x, 8).DisplayText) = "" Then AppStartup.ReportSheet.Cells(x, 8).SetValue(StringDecoder.ReadString(21330))
                     End If
 
-                    If Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34644) Or
-                       Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34677) Or
-                       Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34671) Or
-                       Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34686) Or
-                       Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34823) Or
-                       Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34826) Or
-                       Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(59294) Or
-                       Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(955) Then
+                    If Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34644) Or
+                       Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34677) Or
+                       Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34671) Or
+                       Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34686) Or
+                       Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34823) Or
+                       Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34826) Or
+                       Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(59294) Or
+                       Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(955) Then
                         If AppStartup.ReportSheet.Cells(x, 11).DisplayText.ToUpper = StringDecoder.ReadString(958) Then
                             b.Append(TextHelper.LineEnd() & "")
                         ElseIf CDbl(AppStartup.VersionText) > 2012 Then
@@ -225,8 +225,8 @@ Partial Public Class Frm_ExcelUtility
                     ' The deductee lines for this challan follow its record directly. If
                     ' tblCreated is True after the call, the message is shown and the function
                     ' returns Nothing, and everything built so far is dropped.
-                    b.Append(BuildExcelReport(CInt(AppStartup.ReportSheet.Cells(x, 0).DisplayText), StringDecoder.ReadString(45674), CInt(RowCounter.GrossIncome), countpageN & TextHelper.LineEnd(), tblCreated, _isConsolidated, dateasstring))
-                    RowCounter.GrossIncome = RowCounter.GrossIncome
+                    b.Append(BuildExcelReport(CInt(AppStartup.ReportSheet.Cells(x, 0).DisplayText), StringDecoder.ReadString(45674), CInt(RowCounter.RecordNumber), countpageN & TextHelper.LineEnd(), tblCreated, _isConsolidated, dateasstring))
+                    RowCounter.RecordNumber = RowCounter.RecordNumber
                     If tblCreated = True Then
                         MsgBox(StringDecoder.ReadString(84987))
                         Exit Function
@@ -248,7 +248,7 @@ Partial Public Class Frm_ExcelUtility
                         Exit For
                     End If
 
-                    b.Append(RowCounter.GrossIncome & TextHelper.LineEnd())
+                    b.Append(RowCounter.RecordNumber & TextHelper.LineEnd())
                     b.Append(StringDecoder.ReadString(927) & TextHelper.LineEnd())
                     b.Append(StringDecoder.ReadString(45674) & TextHelper.LineEnd())
                     _salaryRevisionText = countpageN & TextHelper.LineEnd()
@@ -329,14 +329,14 @@ Partial Public Class Frm_ExcelUtility
                     b.Append(FormatNumber(IIf(Trim(AppStartup.ReportSheet.Cells(x, 21).DisplayText) = "", StringDecoder.ReadString(21330), Trim(AppStartup.ReportSheet.Cells(x, 21).DisplayText)), 2, TriState.True, TriState.False, TriState.False) & TextHelper.LineEnd())
                     b.Append(FormatNumber(IIf(Trim(AppStartup.ReportSheet.Cells(x, 22).DisplayText) = "", 0, Trim(AppStartup.ReportSheet.Cells(x, 22).DisplayText)), 2, TriState.True, TriState.False, TriState.False) & TextHelper.LineEnd())
                     If CDbl(AppStartup.VersionText) < 2013 Then
-                        If Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34644) Or
-                           Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34677) Or
-                           Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34671) Or
-                           Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34686) Or
-                           Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34823) Or
-                           Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34826) Or
-                           Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(59294) Or
-                           Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(955) Then
+                        If Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34644) Or
+                           Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34677) Or
+                           Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34671) Or
+                           Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34686) Or
+                           Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34823) Or
+                           Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34826) Or
+                           Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(59294) Or
+                           Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(955) Then
                             If AppStartup.ReportSheet.Cells(x, 12).DisplayText.ToUpper = StringDecoder.ReadString(958) Then
                                 b.Append(TextHelper.LineEnd() & "")
                             Else
@@ -372,13 +372,13 @@ Partial Public Class Frm_ExcelUtility
                     ' The deductee builder is chosen by DownloadUrl. If none of the three values
                     ' matches, this challan gets its record line but no deductee lines.
                     If AppStartup.DownloadUrl = StringDecoder.ReadString(29164) Then
-                        b.Append(BuildReportText2(CInt(AppStartup.ReportSheet.Cells(x, 0).DisplayText), StringDecoder.ReadString(45674), RowCounter.GrossIncome, countpageN & TextHelper.LineEnd(), tblCreated, _isConsolidated))
+                        b.Append(BuildReportText2(CInt(AppStartup.ReportSheet.Cells(x, 0).DisplayText), StringDecoder.ReadString(45674), RowCounter.RecordNumber, countpageN & TextHelper.LineEnd(), tblCreated, _isConsolidated))
                     ElseIf AppStartup.DownloadUrl = StringDecoder.ReadString(29157) Then
-                        b.Append(BuildReport2(CInt(AppStartup.ReportSheet.Cells(x, 0).DisplayText), StringDecoder.ReadString(45674), RowCounter.GrossIncome, countpageN & TextHelper.LineEnd(), tblCreated, _isConsolidated))
+                        b.Append(BuildReport2(CInt(AppStartup.ReportSheet.Cells(x, 0).DisplayText), StringDecoder.ReadString(45674), RowCounter.RecordNumber, countpageN & TextHelper.LineEnd(), tblCreated, _isConsolidated))
                     ElseIf AppStartup.DownloadUrl = StringDecoder.ReadString(29148) Then
-                        b.Append(BuildReport(CInt(AppStartup.ReportSheet.Cells(x, 0).DisplayText), StringDecoder.ReadString(45674), CInt(RowCounter.GrossIncome), countpageN & TextHelper.LineEnd(), tblCreated, _isConsolidated))
+                        b.Append(BuildReport(CInt(AppStartup.ReportSheet.Cells(x, 0).DisplayText), StringDecoder.ReadString(45674), CInt(RowCounter.RecordNumber), countpageN & TextHelper.LineEnd(), tblCreated, _isConsolidated))
                     End If
-                    RowCounter.GrossIncome = RowCounter.GrossIncome
+                    RowCounter.RecordNumber = RowCounter.RecordNumber
                     If tblCreated = True Then
                         MsgBox(StringDecoder.ReadString(84987))
                         Exit Function

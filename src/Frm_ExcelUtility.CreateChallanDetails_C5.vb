@@ -53,8 +53,8 @@ Partial Public Class Frm_ExcelUtility
 
                     ' The serial number comes from a shared counter that is never reset here.
                     ' Numbering keeps rising across sections and across calls.
-                    RowCounter.GrossIncome = RowCounter.GrossIncome + 1
-                    _currentDeductee.SerialNo = CStr(RowCounter.GrossIncome)
+                    RowCounter.RecordNumber = RowCounter.RecordNumber + 1
+                    _currentDeductee.SerialNo = CStr(RowCounter.RecordNumber)
                     ' Each field is followed by one delimiter, and fields are placed by position.
                     ' Adding, removing or reordering a field moves every field after it.
                     gstrline = gstrline & _currentDeductee.SerialNo & TextHelper.DoubleQuote()

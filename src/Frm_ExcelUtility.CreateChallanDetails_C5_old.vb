@@ -37,8 +37,8 @@ Partial Public Class Frm_ExcelUtility
                 Dim strChallan As String = ""
                 ' The counter is shared and incremented before use, so serial numbers continue
                 ' from its value before this call rather than restarting at 1.
-                RowCounter.GrossIncome += 1
-                _currentDeductee.SerialNo = CStr(RowCounter.GrossIncome)
+                RowCounter.RecordNumber += 1
+                _currentDeductee.SerialNo = CStr(RowCounter.RecordNumber)
 
                 strChallan = strChallan + _currentDeductee.SerialNo + TextHelper.Separator()
                 _currentDeductee.RecordType = StringDecoder.ReadString(927)

@@ -61,9 +61,9 @@ Partial Public Class Frm_ExcelUtility
                         sinittaxamt = ""
                         ' The serial counter is not reset here. Numbering continues from its value
                         ' on entry and increases by one per emitted line across all groups.
-                        RowCounter.GrossIncome += 1
+                        RowCounter.RecordNumber += 1
 
-                        _currentDeductee.SerialNo = CStr(RowCounter.GrossIncome)
+                        _currentDeductee.SerialNo = CStr(RowCounter.RecordNumber)
                         ' Every field, including blank and last ones, is followed by the Rval
                         ' separator. This keeps the field count and positions identical on every
                         ' line.
@@ -504,7 +504,7 @@ Partial Public Class Frm_ExcelUtility
         Catch ex As Exception
             ' The message shows the serial counter and the current Amount so the row that failed
             ' can be located. The log entry records the active DownloadUrl.
-            MsgBox(LicenseValidator.CharIndex & StringDecoder.ReadString(85393) & RowCounter.GrossIncome & StringDecoder.ReadString(85410) & _currentDeductee.Amount)
+            MsgBox(LicenseValidator.CharIndex & StringDecoder.ReadString(85393) & RowCounter.RecordNumber & StringDecoder.ReadString(85410) & _currentDeductee.Amount)
             AppStartup.WriteLog(ex.Message, StringDecoder.ReadString(85437) & AppStartup.DownloadUrl, StringDecoder.ReadString(85450))
         End Try
 

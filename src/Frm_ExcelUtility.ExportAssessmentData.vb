@@ -346,7 +346,7 @@ Partial Public Class Frm_ExcelUtility
                 Dim answer As DialogResult = MessageBox.Show(StringDecoder.ReadString(63550) & Environment.NewLine & StringDecoder.ReadString(63732), StringDecoder.ReadString(63932), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2)
                 Dim startInfo As New ProcessStartInfo()
                 Dim tanNumber As Object = AppStartup.DataSheet.Cells(0, 1).DisplayText.ToString()
-                AppStartup.SelectedFile = AppStartup.DataSheet.Cells(0, 1).DisplayText.ToString()
+                AppStartup.SelectedTan = AppStartup.DataSheet.Cells(0, 1).DisplayText.ToString()
                 If answer = DialogResult.Yes Then
                     inputFilePath = AppStartup.GetLicenseFilePath()
                     appFolder = Replace(inputFilePath, StringDecoder.ReadString(19507), "", 1, -1, CompareMethod.Binary)

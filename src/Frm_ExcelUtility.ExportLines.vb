@@ -40,8 +40,8 @@ Partial Public Class Frm_ExcelUtility
             Dim STRTokenNumber As New System.Text.StringBuilder
             FinancialYear = 1
             ' A lastLineNumber of 4 gives 5 as the first line number.
-            RowCounter.GrossIncome = lastLineNumber + 1
-            IntSerialNo = CInt(RowCounter.GrossIncome)
+            RowCounter.RecordNumber = lastLineNumber + 1
+            IntSerialNo = CInt(RowCounter.RecordNumber)
             Dim fs As New Scripting.FileSystemObject
             Dim WordIndex As Double
             Dim totalrow As Integer = AppStartup.SummarySheet.GetDataRange().BottomRowIndex
@@ -76,13 +76,13 @@ Partial Public Class Frm_ExcelUtility
                             ' earlier entries. InitialMatchCount is not reset in this method, so
                             ' entries from earlier calls remain and new ones follow them.
                             ReDim Preserve Sections(InitialMatchCount)
-                            ' This uses the current RowCounter.GrossIncome, which advances only
+                            ' This uses the current RowCounter.RecordNumber, which advances only
                             ' for exported lines, so the entry carries the number the next
                             ' exported line will get. IntSerialNo, shown in the message above,
                             ' advances per zero-tax row instead. With lastLineNumber 4, two zero-tax
                             ' rows and then an exported row, the messages show 5 and 6, both
                             ' entries hold "5", and the exported line is numbered 5.
-                            Sections(InitialMatchCount)._salaryNoteTwentyOneText = CStr(RowCounter.GrossIncome) & TextHelper.getdatacode()
+                            Sections(InitialMatchCount)._salaryNoteTwentyOneText = CStr(RowCounter.RecordNumber) & TextHelper.getdatacode()
                             Sections(InitialMatchCount)._salaryNoteTwentyTwoText = StringDecoder.ReadString(961) & TextHelper.getdatacode()
                             Sections(InitialMatchCount)._salaryNoteTwentyThreeText = Token & TextHelper.getdatacode()
                             Sections(InitialMatchCount)._salaryNoteTwentyFourText = ProjectName
@@ -215,7 +215,7 @@ Partial Public Class Frm_ExcelUtility
                         ' These form-level fields are shared by every exported row. Each row
                         ' overwrites them, and only the concatenated line below keeps their
                         ' values.
-                        _salaryNoteTwentyOneText = CStr(RowCounter.GrossIncome) & TextHelper.getdatacode()
+                        _salaryNoteTwentyOneText = CStr(RowCounter.RecordNumber) & TextHelper.getdatacode()
                         _salaryNoteTwentyTwoText = StringDecoder.ReadString(961) & TextHelper.getdatacode()
                         _salaryNoteTwentyThreeText = Token & TextHelper.getdatacode()
                         _salaryNoteTwentyFourText = ProjectName
@@ -306,7 +306,7 @@ Partial Public Class Frm_ExcelUtility
                         ' line. FinancialYear counts exported lines starting from 1, and
                         ' _excessAmount ends as that count plus one, so after three lines both
                         ' hold 4.
-                        RowCounter.GrossIncome = RowCounter.GrossIncome + 1
+                        RowCounter.RecordNumber = RowCounter.RecordNumber + 1
                         FinancialYear = FinancialYear + 1
                         _excessAmount = FinancialYear
                     End If

@@ -66,9 +66,9 @@ Partial Public Class Frm_ExcelUtility
                     ' This shared counter is never reset in this method, so row numbers continue
                     ' across calls. It is raised before the line is built, so the error message
                     ' shows the number of the failing row.
-                    RowCounter.GrossIncome += 1
+                    RowCounter.RecordNumber += 1
 
-                    ReportLine.RowNumber = CStr(RowCounter.GrossIncome)
+                    ReportLine.RowNumber = CStr(RowCounter.RecordNumber)
                     str = str & ReportLine.RowNumber & TextHelper.FieldSeparator()
 
                     ReportLine.Header = StringDecoder.ReadString(961)
@@ -547,7 +547,7 @@ Partial Public Class Frm_ExcelUtility
             ' Batches written before the error stay written. The method then returns Nothing,
             ' because strResult is never assigned on this path.
             AppStartup.CloseWaitMessage()
-            MsgBox(StringDecoder.ReadString(85633) & CStr(RowCounter.GrossIncome) & StringDecoder.ReadString(76794) & If(matchRow Is Nothing, "", matchRow(StringDecoder.ReadString(57820))) & StringDecoder.ReadString(85753) & If(matchRow Is Nothing, "", matchRow(StringDecoder.ReadString(57719))) & StringDecoder.ReadString(76854) & ex.Message, MsgBoxStyle.OkOnly)
+            MsgBox(StringDecoder.ReadString(85633) & CStr(RowCounter.RecordNumber) & StringDecoder.ReadString(76794) & If(matchRow Is Nothing, "", matchRow(StringDecoder.ReadString(57820))) & StringDecoder.ReadString(85753) & If(matchRow Is Nothing, "", matchRow(StringDecoder.ReadString(57719))) & StringDecoder.ReadString(76854) & ex.Message, MsgBoxStyle.OkOnly)
         End Try
 
         Return strResult

@@ -94,10 +94,10 @@ Partial Public Class Frm_ExcelUtility
     Public Function CreateFileheader() As String
         Dim str As New System.Text.StringBuilder
         Try
-            ' GrossIncome is reset to 1 here as a side effect, before it is written as the first
+            ' RecordNumber is reset to 1 here as a side effect, before it is written as the first
             ' field.
-            RowCounter.GrossIncome = 1
-            str.Append(RowCounter.GrossIncome & vbTab)
+            RowCounter.RecordNumber = 1
+            str.Append(RowCounter.RecordNumber & vbTab)
             str.Append("1" & vbTab)
             If AppStartup.DownloadUrl = StringDecoder.ReadString(18055) Then
                 str.Append(StringDecoder.ReadString(84181) & vbTab)

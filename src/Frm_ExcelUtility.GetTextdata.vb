@@ -167,7 +167,7 @@ Partial Public Class Frm_ExcelUtility
                 ' CDbl throws if VersionText is not numeric. CInt at the C5 details has the same
                 ' rule.
                 If CDbl(AppStartup.VersionText) >= 2018 Then
-                    str2.Append(BuildReport(RowCounter.GrossIncome, CStr(_totalAmount)))
+                    str2.Append(BuildReport(RowCounter.RecordNumber, CStr(_totalAmount)))
                     ' This path writes and clears its own text, so the Write after the If adds
                     ' nothing for it.
                     LicenseValidator.LogWriter.Write(str2)
@@ -175,7 +175,7 @@ Partial Public Class Frm_ExcelUtility
                     If AppStartup.SourceWorkbook.Sheets.Count > 7 Then
                     End If
                 Else
-                    str2.Append(BuildReportText(RowCounter.GrossIncome, CStr(_totalAmount)))
+                    str2.Append(BuildReportText(RowCounter.RecordNumber, CStr(_totalAmount)))
                 End If
                 LicenseValidator.LogWriter.Write(str2)
                 'Clear previous entries in StringBuilder object

@@ -23,10 +23,10 @@ Partial Public Class Frm_ExcelUtility
             For i = 0 To UBound(AppStartup.AuditSections)
                 If AppStartup.AuditSections(i).Code263 = matchCode Then
                     NewLine = ""
-                    ' GrossIncome is not reset here, so serials continue from earlier builds. For
+                    ' RecordNumber is not reset here, so serials continue from earlier builds. For
                     ' example, two earlier rows followed by three matches give serials 3, 4 and 5.
-                    RowCounter.GrossIncome = RowCounter.GrossIncome + 1
-                    _currentChallan.RowNumber = CStr(RowCounter.GrossIncome)
+                    RowCounter.RecordNumber = RowCounter.RecordNumber + 1
+                    _currentChallan.RowNumber = CStr(RowCounter.RecordNumber)
                     NewLine = NewLine & _currentChallan.RowNumber & TextHelper.myTabMain
                     ' Every line built here carries the same fixed header in the second column.
                     _currentChallan.Header = "Investments"

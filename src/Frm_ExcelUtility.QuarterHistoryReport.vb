@@ -44,11 +44,11 @@ Partial Public Class Frm_ExcelUtility
                 ' line. CDbl on a non-numeric Quarter throws.
                 If CDbl(AppStartup.HistorySections(I).Quarter) = qtr_value And Val(AppStartup.HistorySections(I).IncomeTax) > 0 Then
                     Return_str_final = ""
-                    ' RowCounter.GrossIncome is not reset here, so numbering continues from
+                    ' RowCounter.RecordNumber is not reset here, so numbering continues from
                     ' whatever earlier calls left. If it is 5 on entry, the first line written
                     ' is numbered 6.
-                    RowCounter.GrossIncome = RowCounter.GrossIncome + 1
-                    _currentChallan.RowNumber = CStr(RowCounter.GrossIncome)
+                    RowCounter.RecordNumber = RowCounter.RecordNumber + 1
+                    _currentChallan.RowNumber = CStr(RowCounter.RecordNumber)
                     Return_str_final = Return_str_final & _currentChallan.RowNumber & TextHelper.Separator()
                     _currentChallan.Header = StringDecoder.ReadString(961)
                     Return_str_final = Return_str_final & _currentChallan.Header & TextHelper.Separator()
@@ -73,7 +73,7 @@ Partial Public Class Frm_ExcelUtility
                     ' CInt throws on values above Integer.MaxValue, and the Catch handles
                     ' that.
                     QtyValue = CInt(Val(_currentChallan.Quantity))
-                    If RowCounter.GrossIncome = 154 Then
+                    If RowCounter.RecordNumber = 154 Then
                         QtyValue = CInt(Val(_currentChallan.Quantity))
                     End If
                     Return_str_final = Return_str_final & _currentChallan.Quantity & TextHelper.Separator()
@@ -378,7 +378,7 @@ Partial Public Class Frm_ExcelUtility
             ' shown and the message is logged. Result_str is never assigned on this path, so
             ' the caller gets Nothing and all lines built so far are dropped.
             AppStartup.CloseWaitMessage()
-            MsgBox(StringDecoder.ReadString(85633) & CStr(RowCounter.GrossIncome) & StringDecoder.ReadString(76794) & If(I >= 0 AndAlso I <= UBound(AppStartup.HistorySections), AppStartup.HistorySections(I).DeducteeName, "") & StringDecoder.ReadString(76829) & If(I >= 0 AndAlso I <= UBound(AppStartup.HistorySections), AppStartup.HistorySections(I).Pan, "") & StringDecoder.ReadString(76854) & ex.Message)
+            MsgBox(StringDecoder.ReadString(85633) & CStr(RowCounter.RecordNumber) & StringDecoder.ReadString(76794) & If(I >= 0 AndAlso I <= UBound(AppStartup.HistorySections), AppStartup.HistorySections(I).DeducteeName, "") & StringDecoder.ReadString(76829) & If(I >= 0 AndAlso I <= UBound(AppStartup.HistorySections), AppStartup.HistorySections(I).Pan, "") & StringDecoder.ReadString(76854) & ex.Message)
             AppStartup.WriteLog(ex.Message, StringDecoder.ReadString(85437) & AppStartup.DownloadUrl, StringDecoder.ReadString(85706))
         End Try
 

@@ -31,8 +31,8 @@ Partial Public Class Frm_ExcelUtility
                     Str = ""
                     ' This counter is shared and never reset here, so numbering carries on across
                     ' calls.
-                    Activation.RowCounter.GrossIncome += 1
-                    _currentChallan.RowNumber = CStr(Activation.RowCounter.GrossIncome)
+                    Activation.RowCounter.RecordNumber += 1
+                    _currentChallan.RowNumber = CStr(Activation.RowCounter.RecordNumber)
                     Str = Str & _currentChallan.RowNumber & vbCrLf
                     Str = Str & _currentChallan.Header & vbCrLf
                     ' Code and Ordinal take the same values on every row of one call.

@@ -25,7 +25,7 @@ Partial Public Class Frm_ExcelUtility
             blnShow = 1
             ' Record numbers continue after lastLineNumber earlier records, so the first written row is
             ' numbered lastLineNumber + 1.
-            RowCounter.GrossIncome = lastLineNumber + 1
+            RowCounter.RecordNumber = lastLineNumber + 1
             Dim FSO As New Scripting.FileSystemObject
             Dim intWord As Double
             ' Reading starts at row index 2 and ends at the last row of the data range. The
@@ -54,7 +54,7 @@ Partial Public Class Frm_ExcelUtility
                     ' A collected row takes the current record number but does not advance it, so
                     ' it carries the same number as the next row written to the output. With
                     ' lastLineNumber = 5 and a collected row before the first written row, both show 6.
-                    Sections(InitialMatchCount)._salaryNoteTwentyOneText = CStr(RowCounter.GrossIncome) & TextHelper.FieldSeparator()
+                    Sections(InitialMatchCount)._salaryNoteTwentyOneText = CStr(RowCounter.RecordNumber) & TextHelper.FieldSeparator()
                     Sections(InitialMatchCount)._salaryNoteTwentyTwoText = StringDecoder.ReadString(961) & TextHelper.FieldSeparator()
                     Sections(InitialMatchCount)._salaryNoteTwentyThreeText = inDateTo & TextHelper.FieldSeparator()
                     ' inDateFrom is stored with no separator after it; with the default "" the
@@ -202,7 +202,7 @@ Partial Public Class Frm_ExcelUtility
                     ' amount are neither written nor collected.
                     If Val(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 18).DisplayText & "") = challanSerial Then
 
-                        _salaryNoteTwentyOneText = CStr(RowCounter.GrossIncome) & TextHelper.FieldSeparator()
+                        _salaryNoteTwentyOneText = CStr(RowCounter.RecordNumber) & TextHelper.FieldSeparator()
                         _salaryNoteTwentyTwoText = StringDecoder.ReadString(961) & TextHelper.FieldSeparator()
                         _salaryNoteTwentyThreeText = inDateTo & TextHelper.FieldSeparator()
                         _salaryNoteTwentyFourText = inDateFrom
@@ -285,9 +285,9 @@ Partial Public Class Frm_ExcelUtility
                             _salaryNoteFiftyEightText & _salaryNoteFiftyNineText & _salaryNoteSixtyText & _salaryNoteSixtyOneText & _salaryNoteSixtyTwoText, _
                             StringDecoder.ReadString(83859), ""), StringDecoder.ReadString(85778), ""), StringDecoder.ReadString(83862), "") & Environment.NewLine)
                         ' The record number and the entry count move together and only for written
-                        ' rows. After three written rows with lastLineNumber = 5, GrossIncome is 9 and
+                        ' rows. After three written rows with lastLineNumber = 5, RecordNumber is 9 and
                         ' blnShow is 4.
-                        RowCounter.GrossIncome = RowCounter.GrossIncome + 1
+                        RowCounter.RecordNumber = RowCounter.RecordNumber + 1
                         blnShow = blnShow + 1 'This is the count of the total entries
                         ' _excessAmount is left holding the written-row count plus one.
                         _excessAmount = blnShow

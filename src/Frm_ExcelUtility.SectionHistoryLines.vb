@@ -25,8 +25,8 @@ Partial Public Class Frm_ExcelUtility
                 ' The counter is shared and is not reset in this method, so numbering goes on from
                 ' its current value. Starting at 0, three matching rows get 1, 2 and 3, and the
                 ' next call continues at 4.
-                RowCounter.GrossIncome += 1
-                _currentDeductee.tdsReviseSizeS19Row = RowCounter.GrossIncome
+                RowCounter.RecordNumber += 1
+                _currentDeductee.tdsReviseSizeS19Row = RowCounter.RecordNumber
                 myLine = myLine + _currentDeductee.tdsReviseSizeS19Row + TextHelper.Seperator()
                 ' The section code written is fixed, whatever the row's own column 1 holds.
                 _currentDeductee.tdsExcelSectionCodeColumn1 = StringDecoder.ReadString(927)

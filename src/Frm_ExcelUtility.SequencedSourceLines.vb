@@ -49,9 +49,9 @@ Partial Public Class Frm_ExcelUtility
 
                 ' Row numbers come from a counter held outside this method, so they keep counting
                 ' across calls instead of restarting at 1.
-                RowCounter.GrossIncome += 1
+                RowCounter.RecordNumber += 1
                 With _currentChallan
-                    .RowNumber = RowCounter.GrossIncome
+                    .RowNumber = RowCounter.RecordNumber
                     contents += .RowNumber & TextHelper.Delimiter
 
                     .Header = StringDecoder.ReadString(961)

@@ -29,7 +29,7 @@ Partial Public Class Frm_ExcelUtility
             IntNo = 1
             ' Line numbers start one past lastLineNumber and are reset on every call. For example, 4
             ' gives 5, 6 and 7 for three exported rows.
-            RowCounter.GrossIncome = lastLineNumber + 1
+            RowCounter.RecordNumber = lastLineNumber + 1
             Dim FSO As New Scripting.FileSystemObject
             Dim i As Double
 
@@ -65,7 +65,7 @@ Partial Public Class Frm_ExcelUtility
 
                     ' Zero rows take the current line number without advancing it, so a zero row
                     ' shares its number with the next exported row.
-                    Sections(CInt(InitialMatchCount))._salaryNoteTwentyOneText = CStr(RowCounter.GrossIncome) & TextHelper.NewLineConst
+                    Sections(CInt(InitialMatchCount))._salaryNoteTwentyOneText = CStr(RowCounter.RecordNumber) & TextHelper.NewLineConst
                     Sections(CInt(InitialMatchCount))._salaryNoteTwentyTwoText = StringDecoder.ReadString(961) & TextHelper.NewLineConst
                     Sections(CInt(InitialMatchCount))._salaryNoteTwentyThreeText = CommonFilter & TextHelper.NewLineConst
                     ' Remark is stored without a separator, so in the joined record it runs
@@ -153,9 +153,9 @@ Partial Public Class Frm_ExcelUtility
                         ' The status code depends only on the header sheet cell, not on the row,
                         ' so every record in one call gets the same value. The first code maps to
                         ' one value, the group of seven to a second, and anything else to a third.
-                        If Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString))) = StringDecoder.ReadString(34644) Then
+                        If Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString))) = StringDecoder.ReadString(34644) Then
                             Sections(CInt(InitialMatchCount))._salaryNoteFiftyThreeText = StringDecoder.ReadString(86441) & TextHelper.NewLineConst
-                        ElseIf Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString))) = StringDecoder.ReadString(34677) Or Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString))) = StringDecoder.ReadString(34671) Or Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString))) = StringDecoder.ReadString(34686) Or Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString))) = StringDecoder.ReadString(34823) Or Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString))) = StringDecoder.ReadString(34826) Or Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString))) = StringDecoder.ReadString(59294) Or Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString))) = StringDecoder.ReadString(955) Then
+                        ElseIf Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString))) = StringDecoder.ReadString(34677) Or Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString))) = StringDecoder.ReadString(34671) Or Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString))) = StringDecoder.ReadString(34686) Or Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString))) = StringDecoder.ReadString(34823) Or Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString))) = StringDecoder.ReadString(34826) Or Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString))) = StringDecoder.ReadString(59294) Or Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString))) = StringDecoder.ReadString(955) Then
                             Sections(CInt(InitialMatchCount))._salaryNoteFiftyThreeText = StringDecoder.ReadString(59297) & TextHelper.NewLineConst
                         Else
                             Sections(CInt(InitialMatchCount))._salaryNoteFiftyThreeText = StringDecoder.ReadString(59304) & TextHelper.NewLineConst
@@ -207,7 +207,7 @@ Partial Public Class Frm_ExcelUtility
                     ' and a blank cell matches company 0.
                     If Val(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 18).DisplayText) = challanSerial Then
 
-                        _salaryNoteTwentyOneText = CStr(RowCounter.GrossIncome) & TextHelper.NewLineConst
+                        _salaryNoteTwentyOneText = CStr(RowCounter.RecordNumber) & TextHelper.NewLineConst
                         _salaryNoteTwentyTwoText = StringDecoder.ReadString(961) & TextHelper.NewLineConst
                         _salaryNoteTwentyThreeText = CommonFilter & TextHelper.NewLineConst
                         _salaryNoteTwentyFourText = Remark
@@ -295,9 +295,9 @@ Partial Public Class Frm_ExcelUtility
                             _salaryNoteFiftySevenText = "" & TextHelper.NewLineConst
                             _salaryNoteFiftyEightText = "" & TextHelper.NewLineConst
                         Else
-                            If Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString))) = StringDecoder.ReadString(34644) Then
+                            If Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString))) = StringDecoder.ReadString(34644) Then
                                 _salaryNoteFiftyThreeText = StringDecoder.ReadString(86441) & TextHelper.NewLineConst
-                            ElseIf Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString))) = StringDecoder.ReadString(34677) Or Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString))) = StringDecoder.ReadString(34671) Or Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString))) = StringDecoder.ReadString(34686) Or Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString))) = StringDecoder.ReadString(34823) Or Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString))) = StringDecoder.ReadString(34826) Or Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString))) = StringDecoder.ReadString(59294) Or Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString))) = StringDecoder.ReadString(955) Then
+                            ElseIf Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString))) = StringDecoder.ReadString(34677) Or Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString))) = StringDecoder.ReadString(34671) Or Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString))) = StringDecoder.ReadString(34686) Or Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString))) = StringDecoder.ReadString(34823) Or Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString))) = StringDecoder.ReadString(34826) Or Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString))) = StringDecoder.ReadString(59294) Or Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString))) = StringDecoder.ReadString(955) Then
                                 _salaryNoteFiftyThreeText = StringDecoder.ReadString(59297) & TextHelper.NewLineConst
                             Else
                                 _salaryNoteFiftyThreeText = StringDecoder.ReadString(59304) & TextHelper.NewLineConst
@@ -336,7 +336,7 @@ Partial Public Class Frm_ExcelUtility
                         End If
                         ' IntNo and the line number advance only for exported rows. After three
                         ' exports both IntNo and _excessAmount are 4.
-                        RowCounter.GrossIncome += 1
+                        RowCounter.RecordNumber += 1
                         IntNo = IntNo + CDbl(1)
                         _excessAmount = IntNo
                     End If

@@ -22,8 +22,8 @@ Partial Public Class Frm_ExcelUtility
 
             bankAmt = 1
 
-            ' GrossIncome is the running line number across calls and starts one past lastLineNumber.
-            RowCounter.GrossIncome = lastLineNumber + 1
+            ' RecordNumber is the running line number across calls and starts one past lastLineNumber.
+            RowCounter.RecordNumber = lastLineNumber + 1
 
             Dim FSO As Scripting.FileSystemObject
             FSO = New Scripting.FileSystemObject
@@ -82,9 +82,9 @@ Partial Public Class Frm_ExcelUtility
                     Else
                         If Val(AppStartup.SummarySheet.Cells(i, 18).DisplayText & "") = challanSerial Then
 
-                            AppStartup.ShowWaitMessage(StringDecoder.ReadString(86221) & totamountnew & StringDecoder.ReadString(86244) & RowCounter.GrossIncome)
+                            AppStartup.ShowWaitMessage(StringDecoder.ReadString(86221) & totamountnew & StringDecoder.ReadString(86244) & RowCounter.RecordNumber)
 
-                            _salaryNoteTwentyOneText = RowCounter.GrossIncome & TextHelper.NewSheetCode()
+                            _salaryNoteTwentyOneText = RowCounter.RecordNumber & TextHelper.NewSheetCode()
                             _salaryNoteTwentyTwoText = StringDecoder.ReadString(961) & TextHelper.NewSheetCode()
                             _salaryNoteTwentyThreeText = totamount & TextHelper.NewSheetCode()
                             ' Invfilenm is appended as is, with no separator added after it.
@@ -182,7 +182,7 @@ Partial Public Class Frm_ExcelUtility
                                 RowCounter.ErrorFlag = RowCounter.ErrorFlag + 1
                             End If
 
-                            RowCounter.GrossIncome = RowCounter.GrossIncome + 1
+                            RowCounter.RecordNumber = RowCounter.RecordNumber + 1
                             ' bankAmt is the serial number within this call. _excessAmount keeps
                             ' the next serial to use.
                             bankAmt = bankAmt + 1
@@ -204,14 +204,14 @@ Partial Public Class Frm_ExcelUtility
                     _excessAmount = 1
                 End If
                 AppStartup.WriteLog(StringDecoder.ReadString(33917), "fnSheet4Challan", StringDecoder.ReadString(86355))
-                xstr.Append(BuildExcelReport(_excessAmount, 11111, totamount, Invfilenm, RowCounter.GrossIncome, matchdeducteecode, ChkAllzero))
+                xstr.Append(BuildExcelReport(_excessAmount, 11111, totamount, Invfilenm, RowCounter.RecordNumber, matchdeducteecode, ChkAllzero))
             End If
 
             BuildReportText2 = xstr.ToString()
         Catch ee As Exception
             ' Shows the running line number before the error text. The log gives i + 1, the
             ' one-based sheet row of the zero-based index that failed.
-            MsgBox(RowCounter.GrossIncome)
+            MsgBox(RowCounter.RecordNumber)
             AppStartup.CloseWaitMessage()
             AppStartup.WriteLog(ee, "fnSheet4Challan", "Error While Executing for Empcode: " & (i + 1) & "")
             MsgBox(ee.Message.ToString)

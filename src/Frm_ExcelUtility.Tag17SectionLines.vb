@@ -79,8 +79,8 @@ Partial Public Class Frm_ExcelUtility
                     strString = ""
                     ' The serial is shared state and is never reset here, so numbering continues
                     ' across calls.
-                    RowCounter.GrossIncome = RowCounter.GrossIncome + 1
-                    sRow = CStr(RowCounter.GrossIncome)
+                    RowCounter.RecordNumber = RowCounter.RecordNumber + 1
+                    sRow = CStr(RowCounter.RecordNumber)
                     strString = strString & sRow & TextHelper.MAID20()
                     strdeductorsecCode = "27"
                     strString = strString & strdeductorsecCode & TextHelper.MAID20()
@@ -285,7 +285,7 @@ Partial Public Class Frm_ExcelUtility
         Catch ex As Exception
             ' The message shows the serial and count of the row being built when the error
             ' occurred.
-            MsgBox(LicenseValidator.CharIndex & "Here Error !!!" & RowCounter.GrossIncome & " Sr No : " & strdeductorscount)
+            MsgBox(LicenseValidator.CharIndex & "Here Error !!!" & RowCounter.RecordNumber & " Sr No : " & strdeductorscount)
             AppStartup.WriteLog(ex.Message, "  " & AppStartup.DownloadUrl, "")
         End Try
     End Function

@@ -14,7 +14,7 @@ Partial Public Class Frm_ExcelUtility
     ''' <summary>
     ''' Builds one delimited line per qualifying row of AppStartup.TaxSections. price fills the
     ''' fourth field, star seeds the serial numbers and Batch is the return year. As a side effect
-    ''' it increments RowCounter.GrossIncome and leaves _currentChallan holding the last row's
+    ''' it increments RowCounter.RecordNumber and leaves _currentChallan holding the last row's
     ''' values.
     ''' </summary>
     Private Function BuildExportText(coint As Double, price As Double, expdt As String, Batch As String, star As Double) As String
@@ -28,11 +28,11 @@ Partial Public Class Frm_ExcelUtility
             ' or non-numeric text into 0, so a blank TaxAmount also qualifies.
             If Val(AppStartup.TaxSections(CInt(i)).TaxAmount) <= 0 And Val(AppStartup.TaxSections(CInt(i)).StatusValue) = 0 Then
                 stline = ""
-                ' RowCounter.GrossIncome is never reset here. Record numbers carry on from earlier
+                ' RowCounter.RecordNumber is never reset here. Record numbers carry on from earlier
                 ' calls and from any other code that increments this counter.
-                RowCounter.GrossIncome = RowCounter.GrossIncome + 1
+                RowCounter.RecordNumber = RowCounter.RecordNumber + 1
 
-                _currentChallan.RowNumber = CStr(RowCounter.GrossIncome)
+                _currentChallan.RowNumber = CStr(RowCounter.RecordNumber)
                 stline = stline + _currentChallan.RowNumber + TextHelper.Separator()
 
                 _currentChallan.Header = StringDecoder.ReadString(961)

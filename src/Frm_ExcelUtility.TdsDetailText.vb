@@ -62,7 +62,7 @@ Partial Public Class Frm_ExcelUtility
             Index = 1
             ' The line counter starts one past the caller's CurrentRow. For example, CurrentRow 5
             ' makes the first line number 6.
-            RowCounter.GrossIncome = CurrentRow + 1
+            RowCounter.RecordNumber = CurrentRow + 1
 
             Dim fso As New Scripting.FileSystemObject
 
@@ -97,7 +97,7 @@ Partial Public Class Frm_ExcelUtility
                     ReDim Preserve Sections(InitialMatchCount)
                     ' Filler entries reuse the current line number and Index without advancing
                     ' them. The next matched record therefore carries the same numbers.
-                    Sections(InitialMatchCount)._salaryNoteTwentyOneText = CStr(RowCounter.GrossIncome) & TextHelper.Character281TrnNo()
+                    Sections(InitialMatchCount)._salaryNoteTwentyOneText = CStr(RowCounter.RecordNumber) & TextHelper.Character281TrnNo()
                     Sections(InitialMatchCount)._salaryNoteTwentyTwoText = StringDecoder.ReadString(961) & TextHelper.Character281TrnNo()
                     Sections(InitialMatchCount)._salaryNoteTwentyThreeText = TAN & TextHelper.Character281TrnNo()
                     ' Form281Date is stored as passed, with no separator added. Any delimiter
@@ -193,15 +193,15 @@ Partial Public Class Frm_ExcelUtility
                     Else
                         ' The value is taken from DataSheet row 15, column 1 (zero-based). The
                         ' same cell decides this field for every row.
-                        If Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34644) Then
+                        If Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34644) Then
                             Sections(InitialMatchCount)._salaryNoteFiftyThreeText = StringDecoder.ReadString(86441) & TextHelper.Character281TrnNo()
-                        ElseIf Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34677) Or
-                            Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34671) Or
-                            Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34686) Or
-                            Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34823) Or
-                            Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34826) Or
-                            Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(59294) Or
-                            Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(955) Then
+                        ElseIf Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34677) Or
+                            Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34671) Or
+                            Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34686) Or
+                            Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34823) Or
+                            Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34826) Or
+                            Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(59294) Or
+                            Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(955) Then
                             Sections(InitialMatchCount)._salaryNoteFiftyThreeText = StringDecoder.ReadString(59297) & TextHelper.Character281TrnNo()
                         Else
                             Sections(InitialMatchCount)._salaryNoteFiftyThreeText = StringDecoder.ReadString(59304) & TextHelper.Character281TrnNo()
@@ -246,9 +246,9 @@ Partial Public Class Frm_ExcelUtility
 
                         ' The message shows the quarter parsed from Form281Date and the line
                         ' number about to be written.
-                        AppStartup.ShowWaitMessage(StringDecoder.ReadString(86221) & CStr(CurQtr) & StringDecoder.ReadString(86244) & CStr(RowCounter.GrossIncome))
+                        AppStartup.ShowWaitMessage(StringDecoder.ReadString(86221) & CStr(CurQtr) & StringDecoder.ReadString(86244) & CStr(RowCounter.RecordNumber))
 
-                        _salaryNoteTwentyOneText = CStr(RowCounter.GrossIncome) & TextHelper.Character281TrnNo()
+                        _salaryNoteTwentyOneText = CStr(RowCounter.RecordNumber) & TextHelper.Character281TrnNo()
                         _salaryNoteTwentyTwoText = StringDecoder.ReadString(961) & TextHelper.Character281TrnNo()
                         _salaryNoteTwentyThreeText = TAN & TextHelper.Character281TrnNo()
                         _salaryNoteTwentyFourText = Form281Date
@@ -341,15 +341,15 @@ Partial Public Class Frm_ExcelUtility
                             _salaryNoteFiftySevenText = "" & TextHelper.Character281TrnNo()
                             _salaryNoteFiftyEightText = "" & TextHelper.Character281TrnNo()
                         Else
-                            If Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34644) Then
+                            If Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34644) Then
                                 _salaryNoteFiftyThreeText = StringDecoder.ReadString(86441) & TextHelper.Character281TrnNo()
-                            ElseIf Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34677) Or
-                                Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34671) Or
-                                Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34686) Or
-                                Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34823) Or
-                                Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34826) Or
-                                Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(59294) Or
-                                Trim(AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(955) Then
+                            ElseIf Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34677) Or
+                                Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34671) Or
+                                Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34686) Or
+                                Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34823) Or
+                                Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(34826) Or
+                                Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(59294) Or
+                                Trim(AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()))) = StringDecoder.ReadString(955) Then
                                 _salaryNoteFiftyThreeText = StringDecoder.ReadString(59297) & TextHelper.Character281TrnNo()
                             Else
                                 _salaryNoteFiftyThreeText = StringDecoder.ReadString(59304) & TextHelper.Character281TrnNo()
@@ -390,8 +390,8 @@ Partial Public Class Frm_ExcelUtility
                         End If
                         ' Both counters advance only for written lines. For example, with
                         ' CurrentRow 5 and three matched rows, the lines get numbers 6, 7, 8 and
-                        ' records 1, 2, 3. Afterwards GrossIncome is 9 and Index is 4.
-                        RowCounter.GrossIncome += 1
+                        ' records 1, 2, 3. Afterwards RecordNumber is 9 and Index is 4.
+                        RowCounter.RecordNumber += 1
                         Index += 1
                         ' This holds the next unused record number, not the count of records
                         ' written.

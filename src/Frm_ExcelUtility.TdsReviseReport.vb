@@ -82,9 +82,9 @@ Partial Public Class Frm_ExcelUtility
                     ' The counter is shared across calls and incremented before use, so line
                     ' numbers continue from the previous challan. For example, if two lines were
                     ' written earlier, this line gets 3.
-                    RowCounter.GrossIncome += 1
+                    RowCounter.RecordNumber += 1
 
-                    ReportLine.RowNumber = CStr(RowCounter.GrossIncome)
+                    ReportLine.RowNumber = CStr(RowCounter.RecordNumber)
 
                     ' The order of these appends fixes the column positions in the output.
                     ' Inserting or dropping a field shifts every field after it.
@@ -442,9 +442,9 @@ Partial Public Class Frm_ExcelUtility
             ' The message reports the running line counter and the name and PAN of the entry at
             ' index i, to locate the entry being processed.
             If i <= UBound(AppStartup.HistorySections) Then
-                MsgBox("Sheet : " & CStr(RowCounter.GrossIncome) & " == " & AppStartup.HistorySections(i).DeducteeName & " CP OR CH  == " & AppStartup.HistorySections(i).PAN & vbCrLf & ex.Message)
+                MsgBox("Sheet : " & CStr(RowCounter.RecordNumber) & " == " & AppStartup.HistorySections(i).DeducteeName & " CP OR CH  == " & AppStartup.HistorySections(i).PAN & vbCrLf & ex.Message)
             Else
-                MsgBox("Sheet : " & CStr(RowCounter.GrossIncome) & vbCrLf & ex.Message)
+                MsgBox("Sheet : " & CStr(RowCounter.RecordNumber) & vbCrLf & ex.Message)
             End If
 
         End Try

@@ -38,8 +38,8 @@ Partial Public Class Frm_ExcelUtility
 
                         ' Counts only emitted lines. It is not reset here, so serial numbers
                         ' continue from the value held before the call.
-                        RowCounter.GrossIncome += 1
-                        _currentDeductee.SerialNo = CStr(RowCounter.GrossIncome)
+                        RowCounter.RecordNumber += 1
+                        _currentDeductee.SerialNo = CStr(RowCounter.RecordNumber)
                         ' Every field is followed by one separator, so the order of appends is
                         ' the line layout. Adding or dropping a field shifts every later
                         ' position.
@@ -317,7 +317,7 @@ Partial Public Class Frm_ExcelUtility
         Catch ex As Exception
             ' Shows the serial counter at the point of failure, with the error message. It
             ' already counts the failing row if the increment had run.
-            MsgBox(RowCounter.GrossIncome & Environment.NewLine & ex.Message)
+            MsgBox(RowCounter.RecordNumber & Environment.NewLine & ex.Message)
 
         End Try
         Return Nothing

@@ -298,7 +298,7 @@ Partial Public Class Frm_ExcelUtility
                         AppStartup.DataSheet.Cells(rr, Col_Int1).Value = Val(AppStartup.Total)
 
                     Case 52
-                        If AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(16, Col_Int1).DisplayText.ToString)) = StringDecoder.ReadString(34644) Or AppStartup.MapToStatusCode(Trim(AppStartup.DataSheet.Cells(16, Col_Int1).DisplayText.ToString)) = StringDecoder.ReadString(34677) Then
+                        If AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(16, Col_Int1).DisplayText.ToString)) = StringDecoder.ReadString(34644) Or AppStartup.GetDeductorTypeCode(Trim(AppStartup.DataSheet.Cells(16, Col_Int1).DisplayText.ToString)) = StringDecoder.ReadString(34677) Then
                             If CheckBookEntryForAIN(13) = True Then
                                 If Trim(AppStartup.DataSheet.Cells(rr, Col_Int1).DisplayText.ToString) = "" Then
                                     AppStartup.DataSheet.Cells(rr, Col_Int1).FillColor = Color.Red

@@ -363,7 +363,7 @@ Partial Public Class Frm_ExcelUtility
                         ' This reads row 15, which Case 15 may already have replaced earlier in
                         ' this pass. The mapping therefore sees the substituted value, not what
                         ' was typed.
-                        If MapToStatusCode(Trim(DataSheet.Cells(15, columnIndex).DisplayText.ToString)) = StringDecoder.ReadString(34644) Or MapToStatusCode(Trim(DataSheet.Cells(15, columnIndex).DisplayText.ToString)) = StringDecoder.ReadString(34677) Then
+                        If GetDeductorTypeCode(Trim(DataSheet.Cells(15, columnIndex).DisplayText.ToString)) = StringDecoder.ReadString(34644) Or GetDeductorTypeCode(Trim(DataSheet.Cells(15, columnIndex).DisplayText.ToString)) = StringDecoder.ReadString(34677) Then
                             If CheckBookEntryForAIN(13) = True Then
                                 If Trim(DataSheet.Cells(rowIndex, columnIndex).DisplayText.ToString()) = "" Then
                                     DataSheet.Cells(rowIndex, columnIndex).FillColor = Color.Red

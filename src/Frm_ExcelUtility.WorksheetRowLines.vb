@@ -49,13 +49,13 @@ Partial Public Class Frm_ExcelUtility
             For Each row In deducteeRows
                 If row("DeducteeCode") = targetCode Then
                     sWrite = ""
-                    ' RowCounter.GrossIncome is shared state that is never reset here. Line
+                    ' RowCounter.RecordNumber is shared state that is never reset here. Line
                     ' numbers therefore continue from any earlier call.
-                    RowCounter.GrossIncome += 1
-                    If (RowCounter.GrossIncome = 23) Then
-                        _currentChallan.RowNumber = CStr(RowCounter.GrossIncome)
+                    RowCounter.RecordNumber += 1
+                    If (RowCounter.RecordNumber = 23) Then
+                        _currentChallan.RowNumber = CStr(RowCounter.RecordNumber)
                     End If
-                    _currentChallan.RowNumber = CStr(RowCounter.GrossIncome)
+                    _currentChallan.RowNumber = CStr(RowCounter.RecordNumber)
                     sWrite = sWrite & _currentChallan.RowNumber & TextHelper.FieldSeparator()
 
                     _currentChallan.Header = "N"
@@ -430,7 +430,7 @@ Partial Public Class Frm_ExcelUtility
             AppStartup.CloseWaitMessage()
             ' writeCount is the number of lines in the current batch, and it is used here as the
             ' index into HistorySections.
-            MsgBox("Error on mProcessAllowed " & RowCounter.GrossIncome & "Challan No " & AppStartup.HistorySections(CInt(writeCount)).ChallanNo & "Challan Date " & AppStartup.HistorySections(CInt(writeCount)).ChallanDate & " Pls reprocess this month after closing revision form. Error : " & ex.Message)
+            MsgBox("Error on mProcessAllowed " & RowCounter.RecordNumber & "Challan No " & AppStartup.HistorySections(CInt(writeCount)).ChallanNo & "Challan Date " & AppStartup.HistorySections(CInt(writeCount)).ChallanDate & " Pls reprocess this month after closing revision form. Error : " & ex.Message)
         End Try
     End Function
 End Class

@@ -29,7 +29,7 @@ Partial Public Class Frm_ExcelUtility
             InitialMatchCount = 0
             ' Line numbers continue from the caller's RowNo, so with RowNo 10 the first line
             ' emitted here is numbered 11.
-            RowCounter.GrossIncome = RowNo + 1
+            RowCounter.RecordNumber = RowNo + 1
 
             Dim fsoGen As Scripting.FileSystemObject
             fsoGen = New Scripting.FileSystemObject
@@ -82,11 +82,11 @@ Partial Public Class Frm_ExcelUtility
 
                     If Val(AppStartup.SummarySheet.Cells(LicenseValidator.RetryCount, 18).DisplayText & "") = challanSerial Then
 
-                        AppStartup.ShowWaitMessage(StringDecoder.ReadString(86221) & neededcodes & StringDecoder.ReadString(86244) & RowCounter.GrossIncome)
+                        AppStartup.ShowWaitMessage(StringDecoder.ReadString(86221) & neededcodes & StringDecoder.ReadString(86244) & RowCounter.RecordNumber)
 
                         ' Every field ends with the delimiter, and empty fields still emit one, so
                         ' each value keeps a fixed position in the line.
-                        _salaryNoteTwentyOneText = RowCounter.GrossIncome & TextHelper.Delimiter()
+                        _salaryNoteTwentyOneText = RowCounter.RecordNumber & TextHelper.Delimiter()
                         _salaryNoteTwentyTwoText = StringDecoder.ReadString(961) & TextHelper.Delimiter()
                         _salaryNoteTwentyThreeText = Header & TextHelper.Delimiter()
                         ' This value is used as passed, with no delimiter added, so the caller
@@ -224,7 +224,7 @@ Partial Public Class Frm_ExcelUtility
                             RowCounter.ErrorFlag += 1
                         End If
 
-                        RowCounter.GrossIncome += 1
+                        RowCounter.RecordNumber += 1
                         ctr = ctr + 1
                         ' After n emitted rows this holds n + 1, so three rows leave 4.
                         _excessAmount = ctr
@@ -237,7 +237,7 @@ Partial Public Class Frm_ExcelUtility
                     ' With no counted rows the summary is given 1 instead of the leftover counter.
                     _excessAmount = 1
                 End If
-                strlist.Append(BuildReport(_excessAmount, 11111, Header, _salaryRevisionText, RowCounter.GrossIncome, _hasHeader, _isConsolidated))
+                strlist.Append(BuildReport(_excessAmount, 11111, Header, _salaryRevisionText, RowCounter.RecordNumber, _hasHeader, _isConsolidated))
             End If
 
             BuildReport2 = strlist.ToString

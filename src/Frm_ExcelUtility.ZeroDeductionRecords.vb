@@ -44,8 +44,8 @@ Partial Public Class Frm_ExcelUtility
             If currentDataRow.Item("Deduction") = 0 And Val("" & currentDataRow.Item("DEDUCTEEPANNO")) = 0 Then
                 Dim SerialNoS As String = ""
                 ' The counter is not reset here, so row numbers continue from its value on entry.
-                RowCounter.GrossIncome = RowCounter.GrossIncome + 1
-                _currentChallan.RowNumber = CStr(RowCounter.GrossIncome)
+                RowCounter.RecordNumber = RowCounter.RecordNumber + 1
+                _currentChallan.RowNumber = CStr(RowCounter.RecordNumber)
                 SerialNoS = SerialNoS & _currentChallan.RowNumber & TextHelper.LineBreak()
                 _currentChallan.Header = StringDecoder.ReadString(961)
                 SerialNoS = SerialNoS & _currentChallan.Header & TextHelper.LineBreak()
@@ -57,7 +57,7 @@ Partial Public Class Frm_ExcelUtility
                 i = i + 1
                 _currentChallan.Quantity = CStr(i)
                 ' Continue For skips only this row, and later rows are still read.
-                ' RowCounter.GrossIncome and i have already been advanced for this row, but
+                ' RowCounter.RecordNumber and i have already been advanced for this row, but
                 ' nothing of it is appended.
                 If currentDataRow.Item(StringDecoder.ReadString(57719)) = "" And currentDataRow.Item(StringDecoder.ReadString(57820)) = "" Then
                     Continue For

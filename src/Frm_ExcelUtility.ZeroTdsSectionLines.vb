@@ -23,10 +23,10 @@ Partial Public Class Frm_ExcelUtility
             If Val(AppStartup.TaxSections(I).Deductee_AmountTds) <= 0 And Val(AppStartup.TaxSections(I).Deductee_Amountsurcharge) = 0 Then
 
                 Dim selrow As String = ""
-                ' GrossIncome is not reset here, so row numbers keep rising across calls. For
+                ' RecordNumber is not reset here, so row numbers keep rising across calls. For
                 ' example, at 5 on entry with two qualifying entries, the lines get 6 and 7.
-                RowCounter.GrossIncome += 1
-                _currentChallan.RowNumber = CStr(RowCounter.GrossIncome)
+                RowCounter.RecordNumber += 1
+                _currentChallan.RowNumber = CStr(RowCounter.RecordNumber)
                 selrow = selrow & _currentChallan.RowNumber & TextHelper.FieldSeparator()
 
                 ' This header value is the same on every line.

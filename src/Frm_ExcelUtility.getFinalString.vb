@@ -42,8 +42,8 @@ Partial Public Class Frm_ExcelUtility
 
                 ' The counter is not reset here, so numbering continues from the value it already
                 ' holds.
-                RowCounter.GrossIncome += 1
-                _currentChallan.RowNumber = CStr(RowCounter.GrossIncome)
+                RowCounter.RecordNumber += 1
+                _currentChallan.RowNumber = CStr(RowCounter.RecordNumber)
                 lineStr += _currentChallan.RowNumber & TextHelper.Separator()
 
                 _currentChallan.Header = StringDecoder.ReadString(961)

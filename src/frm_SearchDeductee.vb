@@ -2,7 +2,7 @@ Imports Activation
 
 Public Class frm_SearchDeductee
     ' The open main window, whose deductee list and filter this window uses.
-    Private ReadOnly Property SearchDeductee As Frm_ExcelUtility
+    Private ReadOnly Property ExcelUtilityWindow As Frm_ExcelUtility
         Get
             Return Application.OpenForms.OfType(Of Frm_ExcelUtility)().FirstOrDefault()
         End Get
@@ -16,7 +16,7 @@ Public Class frm_SearchDeductee
         Try
             cboDeductee.Items.Clear()
             AppStartup.ShowWaitMessage("")
-            cboDeductee.Items.AddRange(SearchDeductee.FillCombo("DeducteeName").Items.Cast(Of String).ToArray)
+            cboDeductee.Items.AddRange(ExcelUtilityWindow.FillCombo("DeducteeName").Items.Cast(Of String).ToArray)
             If cboDeductee.Items.Count > 0 Then cboDeductee.SelectedIndex = 0
             AppStartup.CloseWaitMessage()
         Catch ex As Exception
@@ -31,6 +31,6 @@ Public Class frm_SearchDeductee
     Private Sub cmdSearch_Click(sender As Object, e As EventArgs) Handles cmdSearch.Click
         ' Math.Min keeps Substring in range: "Smith" passes "Smit", "Al" passes "Al", empty text
         ' passes "".
-        Call SearchDeductee.SearchDeducteebyFilter(cboDeductee.Text.Substring(0, Math.Min(4, cboDeductee.Text.Length)), "Deducteename")
+        Call ExcelUtilityWindow.SearchDeducteebyFilter(cboDeductee.Text.Substring(0, Math.Min(4, cboDeductee.Text.Length)), "Deducteename")
     End Sub
 End Class

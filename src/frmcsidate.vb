@@ -33,7 +33,7 @@ Public Class frmcsidate
         ' The same folder as the export's target (text before the last separator of StatusText).
         Dim target As String = Activation.AppStartup.StatusText
         target = Strings.Left(target, Len(target) - InStr(1, StrReverse(target), Activation.StringDecoder.ReadString(17030), CompareMethod.Binary))
-        TANNoForCSI = Activation.AppStartup.SelectedFile
+        TANNoForCSI = Activation.AppStartup.SelectedTan
         CSIfromdate = dtpFrom.Value.Date
         CSITodate = dtpTo.Value.Date
         ' Downloadcsi reads the from date as month/day/year and the to date as day/month/year.

@@ -28,7 +28,7 @@ Module AppStartup
     Public LastMessage As String
     Public SummarySections As RowCounter.SheetRow()
     Public SummaryItems As RowCounter.Record()
-    Public SelectedFile As String
+    Public SelectedTan As String
     Public StartTime As DateTime
     Public RetryCount As Integer
     Public MainWorkItem As RowCounter.HeaderRecord
@@ -168,7 +168,7 @@ Module AppStartup
         Return defaultPath
     End Function
 
-    Public Function IsOffice64Bit() As Boolean
+    Public Function IsOs64Bit() As Boolean
         Dim processors As Object = CallByName(GetObject(StringDecoder.ReadString(95237)), StringDecoder.ReadString(86795), CallType.Get, StringDecoder.ReadString(95256))
         For Each processor As Object In processors
             If CDbl(CStr(CallByName(processor, StringDecoder.ReadString(95315), CallType.Get))) = 64 Then
@@ -184,7 +184,7 @@ Module AppStartup
             Dim systemPath As String
             Dim value As Integer = 0
             systemPath = Environment.GetFolderPath(Environment.SpecialFolder.System)
-            If IsOffice64Bit() Then
+            If IsOs64Bit() Then
                 If File.Exists(Left(systemPath, 2) + StringDecoder.ReadString(95340)) Then
                     value = 12
                 Else
@@ -814,7 +814,7 @@ L0:
     Public Function GetUnusedValue(ByVal value As String) As String
     End Function
 
-    Public Function MapToCategoryCode(ByVal value As String) As String
+    Public Function GetStateCode(ByVal value As String) As String
         Dim code As String
         Dim key As String = value.ToUpper().Trim()
         If key = StringDecoder.ReadString(1424) Then
@@ -897,7 +897,7 @@ L0:
         Return code
     End Function
 
-    Public Function MapToStatusCode(ByVal value As String) As String
+    Public Function GetDeductorTypeCode(ByVal value As String) As String
         Dim code As String = Nothing
         If Trim(UCase(value)) = UCase(StringDecoder.ReadString(96928)) Then
             code = StringDecoder.ReadString(34644)

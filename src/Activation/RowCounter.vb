@@ -5,7 +5,7 @@
 Namespace Global.Activation
     Public NotInheritable Class RowCounter
         ' Running record number of the text file; it is not reset between sections.
-        Public Shared GrossIncome As Double
+        Public Shared RecordNumber As Double
         Public Shared ErrorFlag As Integer
         Public Shared Factor As Double
         Public Shared FormCode As String
