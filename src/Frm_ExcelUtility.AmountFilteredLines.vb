@@ -21,7 +21,7 @@ Partial Public Class Frm_ExcelUtility
     Inherits System.Windows.Forms.Form
 
     Private Function BuildReportText(ByVal CustomerWiseCNo As Double, ByVal section As Double, ByVal Fye As String, ByVal FinYear As Double) As String
-        Dim amountFilter As New AmountRowFilter2(Nothing)
+        Dim amountFilter As New AmountRowFilter(Nothing)
         amountFilter.Amount = CustomerWiseCNo
         Dim sb As New StringBuilder
         Dim fso As New Scripting.FileSystemObject

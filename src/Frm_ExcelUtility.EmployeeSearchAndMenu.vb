@@ -106,7 +106,7 @@ Partial Public Class Frm_ExcelUtility
             If AppStartup.ArchiveSheet.IsProtected = True Then
                 AppStartup.ArchiveSheet.Unprotect(password)
 
-                AppStartup.ArchiveSheet.Cells(lastRow, 92).SetValue(MiscCalculations) 'SL.no
+                AppStartup.ArchiveSheet.Cells(lastRow, 92).SetValue(AddedRowMarker) 'SL.no
                 AppStartup.ArchiveSheet.Cells(lastRow, 0).SetValue(SrNo) ' SRNO
                 ' Unlocking must happen before Protect, so only these cells stay editable once
                 ' protection is back on.
@@ -118,7 +118,7 @@ Partial Public Class Frm_ExcelUtility
             Else
 
                 AppStartup.ArchiveSheet.Cells(lastRow, 0).SetValue(SrNo) ' SRNO
-                AppStartup.ArchiveSheet.Cells(lastRow, 92).SetValue(MiscCalculations)
+                AppStartup.ArchiveSheet.Cells(lastRow, 92).SetValue(AddedRowMarker)
                 AppStartup.ArchiveSheet.Range(maxRangeColumn).Protection.Locked = False
                 AppStartup.ArchiveSheet.Range(TotalAmount).Protection.Locked = False
                 AppStartup.ArchiveSheet.Range(maxRangeColumn).FillColor = Color.LightGreen
@@ -143,7 +143,7 @@ Partial Public Class Frm_ExcelUtility
             If AppStartup.ArchiveSheet.IsProtected = True Then
                 Dim IsSuccess As Boolean = AppStartup.ArchiveSheet.Unprotect(password)
 
-                AppStartup.ArchiveSheet.Cells(lastRow, 59).SetValue(MiscCalculations) ' SLNO
+                AppStartup.ArchiveSheet.Cells(lastRow, 59).SetValue(AddedRowMarker) ' SLNO
                 AppStartup.ArchiveSheet.Cells(lastRow, 0).SetValue(SrNo) ' SRNO
                 AppStartup.ArchiveSheet.Range(maxRangeColumn).Protection.Locked = False
                 AppStartup.ArchiveSheet.Range(TotalAmount).Protection.Locked = False
@@ -152,7 +152,7 @@ Partial Public Class Frm_ExcelUtility
                 AppStartup.ArchiveSheet.Protect(password, DevExpress.Spreadsheet.WorksheetProtectionPermissions.Default)
             Else
                 AppStartup.ArchiveSheet.Cells(lastRow, 0).SetValue(SrNo) ' SRNO
-                AppStartup.ArchiveSheet.Cells(lastRow, 59).SetValue(MiscCalculations) ' SLNO
+                AppStartup.ArchiveSheet.Cells(lastRow, 59).SetValue(AddedRowMarker) ' SLNO
                 AppStartup.ArchiveSheet.Range(maxRangeColumn).Protection.Locked = False
                 AppStartup.ArchiveSheet.Range(TotalAmount).Protection.Locked = False
                 AppStartup.ArchiveSheet.Range(maxRangeColumn).FillColor = Color.LightGreen
@@ -179,7 +179,7 @@ Partial Public Class Frm_ExcelUtility
             If AppStartup.ArchiveSheet.IsProtected = True Then
                 AppStartup.ArchiveSheet.Unprotect(password)
 
-                AppStartup.ArchiveSheet.Cells(lastRow, 27).SetValue(MiscCalculations) 'SLno
+                AppStartup.ArchiveSheet.Cells(lastRow, 27).SetValue(AddedRowMarker) 'SLno
                 AppStartup.ArchiveSheet.Cells(lastRow, 0).SetValue(SrNo) ' SRNO
                 AppStartup.ArchiveSheet.Range(maxRangeColumn).Protection.Locked = False
                 AppStartup.ArchiveSheet.Range(TotalAmount).Protection.Locked = False
@@ -189,7 +189,7 @@ Partial Public Class Frm_ExcelUtility
             Else
 
                 AppStartup.ArchiveSheet.Cells(lastRow, 0).SetValue(SrNo) ' SRNO
-                AppStartup.ArchiveSheet.Cells(lastRow, 27).SetValue(MiscCalculations) 'SLno
+                AppStartup.ArchiveSheet.Cells(lastRow, 27).SetValue(AddedRowMarker) 'SLno
                 AppStartup.ArchiveSheet.Range(maxRangeColumn).Protection.Locked = False
                 AppStartup.ArchiveSheet.Range(TotalAmount).Protection.Locked = False
                 AppStartup.ArchiveSheet.Range(maxRangeColumn).FillColor = Color.LightGreen

@@ -14,7 +14,7 @@ Partial Public Class Frm_ExcelUtility
     ''' Runs on KeyUp, which does not auto-repeat, so each function key acts once per release. The
     ''' active sheet's name picks the action, and a name that matches no branch does nothing.
     ''' </summary>
-    Private Sub HandleKeyDown(sender As Object, e As Windows.Forms.KeyEventArgs) Handles Me.KeyUp
+    Private Sub HandleKeyUp(sender As Object, e As Windows.Forms.KeyEventArgs) Handles Me.KeyUp
         ' Re-read on every key so the actions below work on the document currently loaded in the
         ' control.
         AppStartup.SourceWorkbook = SpreadsheetControl1.Document

@@ -29,7 +29,7 @@ Partial Public Class Frm_ExcelUtility
                 rowFilter.Row = currentRow
                 ' A row is emitted only when the match count is zero; Distinct cannot change a
                 ' zero result. Each named row scans the whole of _sourceTable.
-                If _sourceTable.AsEnumerable().Where(AddressOf rowFilter.MatchesIndexedValue).Select(AddressOf SelectMatchedRowThree).Distinct().Count() = 0 Then
+                If _sourceTable.AsEnumerable().Where(AddressOf rowFilter.MatchesIndexedValue).Select(AddressOf SelectMatchedRow).Distinct().Count() = 0 Then
                     ' Late-bound property chain resolved at run time. A missing member or an
                     ' unexpected value throws into the Catch, which abandons every remaining
                     ' row.

@@ -241,7 +241,7 @@ Public Class EditJobsTests
 
     ' Delete all within a challan: the main menu's item (FilterAndHighlightMatches) for SERVICE:
     ' rows with the challan number lose their amounts, get yellow K:M and E:F and "NO" in AC. F8
-    ' (HandleKeyDown) for the token type asks for the challan, switches to S29541, stops on a hidden
+    ' (HandleKeyUp) for the token type asks for the challan, switches to S29541, stops on a hidden
     ' range address and ends its batch update; the challan
     ' menu's item (ApplyFilterFromInput) for AORTDS likewise.
     <Fact>
