@@ -1,5 +1,5 @@
-' Export a template (ExportReport_Click, frm_ExcelUtility.21) and import rows from a
-' filled workbook (ImportSpreadsheetData, 23).
+' Export a template (ExportReport_Click) and import rows from a
+' filled workbook (ImportSpreadsheetData).
 Imports ClosedXML.Excel
 
 Public Class TemplateJobsTests
