@@ -73,7 +73,7 @@ Partial Public Class Frm_ExcelUtility
                 End With
             Else
                 ' The sub exits before BeginUpdate, so the sheet is left untouched.
-                Dim MS As MsgBoxResult = MsgBox("This option is not implemented.", MsgBoxStyle.OkOnly)
+                MsgBox("This option is not implemented.", MsgBoxStyle.OkOnly)
                 Exit Sub
             End If
         ElseIf AppStartup.DownloadUrl = StringDecoder.ReadString(29164) Then
@@ -100,7 +100,7 @@ Partial Public Class Frm_ExcelUtility
                     .EndUpdate()
                 End With
             Else
-                Dim MS As MsgBoxResult = MsgBox("This option is not implemented.", MsgBoxStyle.OkOnly)
+                MsgBox("This option is not implemented.", MsgBoxStyle.OkOnly)
                 Exit Sub
             End If
         ElseIf AppStartup.DownloadUrl = StringDecoder.ReadString(29157) Then
@@ -126,7 +126,7 @@ Partial Public Class Frm_ExcelUtility
                     .EndUpdate()
                 End With
             Else
-                Dim MS As MsgBoxResult = MsgBox("This option is not implemented.", MsgBoxStyle.OkOnly)
+                MsgBox("This option is not implemented.", MsgBoxStyle.OkOnly)
                 Exit Sub
             End If
         ElseIf AppStartup.DownloadUrl = StringDecoder.ReadString(29148) Then

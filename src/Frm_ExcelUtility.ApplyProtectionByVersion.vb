@@ -75,7 +75,7 @@ Partial Public Class Frm_ExcelUtility
                 End If
                 AppStartup.SourceWorkbook.EndUpdate()
             Else
-                Dim dr As DialogResult = MessageBox.Show(StringDecoder.ReadString(48861))
+                MessageBox.Show(StringDecoder.ReadString(48861))
             End If
         Else
             AppStartup.ArchiveSheet = AppStartup.SourceWorkbook.Worksheets.Item(StringDecoder.ReadString(29700))

@@ -126,7 +126,7 @@ Partial Public Class Frm_ExcelUtility
     Private Sub OnCellValueConversionError(ByVal sender As System.Object, ByVal e As DevExpress.Spreadsheet.Export.CellValueConversionErrorEventArgs)
         ' The wait message is closed before the modal box is shown.
         AppStartup.CloseWaitMessage()
-        Dim result As DialogResult = MessageBox.Show("error occurs inside this cell : " & e.Cell.GetReferenceA1())
+        MessageBox.Show("error occurs inside this cell : " & e.Cell.GetReferenceA1())
         ' Nothing becomes the table value for the faulty cell, and Continue keeps the export
         ' going.
         e.DataTableValue = Nothing

@@ -50,7 +50,7 @@ Partial Public Class Frm_ExcelUtility
                     AppStartup.SourceWorkbook.EndUpdate()
                 End Try
             Else
-                Dim msg As DialogResult = MessageBox.Show(StringDecoder.ReadString(49259))
+                MessageBox.Show(StringDecoder.ReadString(49259))
             End If
 
         ElseIf AppStartup.DownloadUrl = StringDecoder.ReadString(29164) Or AppStartup.DownloadUrl = StringDecoder.ReadString(29157) Then
@@ -70,7 +70,7 @@ Partial Public Class Frm_ExcelUtility
                     AppStartup.SourceWorkbook.EndUpdate()
                 End Try
             Else
-                Dim msg As DialogResult = MessageBox.Show(StringDecoder.ReadString(49259))
+                MessageBox.Show(StringDecoder.ReadString(49259))
             End If
         ElseIf AppStartup.DownloadUrl = StringDecoder.ReadString(29148) Then
             ' For this return type, the marker is in column 28.

@@ -21,7 +21,7 @@ Partial Public Class Frm_ExcelUtility
         Try
             If rdoNameofEmployee.Checked = True Then
                 If cboEmployee.Text = "All" Then
-                    Dim msg As MsgBoxResult = MsgBox("Please Select Employee From List")
+                    MsgBox("Please Select Employee From List")
                     Exit Sub
                 Else
                     Dim search As String = cboEmployee.Text.Substring(0, Len(cboEmployee.Text))
@@ -29,7 +29,7 @@ Partial Public Class Frm_ExcelUtility
                 End If
             ElseIf rdoemppan.Checked = True Then
                 If TxtEmpPan.Text = "" Then
-                    Dim msg As MsgBoxResult = MsgBox("Please Enter Employee PAN")
+                    MsgBox("Please Enter Employee PAN")
                     Exit Sub
                 Else
                     ' Writes the upper-cased value back so the box shows what was searched.
@@ -41,14 +41,14 @@ Partial Public Class Frm_ExcelUtility
                 End If
             ElseIf rbochallanno.Checked = True Then
                 If cboChallanNo.Text = "All" Then
-                    Dim msg As MsgBoxResult = MsgBox("Please Select from List")
+                    MsgBox("Please Select from List")
                     Exit Sub
                 Else
                     Dim search As String = cboChallanNo.Text.Substring(0, Len(cboChallanNo.Text))
                     SearchDeducteebyFilter(search, SearchBy.ChallanNo)
                 End If
             Else
-                Dim msg As MsgBoxResult = MsgBox("Please Select Employee From List")
+                MsgBox("Please Select Employee From List")
             End If
         Catch ex As Exception
             MsgBox(ex.Message)

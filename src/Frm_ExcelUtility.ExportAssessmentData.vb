@@ -32,7 +32,7 @@ Partial Public Class Frm_ExcelUtility
                     If Not LicenseValidator.RegisterComponent(licensePath, 0) Then
                         AppStartup.WriteLog(StringDecoder.ReadString(61197) & CStr(LicenseValidator.IsInitialized), StringDecoder.ReadString(61095) & AppStartup.DownloadUrl, StringDecoder.ReadString(61110))
                         LicenseValidator.IsInitialized = False
-                        Dim result As MsgBoxResult = MsgBox(StringDecoder.ReadString(61298), MsgBoxStyle.OkOnly)
+                        MsgBox(StringDecoder.ReadString(61298), MsgBoxStyle.OkOnly)
                         LicenseValidator.IsConfigured = False
                         Exit Sub
                     End If
@@ -121,17 +121,17 @@ Partial Public Class Frm_ExcelUtility
             ' throws on a non-numeric VersionText, and the outer Catch logs it and tells the user.
             If LicenseValidator.IsLocked Then
                 If CDbl(AppStartup.VersionText) > 2023 Then
-                    Dim result As MsgBoxResult = MsgBox(StringDecoder.ReadString(61725), MsgBoxStyle.OkOnly)
+                    MsgBox(StringDecoder.ReadString(61725), MsgBoxStyle.OkOnly)
                     Exit Sub
                 End If
             ElseIf LicenseValidator.IsDirty Then
                 If CDbl(AppStartup.VersionText) > 2022 Then
-                    Dim result As MsgBoxResult = MsgBox(StringDecoder.ReadString(61852), MsgBoxStyle.OkOnly)
+                    MsgBox(StringDecoder.ReadString(61852), MsgBoxStyle.OkOnly)
                     Exit Sub
                 End If
             ElseIf LicenseValidator.IsTestMode Then
                 If CDbl(AppStartup.VersionText) > 2021 Then
-                    Dim result As MsgBoxResult = MsgBox(StringDecoder.ReadString(61979), MsgBoxStyle.OkOnly)
+                    MsgBox(StringDecoder.ReadString(61979), MsgBoxStyle.OkOnly)
                     Exit Sub
                 End If
             ElseIf LicenseValidator.IsSecureChannel Then
@@ -141,7 +141,7 @@ Partial Public Class Frm_ExcelUtility
                 End If
             ElseIf LicenseValidator.ComponentEnabled14 Then
                 If CDbl(AppStartup.VersionText) > 2019 Then
-                    Dim result As MsgBoxResult = MsgBox(StringDecoder.ReadString(62233), MsgBoxStyle.OkOnly)
+                    MsgBox(StringDecoder.ReadString(62233), MsgBoxStyle.OkOnly)
                     Exit Sub
                 End If
             ElseIf LicenseValidator.AllowOverwrite Then
@@ -151,17 +151,17 @@ Partial Public Class Frm_ExcelUtility
                 End If
             ElseIf LicenseValidator.ComponentEnabled12 Then
                 If CDbl(AppStartup.VersionText) > 2017 Then
-                    Dim result As MsgBoxResult = MsgBox(StringDecoder.ReadString(62490), MsgBoxStyle.OkOnly)
+                    MsgBox(StringDecoder.ReadString(62490), MsgBoxStyle.OkOnly)
                     Exit Sub
                 End If
             ElseIf LicenseValidator.ComponentEnabled11 Then
                 If CDbl(AppStartup.VersionText) > 2016 Then
-                    Dim result As MsgBoxResult = MsgBox(StringDecoder.ReadString(61298), MsgBoxStyle.OkOnly)
+                    MsgBox(StringDecoder.ReadString(61298), MsgBoxStyle.OkOnly)
                     Exit Sub
                 End If
             ElseIf LicenseValidator.ComponentEnabled10 Then
                 If CDbl(AppStartup.VersionText) > 2015 Then
-                    Dim result As MsgBoxResult = MsgBox(StringDecoder.ReadString(61298), MsgBoxStyle.OkOnly)
+                    MsgBox(StringDecoder.ReadString(61298), MsgBoxStyle.OkOnly)
                     Exit Sub
                 End If
             ElseIf LicenseValidator.ComponentEnabled9 Then
@@ -176,27 +176,27 @@ Partial Public Class Frm_ExcelUtility
                 End If
             ElseIf LicenseValidator.ComponentEnabled7 Then
                 If CDbl(AppStartup.VersionText) > 2012 Then
-                    Dim result As MsgBoxResult = MsgBox(StringDecoder.ReadString(61298), MsgBoxStyle.OkOnly)
+                    MsgBox(StringDecoder.ReadString(61298), MsgBoxStyle.OkOnly)
                     Exit Sub
                 End If
             ElseIf LicenseValidator.IsValid Then
                 If CDbl(AppStartup.VersionText) > 2011 Then
-                    Dim result As MsgBoxResult = MsgBox(StringDecoder.ReadString(61298), MsgBoxStyle.OkOnly)
+                    MsgBox(StringDecoder.ReadString(61298), MsgBoxStyle.OkOnly)
                     Exit Sub
                 End If
             ElseIf LicenseValidator.ComponentEnabled6 Then
                 If CDbl(AppStartup.VersionText) > 2010 Then
-                    Dim result As MsgBoxResult = MsgBox(StringDecoder.ReadString(61298), MsgBoxStyle.OkOnly)
+                    MsgBox(StringDecoder.ReadString(61298), MsgBoxStyle.OkOnly)
                     Exit Sub
                 End If
             ElseIf LicenseValidator.ComponentEnabled5 Then
                 If CDbl(AppStartup.VersionText) > 2009 Then
-                    Dim result As MsgBoxResult = MsgBox(StringDecoder.ReadString(61298), MsgBoxStyle.OkOnly)
+                    MsgBox(StringDecoder.ReadString(61298), MsgBoxStyle.OkOnly)
                     Exit Sub
                 End If
             ElseIf LicenseValidator.ComponentEnabled4 Then
                 If CDbl(AppStartup.VersionText) > 2008 Then
-                    Dim result As MsgBoxResult = MsgBox(StringDecoder.ReadString(61298), MsgBoxStyle.OkOnly)
+                    MsgBox(StringDecoder.ReadString(61298), MsgBoxStyle.OkOnly)
                     Exit Sub
                 End If
             ElseIf LicenseValidator.ComponentEnabled3 Then
@@ -206,16 +206,16 @@ Partial Public Class Frm_ExcelUtility
                 End If
             ElseIf LicenseValidator.ComponentEnabled2 Then
                 If CDbl(AppStartup.VersionText) > 2006 Then
-                    Dim result As MsgBoxResult = MsgBox(StringDecoder.ReadString(61298), MsgBoxStyle.OkOnly)
+                    MsgBox(StringDecoder.ReadString(61298), MsgBoxStyle.OkOnly)
                     Exit Sub
                 End If
             ElseIf LicenseValidator.ComponentEnabled1 Then
                 If CDbl(AppStartup.VersionText) > 2005 Then
-                    Dim result As MsgBoxResult = MsgBox(StringDecoder.ReadString(61298), MsgBoxStyle.OkOnly)
+                    MsgBox(StringDecoder.ReadString(61298), MsgBoxStyle.OkOnly)
                     Exit Sub
                 End If
             Else
-                Dim result As MsgBoxResult = MsgBox(StringDecoder.ReadString(61298), MsgBoxStyle.OkOnly)
+                MsgBox(StringDecoder.ReadString(61298), MsgBoxStyle.OkOnly)
                 Exit Sub
             End If
 
@@ -228,7 +228,7 @@ Partial Public Class Frm_ExcelUtility
             ' Goes on only if at least one of these AppStartup flags is set, or the first-row
             ' cell holds the expected text.
             If Not (AppStartup.IsUploading Or AppStartup.IsCancelled Or AppStartup.IsVerbose Or AppStartup.IsAutoMode Or AppStartup.HasErrors Or AppStartup.DataSheet.Cells(1, 2).DisplayText = StringDecoder.ReadString(62722)) Then
-                Dim result As MsgBoxResult = MsgBox(StringDecoder.ReadString(62759), MsgBoxStyle.OkOnly)
+                MsgBox(StringDecoder.ReadString(62759), MsgBoxStyle.OkOnly)
                 Exit Sub
             End If
 
@@ -408,13 +408,13 @@ Partial Public Class Frm_ExcelUtility
             ' boolCreated must be True after GetTextdata, or the user is told and the method
             ' stops before the log writer is closed.
             If Not boolCreated Then
-                Dim result As MsgBoxResult = MsgBox(StringDecoder.ReadString(62759), MsgBoxStyle.OkOnly)
+                MsgBox(StringDecoder.ReadString(62759), MsgBoxStyle.OkOnly)
                 Exit Sub
             End If
             ' The log writer is closed before the success message and the re-validation.
             LicenseValidator.LogWriter.Close()
             LicenseValidator.LogWriter.Dispose()
-            Dim doneResult As MsgBoxResult = MsgBox(StringDecoder.ReadString(64409) & AppStartup.StatusText & StringDecoder.ReadString(64460), MsgBoxStyle.OkOnly)
+            MsgBox(StringDecoder.ReadString(64409) & AppStartup.StatusText & StringDecoder.ReadString(64460), MsgBoxStyle.OkOnly)
             ' Re-validation reuses this handler's sender and arguments.
             btnReValidate_Click(sender, e)
         Catch ex As Exception

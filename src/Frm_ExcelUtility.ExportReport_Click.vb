@@ -19,7 +19,7 @@ Partial Public Class Frm_ExcelUtility
         ' Any process named Excel blocks the export, even one unrelated to these templates, so
         ' Excel automation below always starts from no running instance.
         If Diagnostics.Process.GetProcessesByName("Excel").Count > 0 Then
-            Dim v_Processresult As MsgBoxResult = MsgBox("Please Close All Running Excel Files ", vbInformation, "Please Close File")
+            MsgBox("Please Close All Running Excel Files ", vbInformation, "Please Close File")
             Exit Sub
         End If
 
@@ -74,7 +74,7 @@ Partial Public Class Frm_ExcelUtility
 
                 End If
 
-                Dim v_result As MsgBoxResult = MsgBox("Template Exported Successfully ", vbOKOnly, Nothing)
+                MsgBox("Template Exported Successfully ", vbOKOnly, Nothing)
 
 
                 v_workbook.Close(False)
@@ -97,7 +97,7 @@ Partial Public Class Frm_ExcelUtility
                 AppStartup.WriteLog("Creating File", "Please Wait", "")
 
                 If System.IO.File.Exists(Application.StartupPath & "\XLTemplateOutput\" & "Form_408AE_MDB.xls") = False Then
-                    Dim v_Processresult As MsgBoxResult = MsgBox("Template Does not Exist ", vbInformation, Nothing)
+                    MsgBox("Template Does not Exist ", vbInformation, Nothing)
                     v_app.Quit()
                     Marshal.FinalReleaseComObject(v_app)
                     Exit Sub
@@ -116,7 +116,7 @@ Partial Public Class Frm_ExcelUtility
                     FileCopy(Application.StartupPath & "\XLTemplateOutput\" & "Form_408AE_MDB.xls", dlgSave1.FileName)
                 End If
                 AppStartup.WriteLog("Updating Deductee file Please Wait", "Please Wait", "")
-                Dim v_Answer As MsgBoxResult = MsgBox("Template Exported Successfully ", vbOKOnly, Nothing)
+                MsgBox("Template Exported Successfully ", vbOKOnly, Nothing)
                 v_app.Quit()
                 GC.Collect()
                 GC.WaitForPendingFinalizers()
@@ -125,7 +125,7 @@ Partial Public Class Frm_ExcelUtility
             ElseIf AppStartup.DownloadUrl = "26QE" Then
 
                 If System.IO.File.Exists(Application.StartupPath & "\XLTemplateOutput\" & "Form_408AE_MDB.xls") = False Then
-                    Dim v_Processresult As MsgBoxResult = MsgBox("Template Does not Exist ", vbInformation, Nothing)
+                    MsgBox("Template Does not Exist ", vbInformation, Nothing)
                     v_app.Quit()
                     Marshal.FinalReleaseComObject(v_app)
                     Exit Sub
@@ -155,7 +155,7 @@ Partial Public Class Frm_ExcelUtility
 
                 End If
 
-                Dim v_result As MsgBoxResult = MsgBox("Template Exported Successfully ", vbOKOnly, Nothing)
+                MsgBox("Template Exported Successfully ", vbOKOnly, Nothing)
 
 
                 v_workbook.Close(False)
@@ -170,7 +170,7 @@ Partial Public Class Frm_ExcelUtility
             ElseIf AppStartup.DownloadUrl = "FORM3BB" Then
 
                 If System.IO.File.Exists(Application.StartupPath & "\XLTemplateOutput\" & "Form_408AE_MDB.xls") = False Then
-                    Dim v_Processresult As MsgBoxResult = MsgBox("Template Does not Exist ", vbInformation, Nothing)
+                    MsgBox("Template Does not Exist ", vbInformation, Nothing)
                     v_app.Quit()
                     Marshal.FinalReleaseComObject(v_app)
                     Exit Sub
@@ -201,7 +201,7 @@ Partial Public Class Frm_ExcelUtility
 
                 End If
 
-                Dim v_result As MsgBoxResult = MsgBox("Template Exported Successfully ", vbOKOnly, Nothing)
+                MsgBox("Template Exported Successfully ", vbOKOnly, Nothing)
 
 
                 v_workbook.Close(False)
@@ -221,7 +221,7 @@ Partial Public Class Frm_ExcelUtility
         Else
 
             If System.IO.File.Exists(Application.StartupPath & "\XLTemplateOutput\" & "Form.xls") = False Then
-                Dim v_Processresult As MsgBoxResult = MsgBox("Template Does not Exist ", vbInformation, Nothing)
+                MsgBox("Template Does not Exist ", vbInformation, Nothing)
                 v_app.Quit()
                 Marshal.FinalReleaseComObject(v_app)
                 Exit Sub
@@ -265,7 +265,7 @@ Partial Public Class Frm_ExcelUtility
                 v_workbook.SaveAs(dlgSave.FileName, , , , , , , , , , , )
                 v_workbook.Application.DisplayAlerts = True
             End If
-            Dim v_result As MsgBoxResult = MsgBox("Template Exported Successfully ", vbOKOnly, Nothing)
+            MsgBox("Template Exported Successfully ", vbOKOnly, Nothing)
 
 
             v_workbook.Close(False)

@@ -103,7 +103,7 @@ Partial Public Class Frm_ExcelUtility
                     ' after a message. Since the old extracts were already deleted, no extract
                     ' remains.
                     If _reportSettings.RecordMode <> AppStartup.DownloadUrl Then
-                        Dim ResNo As MsgBoxResult = MsgBox(StringDecoder.ReadString(239))
+                        MsgBox(StringDecoder.ReadString(239))
                         Exit Sub
                     End If
                     _reportSettings.AccountCode = arRou(12)

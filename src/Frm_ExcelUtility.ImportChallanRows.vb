@@ -135,7 +135,7 @@ Partial Public Class Frm_ExcelUtility
             ' i is the zero-based sheet row that failed. Rows before it stay in the table, but
             ' AcceptChanges is not called for them.
             MsgBox(StringDecoder.ReadString(34683) + CStr(i) + StringDecoder.ReadString(52267) + CStr(imsgtime))
-            Dim msg As MsgBoxResult = MsgBox(ex.Message.ToString)
+            MsgBox(ex.Message.ToString)
             AppStartup.CloseWaitMessage()
         End Try
     End Sub

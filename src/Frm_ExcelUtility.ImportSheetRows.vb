@@ -227,14 +227,14 @@ Partial Public Class Frm_ExcelUtility
             If AppStartup.Total < 1 Then
                 AppStartup.SheetIndex = AppStartup.SheetIndex + 1
                 Dim buttons As MsgBoxStyle = MsgBoxStyle.Information
-                Dim response As MsgBoxResult = MsgBox(StringDecoder.ReadString(60299), buttons, StringDecoder.ReadString(60376))
+                MsgBox(StringDecoder.ReadString(60299), buttons, StringDecoder.ReadString(60376))
             End If
 
         Catch ex As Exception
             AppStartup.CloseWaitMessage()
             AppStartup.WriteLog(ex, Me.Name, StringDecoder.ReadString(60699))
             ' RowNo reports the sheet row being read when the error occurred.
-            Dim response_EROR As MsgBoxResult = MsgBox(StringDecoder.ReadString(60738) & RowNo & StringDecoder.ReadString(60743) & ColNo)
+            MsgBox(StringDecoder.ReadString(60738) & RowNo & StringDecoder.ReadString(60743) & ColNo)
             MsgBox(ex.Message.ToString)
         Finally
             If waitEvent IsNot Nothing Then waitEvent.Dispose()

@@ -46,7 +46,7 @@ Partial Public Class Frm_ExcelUtility
                 ' The fourth sheet's property must equal the same string that 46 uses as the
                 ' sheet name. The scan below then opens the sheet this check accepted.
                 If CallByName(_sheetData.sheets(4), StringDecoder.ReadString(35883), CallType.Get) <> StringDecoder.ReadString(33773) Then
-                    Dim message4 As MsgBoxResult = MsgBox("This is not 26Q Return Copy.", vbOKOnly, Nothing)
+                    MsgBox("This is not 26Q Return Copy.", vbOKOnly, Nothing)
                     Exit Sub
                 End If
                 Dim LoadRef As Boolean
@@ -73,7 +73,7 @@ Partial Public Class Frm_ExcelUtility
                     ' produces a warning, and the scan carries on.
                     If cntChallan > 0 Then
                         If Not _lookupMap.ContainsValue(CInt(cntChallan)) Then
-                            Dim message5 As MsgBoxResult = MsgBox("Invoice For FY " & cntChallan & " Not Found", vbOKOnly, Nothing)
+                            MsgBox("Invoice For FY " & cntChallan & " Not Found", vbOKOnly, Nothing)
                         End If
                     End If
                     ' Val reads digits up to the first character it can't use and gives 0 for
@@ -93,7 +93,7 @@ Partial Public Class Frm_ExcelUtility
                     AppStartup.CloseWaitMessage()
                 Else
                     AppStartup.CloseWaitMessage()
-                    Dim message7 As MsgBoxResult = MsgBox("Amount has been exceeded." & vbNewLine & "Please Revise The Excel Utility.", vbOKOnly, Nothing)
+                    MsgBox("Amount has been exceeded." & vbNewLine & "Please Revise The Excel Utility.", vbOKOnly, Nothing)
                     Exit Sub
                 End If
 
@@ -339,7 +339,7 @@ Partial Public Class Frm_ExcelUtility
                 _sheetData = Nothing
             ElseIf AppStartup.DownloadUrl = StringDecoder.ReadString(29157) Then
                 If CallByName(_sheetData.sheets(3), StringDecoder.ReadString(35883), CallType.Get) <> StringDecoder.ReadString(34082) Then
-                    Dim message4 As MsgBoxResult = MsgBox(StringDecoder.ReadString(36617), vbOKOnly, Nothing)
+                    MsgBox(StringDecoder.ReadString(36617), vbOKOnly, Nothing)
                     Exit Sub
                 End If
                 Dim LoadRef As Boolean
@@ -361,7 +361,7 @@ Partial Public Class Frm_ExcelUtility
                     cntChallan = WorksheetG.Cells(LicenseValidator.CharIndex, 18).DisplayText
                     If cntChallan > 0 Then
                         If Not _lookupMap.ContainsValue(CInt(cntChallan)) Then
-                            Dim message5 As MsgBoxResult = MsgBox("Invoice For FY " & cntChallan & " Not Found", vbOKOnly, Nothing)
+                            MsgBox("Invoice For FY " & cntChallan & " Not Found", vbOKOnly, Nothing)
                         End If
                     End If
                     cntTotalETDSPayment = cntTotalETDSPayment + Val(WorksheetG.Cells(LicenseValidator.CharIndex, 15).DisplayText)
@@ -394,7 +394,7 @@ Partial Public Class Frm_ExcelUtility
                 Next
                 If ConfirmDocHasAllProp(RefFile) = False Then
                     AppStartup.CloseWaitMessage()
-                    Dim message6 As MsgBoxResult = MsgBox("File Property Not Found")
+                    MsgBox("File Property Not Found")
                     Exit Sub
                 End If
                 AppStartup.SourceWorkbook = SpreadsheetControl1.Document
@@ -496,7 +496,7 @@ Partial Public Class Frm_ExcelUtility
                     cntChallan = WorksheetG.Cells(LicenseValidator.CharIndex, 19).DisplayText
                     If cntChallan > 0 Then
                         If Not _lookupMap.ContainsValue(CInt(cntChallan)) Then
-                            Dim message5 As MsgBoxResult = MsgBox(StringDecoder.ReadString(36686) & cntChallan & " Not Found", vbOKOnly, Nothing)
+                            MsgBox(StringDecoder.ReadString(36686) & cntChallan & " Not Found", vbOKOnly, Nothing)
                         End If
                     End If
                     cntTotalETDSPayment = cntTotalETDSPayment + Val(WorksheetG.Cells(LicenseValidator.CharIndex, 16).DisplayText)
@@ -507,7 +507,7 @@ Partial Public Class Frm_ExcelUtility
                     AppStartup.CloseWaitMessage()
                 Else
                     AppStartup.CloseWaitMessage()
-                    Dim message7 As MsgBoxResult = MsgBox("Amount has been exceeded." & vbNewLine & "Please Revise The Excel Utility.", vbOKOnly, Nothing)
+                    MsgBox("Amount has been exceeded." & vbNewLine & "Please Revise The Excel Utility.", vbOKOnly, Nothing)
                     Exit Sub
                 End If
                 If ConfirmDocHasAllProp(RefFile) = False Then
@@ -597,7 +597,7 @@ Partial Public Class Frm_ExcelUtility
             ' non-numeric year. The wait message is closed, the error text shown, and nothing
             ' is saved.
             AppStartup.CloseWaitMessage()
-            Dim message8 As MsgBoxResult = MsgBox(ex.Message.ToString, vbOKOnly, Nothing)
+            MsgBox(ex.Message.ToString, vbOKOnly, Nothing)
         End Try
     End Sub
 End Class

@@ -149,7 +149,7 @@ Partial Public Class Frm_ExcelUtility
             AppStartup.CloseWaitMessage()
             ' "+" binds tighter than "&", so the sum is worked out before joining. A failure on
             ' the third table row shows 5.
-            Dim Errmsg As MsgBoxResult = MsgBox(StringDecoder.ReadString(83964) & dblRowNo + 2 & StringDecoder.ReadString(84035) & strTanNo & StringDecoder.ReadString(76829) & strFileName & StringDecoder.ReadString(76854) & ex.Message)
+            MsgBox(StringDecoder.ReadString(83964) & dblRowNo + 2 & StringDecoder.ReadString(84035) & strTanNo & StringDecoder.ReadString(76829) & strFileName & StringDecoder.ReadString(76854) & ex.Message)
             AppStartup.WriteLog(ex, Me.Name, StringDecoder.ReadString(84070))
 
         End Try

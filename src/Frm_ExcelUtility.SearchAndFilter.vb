@@ -33,7 +33,7 @@ Partial Public Class Frm_ExcelUtility
         Try
             If rdoNameofParty.Checked = True Then
                 If cboDeductee.Text = "" Then
-                    Dim WV_Msg As MsgBoxResult = MsgBox("Kindly Select Deductee Name !!!", MsgBoxStyle.OkOnly)
+                    MsgBox("Kindly Select Deductee Name !!!", MsgBoxStyle.OkOnly)
                     Exit Sub
                 Else
                     ' Substring(0, Len(text)) passes the whole text unchanged.
@@ -41,7 +41,7 @@ Partial Public Class Frm_ExcelUtility
                 End If
             ElseIf rdoPAN.Checked = True Then
                 If txtPAN.Text = "" Then
-                    Dim WV_Msg As MsgBoxResult = MsgBox("Kindly Enter Deductee PAN !!!", MsgBoxStyle.OkOnly)
+                    MsgBox("Kindly Enter Deductee PAN !!!", MsgBoxStyle.OkOnly)
                     Exit Sub
                 Else
                     ' Only the first five characters of the upper-cased PAN are matched, so
@@ -50,7 +50,7 @@ Partial Public Class Frm_ExcelUtility
                 End If
             ElseIf rbochallanno.Checked = True Then
                 If cboChallanNo.Text = "" Then
-                    Dim WV_Msg As MsgBoxResult = MsgBox("Kindly Select Challan No !!!", MsgBoxStyle.OkOnly)
+                    MsgBox("Kindly Select Challan No !!!", MsgBoxStyle.OkOnly)
                     Exit Sub
                 Else
                     SearchDeducteebyFilter(cboChallanNo.Text.Substring(0, Len(cboChallanNo.Text)), SearchBy.ChallanNo)
@@ -77,7 +77,7 @@ Partial Public Class Frm_ExcelUtility
     Private Sub OnFilterSearchClick(ByVal sender As Object, ByVal e As EventArgs)
         If rdoNameofParty.Checked = True Then
             If cboDeductee.Text = "" Then
-                Dim WV_Msg As MsgBoxResult = MsgBox(StringDecoder.ReadString(32924), MsgBoxStyle.OkOnly)
+                MsgBox(StringDecoder.ReadString(32924), MsgBoxStyle.OkOnly)
                 Exit Sub
             End If
             ' Only the first four characters of the name are matched, so "Sharma" searches for
@@ -85,7 +85,7 @@ Partial Public Class Frm_ExcelUtility
             SearchDeducteebyFilter(cboDeductee.Text.Substring(0, 4), "Party")
         ElseIf rdoPAN.Checked = True Then
             If txtPAN.Text = "" Then
-                Dim WV_Msg As MsgBoxResult = MsgBox("Kindly Enter Deductee PAN !!!", MsgBoxStyle.OkOnly)
+                MsgBox("Kindly Enter Deductee PAN !!!", MsgBoxStyle.OkOnly)
                 Exit Sub
             End If
             SearchDeducteebyFilter(txtPAN.Text.ToUpper.Substring(0, 5), SearchBy.Pan)

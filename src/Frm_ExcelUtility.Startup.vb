@@ -47,7 +47,7 @@ Partial Public Class Frm_ExcelUtility
 
             AppStartup.WriteLog(StringDecoder.ReadString(29075), StringDecoder.ReadString(29326), StringDecoder.ReadString(29272))
 
-            Dim result As DialogResult = MessageBox.Show(StringDecoder.ReadString(29357), StringDecoder.ReadString(29410), _
+            MessageBox.Show(StringDecoder.ReadString(29357), StringDecoder.ReadString(29410), _
                  MessageBoxButtons.OK, MessageBoxIcon.Information, _
                  MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
 
