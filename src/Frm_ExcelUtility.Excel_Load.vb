@@ -96,10 +96,10 @@ Partial Public Class Frm_ExcelUtility
                 ' row 50) gives a reference ending in 149.
                 Dim lRowIndex As Integer = AppStartup.SummarySheet.GetDataRange().BottomRowIndex + 100
                 ' VB "And" evaluates both sides. When busy, columns are formatted only while
-                ' lRowIndex is below _totalTaxAmount. When not busy, they are always
+                ' lRowIndex is below _batchSize. When not busy, they are always
                 ' formatted. The two blocks are identical, so a change to one must be made in
                 ' both.
-                If _isBusy = True And lRowIndex < _totalTaxAmount Then
+                If _isBusy = True And lRowIndex < _batchSize Then
                     AppStartup.ReportSheet.Range(StringDecoder.ReadString(50456)).NumberFormat = "#,##0.00"
                     AppStartup.ReportSheet.Range(StringDecoder.ReadString(50473)).Alignment.Horizontal = SpreadsheetHorizontalAlignment.Right
                     AppStartup.ReportSheet.Range(StringDecoder.ReadString(50490)).Alignment.Horizontal = SpreadsheetHorizontalAlignment.Right
@@ -156,7 +156,7 @@ Partial Public Class Frm_ExcelUtility
                         ' lRowIndex is reused here, now measured on the annex sheet instead of
                         ' the summary sheet.
                         lRowIndex = AppStartup.ArchiveSheet.GetDataRange().BottomRowIndex + 100
-                        If _isBusy = True And lRowIndex < _totalTaxAmount Then
+                        If _isBusy = True And lRowIndex < _batchSize Then
                             AppStartup.ArchiveSheet.Range(StringDecoder.ReadString(50571) & lRowIndex).NumberFormat = "#,##0.00"
                             AppStartup.ArchiveSheet.Range(StringDecoder.ReadString(50633) & lRowIndex).NumberFormat = "#,##0.00"
                             AppStartup.ArchiveSheet.Range(StringDecoder.ReadString(50642) & lRowIndex).NumberFormat = "#,##0.00"
@@ -177,7 +177,7 @@ Partial Public Class Frm_ExcelUtility
                     ElseIf AppStartup.DataSheet.Cells(30, 1).DisplayText.Substring(0, 4) >= 2013 Then
                         AppStartup.ArchiveSheet = AppStartup.SourceWorkbook.Worksheets("Annex Demand - Salary_2013_2017")
                         lRowIndex = AppStartup.ArchiveSheet.GetDataRange().BottomRowIndex + 100
-                        If _isBusy = True And lRowIndex < _totalTaxAmount Then
+                        If _isBusy = True And lRowIndex < _batchSize Then
                             AppStartup.ArchiveSheet.Range(StringDecoder.ReadString(50668) & lRowIndex).NumberFormat = "#,##0.00"
                             AppStartup.ArchiveSheet.Range(StringDecoder.ReadString(50571) & lRowIndex).NumberFormat = "#,##0.00"
                             AppStartup.ArchiveSheet.Range(StringDecoder.ReadString(50677) & lRowIndex).NumberFormat = "#,##0.00"
@@ -197,7 +197,7 @@ Partial Public Class Frm_ExcelUtility
                     Else
                         AppStartup.ArchiveSheet = AppStartup.SourceWorkbook.Worksheets("AnneelII")
                         lRowIndex = AppStartup.ArchiveSheet.GetDataRange().BottomRowIndex + 100
-                        If _isBusy = True And lRowIndex < _totalTaxAmount Then
+                        If _isBusy = True And lRowIndex < _batchSize Then
                             AppStartup.ArchiveSheet.Range(StringDecoder.ReadString(50571) & lRowIndex).NumberFormat = "#,##0.00"
                             AppStartup.ArchiveSheet.Range(StringDecoder.ReadString(50633) & lRowIndex).NumberFormat = "#,##0.00"
                             AppStartup.ArchiveSheet.Range(StringDecoder.ReadString(50703) & lRowIndex).NumberFormat = "@"
@@ -243,7 +243,7 @@ Partial Public Class Frm_ExcelUtility
 
                 ' Same 100-row margin as the 26Q branch.
                 Dim lRowIndex As Integer = AppStartup.SummarySheet.GetDataRange().BottomRowIndex + 100
-                If _isBusy = True And lRowIndex < _totalTaxAmount Then
+                If _isBusy = True And lRowIndex < _batchSize Then
                     AppStartup.ReportSheet.Range(StringDecoder.ReadString(50861)).NumberFormat = "#,##0.00"
                     AppStartup.ReportSheet.Range(StringDecoder.ReadString(50878)).NumberFormat = "yyyy-mm-dd"
                     AppStartup.ReportSheet.Range(StringDecoder.ReadString(50895)).NumberFormat = "@"
@@ -302,7 +302,7 @@ Partial Public Class Frm_ExcelUtility
                 ' No 100-row margin in this branch. BottomRowIndex 49 (data ending on row 50)
                 ' gives a reference ending in 49.
                 Dim lRowIndex As Integer = AppStartup.SummarySheet.GetDataRange().BottomRowIndex
-                If _isBusy = True And lRowIndex < _totalTaxAmount Then
+                If _isBusy = True And lRowIndex < _batchSize Then
                     AppStartup.SummarySheet.Range(StringDecoder.ReadString(50633) & lRowIndex).NumberFormat = "#,##0.00"
                     AppStartup.SummarySheet.Range(StringDecoder.ReadString(50589) & lRowIndex).NumberFormat = "#,##0.00"
                     AppStartup.SummarySheet.Range(StringDecoder.ReadString(50571) & lRowIndex).NumberFormat = "@"
@@ -348,7 +348,7 @@ Partial Public Class Frm_ExcelUtility
                 ' Same reference rule as the branch above: no margin, and the number is the
                 ' zero-based BottomRowIndex.
                 Dim lRowIndex As Integer = AppStartup.SummarySheet.GetDataRange().BottomRowIndex
-                If _isBusy = True And lRowIndex < _totalTaxAmount Then
+                If _isBusy = True And lRowIndex < _batchSize Then
                     AppStartup.ReportSheet.Range(StringDecoder.ReadString(50861)).NumberFormat = "#,##0.00"
                     AppStartup.ReportSheet.Range(StringDecoder.ReadString(50895)).NumberFormat = "@"
                     AppStartup.ReportSheet.Range(StringDecoder.ReadString(50878)).NumberFormat = "yyyy-mm-dd"
@@ -397,9 +397,9 @@ Partial Public Class Frm_ExcelUtility
             cboChallanNo.Items.Clear()
             cboDeductee.Items.Clear()
             cboEmployee.Items.Clear()
-            ' A busy session fills the lists only while _totalTaxAmount is below 450000.
+            ' A busy session fills the lists only while _batchSize is below 450000.
             ' Otherwise the lists stay empty and no index is selected.
-            If _isBusy = True And _totalTaxAmount < 450000 Then
+            If _isBusy = True And _batchSize < 450000 Then
                 FillDeducteeCombo()
                 If AppStartup.DownloadUrl = "File 26Q" Then
                     ' An empty B31 skips the employee list, because Substring(0, 4) would
@@ -460,7 +460,7 @@ Partial Public Class Frm_ExcelUtility
             ' and 450000 gate as the list filling.
             If _officeVersionCode <> 15 Then
 
-                If _isBusy = True And _totalTaxAmount < 450000 Then
+                If _isBusy = True And _batchSize < 450000 Then
                     ApplySheetProtectionMode()
                 ElseIf _isBusy = False Then
                     ApplySheetProtectionMode()

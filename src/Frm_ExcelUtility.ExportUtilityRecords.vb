@@ -58,7 +58,7 @@ Partial Public Class Frm_ExcelUtility
             End If
 
 
-            _totalTaxAmount = BrNoChk
+            _batchSize = BrNoChk
 
             sr = New StreamReader(AppStartup.ErrorText)
 

@@ -63,8 +63,8 @@ Partial Public Class Frm_ExcelUtility
                 totalrecreducebyn400000 = 400000
             End Try
             AppStartup.WriteLog(StringDecoder.ReadString(31172), StringDecoder.ReadString(29230), StringDecoder.ReadString(30708))
-            ' The trim interval is also kept in _totalTaxAmount.
-            _totalTaxAmount = totalrecreducebyn400000
+            ' The trim interval is also kept in _batchSize.
+            _batchSize = totalrecreducebyn400000
 
             fileReader = New System.IO.StreamReader(AppStartup.ErrorText)
             AppStartup.WriteLog(StringDecoder.ReadString(31203), StringDecoder.ReadString(29230), StringDecoder.ReadString(30708))

@@ -42,7 +42,7 @@ Partial Public Class Frm_ExcelUtility
                 Text.Dispose()
                 Cntr = 400000
             End If
-            _totalTaxAmount = Cntr
+            _batchSize = Cntr
 
             SR = New System.IO.StreamReader(AppStartup.ErrorText)
 

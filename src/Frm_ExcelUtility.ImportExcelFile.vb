@@ -48,7 +48,7 @@ Partial Public Class Frm_ExcelUtility
             Catch ex As Exception
                 excelCounter = 400000
             End Try
-            _totalTaxAmount = excelCounter
+            _batchSize = excelCounter
 
             Dim RR As Double = 2
             objReader001 = New StreamReader(AppStartup.ErrorText)

@@ -73,8 +73,8 @@ Partial Public Class Frm_ExcelUtility
             Catch ex As Exception
                 batchSize = 400000
             End Try
-            ' _totalTaxAmount receives the batch size.
-            _totalTaxAmount = batchSize
+            ' _batchSize receives the batch size.
+            _batchSize = batchSize
 
             AppStartup.SourceWorkbook = SpreadsheetControl1.Document
             AppStartup.ReportSheet = AppStartup.SourceWorkbook.Worksheets(StringDecoder.ReadString(29510))

@@ -20,7 +20,7 @@ Partial Public Class Frm_ExcelUtility
         Dim ValidRow As Boolean
         ' Holds the count of rows collected into TaxSections, which is also the index of the next
         ' free slot. It is reset so each import starts at 0.
-        _grossSalaryAmount = 0
+        _taxSectionCount = 0
         ' Column 28 holds the section code read by the first pass and the "Y" flag read by the
         ' second.
         ColDeductee = 28
@@ -46,11 +46,11 @@ Partial Public Class Frm_ExcelUtility
                     ' holds one spare slot past the last collected row unless the last row is
                     ' collected. The sort below stops at the collected count to leave any spare
                     ' slot out, and the second pass starts filling at it.
-                    ReDim Preserve TaxSections(_grossSalaryAmount)
+                    ReDim Preserve TaxSections(_taxSectionCount)
                     ' Only sections 192I, 192B and 195I are taken in this pass. The match ignores
                     ' case and surrounding spaces.
                     If AllTDS.Cells(CType(y, Integer), ColDeductee).DisplayText.Trim.ToUpper = UCase("192I") Or AllTDS.Cells(CType(y, Integer), ColDeductee).DisplayText.Trim.ToUpper = UCase("192B") Or AllTDS.Cells(CType(y, Integer), ColDeductee).DisplayText.Trim.ToUpper = UCase("195I") Then
-                        With TaxSections(_grossSalaryAmount)
+                        With TaxSections(_taxSectionCount)
                             ' This value is the sort key for the exchange sort below. Val gives 0
                             ' for a blank cell.
                             .RevTanno = Val(AllTDS.Cells(CType(y, Integer), 49).DisplayText)
@@ -114,11 +114,11 @@ Partial Public Class Frm_ExcelUtility
                             ' column 18 is positive. Example: with column 6 blank, column 19 blank
                             ' and column 18 "45", RevMaterialcodeMiscode becomes
                             ' FindNameByCode(45). Only first-pass rows get this lookup.
-                            If (Val(TaxSections(_grossSalaryAmount).Revccode) = 0 And Val(TaxSections(_grossSalaryAmount).RevMaterialcodeMiscode) = 0 And Val(TaxSections(_grossSalaryAmount).RevMinTDS) > 0) Then
-                                .RevMaterialcodeMiscode = FindNameByCode(Val(TaxSections(_grossSalaryAmount).RevMinTDS))
+                            If (Val(TaxSections(_taxSectionCount).Revccode) = 0 And Val(TaxSections(_taxSectionCount).RevMaterialcodeMiscode) = 0 And Val(TaxSections(_taxSectionCount).RevMinTDS) > 0) Then
+                                .RevMaterialcodeMiscode = FindNameByCode(Val(TaxSections(_taxSectionCount).RevMinTDS))
                             End If
                         End With
-                        _grossSalaryAmount = _grossSalaryAmount + 1
+                        _taxSectionCount = _taxSectionCount + 1
                     End If
                     y += 1
                 End If
@@ -128,8 +128,8 @@ Partial Public Class Frm_ExcelUtility
             ' Exchange sort of the first-pass rows, ascending by Val(RevTanno) from column 49. A
             ' blank cell, or text that Val cannot read, sorts as 0, and equal keys are never
             ' swapped. Example: keys 30, 10, 20 end as 10, 20, 30.
-            For i = 0 To _grossSalaryAmount - 1
-                For y1 = i + 1 To _grossSalaryAmount - 1
+            For i = 0 To _taxSectionCount - 1
+                For y1 = i + 1 To _taxSectionCount - 1
                     If Val(TaxSections(i).RevTanno) > Val(TaxSections(y1).RevTanno) Then
                         ' ReceiptSections(0) is the swap buffer. Every field of the record is
                         ' copied out, over and back in three matching blocks. A field added to the
@@ -248,12 +248,12 @@ Partial Public Class Frm_ExcelUtility
                     Exit While
                 Else
                     ShowWaitMessage("Preparing Revision TDS statement Row No " + CStr(y))
-                    ReDim Preserve TaxSections(_grossSalaryAmount)
+                    ReDim Preserve TaxSections(_taxSectionCount)
                     ' The second pass picks rows flagged "Y" in the same column 28, so no row can
                     ' be taken by both passes. These rows are appended after the sorted block in
                     ' sheet order. They are not sorted and get no code lookup.
                     If AllTDS.Cells(CType(y, Integer), ColDeductee).DisplayText.Trim.ToUpper = UCase("Y") Then
-                        With TaxSections(_grossSalaryAmount)
+                        With TaxSections(_taxSectionCount)
                             .RevTanno = Val(AllTDS.Cells(CType(y, Integer), 49).DisplayText)
                             .RevDeducteeCode = AllTDS.Cells(CType(y, Integer), 0).DisplayText
                             .RevDeductorBranchPANNo = AllTDS.Cells(CType(y, Integer), 1).DisplayText
@@ -307,7 +307,7 @@ Partial Public Class Frm_ExcelUtility
                                 .Revbranchdivisioncode = ""
                             End If
                         End With
-                        _grossSalaryAmount = _grossSalaryAmount + 1
+                        _taxSectionCount = _taxSectionCount + 1
                     End If
                     y += 1
                 End If
@@ -315,8 +315,8 @@ Partial Public Class Frm_ExcelUtility
             AllTDS = Nothing
             ShowWaitMessage("")
             ' Walks only the filled slots 0 to count - 1, never the spare slot.
-            If (_grossSalaryAmount > 0) Then
-                For y = 0 To _grossSalaryAmount - 1
+            If (_taxSectionCount > 0) Then
+                For y = 0 To _taxSectionCount - 1
                     ValidRow = False
                     ' When IsSingleRowSet is true the batch is not searched, so every row with a
                     ' positive code is imported.
@@ -341,9 +341,9 @@ Partial Public Class Frm_ExcelUtility
             ' Runs after the per-row imports. An empty batch counts as no batch, and so does a
             ' batch holding a single item with RevRecordNo 0. In either case the whole sheet is
             ' imported as well, provided at least one row was collected.
-            If ((BatchItems.Length = 0) And (_grossSalaryAmount > 0)) Then
+            If ((BatchItems.Length = 0) And (_taxSectionCount > 0)) Then
                 LoadLastIndocRecord()
-            ElseIf BatchItems.Length = 1 And (BatchItems(0).RevRecordNo = 0) And (_grossSalaryAmount > 0) Then
+            ElseIf BatchItems.Length = 1 And (BatchItems(0).RevRecordNo = 0) And (_taxSectionCount > 0) Then
                 LoadLastIndocRecord()
             End If
         Catch ex As Exception

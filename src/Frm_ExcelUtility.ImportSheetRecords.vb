@@ -34,9 +34,9 @@ Partial Public Class Frm_ExcelUtility
         Dim aDRange As DevExpress.Spreadsheet.Range = AppStartup.SummarySheet.GetDataRange()
         Dim aRow As Double
         Dim aApplicTDS As Integer = 0
-        ' _grossSalaryAmount serves as the record count and as the next free index in TaxSections.
+        ' _taxSectionCount serves as the record count and as the next free index in TaxSections.
         ' Resetting it here means each import overwrites the array from index 0.
-        _grossSalaryAmount = 0
+        _taxSectionCount = 0
         ' This picks the column that holds the applicability text. It is 21 in one mode and 27 in
         ' two others. In any other mode it stays 0, so column 0 is tested instead.
         If AppStartup.DownloadUrl = StringDecoder.ReadString(18055) Then
@@ -61,115 +61,115 @@ Partial Public Class Frm_ExcelUtility
                     ' data range.
                     If .Cells(CInt(aRow), 0).DisplayText = "" Then Exit For
                     AppStartup.ShowWaitMessage(StringDecoder.ReadString(82558) & aRow)
-                    ' This resizes so that index _grossSalaryAmount exists before it is written. A
+                    ' This resizes so that index _taxSectionCount exists before it is written. A
                     ' non-matching row leaves that slot unfilled, and the next matching row reuses
                     ' it.
-                    ReDim Preserve AppStartup.TaxSections(CInt(_grossSalaryAmount))
+                    ReDim Preserve AppStartup.TaxSections(CInt(_taxSectionCount))
                     ' The comparison is trimmed and case-insensitive, so padding and letter case
                     ' in the cell do not affect the match.
                     If .Cells(CInt(aRow), aApplicTDS).DisplayText.Trim.ToUpper = UCase(StringDecoder.ReadString(28448)) Or .Cells(CInt(aRow), aApplicTDS).DisplayText.Trim.ToUpper = UCase(StringDecoder.ReadString(28199)) Or .Cells(CInt(aRow), aApplicTDS).DisplayText.Trim.ToUpper = UCase(StringDecoder.ReadString(25585)) Then
                         ' Val reads only the leading number, so "12abc" becomes "12", and blank or
                         ' text becomes "0". A value of "0" triggers the fallback below.
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).RowIndex = CStr(Val(.Cells(CInt(aRow), 49).DisplayText))
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).AdminId = .Cells(CInt(aRow), 0).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).mDeductorMasterID = .Cells(CInt(aRow), 1).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).DeductorTAN = .Cells(CInt(aRow), 2).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).FormNo = .Cells(CInt(aRow), 3).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).Section = .Cells(CInt(aRow), 53).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).TransporterDeductorName = .Cells(CInt(aRow), 4).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).Branchname = .Cells(CInt(aRow), 5).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).Book = .Cells(CInt(aRow), 6).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).FileNumber = .Cells(CInt(aRow), 7).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).LedgerName = .Cells(CInt(aRow), 8).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).HSN_Cd = .Cells(CInt(aRow), 9).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).PurchasePartyName = .Cells(CInt(aRow), 10).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).Buyer_Cd = .Cells(CInt(aRow), 11).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).PAN = .Cells(CInt(aRow), 12).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).ConsigneeState = .Cells(CInt(aRow), 13).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).BillNo = .Cells(CInt(aRow), 14).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).BillDate = .Cells(CInt(aRow), 15).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).Amount = .Cells(CInt(aRow), 16).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).TDSRate = .Cells(CInt(aRow), 17).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).RowIndex = CStr(Val(.Cells(CInt(aRow), 49).DisplayText))
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).AdminId = .Cells(CInt(aRow), 0).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).mDeductorMasterID = .Cells(CInt(aRow), 1).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).DeductorTAN = .Cells(CInt(aRow), 2).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).FormNo = .Cells(CInt(aRow), 3).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).Section = .Cells(CInt(aRow), 53).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).TransporterDeductorName = .Cells(CInt(aRow), 4).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).Branchname = .Cells(CInt(aRow), 5).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).Book = .Cells(CInt(aRow), 6).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).FileNumber = .Cells(CInt(aRow), 7).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).LedgerName = .Cells(CInt(aRow), 8).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).HSN_Cd = .Cells(CInt(aRow), 9).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).PurchasePartyName = .Cells(CInt(aRow), 10).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).Buyer_Cd = .Cells(CInt(aRow), 11).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).PAN = .Cells(CInt(aRow), 12).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).ConsigneeState = .Cells(CInt(aRow), 13).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).BillNo = .Cells(CInt(aRow), 14).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).BillDate = .Cells(CInt(aRow), 15).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).Amount = .Cells(CInt(aRow), 16).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).TDSRate = .Cells(CInt(aRow), 17).DisplayText
                         ' This is normalised the same way as RowIndex. "0012" becomes "12", and
                         ' blank becomes "0". The duplicate check against BatchItems later compares
                         ' this exact string.
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).TDSCal = CStr(Val(.Cells(CInt(aRow), 18).DisplayText))
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).TDSBal = .Cells(CInt(aRow), 19).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).TDSAmount = .Cells(CInt(aRow), 21).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).TDSBal_ = .Cells(CInt(aRow), 22).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).ConcernedAuthorisedPerson = .Cells(CInt(aRow), 29).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).TDSCal = CStr(Val(.Cells(CInt(aRow), 18).DisplayText))
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).TDSBal = .Cells(CInt(aRow), 19).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).TDSAmount = .Cells(CInt(aRow), 21).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).TDSBal_ = .Cells(CInt(aRow), 22).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).ConcernedAuthorisedPerson = .Cells(CInt(aRow), 29).DisplayText
                         ' RowIndex falls back to TDSBal_ (column 22) only when column 49 gave 0.
                         ' This comparison is not trimmed, so a padded applicability cell does not
                         ' take the fallback.
-                        If Val(AppStartup.TaxSections(CInt(_grossSalaryAmount)).RowIndex) = 0 And (.Cells(CInt(aRow), aApplicTDS).DisplayText.ToUpper = UCase(StringDecoder.ReadString(28448)) Or .Cells(CInt(aRow), aApplicTDS).DisplayText.ToUpper = UCase(StringDecoder.ReadString(25585))) Then
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).RowIndex = AppStartup.TaxSections(CInt(_grossSalaryAmount)).TDSBal_
+                        If Val(AppStartup.TaxSections(CInt(_taxSectionCount)).RowIndex) = 0 And (.Cells(CInt(aRow), aApplicTDS).DisplayText.ToUpper = UCase(StringDecoder.ReadString(28448)) Or .Cells(CInt(aRow), aApplicTDS).DisplayText.ToUpper = UCase(StringDecoder.ReadString(25585))) Then
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).RowIndex = AppStartup.TaxSections(CInt(_taxSectionCount)).TDSBal_
                         End If
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).SellerBillingAddress_HSN = .Cells(CInt(aRow), 23).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).GSTNO_HSN = .Cells(CInt(aRow), 24).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).State_HSN = .Cells(CInt(aRow), 25).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).DeducteeType = .Cells(CInt(aRow), 27).DisplayText.Trim
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).SellerBillingAddress_HSN = .Cells(CInt(aRow), 23).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).GSTNO_HSN = .Cells(CInt(aRow), 24).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).State_HSN = .Cells(CInt(aRow), 25).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).DeducteeType = .Cells(CInt(aRow), 27).DisplayText.Trim
                         ' Appending "" gives Val a string even when the text is missing. Empty or
                         ' non-numeric cells give 0.
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).ExtraValue1 = Val(.Cells(CInt(aRow), 37).DisplayText & "")
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).ExtraValue2 = Val(.Cells(CInt(aRow), 38).DisplayText & "")
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).ExtraValue3 = Val(.Cells(CInt(aRow), 39).DisplayText & "")
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).Cmnt = .Cells(CInt(aRow), 20).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).ExtraValue1 = Val(.Cells(CInt(aRow), 37).DisplayText & "")
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).ExtraValue2 = Val(.Cells(CInt(aRow), 38).DisplayText & "")
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).ExtraValue3 = Val(.Cells(CInt(aRow), 39).DisplayText & "")
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).Cmnt = .Cells(CInt(aRow), 20).DisplayText
                         ' The columns from 28 onward are read only in this mode. In other modes
                         ' these fields keep their default values.
                         If AppStartup.DownloadUrl = StringDecoder.ReadString(29157) Then
                             ' In this mode, column 46 replaces the column 29 value assigned above.
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).ConcernedAuthorisedPerson = .Cells(CInt(aRow), 46).DisplayText
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).DeductorName_HSN = .Cells(CInt(aRow), 42).DisplayText
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).ConcernedAuthorisedPerson = .Cells(CInt(aRow), 46).DisplayText
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).DeductorName_HSN = .Cells(CInt(aRow), 42).DisplayText
                             ' Column 54 is used only when column 42 is empty. The same pattern
                             ' applies for 43 to 55 and 44 to 56.
-                            If AppStartup.TaxSections(CInt(_grossSalaryAmount)).DeductorName_HSN = "" Then
-                                AppStartup.TaxSections(CInt(_grossSalaryAmount)).DeductorName_HSN = .Cells(CInt(aRow), 54).DisplayText
+                            If AppStartup.TaxSections(CInt(_taxSectionCount)).DeductorName_HSN = "" Then
+                                AppStartup.TaxSections(CInt(_taxSectionCount)).DeductorName_HSN = .Cells(CInt(aRow), 54).DisplayText
                             End If
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).DeductorTan_HSN = .Cells(CInt(aRow), 43).DisplayText
-                            If AppStartup.TaxSections(CInt(_grossSalaryAmount)).DeductorTan_HSN = "" Then
-                                AppStartup.TaxSections(CInt(_grossSalaryAmount)).DeductorTan_HSN = AppStartup.SummarySheet.Cells(CInt(aRow), 55).DisplayText
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).DeductorTan_HSN = .Cells(CInt(aRow), 43).DisplayText
+                            If AppStartup.TaxSections(CInt(_taxSectionCount)).DeductorTan_HSN = "" Then
+                                AppStartup.TaxSections(CInt(_taxSectionCount)).DeductorTan_HSN = AppStartup.SummarySheet.Cells(CInt(aRow), 55).DisplayText
                             End If
                             ' This uses the stored cell value, not the display text, so the cell's
                             ' number format does not change the code that is read.
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).Distributor_Cd = .Cells(CInt(aRow), 44).Value.ToString
-                            If AppStartup.TaxSections(CInt(_grossSalaryAmount)).Distributor_Cd = "" Then
-                                AppStartup.TaxSections(CInt(_grossSalaryAmount)).Distributor_Cd = .Cells(CInt(aRow), 56).Value.ToString
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).Distributor_Cd = .Cells(CInt(aRow), 44).Value.ToString
+                            If AppStartup.TaxSections(CInt(_taxSectionCount)).Distributor_Cd = "" Then
+                                AppStartup.TaxSections(CInt(_taxSectionCount)).Distributor_Cd = .Cells(CInt(aRow), 56).Value.ToString
                             End If
                             ' The priority here is reversed: column 57 comes first, and column 45
                             ' is the fallback.
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).SectionID = .Cells(CInt(aRow), 57).DisplayText
-                            If AppStartup.TaxSections(CInt(_grossSalaryAmount)).SectionID = "" Then
-                                AppStartup.TaxSections(CInt(_grossSalaryAmount)).SectionID = .Cells(CInt(aRow), 45).DisplayText
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).SectionID = .Cells(CInt(aRow), 57).DisplayText
+                            If AppStartup.TaxSections(CInt(_taxSectionCount)).SectionID = "" Then
+                                AppStartup.TaxSections(CInt(_taxSectionCount)).SectionID = .Cells(CInt(aRow), 45).DisplayText
                             End If
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).ActionName = .Cells(CInt(aRow), 28).DisplayText
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).ActionName = .Cells(CInt(aRow), 28).DisplayText
                             ' This reads column 29, the same column that gave
                             ' ConcernedAuthorisedPerson outside this mode.
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).AggSuppProv28 = .Cells(CInt(aRow), 29).DisplayText
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).TDSDate = .Cells(CInt(aRow), 30).DisplayText
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).Qty = .Cells(CInt(aRow), 31).DisplayText
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).Unit = .Cells(CInt(aRow), 32).DisplayText
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).ExAmt = .Cells(CInt(aRow), 33).DisplayText
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).GrossAmtWt = .Cells(CInt(aRow), 34).DisplayText
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).Freight = .Cells(CInt(aRow), 35).DisplayText
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).AddlTcsCollection = .Cells(CInt(aRow), 36).Value.ToString
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).AggSuppProv28 = .Cells(CInt(aRow), 29).DisplayText
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).TDSDate = .Cells(CInt(aRow), 30).DisplayText
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).Qty = .Cells(CInt(aRow), 31).DisplayText
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).Unit = .Cells(CInt(aRow), 32).DisplayText
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).ExAmt = .Cells(CInt(aRow), 33).DisplayText
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).GrossAmtWt = .Cells(CInt(aRow), 34).DisplayText
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).Freight = .Cells(CInt(aRow), 35).DisplayText
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).AddlTcsCollection = .Cells(CInt(aRow), 36).Value.ToString
                         End If
                         ' Val of a branch name that does not start with a digit is 0, so text
                         ' branch names pass this test. TDSCal is filled from FindNameByCode only
                         ' when it is still 0 and a TDS rate is present.
-                        If Val(AppStartup.TaxSections(CInt(_grossSalaryAmount)).Branchname) = 0 And Val(AppStartup.TaxSections(CInt(_grossSalaryAmount)).TDSCal) = 0 And AppStartup.TaxSections(CInt(_grossSalaryAmount)).TDSRate <> "" Then
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).TDSCal = FindNameByCode(Val(AppStartup.TaxSections(CInt(_grossSalaryAmount)).TDSRate))
+                        If Val(AppStartup.TaxSections(CInt(_taxSectionCount)).Branchname) = 0 And Val(AppStartup.TaxSections(CInt(_taxSectionCount)).TDSCal) = 0 And AppStartup.TaxSections(CInt(_taxSectionCount)).TDSRate <> "" Then
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).TDSCal = FindNameByCode(Val(AppStartup.TaxSections(CInt(_taxSectionCount)).TDSRate))
                         End If
                         ' A blank column 70 stores -1. Any other text goes through CDbl.
                         ' Non-numeric text raises an exception, which ends the whole import
                         ' through the Catch.
                         If Trim(.Cells(CInt(aRow), 70).DisplayText) = "" Then
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).ReferenceNo = -1
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).ReferenceNo = -1
                         Else
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).ReferenceNo = CDbl(.Cells(CInt(aRow), 70).DisplayText)
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).ReferenceNo = CDbl(.Cells(CInt(aRow), 70).DisplayText)
                         End If
                         ' The count grows only for matching rows. It always equals the number of
                         ' filled records.
-                        _grossSalaryAmount = _grossSalaryAmount + 1
+                        _taxSectionCount = _taxSectionCount + 1
                     End If
                     ' This is called once per row. Because the handle is unsignalled, it returns
                     ' without waiting.
@@ -182,8 +182,8 @@ Partial Public Class Frm_ExcelUtility
                 ' This is an exchange sort, ascending by the numeric value of RowIndex. Records
                 ' with equal keys are not swapped. The cost grows with the square of the record
                 ' count.
-                For aFirst = 0 To CInt(_grossSalaryAmount) - 2
-                    For aSecond = aFirst + 1 To CInt(_grossSalaryAmount) - 1
+                For aFirst = 0 To CInt(_taxSectionCount) - 2
+                    For aSecond = aFirst + 1 To CInt(_taxSectionCount) - 1
                         ' The comparison uses Val, so RowIndex "9" sorts before "10" rather than
                         ' after it, as text order would place it.
                         If Val(AppStartup.TaxSections(aFirst).RowIndex) > Val(AppStartup.TaxSections(aSecond).RowIndex) Then
@@ -351,93 +351,93 @@ Partial Public Class Frm_ExcelUtility
                 Next
 
                 ' The second pass rescans the same rows. It appends after the sorted records,
-                ' starting at the current _grossSalaryAmount, and these records are not sorted.
+                ' starting at the current _taxSectionCount, and these records are not sorted.
                 For aRow = 2 To aDRange.BottomRowIndex
                     If .Cells(CInt(aRow), 0).DisplayText = "" Then Exit For
-                    ReDim Preserve AppStartup.TaxSections(CInt(_grossSalaryAmount))
+                    ReDim Preserve AppStartup.TaxSections(CInt(_taxSectionCount))
                     ' Only one applicability value is accepted here. It is compared after trimming
                     ' and case-insensitively, the same way as in the first pass.
                     If .Cells(CInt(aRow), aApplicTDS).DisplayText.Trim.ToUpper = UCase(StringDecoder.ReadString(28087)) Then
                         ' In this pass, the wait message updates only for matching rows.
                         AppStartup.ShowWaitMessage(StringDecoder.ReadString(82621) & aRow)
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).RowIndex = CStr(Val(.Cells(CInt(aRow), 49).DisplayText))
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).AdminId = .Cells(CInt(aRow), 0).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).mDeductorMasterID = .Cells(CInt(aRow), 1).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).DeductorTAN = .Cells(CInt(aRow), 2).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).FormNo = .Cells(CInt(aRow), 3).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).Section = .Cells(CInt(aRow), 53).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).TransporterDeductorName = .Cells(CInt(aRow), 4).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).Branchname = .Cells(CInt(aRow), 5).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).Book = .Cells(CInt(aRow), 6).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).FileNumber = .Cells(CInt(aRow), 7).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).LedgerName = .Cells(CInt(aRow), 8).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).HSN_Cd = .Cells(CInt(aRow), 9).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).PurchasePartyName = .Cells(CInt(aRow), 10).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).Buyer_Cd = .Cells(CInt(aRow), 11).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).PAN = .Cells(CInt(aRow), 12).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).ConsigneeState = .Cells(CInt(aRow), 13).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).BillNo = .Cells(CInt(aRow), 14).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).BillDate = .Cells(CInt(aRow), 15).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).Amount = .Cells(CInt(aRow), 16).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).TDSRate = .Cells(CInt(aRow), 17).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).TDSCal = CStr(Val(.Cells(CInt(aRow), 18).DisplayText))
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).TDSBal = .Cells(CInt(aRow), 19).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).TDSAmount = .Cells(CInt(aRow), 21).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).TDSBal_ = .Cells(CInt(aRow), 22).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).ConcernedAuthorisedPerson = .Cells(CInt(aRow), 29).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).RowIndex = CStr(Val(.Cells(CInt(aRow), 49).DisplayText))
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).AdminId = .Cells(CInt(aRow), 0).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).mDeductorMasterID = .Cells(CInt(aRow), 1).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).DeductorTAN = .Cells(CInt(aRow), 2).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).FormNo = .Cells(CInt(aRow), 3).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).Section = .Cells(CInt(aRow), 53).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).TransporterDeductorName = .Cells(CInt(aRow), 4).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).Branchname = .Cells(CInt(aRow), 5).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).Book = .Cells(CInt(aRow), 6).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).FileNumber = .Cells(CInt(aRow), 7).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).LedgerName = .Cells(CInt(aRow), 8).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).HSN_Cd = .Cells(CInt(aRow), 9).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).PurchasePartyName = .Cells(CInt(aRow), 10).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).Buyer_Cd = .Cells(CInt(aRow), 11).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).PAN = .Cells(CInt(aRow), 12).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).ConsigneeState = .Cells(CInt(aRow), 13).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).BillNo = .Cells(CInt(aRow), 14).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).BillDate = .Cells(CInt(aRow), 15).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).Amount = .Cells(CInt(aRow), 16).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).TDSRate = .Cells(CInt(aRow), 17).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).TDSCal = CStr(Val(.Cells(CInt(aRow), 18).DisplayText))
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).TDSBal = .Cells(CInt(aRow), 19).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).TDSAmount = .Cells(CInt(aRow), 21).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).TDSBal_ = .Cells(CInt(aRow), 22).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).ConcernedAuthorisedPerson = .Cells(CInt(aRow), 29).DisplayText
                         ' This fallback tests the two values from the first pass. Both comparisons
                         ' are untrimmed.
-                        If Val(AppStartup.TaxSections(CInt(_grossSalaryAmount)).RowIndex) = 0 And (.Cells(CInt(aRow), aApplicTDS).DisplayText.ToUpper = UCase(StringDecoder.ReadString(28448)) Or .Cells(CInt(aRow), aApplicTDS).DisplayText.ToUpper = UCase(StringDecoder.ReadString(25585))) Then
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).RowIndex = AppStartup.TaxSections(CInt(_grossSalaryAmount)).TDSBal_
+                        If Val(AppStartup.TaxSections(CInt(_taxSectionCount)).RowIndex) = 0 And (.Cells(CInt(aRow), aApplicTDS).DisplayText.ToUpper = UCase(StringDecoder.ReadString(28448)) Or .Cells(CInt(aRow), aApplicTDS).DisplayText.ToUpper = UCase(StringDecoder.ReadString(25585))) Then
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).RowIndex = AppStartup.TaxSections(CInt(_taxSectionCount)).TDSBal_
                         End If
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).SellerBillingAddress_HSN = .Cells(CInt(aRow), 23).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).GSTNO_HSN = .Cells(CInt(aRow), 24).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).State_HSN = .Cells(CInt(aRow), 25).DisplayText
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).DeducteeType = .Cells(CInt(aRow), 27).DisplayText.Trim
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).ExtraValue1 = Val(.Cells(CInt(aRow), 37).DisplayText & "")
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).ExtraValue2 = Val(.Cells(CInt(aRow), 38).DisplayText & "")
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).ExtraValue3 = Val(.Cells(CInt(aRow), 39).DisplayText & "")
-                        AppStartup.TaxSections(CInt(_grossSalaryAmount)).Cmnt = .Cells(CInt(aRow), 20).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).SellerBillingAddress_HSN = .Cells(CInt(aRow), 23).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).GSTNO_HSN = .Cells(CInt(aRow), 24).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).State_HSN = .Cells(CInt(aRow), 25).DisplayText
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).DeducteeType = .Cells(CInt(aRow), 27).DisplayText.Trim
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).ExtraValue1 = Val(.Cells(CInt(aRow), 37).DisplayText & "")
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).ExtraValue2 = Val(.Cells(CInt(aRow), 38).DisplayText & "")
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).ExtraValue3 = Val(.Cells(CInt(aRow), 39).DisplayText & "")
+                        AppStartup.TaxSections(CInt(_taxSectionCount)).Cmnt = .Cells(CInt(aRow), 20).DisplayText
                         If AppStartup.DownloadUrl = StringDecoder.ReadString(29157) Then
                             ' In this pass and mode, ConcernedAuthorisedPerson comes from column
                             ' 37.
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).ConcernedAuthorisedPerson = .Cells(CInt(aRow), 37).DisplayText
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).DeductorName_HSN = .Cells(CInt(aRow), 42).DisplayText
-                            If AppStartup.TaxSections(CInt(_grossSalaryAmount)).DeductorName_HSN = "" Then
-                                AppStartup.TaxSections(CInt(_grossSalaryAmount)).DeductorName_HSN = .Cells(CInt(aRow), 54).DisplayText
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).ConcernedAuthorisedPerson = .Cells(CInt(aRow), 37).DisplayText
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).DeductorName_HSN = .Cells(CInt(aRow), 42).DisplayText
+                            If AppStartup.TaxSections(CInt(_taxSectionCount)).DeductorName_HSN = "" Then
+                                AppStartup.TaxSections(CInt(_taxSectionCount)).DeductorName_HSN = .Cells(CInt(aRow), 54).DisplayText
                             End If
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).DeductorTan_HSN = .Cells(CInt(aRow), 43).DisplayText
-                            If AppStartup.TaxSections(CInt(_grossSalaryAmount)).DeductorTan_HSN = "" Then
-                                AppStartup.TaxSections(CInt(_grossSalaryAmount)).DeductorTan_HSN = .Cells(CInt(aRow), 55).DisplayText
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).DeductorTan_HSN = .Cells(CInt(aRow), 43).DisplayText
+                            If AppStartup.TaxSections(CInt(_taxSectionCount)).DeductorTan_HSN = "" Then
+                                AppStartup.TaxSections(CInt(_taxSectionCount)).DeductorTan_HSN = .Cells(CInt(aRow), 55).DisplayText
                             End If
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).Distributor_Cd = .Cells(CInt(aRow), 44).Value.ToString
-                            If AppStartup.TaxSections(CInt(_grossSalaryAmount)).Distributor_Cd = "" Then
-                                AppStartup.TaxSections(CInt(_grossSalaryAmount)).Distributor_Cd = .Cells(CInt(aRow), 56).Value.ToString
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).Distributor_Cd = .Cells(CInt(aRow), 44).Value.ToString
+                            If AppStartup.TaxSections(CInt(_taxSectionCount)).Distributor_Cd = "" Then
+                                AppStartup.TaxSections(CInt(_taxSectionCount)).Distributor_Cd = .Cells(CInt(aRow), 56).Value.ToString
                             End If
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).SectionID = .Cells(CInt(aRow), 57).DisplayText
-                            If AppStartup.TaxSections(CInt(_grossSalaryAmount)).SectionID = "" Then
-                                AppStartup.TaxSections(CInt(_grossSalaryAmount)).SectionID = .Cells(CInt(aRow), 45).DisplayText
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).SectionID = .Cells(CInt(aRow), 57).DisplayText
+                            If AppStartup.TaxSections(CInt(_taxSectionCount)).SectionID = "" Then
+                                AppStartup.TaxSections(CInt(_taxSectionCount)).SectionID = .Cells(CInt(aRow), 45).DisplayText
                             End If
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).ActionName = .Cells(CInt(aRow), 28).DisplayText
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).AggSuppProv28 = .Cells(CInt(aRow), 29).DisplayText
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).TDSDate = .Cells(CInt(aRow), 30).DisplayText
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).Qty = .Cells(CInt(aRow), 31).DisplayText
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).Unit = .Cells(CInt(aRow), 32).DisplayText
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).ExAmt = .Cells(CInt(aRow), 33).DisplayText
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).GrossAmtWt = .Cells(CInt(aRow), 34).DisplayText
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).Freight = .Cells(CInt(aRow), 35).DisplayText
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).AddlTcsCollection = .Cells(CInt(aRow), 36).Value.ToString
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).ActionName = .Cells(CInt(aRow), 28).DisplayText
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).AggSuppProv28 = .Cells(CInt(aRow), 29).DisplayText
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).TDSDate = .Cells(CInt(aRow), 30).DisplayText
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).Qty = .Cells(CInt(aRow), 31).DisplayText
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).Unit = .Cells(CInt(aRow), 32).DisplayText
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).ExAmt = .Cells(CInt(aRow), 33).DisplayText
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).GrossAmtWt = .Cells(CInt(aRow), 34).DisplayText
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).Freight = .Cells(CInt(aRow), 35).DisplayText
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).AddlTcsCollection = .Cells(CInt(aRow), 36).Value.ToString
                         End If
                         ' The same rule as the first pass applies. Blank gives -1, and non-numeric
                         ' text ends the import through the Catch.
                         If Trim(.Cells(CInt(aRow), 70).DisplayText) = "" Then
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).ReferenceNo = -1
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).ReferenceNo = -1
                         Else
-                            AppStartup.TaxSections(CInt(_grossSalaryAmount)).ReferenceNo = CDbl(.Cells(CInt(aRow), 70).DisplayText)
+                            AppStartup.TaxSections(CInt(_taxSectionCount)).ReferenceNo = CDbl(.Cells(CInt(aRow), 70).DisplayText)
                         End If
                         ' The count now covers both passes. The import loop below walks records 0
-                        ' to _grossSalaryAmount - 1.
-                        _grossSalaryAmount = _grossSalaryAmount + 1
+                        ' to _taxSectionCount - 1.
+                        _taxSectionCount = _taxSectionCount + 1
                     End If
                     CoWaitForMultipleHandles(0, 0, aHandleS.Length, aHandleS, aFIndex)
                 Next
@@ -446,8 +446,8 @@ Partial Public Class Frm_ExcelUtility
             AppStartup.SourceWorkbook.EndUpdate()
             aUpdating = False
             ' With zero records read, no import is attempted and LoadLastDeducteeRecord is not called.
-            If _grossSalaryAmount > 0 Then
-                For aRow = 0 To _grossSalaryAmount - 1
+            If _taxSectionCount > 0 Then
+                For aRow = 0 To _taxSectionCount - 1
                     aReturnTrue = False
                     ' When IsSingleRowSet returns True, the duplicate check is skipped. Every
                     ' record with a positive TDSCal is then imported.
@@ -477,9 +477,9 @@ Partial Public Class Frm_ExcelUtility
             End If
             ' BatchItems.Length is read after the import loop. The record list is refreshed only
             ' when the batch holds zero or one item and at least one record was read.
-            If AppStartup.BatchItems.Length = 0 And _grossSalaryAmount > 0 Then
+            If AppStartup.BatchItems.Length = 0 And _taxSectionCount > 0 Then
                 LoadLastDeducteeRecord()
-            ElseIf AppStartup.BatchItems.Length = 1 And _grossSalaryAmount > 0 Then
+            ElseIf AppStartup.BatchItems.Length = 1 And _taxSectionCount > 0 Then
                 LoadLastDeducteeRecord()
             End If
         Catch ex As Exception

@@ -18,7 +18,7 @@ Partial Public Class Frm_ExcelUtility
         Dim flagColumn As Integer = 0
         ' Doubles as the row count and the index of the next free slot. It is reset on every call,
         ' so rows from an earlier import are overwritten.
-        _grossSalaryAmount = 0
+        _taxSectionCount = 0
         ' flagColumn is the zero-based column holding the include flag. It stays 0 for any other form
         ' name, which reads the flag from the first column.
         If DownloadUrl = "FORM 16A" Then
@@ -42,55 +42,55 @@ Partial Public Class Frm_ExcelUtility
                     ' the slot to be reused by the next row. For example, with rows flagged Yes,
                     ' blank, Yes, slot 0 holds the first row, slot 1 is reused for the third, and
                     ' the count ends at 2.
-                    ReDim Preserve TaxSections(_grossSalaryAmount)
+                    ReDim Preserve TaxSections(_taxSectionCount)
 
                     ' The flag is trimmed and upper-cased, so "yes", " Y " and "1" all count as
                     ' included.
                     If SummarySheet.Cells(row, flagColumn).DisplayText.Trim().ToUpper() = UCase("Yes") Or SummarySheet.Cells(row, flagColumn).DisplayText.Trim().ToUpper() = UCase("Y") Or SummarySheet.Cells(row, flagColumn).DisplayText.Trim().ToUpper() = UCase("1") Then
 
-                        TaxSections(_grossSalaryAmount).Month = SummarySheet.Cells(row, 49).DisplayText
-                        TaxSections(_grossSalaryAmount).Id = ItemType
-                        TaxSections(_grossSalaryAmount).TypeofFileMovement = ""
-                        TaxSections(_grossSalaryAmount).panNo = SummarySheet.Cells(row, 3).DisplayText
-                        TaxSections(_grossSalaryAmount).vouType = SummarySheet.Cells(row, 2).DisplayText
-                        TaxSections(_grossSalaryAmount).remark = SummarySheet.Cells(row, 53).DisplayText
-                        TaxSections(_grossSalaryAmount).deducteeName = SummarySheet.Cells(row, 4).DisplayText
-                        TaxSections(_grossSalaryAmount).BookYear = SummarySheet.Cells(row, 6).DisplayText
-                        TaxSections(_grossSalaryAmount).BookMonth = SummarySheet.Cells(row, 5).DisplayText
-                        TaxSections(_grossSalaryAmount).TotalCreditToSupp = ""
-                        TaxSections(_grossSalaryAmount).Tds_Surcharge = ""
-                        TaxSections(_grossSalaryAmount).Total_Tax = ""
-                        TaxSections(_grossSalaryAmount).pay_Cr_Acc = SummarySheet.Cells(row, 7).DisplayText
-                        TaxSections(_grossSalaryAmount).tds_onAmt = SummarySheet.Cells(row, 8).DisplayText
-                        TaxSections(_grossSalaryAmount).sec_startDate = SummarySheet.Cells(row, 9).DisplayText
-                        TaxSections(_grossSalaryAmount).sec_endDate = SummarySheet.Cells(row, 10).DisplayText
-                        TaxSections(_grossSalaryAmount).DeducteePan = SummarySheet.Cells(row, 13).DisplayText
-                        TaxSections(_grossSalaryAmount).DeducteeCategory = SummarySheet.Cells(row, 12).DisplayText
-                        TaxSections(_grossSalaryAmount).SurType_TaxRate = ""
-                        TaxSections(_grossSalaryAmount).Tax_BalCapGain_Int = ""
+                        TaxSections(_taxSectionCount).Month = SummarySheet.Cells(row, 49).DisplayText
+                        TaxSections(_taxSectionCount).Id = ItemType
+                        TaxSections(_taxSectionCount).TypeofFileMovement = ""
+                        TaxSections(_taxSectionCount).panNo = SummarySheet.Cells(row, 3).DisplayText
+                        TaxSections(_taxSectionCount).vouType = SummarySheet.Cells(row, 2).DisplayText
+                        TaxSections(_taxSectionCount).remark = SummarySheet.Cells(row, 53).DisplayText
+                        TaxSections(_taxSectionCount).deducteeName = SummarySheet.Cells(row, 4).DisplayText
+                        TaxSections(_taxSectionCount).BookYear = SummarySheet.Cells(row, 6).DisplayText
+                        TaxSections(_taxSectionCount).BookMonth = SummarySheet.Cells(row, 5).DisplayText
+                        TaxSections(_taxSectionCount).TotalCreditToSupp = ""
+                        TaxSections(_taxSectionCount).Tds_Surcharge = ""
+                        TaxSections(_taxSectionCount).Total_Tax = ""
+                        TaxSections(_taxSectionCount).pay_Cr_Acc = SummarySheet.Cells(row, 7).DisplayText
+                        TaxSections(_taxSectionCount).tds_onAmt = SummarySheet.Cells(row, 8).DisplayText
+                        TaxSections(_taxSectionCount).sec_startDate = SummarySheet.Cells(row, 9).DisplayText
+                        TaxSections(_taxSectionCount).sec_endDate = SummarySheet.Cells(row, 10).DisplayText
+                        TaxSections(_taxSectionCount).DeducteePan = SummarySheet.Cells(row, 13).DisplayText
+                        TaxSections(_taxSectionCount).DeducteeCategory = SummarySheet.Cells(row, 12).DisplayText
+                        TaxSections(_taxSectionCount).SurType_TaxRate = ""
+                        TaxSections(_taxSectionCount).Tax_BalCapGain_Int = ""
                         ' Val returns 0 for blank or non-numeric text. A zero here is skipped when
                         ' assessment years are stored below.
-                        TaxSections(_grossSalaryAmount).assessmentYear_Opt = Val(SummarySheet.Cells(row, 11).DisplayText)
-                        TaxSections(_grossSalaryAmount).panValid_invalid = SummarySheet.Cells(row, 14).DisplayText
-                        TaxSections(_grossSalaryAmount).approvedScheme = SummarySheet.Cells(row, 15).DisplayText
-                        TaxSections(_grossSalaryAmount).lowerTaxCert_Sec = SummarySheet.Cells(row, 16).DisplayText
-                        TaxSections(_grossSalaryAmount).lowerTaxCert_Rate = SummarySheet.Cells(row, 17).DisplayText
-                        TaxSections(_grossSalaryAmount).lowerTaxCert_validFrom = SummarySheet.Cells(row, 18).DisplayText
-                        TaxSections(_grossSalaryAmount).lowerTaxCert_validTill = SummarySheet.Cells(row, 19).DisplayText
-                        TaxSections(_grossSalaryAmount).res_nonRes_Oth = SummarySheet.Cells(row, 20).DisplayText
-                        TaxSections(_grossSalaryAmount).NRTDS_GrossingUpStatus_Code = SummarySheet.Cells(row, 21).DisplayText.Trim()
+                        TaxSections(_taxSectionCount).assessmentYear_Opt = Val(SummarySheet.Cells(row, 11).DisplayText)
+                        TaxSections(_taxSectionCount).panValid_invalid = SummarySheet.Cells(row, 14).DisplayText
+                        TaxSections(_taxSectionCount).approvedScheme = SummarySheet.Cells(row, 15).DisplayText
+                        TaxSections(_taxSectionCount).lowerTaxCert_Sec = SummarySheet.Cells(row, 16).DisplayText
+                        TaxSections(_taxSectionCount).lowerTaxCert_Rate = SummarySheet.Cells(row, 17).DisplayText
+                        TaxSections(_taxSectionCount).lowerTaxCert_validFrom = SummarySheet.Cells(row, 18).DisplayText
+                        TaxSections(_taxSectionCount).lowerTaxCert_validTill = SummarySheet.Cells(row, 19).DisplayText
+                        TaxSections(_taxSectionCount).res_nonRes_Oth = SummarySheet.Cells(row, 20).DisplayText
+                        TaxSections(_taxSectionCount).NRTDS_GrossingUpStatus_Code = SummarySheet.Cells(row, 21).DisplayText.Trim()
                         ' Appending "" turns a Nothing display text into an empty string, which
                         ' Val reads as 0.
-                        TaxSections(_grossSalaryAmount).totalGrossedPayments_FCY = Val(SummarySheet.Cells(row, 23).DisplayText & "")
-                        TaxSections(_grossSalaryAmount).totalPayOrCredToSupp_FCY = Val(SummarySheet.Cells(row, 24).DisplayText & "")
-                        TaxSections(_grossSalaryAmount).totTdsCredited_FCY = Val(SummarySheet.Cells(row, 25).DisplayText & "")
-                        TaxSections(_grossSalaryAmount).Nature_of_Payment_Description = SummarySheet.Cells(row, 27).DisplayText
+                        TaxSections(_taxSectionCount).totalGrossedPayments_FCY = Val(SummarySheet.Cells(row, 23).DisplayText & "")
+                        TaxSections(_taxSectionCount).totalPayOrCredToSupp_FCY = Val(SummarySheet.Cells(row, 24).DisplayText & "")
+                        TaxSections(_taxSectionCount).totTdsCredited_FCY = Val(SummarySheet.Cells(row, 25).DisplayText & "")
+                        TaxSections(_taxSectionCount).Nature_of_Payment_Description = SummarySheet.Cells(row, 27).DisplayText
 
-                        If Val(TaxSections(_grossSalaryAmount).BookYear) = 0.0 And Val(TaxSections(_grossSalaryAmount).assessmentYear_Opt) = 0.0 And TaxSections(_grossSalaryAmount).Tax_BalCapGain_Int <> "" Then
-                            TaxSections(_grossSalaryAmount).assessmentYear_Opt = FindNameByCode(Val(TaxSections(_grossSalaryAmount).Tax_BalCapGain_Int))
+                        If Val(TaxSections(_taxSectionCount).BookYear) = 0.0 And Val(TaxSections(_taxSectionCount).assessmentYear_Opt) = 0.0 And TaxSections(_taxSectionCount).Tax_BalCapGain_Int <> "" Then
+                            TaxSections(_taxSectionCount).assessmentYear_Opt = FindNameByCode(Val(TaxSections(_taxSectionCount).Tax_BalCapGain_Int))
                         End If
 
-                        _grossSalaryAmount += 1
+                        _taxSectionCount += 1
                     End If
                 End If
             Next
@@ -100,8 +100,8 @@ Partial Public Class Frm_ExcelUtility
             ReDim Preserve ReceiptSections(0)
             ' Exchange sort ascending by the numeric value of Month. A blank or non-numeric month
             ' counts as 0 and sorts first. Rows with equal months may change their relative order.
-            For j = 0 To _grossSalaryAmount - 1
-                For k = j + 1 To _grossSalaryAmount - 1
+            For j = 0 To _taxSectionCount - 1
+                For k = j + 1 To _taxSectionCount - 1
                     If Val(TaxSections(j).Month) > Val(TaxSections(k).Month) Then
 
                         ' The swap copies j into the holding slot, then k into j, then the holding
@@ -221,54 +221,54 @@ Partial Public Class Frm_ExcelUtility
                 Else
                     ' Same slot reuse as the first pass. Rows flagged with anything other than
                     ' Yes, Y, 1 or No are dropped in both passes.
-                    ReDim Preserve TaxSections(_grossSalaryAmount)
+                    ReDim Preserve TaxSections(_taxSectionCount)
 
                     ' Only "No" after trimming and case folding is accepted here. "N" or "0" does
                     ' not mark a row.
                     If SummarySheet.Cells(row, flagColumn).DisplayText.Trim().ToUpper() = UCase("No") Then
 
-                        TaxSections(_grossSalaryAmount).Month = SummarySheet.Cells(row, 49).DisplayText
-                        TaxSections(_grossSalaryAmount).Id = ItemType
-                        TaxSections(_grossSalaryAmount).TypeofFileMovement = ""
-                        TaxSections(_grossSalaryAmount).panNo = SummarySheet.Cells(row, 3).DisplayText
-                        TaxSections(_grossSalaryAmount).vouType = SummarySheet.Cells(row, 2).DisplayText
-                        TaxSections(_grossSalaryAmount).remark = SummarySheet.Cells(row, 53).DisplayText
-                        TaxSections(_grossSalaryAmount).deducteeName = SummarySheet.Cells(row, 4).DisplayText
-                        TaxSections(_grossSalaryAmount).BookYear = SummarySheet.Cells(row, 6).DisplayText
-                        TaxSections(_grossSalaryAmount).BookMonth = SummarySheet.Cells(row, 5).DisplayText
-                        TaxSections(_grossSalaryAmount).TotalCreditToSupp = ""
-                        TaxSections(_grossSalaryAmount).Tds_Surcharge = ""
-                        TaxSections(_grossSalaryAmount).Total_Tax = ""
-                        TaxSections(_grossSalaryAmount).pay_Cr_Acc = SummarySheet.Cells(row, 7).DisplayText
-                        TaxSections(_grossSalaryAmount).tds_onAmt = SummarySheet.Cells(row, 8).DisplayText
-                        TaxSections(_grossSalaryAmount).sec_startDate = SummarySheet.Cells(row, 9).DisplayText
-                        TaxSections(_grossSalaryAmount).sec_endDate = SummarySheet.Cells(row, 10).DisplayText
-                        TaxSections(_grossSalaryAmount).DeducteePan = SummarySheet.Cells(row, 13).DisplayText
-                        TaxSections(_grossSalaryAmount).DeducteeCategory = SummarySheet.Cells(row, 12).DisplayText
-                        TaxSections(_grossSalaryAmount).SurType_TaxRate = ""
-                        TaxSections(_grossSalaryAmount).Tax_BalCapGain_Int = ""
-                        TaxSections(_grossSalaryAmount).assessmentYear_Opt = Val(SummarySheet.Cells(row, 11).DisplayText)
-                        TaxSections(_grossSalaryAmount).panValid_invalid = SummarySheet.Cells(row, 14).DisplayText
-                        TaxSections(_grossSalaryAmount).approvedScheme = SummarySheet.Cells(row, 15).DisplayText
-                        TaxSections(_grossSalaryAmount).lowerTaxCert_Sec = SummarySheet.Cells(row, 16).DisplayText
-                        TaxSections(_grossSalaryAmount).lowerTaxCert_Rate = SummarySheet.Cells(row, 17).DisplayText
-                        TaxSections(_grossSalaryAmount).lowerTaxCert_validFrom = SummarySheet.Cells(row, 18).DisplayText
-                        TaxSections(_grossSalaryAmount).lowerTaxCert_validTill = SummarySheet.Cells(row, 19).DisplayText
-                        TaxSections(_grossSalaryAmount).res_nonRes_Oth = SummarySheet.Cells(row, 20).DisplayText
-                        TaxSections(_grossSalaryAmount).NRTDS_GrossingUpStatus_Code = SummarySheet.Cells(row, 21).DisplayText.Trim()
-                        TaxSections(_grossSalaryAmount).totalGrossedPayments_FCY = Val(SummarySheet.Cells(row, 23).DisplayText & "")
-                        TaxSections(_grossSalaryAmount).totalPayOrCredToSupp_FCY = Val(SummarySheet.Cells(row, 24).DisplayText & "")
-                        TaxSections(_grossSalaryAmount).totTdsCredited_FCY = Val(SummarySheet.Cells(row, 25).DisplayText & "")
-                        TaxSections(_grossSalaryAmount).Nature_of_Payment_Description = SummarySheet.Cells(row, 27).DisplayText
-                        _grossSalaryAmount += 1
+                        TaxSections(_taxSectionCount).Month = SummarySheet.Cells(row, 49).DisplayText
+                        TaxSections(_taxSectionCount).Id = ItemType
+                        TaxSections(_taxSectionCount).TypeofFileMovement = ""
+                        TaxSections(_taxSectionCount).panNo = SummarySheet.Cells(row, 3).DisplayText
+                        TaxSections(_taxSectionCount).vouType = SummarySheet.Cells(row, 2).DisplayText
+                        TaxSections(_taxSectionCount).remark = SummarySheet.Cells(row, 53).DisplayText
+                        TaxSections(_taxSectionCount).deducteeName = SummarySheet.Cells(row, 4).DisplayText
+                        TaxSections(_taxSectionCount).BookYear = SummarySheet.Cells(row, 6).DisplayText
+                        TaxSections(_taxSectionCount).BookMonth = SummarySheet.Cells(row, 5).DisplayText
+                        TaxSections(_taxSectionCount).TotalCreditToSupp = ""
+                        TaxSections(_taxSectionCount).Tds_Surcharge = ""
+                        TaxSections(_taxSectionCount).Total_Tax = ""
+                        TaxSections(_taxSectionCount).pay_Cr_Acc = SummarySheet.Cells(row, 7).DisplayText
+                        TaxSections(_taxSectionCount).tds_onAmt = SummarySheet.Cells(row, 8).DisplayText
+                        TaxSections(_taxSectionCount).sec_startDate = SummarySheet.Cells(row, 9).DisplayText
+                        TaxSections(_taxSectionCount).sec_endDate = SummarySheet.Cells(row, 10).DisplayText
+                        TaxSections(_taxSectionCount).DeducteePan = SummarySheet.Cells(row, 13).DisplayText
+                        TaxSections(_taxSectionCount).DeducteeCategory = SummarySheet.Cells(row, 12).DisplayText
+                        TaxSections(_taxSectionCount).SurType_TaxRate = ""
+                        TaxSections(_taxSectionCount).Tax_BalCapGain_Int = ""
+                        TaxSections(_taxSectionCount).assessmentYear_Opt = Val(SummarySheet.Cells(row, 11).DisplayText)
+                        TaxSections(_taxSectionCount).panValid_invalid = SummarySheet.Cells(row, 14).DisplayText
+                        TaxSections(_taxSectionCount).approvedScheme = SummarySheet.Cells(row, 15).DisplayText
+                        TaxSections(_taxSectionCount).lowerTaxCert_Sec = SummarySheet.Cells(row, 16).DisplayText
+                        TaxSections(_taxSectionCount).lowerTaxCert_Rate = SummarySheet.Cells(row, 17).DisplayText
+                        TaxSections(_taxSectionCount).lowerTaxCert_validFrom = SummarySheet.Cells(row, 18).DisplayText
+                        TaxSections(_taxSectionCount).lowerTaxCert_validTill = SummarySheet.Cells(row, 19).DisplayText
+                        TaxSections(_taxSectionCount).res_nonRes_Oth = SummarySheet.Cells(row, 20).DisplayText
+                        TaxSections(_taxSectionCount).NRTDS_GrossingUpStatus_Code = SummarySheet.Cells(row, 21).DisplayText.Trim()
+                        TaxSections(_taxSectionCount).totalGrossedPayments_FCY = Val(SummarySheet.Cells(row, 23).DisplayText & "")
+                        TaxSections(_taxSectionCount).totalPayOrCredToSupp_FCY = Val(SummarySheet.Cells(row, 24).DisplayText & "")
+                        TaxSections(_taxSectionCount).totTdsCredited_FCY = Val(SummarySheet.Cells(row, 25).DisplayText & "")
+                        TaxSections(_taxSectionCount).Nature_of_Payment_Description = SummarySheet.Cells(row, 27).DisplayText
+                        _taxSectionCount += 1
                     End If
                 End If
             Next
 
             ' Each row's assessment-year value is stored only if no BatchItems entry already has
             ' it as Month.
-            If _grossSalaryAmount > 0 Then
-                For row = 0 To _grossSalaryAmount - 1
+            If _taxSectionCount > 0 Then
+                For row = 0 To _taxSectionCount - 1
                     found = False
                     ' When IsSingleRowSet is true, no lookup is done and found stays False. Every
                     ' row with a positive value is then passed to StoreMatchingRow, repeats
@@ -292,9 +292,9 @@ Partial Public Class Frm_ExcelUtility
 
             ' This runs after the storing loop, so it sees BatchItems as StoreMatchingRow left it.
             ' Records are loaded only if at least one row was read.
-            If BatchItems.Length = 0 And _grossSalaryAmount > 0 Then
+            If BatchItems.Length = 0 And _taxSectionCount > 0 Then
                 LoadLastRecord()
-            ElseIf BatchItems.Length = 1 And _grossSalaryAmount > 0 Then
+            ElseIf BatchItems.Length = 1 And _taxSectionCount > 0 Then
             End If
 
         Catch ex As Exception

@@ -21,12 +21,12 @@ Partial Public Class Frm_ExcelUtility
     ''' Amounts are binary Double, so equality between sums is exact to the last bit. For example,
     ''' 0.1 + 0.2 gives 0.30000000000000004 and is not equal to 0.3.
     ''' </summary>
-    Private _totalTaxAmount As Double
+    Private _batchSize As Double
     Private _challanSerial As Integer
     Public GetHashValueConsolidated As String
     Private ItemType As String
     Private _isBusy As Boolean
-    Private _grossSalaryAmount As Double
+    Private _taxSectionCount As Double
     Public boolCreated As Boolean
     Public flgExceedPAN As Boolean
     Private _challanNumberText As String
