@@ -11,8 +11,8 @@ Partial Public Class Frm_ExcelUtility
     ''' and is compared with the computed value; acess selects the column layout by year.
     ''' </summary>
     Private Function ExportRowsToText(ByVal acntno As Double, ByVal refno As Double, ByVal acess As String, ByVal barno As Double) As String
-        Dim amountFilter As New AmountRowFilter3()
-        amountFilter.Amount = acntno
+        Dim challanFilter As New ExportChallanRowFilter()
+        challanFilter.ChallanNo = acntno
         Dim strResult As String
 
         Dim fso As New Scripting.FileSystemObject
@@ -43,7 +43,7 @@ Partial Public Class Frm_ExcelUtility
         Try
             ' Both queries are deferred. The filter, the ordering and the projection run only when
             ' the loops below enumerate them, so any error they raise is caught inside this Try.
-            matchingRows = _sourceTable.AsEnumerable().Where(New Func(Of DataRow, Boolean)(AddressOf amountFilter.Matches)).OrderBy(New Func(Of DataRow, Integer)(AddressOf DelegateCache.Instance.ReadSerialCode)).Select(New Func(Of DataRow, DataRow)(AddressOf DelegateCache.Instance.BearRow))
+            matchingRows = _sourceTable.AsEnumerable().Where(New Func(Of DataRow, Boolean)(AddressOf challanFilter.Matches)).OrderBy(New Func(Of DataRow, Integer)(AddressOf DelegateCache.Instance.ReadSerialCode)).Select(New Func(Of DataRow, DataRow)(AddressOf DelegateCache.Instance.BearRow))
             zeroAmountRows = _sourceTable.AsEnumerable().Where(New Func(Of DataRow, Boolean)(AddressOf DelegateCache.Instance.IsOtherKindZeroAmount)).Select(New Func(Of DataRow, DataRow)(AddressOf DelegateCache.Instance.TraceRow))
 
             For Each zeroRow As DataRow In zeroAmountRows

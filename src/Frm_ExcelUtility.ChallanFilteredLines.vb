@@ -21,8 +21,8 @@ Partial Public Class Frm_ExcelUtility
     Inherits System.Windows.Forms.Form
 
     Private Function BuildReportText(ByVal CustomerWiseCNo As Double, ByVal section As Double, ByVal Fye As String, ByVal FinYear As Double) As String
-        Dim amountFilter As New AmountRowFilter(Nothing)
-        amountFilter.Amount = CustomerWiseCNo
+        Dim challanFilter As New ChallanRowFilter(Nothing)
+        challanFilter.ChallanNo = CustomerWiseCNo
         Dim sb As New StringBuilder
         Dim fso As New Scripting.FileSystemObject
 
@@ -47,7 +47,7 @@ Partial Public Class Frm_ExcelUtility
         Try
             ' The query is deferred and runs when the loop below reads it. Rows come sorted by
             ' serial number, then by ordinal, so output order does not depend on table order.
-            orderedRows = _sourceTable.AsEnumerable().Where(New Func(Of DataRow, Boolean)(AddressOf amountFilter.Matches)).OrderBy(New Func(Of DataRow, Integer)(AddressOf DelegateCache.Instance.ReadSerialNumber)).ThenBy(New Func(Of DataRow, Integer)(AddressOf DelegateCache.Instance.ReadOrdinal)).Select(New Func(Of DataRow, DataRow)(AddressOf DelegateCache.Instance.DeliverRow))
+            orderedRows = _sourceTable.AsEnumerable().Where(New Func(Of DataRow, Boolean)(AddressOf challanFilter.Matches)).OrderBy(New Func(Of DataRow, Integer)(AddressOf DelegateCache.Instance.ReadSerialNumber)).ThenBy(New Func(Of DataRow, Integer)(AddressOf DelegateCache.Instance.ReadOrdinal)).Select(New Func(Of DataRow, DataRow)(AddressOf DelegateCache.Instance.DeliverRow))
 
             zeroAmountRows = _sourceTable.AsEnumerable().Where(New Func(Of DataRow, Boolean)(AddressOf DelegateCache.Instance.IsKindOneOrTwoZeroAmount)).Select(New Func(Of DataRow, DataRow)(AddressOf DelegateCache.Instance.LeadRow))
 
