@@ -187,7 +187,7 @@ Partial Public Class Frm_ExcelUtility
                 sb.Append("" & TextHelper.GetSeparator())
             End If
 
-            ' B10 is mapped to a category code and formatted to width 2. The same value is written
+            ' B10 is mapped to a state code and formatted to width 2. The same value is written
             ' again further on for some codes.
             sb.Append(StripDisallowedChars(AppStartup.FormatAmountToWidth(AppStartup.GetStateCode(Trim(Trim(AppStartup.DataSheet.Cells(9, 1).Value.ToString()))), 2)) & TextHelper.GetSeparator())
 
@@ -369,7 +369,7 @@ Partial Public Class Frm_ExcelUtility
                 sb.Append("" & TextHelper.GetSeparator())
             ElseIf AppStartup.ActiveWorkItem.ReportName = StringDecoder.ReadString(62722) Then
                 If AppStartup.ActiveWorkItem.Code = StringDecoder.ReadString(34677) Or AppStartup.ActiveWorkItem.Code = StringDecoder.ReadString(34686) Or AppStartup.ActiveWorkItem.Code = StringDecoder.ReadString(34826) Or AppStartup.ActiveWorkItem.Code = StringDecoder.ReadString(955) Then
-                    ' This repeats the B10 category code written earlier, and only for these four
+                    ' This repeats the B10 state code written earlier, and only for these four
                     ' codes.
                     sb.Append(AppStartup.FormatAmountToWidth(AppStartup.GetStateCode(Trim(Trim(AppStartup.DataSheet.Cells(9, 1).Value.ToString()))), 2) & TextHelper.GetSeparator())
                 Else

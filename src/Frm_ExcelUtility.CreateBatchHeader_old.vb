@@ -164,7 +164,7 @@ Partial Public Class Frm_ExcelUtility
             bh.Append("" & TextHelper.NewLine())
         End If
 
-        ' The category code from the cell in row 9 is mapped and formatted to width 2. The same
+        ' The cell in row 9 is mapped to its state code and formatted to width 2. The same
         ' expression is written again later for certain Code values.
         bh.Append(AppStartup.FormatAmountToWidth(AppStartup.GetStateCode(Trim(Trim(AppStartup.DataSheet.Cells(9, 1).Value.ToString()))), 2) & TextHelper.NewLine())
 
@@ -191,7 +191,7 @@ Partial Public Class Frm_ExcelUtility
         bh.Append(Trim(AppStartup.DataSheet.Cells(15, 1).Value.ToString()) & TextHelper.NewLine())
 
         ' Each branch writes ten lines. The middle branch writes seven work-item values, a
-        ' formatted category code, Notes and Period.
+        ' formatted state code, Notes and Period.
         If strType = StringDecoder.ReadString(17449) Or strType = StringDecoder.ReadString(83734) Or strType = StringDecoder.ReadString(83739) Then
             bh.Append("" & TextHelper.NewLine())
             bh.Append("" & TextHelper.NewLine())
@@ -347,7 +347,7 @@ Partial Public Class Frm_ExcelUtility
         If strType = StringDecoder.ReadString(17449) Or strType = StringDecoder.ReadString(83734) Or strType = StringDecoder.ReadString(83739) Then
             bh.Append("" & TextHelper.NewLine())
         ElseIf AppStartup.ActiveWorkItem.ReportName = StringDecoder.ReadString(62722) Then
-            ' The category code is written again only for these four Code values.
+            ' The state code is written again only for these four Code values.
             If AppStartup.ActiveWorkItem.Code = StringDecoder.ReadString(34677) Or AppStartup.ActiveWorkItem.Code = StringDecoder.ReadString(34686) Or AppStartup.ActiveWorkItem.Code = StringDecoder.ReadString(34826) Or AppStartup.ActiveWorkItem.Code = StringDecoder.ReadString(955) Then
                 bh.Append(AppStartup.FormatAmountToWidth(AppStartup.GetStateCode(Trim(Trim(AppStartup.DataSheet.Cells(9, 1).Value.ToString()))), 2) & TextHelper.NewLine())
             Else
