@@ -13,7 +13,7 @@ Partial Public Class Frm_ExcelUtility
         End If
     End Function
 
-    Private Function IsNaOrSevenDigits(ByVal cellValue As String) As Boolean
+    Private Function IsPlaceholderOrSevenDigits(ByVal cellValue As String) As Boolean
         ' Only these exact spellings count as placeholders. Any other value needs exactly seven
         ' digits.
         If cellValue = "NA" Or cellValue = "0" Or cellValue = "na" Then

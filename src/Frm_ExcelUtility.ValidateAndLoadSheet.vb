@@ -214,7 +214,7 @@ Partial Public Class Frm_ExcelUtility
                                     ' comparing. The cell itself is rewritten upper-case at the
                                     ' end of this case.
                                     strSectionCode = AppStartup.SummarySheet.Cells(i, ExcelCol).DisplayText.ToString
-                                    If Not IsNaOrSevenDigits(Strings.UCase(TextHelper.ToText(AppStartup.SummarySheet.Cells(i, ExcelCol).DisplayText))) Then
+                                    If Not IsPlaceholderOrSevenDigits(Strings.UCase(TextHelper.ToText(AppStartup.SummarySheet.Cells(i, ExcelCol).DisplayText))) Then
                                         AppStartup.SummarySheet.Cells(i, ExcelCol).FillColor = System.Drawing.Color.Red
                                         AddErrorListItem(StringDecoder.ReadString(29541), i + 1, AppStartup.SummarySheet.Cells(i, ExcelCol).DisplayText.ToString, StringDecoder.ReadString(68722), AppStartup.SummarySheet.Cells(i, ExcelCol).GetReferenceA1.ToString, StringDecoder.ReadString(21330))
                                     End If

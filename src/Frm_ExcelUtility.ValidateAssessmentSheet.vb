@@ -202,7 +202,7 @@ Partial Public Class Frm_ExcelUtility
                                     ' The value is normalised before the check, so the check and
                                     ' every later column see the trimmed, uppercased text.
                                     SummarySheet.Cells(row, col).SetValue(Trim(SummarySheet.Cells(row, col).DisplayText.ToString).ToUpper)
-                                    If Not IsNaOrSevenDigits(UCase(TextHelper.ToText(SummarySheet.Cells(row, col).DisplayText))) Then
+                                    If Not IsPlaceholderOrSevenDigits(UCase(TextHelper.ToText(SummarySheet.Cells(row, col).DisplayText))) Then
                                         SummarySheet.Cells(row, col).FillColor = Color.Red
                                         AddErrorListItem(StringDecoder.ReadString(30733), row + 1, SummarySheet.Cells(row, col).DisplayText.ToString, "Invalid Designation Code", SummarySheet.Cells(row, col).GetReferenceA1.ToString, StringDecoder.ReadString(21330))
                                     End If

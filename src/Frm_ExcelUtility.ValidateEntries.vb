@@ -52,7 +52,7 @@ Partial Public Class Frm_ExcelUtility
                         ' the pattern check.
                         If Not (UCase(Trim(AppStartup.DataSheet.Cells(rr, Col_Int1).DisplayText.ToString)) = "" Or UCase(Trim(AppStartup.DataSheet.Cells(rr, Col_Int1).DisplayText.ToString)) = StringDecoder.ReadString(65482)) Then
                             If Trim(AppStartup.DataSheet.Cells(rr, Col_Int1).DisplayText.ToString) <> "" Then
-                                If IsNaOrSevenDigits(AppStartup.DataSheet.Cells(rr, Col_Int1).DisplayText.ToString) = False Then
+                                If IsPlaceholderOrSevenDigits(AppStartup.DataSheet.Cells(rr, Col_Int1).DisplayText.ToString) = False Then
                                     '---error for row value 
                                     AppStartup.DataSheet.Cells(rr, Col_Int1).FillColor = Color.Red
                                     AddErrorListItem(StringDecoder.ReadString(32983), rr + 1, AppStartup.SummarySheet.Cells(rr, Col_Int1).DisplayText.ToString, StringDecoder.ReadString(65503), AppStartup.SummarySheet.Cells(rr, Col_Int1).GetReferenceA1.ToString, StringDecoder.ReadString(21330))
@@ -153,7 +153,7 @@ Partial Public Class Frm_ExcelUtility
                         ' Row 17 also checks column C. Its fill is reset here because its own pass
                         ' only reset column B.
                         AppStartup.DataSheet.Cells(rr, 2).FillColor = Color.White
-                        If IsNaOrSevenDigits(AppStartup.DataSheet.Cells(rr, 2).DisplayText.ToString) = False Then
+                        If IsPlaceholderOrSevenDigits(AppStartup.DataSheet.Cells(rr, 2).DisplayText.ToString) = False Then
                             AppStartup.DataSheet.Cells(rr, 2).FillColor = Color.Red
                             AddErrorListItem(StringDecoder.ReadString(32446), rr + 1, AppStartup.SummarySheet.Cells(rr, 2).DisplayText.ToString, StringDecoder.ReadString(66244), AppStartup.SummarySheet.Cells(rr, 2).GetReferenceA1.ToString, StringDecoder.ReadString(21330))
                         End If

@@ -55,10 +55,10 @@ Partial Public Class Frm_ExcelUtility
                         AppStartup.DataSheet.Cells(l_int_ErrNo1, l_int_ErrRow).SetValue(AppStartup.PeriodText)
                     Case Is = 1
                         ' A blank cell or one specific value skips the pattern check. Any
-                        ' other text must pass IsNaOrSevenDigits.
+                        ' other text must pass IsPlaceholderOrSevenDigits.
                         If Not (UCase(Trim(AppStartup.DataSheet.Cells(l_int_ErrNo1, l_int_ErrRow).DisplayText.ToString)) = "" Or UCase(Trim(AppStartup.DataSheet.Cells(l_int_ErrNo1, l_int_ErrRow).DisplayText.ToString)) = StringDecoder.ReadString(65482)) Then
                             If Trim(AppStartup.DataSheet.Cells(l_int_ErrNo1, l_int_ErrRow).DisplayText.ToString) <> "" Then
-                                If Not IsNaOrSevenDigits(AppStartup.DataSheet.Cells(l_int_ErrNo1, l_int_ErrRow).DisplayText.ToString) Then
+                                If Not IsPlaceholderOrSevenDigits(AppStartup.DataSheet.Cells(l_int_ErrNo1, l_int_ErrRow).DisplayText.ToString) Then
                                     AppStartup.DataSheet.Cells(l_int_ErrNo1, l_int_ErrRow).FillColor = Color.Red
                                     AddErrorListItem(StringDecoder.ReadString(32983), l_int_ErrNo1 + 1, AppStartup.SummarySheet.Cells(l_int_ErrNo1, l_int_ErrRow).DisplayText.ToString, StringDecoder.ReadString(65503), AppStartup.SummarySheet.Cells(l_int_ErrNo1, l_int_ErrRow).GetReferenceA1().ToString, StringDecoder.ReadString(21330))
                                 End If
@@ -162,10 +162,10 @@ Partial Public Class Frm_ExcelUtility
                             AddErrorListItem(StringDecoder.ReadString(32983), l_int_ErrNo1 + 1, AppStartup.SummarySheet.Cells(l_int_ErrNo1, l_int_ErrRow).DisplayText.ToString, StringDecoder.ReadString(66151), AppStartup.SummarySheet.Cells(l_int_ErrNo1, l_int_ErrRow).GetReferenceA1().ToString, StringDecoder.ReadString(21330))
                         End If
 
-                        ' Row 17 also checks column C with IsNaOrSevenDigits and then
+                        ' Row 17 also checks column C with IsPlaceholderOrSevenDigits and then
                         ' writes that cell back trimmed and upper-cased.
                         AppStartup.DataSheet.Cells(l_int_ErrNo1, 2).FillColor = Color.White
-                        If Not IsNaOrSevenDigits(AppStartup.DataSheet.Cells(l_int_ErrNo1, 2).DisplayText.ToString) Then
+                        If Not IsPlaceholderOrSevenDigits(AppStartup.DataSheet.Cells(l_int_ErrNo1, 2).DisplayText.ToString) Then
                             AppStartup.DataSheet.Cells(l_int_ErrNo1, 2).FillColor = Color.Red
                             AddErrorListItem(StringDecoder.ReadString(32983), l_int_ErrNo1 + 1, AppStartup.SummarySheet.Cells(l_int_ErrNo1, 2).DisplayText.ToString, StringDecoder.ReadString(66244), AppStartup.SummarySheet.Cells(l_int_ErrNo1, 2).GetReferenceA1().ToString, StringDecoder.ReadString(21330))
                         End If

@@ -57,7 +57,7 @@ Partial Public Class Frm_ExcelUtility
                         If Not (UCase(Trim(DataSheet.Cells(rowIndex, columnIndex).DisplayText.ToString)) = "" Or UCase(Trim(DataSheet.Cells(rowIndex, columnIndex).DisplayText.ToString)) = StringDecoder.ReadString(65482)) Then
 
                             If Trim(DataSheet.Cells(rowIndex, columnIndex).DisplayText.ToString) <> "" Then
-                                If IsNaOrSevenDigits(DataSheet.Cells(rowIndex, columnIndex).DisplayText.ToString) = False Then
+                                If IsPlaceholderOrSevenDigits(DataSheet.Cells(rowIndex, columnIndex).DisplayText.ToString) = False Then
                                     DataSheet.Cells(rowIndex, columnIndex).FillColor = Color.Red
                                     AddErrorListItem(StringDecoder.ReadString(32983), rowIndex + 1, SummarySheet.Cells(rowIndex, columnIndex).DisplayText.ToString(), StringDecoder.ReadString(65503), SummarySheet.Cells(rowIndex, columnIndex).GetReferenceA1.ToString(), StringDecoder.ReadString(21330))
                                 End If
@@ -182,7 +182,7 @@ Partial Public Class Frm_ExcelUtility
 
                         ' Column C is set back to white only when it passes. A failing value stays
                         ' red with an error entry.
-                        If IsNaOrSevenDigits(DataSheet.Cells(rowIndex, 2).DisplayText.ToString) = False Then
+                        If IsPlaceholderOrSevenDigits(DataSheet.Cells(rowIndex, 2).DisplayText.ToString) = False Then
                             DataSheet.Cells(rowIndex, 2).FillColor = Color.Red
                             AddErrorListItem(StringDecoder.ReadString(32983), rowIndex + 1, SummarySheet.Cells(rowIndex, 2).DisplayText.ToString, StringDecoder.ReadString(66244), SummarySheet.Cells(rowIndex, 2).GetReferenceA1.ToString, StringDecoder.ReadString(21330))
                         Else

@@ -164,7 +164,7 @@ Partial Public Class Frm_ExcelUtility
                                     If AppStartup.SummarySheet.Cells.Item(i, j).FillColor.ToKnownColor.ToString.ToUpper = CommonConfig.EXCEL_COLOR_WHITE Then
                                         AppStartup.SummarySheet.Cells.Item(i, j).FillColor = Color.White
                                     End If
-                                    If Not IsNaOrSevenDigits(UCase(TextHelper.ToText(AppStartup.SummarySheet.Cells.Item(i, j).DisplayText))) Then
+                                    If Not IsPlaceholderOrSevenDigits(UCase(TextHelper.ToText(AppStartup.SummarySheet.Cells.Item(i, j).DisplayText))) Then
                                         AppStartup.SummarySheet.Cells.Item(i, j).FillColor = Color.Red
                                         Call AddErrorListItem("Sheet2" _
                                                               , i + 1 _

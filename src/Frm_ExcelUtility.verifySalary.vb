@@ -71,7 +71,7 @@ Partial Public Class Frm_ExcelUtility
 
                             Case 1
 
-                                If Not IsNaOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(i, j).DisplayText))) Then
+                                If Not IsPlaceholderOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(i, j).DisplayText))) Then
                                     AppStartup.ArchiveSheet.Cells(i, j).FillColor = Color.Red
                                     AddErrorListItem(StringDecoder.ReadString(29700), i + 1, AppStartup.ArchiveSheet.Cells(i, j).DisplayText.ToString, StringDecoder.ReadString(68722), AppStartup.ArchiveSheet.Cells(i, j).GetReferenceA1.ToString, StringDecoder.ReadString(21330))
                                 End If

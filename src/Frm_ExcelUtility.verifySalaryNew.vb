@@ -100,7 +100,7 @@ Partial Public Class Frm_ExcelUtility
                                 End If
 
                             Case 1
-                                If (Not IsNaOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(row, col).DisplayText)))) Then
+                                If (Not IsPlaceholderOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(row, col).DisplayText)))) Then
                                     AppStartup.ArchiveSheet.Cells(row, col).FillColor = Color.Red
 
                                     AddErrorListItem("Details", row + 1, AppStartup.ArchiveSheet.Cells(row, col).DisplayText.ToString, "OPD/Hospitalisation", AppStartup.ArchiveSheet.Cells(row, col).GetReferenceA1.ToString, "Monthly")
@@ -351,7 +351,7 @@ Partial Public Class Frm_ExcelUtility
                                     If (UCase(cellsValues) = "ADDITION" AndAlso Val(ValueChk) > 0) Then
                                         ' These names are matched exactly and case-sensitively. A
                                         ' listed name is flagged here whatever
-                                        ' IsNaOrSevenDigits later returns.
+                                        ' IsPlaceholderOrSevenDigits later returns.
                                         If (salaryCell = "OPD" Or salaryCell = "Hospitalisation" Or salaryCell = "Maternity") Then
 
                                             AppStartup.ArchiveSheet.Cells(row, col).FillColor = Color.Red
@@ -374,7 +374,7 @@ Partial Public Class Frm_ExcelUtility
                                         If (salaryCell <> "") Then
                                             If (salaryCell <> "Provident Fund" And salaryCell <> "Superannuation" And salaryCell <> "Gratuity") Then
 
-                                                If (IsNaOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(row, col).DisplayText)))) = False Then
+                                                If (IsPlaceholderOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(row, col).DisplayText)))) = False Then
 
                                                     AppStartup.ArchiveSheet.Cells(row, col).FillColor = Color.Red
 
@@ -431,7 +431,7 @@ Partial Public Class Frm_ExcelUtility
 
                                             If (salaryCell <> "") Then
                                                 If (salaryCell <> "Provident Fund" And salaryCell <> "Superannuation" And salaryCell <> "Gratuity") Then
-                                                    If (IsNaOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(row, col).DisplayText))) = False) Then
+                                                    If (IsPlaceholderOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(row, col).DisplayText))) = False) Then
                                                         AppStartup.ArchiveSheet.Cells(row, col).FillColor = Color.Red
 
 
@@ -489,7 +489,7 @@ Partial Public Class Frm_ExcelUtility
                                             If (salaryCell <> "") Then
                                                 If (salaryCell <> "Provident Fund" And salaryCell <> "Superannuation" And salaryCell <> "Gratuity") Then
                                                     Dim bens As String = TextHelper.ToText(AppStartup.ArchiveSheet.Cells(row, col).DisplayText)
-                                                    If (IsNaOrSevenDigits(UCase(bens)) = False) Then
+                                                    If (IsPlaceholderOrSevenDigits(UCase(bens)) = False) Then
                                                         AppStartup.ArchiveSheet.Cells(row, col).FillColor = Color.Red
 
                                                         AddErrorListItem("Details", row + 1, AppStartup.ArchiveSheet.Cells(row, col).DisplayText.ToString, "OPD/Hospitalisation", AppStartup.ArchiveSheet.Cells(row, col).GetReferenceA1.ToString, "Monthly")
@@ -539,7 +539,7 @@ Partial Public Class Frm_ExcelUtility
 
                                             If (salaryCell <> "") Then
                                                 If (salaryCell <> "Provident Fund" And salaryCell <> "Superannuation" And salaryCell <> "Gratuity") Then
-                                                    If Not IsNaOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(row, col).DisplayText))) Then
+                                                    If Not IsPlaceholderOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(row, col).DisplayText))) Then
                                                         AppStartup.ArchiveSheet.Cells(row, col).FillColor = Color.Red
 
                                                         AddErrorListItem("Details", row + 1, AppStartup.ArchiveSheet.Cells(row, col).DisplayText.ToString, "OPD/Hospitalisation", AppStartup.ArchiveSheet.Cells(row, col).GetReferenceA1.ToString, "Monthly")
@@ -644,7 +644,7 @@ Partial Public Class Frm_ExcelUtility
                                         If (Val(ValueChk) > 0) Then
                                             If (salaryCell <> "") Then
                                                 If (salaryCell <> "Provident Fund" And salaryCell <> "Superannuation" And salaryCell <> "Gratuity") Then
-                                                    If Not IsNaOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(row, col).DisplayText))) Then
+                                                    If Not IsPlaceholderOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(row, col).DisplayText))) Then
                                                         AppStartup.ArchiveSheet.Cells(row, col).FillColor = Color.Red
 
                                                         AddErrorListItem("Details", row + 1, AppStartup.ArchiveSheet.Cells(row, col).DisplayText.ToString, "Additions", AppStartup.ArchiveSheet.Cells(row, col).GetReferenceA1.ToString, "Monthly")
@@ -687,7 +687,7 @@ Partial Public Class Frm_ExcelUtility
                                         If (Val((ValueChk)) > 1) Then
                                             If (salaryCell <> "") Then
                                                 If (salaryCell <> "Provident Fund" And salaryCell <> "Superannuation" And salaryCell <> "Gratuity") Then
-                                                    If Not IsNaOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(row, col).DisplayText))) Then
+                                                    If Not IsPlaceholderOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(row, col).DisplayText))) Then
                                                         AppStartup.ArchiveSheet.Cells(row, col).FillColor = Color.Red
 
                                                         AddErrorListItem("Details", row + 1, AppStartup.ArchiveSheet.Cells(row, col).DisplayText.ToString, "Additions", AppStartup.ArchiveSheet.Cells(row, col).GetReferenceA1.ToString, "Monthly")
@@ -732,7 +732,7 @@ Partial Public Class Frm_ExcelUtility
                                         If (Val(ValueChk) > 1) Then
                                             If (salaryCell <> "") Then
                                                 If (salaryCell <> "Provident Fund" And salaryCell <> "Superannuation" And salaryCell <> "Gratuity") Then
-                                                    If Not IsNaOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(row, col).DisplayText))) Then
+                                                    If Not IsPlaceholderOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(row, col).DisplayText))) Then
                                                         AppStartup.ArchiveSheet.Cells(row, col).FillColor = Color.Red
 
                                                         AddErrorListItem("Details", row + 1, AppStartup.ArchiveSheet.Cells(row, col).DisplayText.ToString, "Additions", AppStartup.ArchiveSheet.Cells(row, col).GetReferenceA1.ToString, "Monthly")
@@ -780,7 +780,7 @@ Partial Public Class Frm_ExcelUtility
                                         If (Val(ValueChk) > 1) Then
                                             If (salaryCell <> "") Then
                                                 If (salaryCell <> "Provident Fund" And salaryCell <> "Superannuation" And salaryCell <> "Gratuity") Then
-                                                    If Not IsNaOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(row, col).DisplayText))) Then
+                                                    If Not IsPlaceholderOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(row, col).DisplayText))) Then
                                                         AppStartup.ArchiveSheet.Cells(row, col).FillColor = Color.Red
 
                                                         AddErrorListItem("Details", row + 1, AppStartup.ArchiveSheet.Cells(row, col).DisplayText.ToString, "Additions", AppStartup.ArchiveSheet.Cells(row, col).GetReferenceA1.ToString, "Monthly")

@@ -87,7 +87,7 @@ Partial Public Class Frm_ExcelUtility
                                 ' check, so the sheet keeps it whether or not the check
                                 ' passes.
                                 AppStartup.ArchiveSheet.Cells(cntRow, cntCol).SetValue(Trim(AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText.ToString()).ToUpper())
-                                If Not IsNaOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText))) Then
+                                If Not IsPlaceholderOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText))) Then
                                     AppStartup.ArchiveSheet.Cells(cntRow, cntCol).FillColor = Color.Red
                                     AddErrorListItem("Main", cntRow + 1, AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText.ToString(), StringDecoder.ReadString(68722), AppStartup.ArchiveSheet.Cells(cntRow, cntCol).GetReferenceA1().ToString(), "No data")
                                 End If
@@ -374,7 +374,7 @@ Partial Public Class Frm_ExcelUtility
                                             ' and must not be one of the three marital status
                                             ' texts. A non-blank value that is not one of the
                                             ' three relief types must also pass
-                                            ' IsNaOrSevenDigits.
+                                            ' IsPlaceholderOrSevenDigits.
                                             If PINstr = "SINGLE" Or PINstr = "MARRIED - Spouse NOT working" Or PINstr = "MARRIED - Spouse working" Then
                                                 AppStartup.ArchiveSheet.Cells(cntRow, cntCol).FillColor = Color.Red
                                                 AddErrorListItem("Main", cntRow + 1, AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText.ToString(), StringDecoder.ReadString(70967), AppStartup.ArchiveSheet.Cells(cntRow, cntCol).GetReferenceA1().ToString(), "No data")
@@ -388,7 +388,7 @@ Partial Public Class Frm_ExcelUtility
                                                 If PINstr <> "Single Individual claiming Personal Relief ONLY" Then
                                                     If PINstr <> "Spouse Individual" Then
                                                         If PINstr <> "Disabled Individual" Then
-                                                            If Not IsNaOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText))) Then
+                                                            If Not IsPlaceholderOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText))) Then
                                                                 AppStartup.ArchiveSheet.Cells(cntRow, cntCol).FillColor = Color.Red
                                                                 AddErrorListItem("Main", cntRow + 1, AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText.ToString(), StringDecoder.ReadString(68722), AppStartup.ArchiveSheet.Cells(cntRow, cntCol).GetReferenceA1().ToString(), "No data")
                                                             End If
@@ -436,7 +436,7 @@ Partial Public Class Frm_ExcelUtility
                                             End If
                                             If PINstr <> "" Then
                                                 If PINstr <> "Single Individual claiming Personal Relief ONLY" And PINstr <> "Spouse Individual" And PINstr <> "Disabled Individual" Then
-                                                    If Not IsNaOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText))) Then
+                                                    If Not IsPlaceholderOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText))) Then
                                                         AppStartup.ArchiveSheet.Cells(cntRow, cntCol).FillColor = Color.Red
                                                         AddErrorListItem("Main", cntRow + 1, AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText.ToString(), StringDecoder.ReadString(68722), AppStartup.ArchiveSheet.Cells(cntRow, cntCol).GetReferenceA1().ToString(), "No data")
                                                     End If
@@ -480,7 +480,7 @@ Partial Public Class Frm_ExcelUtility
                                             End If
                                             If PINstr <> "" Then
                                                 If PINstr <> "Single Individual claiming Personal Relief ONLY" And PINstr <> "Spouse Individual" And PINstr <> "Disabled Individual" Then
-                                                    If Not IsNaOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText))) Then
+                                                    If Not IsPlaceholderOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText))) Then
                                                         AppStartup.ArchiveSheet.Cells(cntRow, cntCol).FillColor = Color.Red
                                                         AddErrorListItem("Main", cntRow + 1, AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText.ToString(), StringDecoder.ReadString(68722), AppStartup.ArchiveSheet.Cells(cntRow, cntCol).GetReferenceA1().ToString(), "No data")
                                                     End If
@@ -524,7 +524,7 @@ Partial Public Class Frm_ExcelUtility
                                             End If
                                             If PINstr <> "" Then
                                                 If PINstr <> "Single Individual claiming Personal Relief ONLY" And PINstr <> "Spouse Individual" And PINstr <> "Disabled Individual" Then
-                                                    If Not IsNaOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText))) Then
+                                                    If Not IsPlaceholderOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText))) Then
                                                         AppStartup.ArchiveSheet.Cells(cntRow, cntCol).FillColor = Color.Red
                                                         AddErrorListItem("Main", cntRow + 1, AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText.ToString(), StringDecoder.ReadString(68722), AppStartup.ArchiveSheet.Cells(cntRow, cntCol).GetReferenceA1().ToString(), "No data")
                                                     End If
@@ -600,7 +600,7 @@ Partial Public Class Frm_ExcelUtility
                                             If PINstr <> "" Then
                                                 AppStartup.ArchiveSheet.Cells(cntRow, cntCol).SetValue(Trim(AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText.ToString()).ToUpper())
                                                 If PINstr <> "Single Individual claiming Personal Relief ONLY" And PINstr <> "Spouse Individual" And PINstr <> "Disabled Individual" Then
-                                                    If Not IsNaOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText))) Then
+                                                    If Not IsPlaceholderOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText))) Then
                                                         AppStartup.ArchiveSheet.Cells(cntRow, cntCol).FillColor = Color.Red
                                                         AddErrorListItem("Main", cntRow + 1, AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText.ToString(), StringDecoder.ReadString(71735), AppStartup.ArchiveSheet.Cells(cntRow, cntCol).GetReferenceA1().ToString(), "No data")
                                                     End If
@@ -637,7 +637,7 @@ Partial Public Class Frm_ExcelUtility
                                             If PINstr <> "" Then
                                                 AppStartup.ArchiveSheet.Cells(cntRow, cntCol).SetValue(Trim(AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText.ToString()).ToUpper())
                                                 If PINstr <> "Single Individual claiming Personal Relief ONLY" And PINstr <> "Spouse Individual" And PINstr <> "Disabled Individual" Then
-                                                    If Not IsNaOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText))) Then
+                                                    If Not IsPlaceholderOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText))) Then
                                                         AppStartup.ArchiveSheet.Cells(cntRow, cntCol).FillColor = Color.Red
                                                         AddErrorListItem("Main", cntRow + 1, AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText.ToString(), StringDecoder.ReadString(71735), AppStartup.ArchiveSheet.Cells(cntRow, cntCol).GetReferenceA1().ToString(), "No data")
                                                     End If
@@ -676,7 +676,7 @@ Partial Public Class Frm_ExcelUtility
                                             If PINstr <> "" Then
                                                 AppStartup.ArchiveSheet.Cells(cntRow, cntCol).SetValue(Trim(AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText.ToString()).ToUpper())
                                                 If PINstr <> "Single Individual claiming Personal Relief ONLY" And PINstr <> "Spouse Individual" And PINstr <> "Disabled Individual" Then
-                                                    If Not IsNaOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText))) Then
+                                                    If Not IsPlaceholderOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText))) Then
                                                         AppStartup.ArchiveSheet.Cells(cntRow, cntCol).FillColor = Color.Red
                                                         AddErrorListItem("Main", cntRow + 1, AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText.ToString(), StringDecoder.ReadString(71890), AppStartup.ArchiveSheet.Cells(cntRow, cntCol).GetReferenceA1().ToString(), "No data")
                                                     End If

@@ -70,7 +70,7 @@ Partial Public Class Frm_ExcelUtility
                             ' is stored even when it then fails.
                             AppStartup.ControlSheet.Cells(rowno, colno).SetValue(Trim(AppStartup.ControlSheet.Cells(rowno, colno).DisplayText.ToString).ToUpper)
 
-                            If Not IsNaOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ControlSheet.Cells(rowno, colno).DisplayText))) Then
+                            If Not IsPlaceholderOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ControlSheet.Cells(rowno, colno).DisplayText))) Then
                                 AppStartup.ControlSheet.Cells(rowno, colno).FillColor = System.Drawing.Color.Red
                                 AddErrorListItem(StringDecoder.ReadString(67152), rowno + 1, AppStartup.ControlSheet.Cells(rowno, colno).DisplayText.ToString, StringDecoder.ReadString(68722), AppStartup.ControlSheet.Cells(rowno, colno).GetReferenceA1().ToString, StringDecoder.ReadString(21330))
                             End If
