@@ -57,7 +57,7 @@ Partial Public Class Frm_ExcelUtility
                         Dim firstFilterCellAddress As String = "D5:BC5"
                         ' Column AW is set to text format ("@") from row 5 downward before the
                         ' filter and search run.
-                        CType(AppStartup.SummarySheet.Range("AW5:" + CType((FilterLastRow + 1), String)), DevExpress.Spreadsheet.Formatting).NumberFormat = "@"
+                        CType(AppStartup.SummarySheet.Range("AW5:AW" + CType((FilterLastRow + 1), String)), DevExpress.Spreadsheet.Formatting).NumberFormat = "@"
                         ' Autofilter column 18 counts from A, so it is column S. Rows are kept
                         ' where S equals the amount or is blank. Val turns non-numeric input into
                         ' 0 and reads "12abc" as 12.
