@@ -28,9 +28,9 @@ Partial Public Class Frm_ExcelUtility
     End Sub
 
     Private Sub FilterAndHighlightMatches(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DeleteAllWithinchallanMainMenu.Click
-        ' The amount prompt appears only when DownloadUrl is neither "GOODS" nor "Goods", and it
-        ' appears before any register branch is chosen.
-        If Not (AppStartup.DownloadUrl = "GOODS" Or AppStartup.DownloadUrl = "Goods") Then
+        ' The amount prompt appears only for the exact uppercase values "GOODS" and "SERVICE", and
+        ' it appears before any register branch is chosen.
+        If AppStartup.DownloadUrl = "GOODS" Or AppStartup.DownloadUrl = "SERVICE" Then
             Dim challan As String = InputBox("Amount", "Within Challan")
             If String.IsNullOrWhiteSpace(challan) Then Exit Sub
             Dim updateStarted As Boolean = False

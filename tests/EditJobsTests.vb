@@ -410,4 +410,21 @@ Public Class EditJobsTests
         End Sub)
     End Sub
 
+    ' Delete all within a challan, GOODS: the main menu's item asks for the amount and, in
+    ' SALES_REGISTER, rows whose column S holds it lose their amounts and get "NO" in AB; the sheet
+    ' repaints again.
+    <Fact>
+    Public Sub DeleteAllWithinChallan_Goods()
+        WithWindow("GOODS", Sub(f, a)
+            Dim ws = Go(f, "SALES_REGISTER", 5, 1)
+            For r = 5 To 6
+                ws.Cells(r, 5).SetValue(100 * r) : ws.Cells(r, 18).SetValue(r - 4)
+            Next
+            MainWindow.Click(f.DeleteAllWithinchallanMainMenu)
+            Assert.True(a.Saw("Data deleted Sucessfully !"), String.Join("; ", a.Seen))
+            Assert.Equal({"", "NO", "600", ""}, {Cell(f, "SALES_REGISTER", 5, 5), Cell(f, "SALES_REGISTER", 5, 27), Cell(f, "SALES_REGISTER", 6, 5), Cell(f, "SALES_REGISTER", 6, 27)})
+            Assert.False(CType(f.SpreadsheetControl1.Document, DevExpress.Utils.IBatchUpdateable).IsUpdateLocked)
+        End Sub, "1")
+    End Sub
+
 End Class
