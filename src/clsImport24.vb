@@ -87,7 +87,7 @@ Public Class clsImport24
         ' DD, TOD, TSD, TCD, CCD), and 2 the batch number. Lines of any other type are ignored.
         While srFileRead.EndOfStream = False
 
-            strSplitItem = Split(srFileRead.ReadLine, Chr(13), ,
+            strSplitItem = Split(srFileRead.ReadLine, StringDecoder.ReadString(206), ,
             CompareMethod.Text)
 
             If strSplitItem(1) = "BD" Then

@@ -246,4 +246,17 @@ Public Class StartJobsTests
             Assert.True(Activation.AppStartup.AboutForm.IsDisposed OrElse Not Activation.AppStartup.AboutForm.Visible)
         End Sub)
     End Sub
+
+    ' The older importer (clsImport24) splits each line of a return on the fields' separator: the
+    ' deductor's line gives its PAN, TAN and quarter.
+    <Fact>
+    Public Sub Import24_ReadsTheFieldsOfALine()
+        Dim txt = New ReturnFile(TypeExcel).Add("BD", 16, 2, "ABCPE1000F", 4, Tan, 9, "Q4").Save(Path.Combine(TestFiles.NewDir(), "return.txt"))
+        Dim imp As New Global.ExcelTestVB.clsImport24()
+        Using sr As New StreamReader(txt)
+            imp.GetType().GetMethod("dataImport", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(imp, {sr})
+        End Using
+        Dim info = CType(imp.GetType().GetField("Companyinfo", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(imp), Activation.RowCounter.EntryRecord)
+        Assert.Equal({"ABCPE1000F", Tan, "Q4"}, {info.Deductorpan, info.DeductorTAN, info.Quarter})
+    End Sub
 End Class
