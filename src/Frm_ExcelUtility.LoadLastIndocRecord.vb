@@ -74,8 +74,7 @@ Partial Public Class Frm_ExcelUtility
                         .SAD_Box_43 = AppStartup.ReportSheet.Cells(iIndocCount, 23).DisplayText
                         .Commodity_Code = AppStartup.ReportSheet.Cells(iIndocCount, 24).DisplayText
                         .Document_Type_code = AppStartup.ReportSheet.Cells(iIndocCount, 25).DisplayText
-                        ' Unlike Val, CDbl throws on blank or non-numeric text.
-                        .Quantity = CDbl(AppStartup.ReportSheet.Cells(iIndocCount, 26).DisplayText)
+                        .Quantity = Val(AppStartup.ReportSheet.Cells(iIndocCount, 26).DisplayText)
                         .MVT = AppStartup.ReportSheet.Cells(iIndocCount, 27).DisplayText
                         .Net_Mass = AppStartup.ReportSheet.Cells(iIndocCount, 28).DisplayText
                         .Diverse_Coefficient = AppStartup.ReportSheet.Cells(iIndocCount, 29).DisplayText

@@ -303,4 +303,15 @@ Public Class VerifyJobsTests
             Assert.False(CType(f.SpreadsheetControl1.Document, DevExpress.Utils.IBatchUpdateable).IsUpdateLocked)
         End Sub)
     End Sub
+
+    ' Generate the text file: the last challan's row is copied for the export with a blank quantity
+    ' cell (AA) read as 0.
+    <Fact>
+    Public Sub Generate_LastIndocRecordTakesBlankQuantity()
+        MainWindow.Use(TestWorkbook.Create(Path.Combine(TestFiles.NewDir(), "return.xlsm")), "", TypeExcel, Sub(f, d)
+            f.GetType().GetMethod("LoadLastIndocRecord", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f, Nothing)
+            Assert.Equal("1", Activation.AppStartup.BatchItems(0).Indoc_Index_number)
+            Assert.Equal(0.0, Activation.AppStartup.BatchItems(0).Quantity)
+        End Sub)
+    End Sub
 End Class
