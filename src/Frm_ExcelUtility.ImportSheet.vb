@@ -182,7 +182,7 @@ Partial Public Class Frm_ExcelUtility
                 AppStartup.ActiveWorkItem.Tax = Val(.Cells(33, 1).DisplayText & "")
                 AppStartup.ActiveWorkItem.Discount = Val(.Cells(34, 1).DisplayText & "")
                 AppStartup.ActiveWorkItem.Total = Val(.Cells(35, 1).DisplayText & "")
-                AppStartup.ActiveWorkItem.Currency = Val(.Cells(36, 1).DisplayText & "")
+                AppStartup.ActiveWorkItem.Currency = .Cells(36, 1).DisplayText
                 AppStartup.ActiveWorkItem.Terms = .Cells(37, 1).DisplayText
                 AppStartup.ActiveWorkItem.Method = .Cells(38, 1).DisplayText
                 AppStartup.ActiveWorkItem.Carrier = .Cells(39, 1).DisplayText

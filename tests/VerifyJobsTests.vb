@@ -304,6 +304,19 @@ Public Class VerifyJobsTests
         End Sub)
     End Sub
 
+    ' Generate the text file behind the gate, the header read from the deductor sheet: the second layout
+    ' keeps a currency code written as text (B37).
+    <Fact>
+    Public Sub Generate_HeaderKeepsCurrencyCodeAndDate()
+        MainWindow.Use(TestWorkbook.Create(Path.Combine(TestFiles.NewDir(), "return.xlsm")), "", TypeExcel, Sub(f, d)
+            Dim load = Sub(name As String) f.GetType().GetMethod(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f, Nothing)
+            Dim doc = f.SpreadsheetControl1.Document
+            doc.Worksheets(T(32446)).Cells(36, 1).SetValue("INR")
+            load("ImportSheet")
+            Assert.Equal("INR", Activation.AppStartup.ActiveWorkItem.Currency)
+        End Sub)
+    End Sub
+
     ' Generate the text file: the last challan's row is copied for the export with a blank quantity
     ' cell (AA) read as 0.
     <Fact>
