@@ -73,7 +73,7 @@ Partial Public Class Frm_ExcelUtility
                 ' Takes the first 4 and last 2 characters, so "1234-56" becomes "123456". With
                 ' fewer than 4 characters the two parts overlap: "123" gives "12323".
                 AppStartup.ActiveWorkItem.Stamp = Microsoft.VisualBasic.Left(.Cells(29, 2).DisplayText, 4) + Microsoft.VisualBasic.Right(.Cells(29, 2).DisplayText, 2)
-                AppStartup.ActiveWorkItem.[Date] = Microsoft.VisualBasic.Left(.Cells(31, 2).DisplayText, 4) + Microsoft.VisualBasic.Right(.Cells(31, 2).DisplayText, 2)
+                AppStartup.ActiveWorkItem.[Date] = .Cells(30, 2).DisplayText
                 AppStartup.ActiveWorkItem.DateText = .Cells(31, 2).DisplayText
                 AppStartup.ActiveWorkItem.Quantity = .Cells(32, 2).DisplayText
                 ' CDbl throws on a blank or non-numeric cell, so the amount fields must hold

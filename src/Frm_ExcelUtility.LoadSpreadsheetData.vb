@@ -59,7 +59,7 @@ Partial Public Class Frm_ExcelUtility
                 ' Keeps the first four and last two characters, so "1234-56" becomes "123456".
                 ' Text shorter than six characters overlaps, so "12345" gives "123445".
                 AppStartup.ActiveWorkItem.Stamp = Strings.Left(.Cells(29, 2).DisplayText, 4) & Strings.Right(.Cells(29, 2).DisplayText, 2)
-                AppStartup.ActiveWorkItem.Date = Strings.Left(.Cells(31, 2).DisplayText, 4) & Strings.Right(.Cells(31, 2).DisplayText, 2)
+                AppStartup.ActiveWorkItem.Date = .Cells(30, 2).DisplayText
                 AppStartup.ActiveWorkItem.DateText = .Cells(31, 2).DisplayText
                 AppStartup.ActiveWorkItem.Quantity = .Cells(32, 2).DisplayText
                 ' CDbl throws on blank or non-numeric text, so each amount cell must hold a number
@@ -75,7 +75,7 @@ Partial Public Class Frm_ExcelUtility
                 AppStartup.ActiveWorkItem.Weight = Val(.Cells(41, 2).DisplayText)
                 AppStartup.ActiveWorkItem.Destination = .Cells(44, 2).DisplayText
                 AppStartup.ActiveWorkItem.Route = .Cells(45, 2).DisplayText
-                ' Built from the same cell as Date above, so both hold the same six characters.
+                ' Built from the DateText cell, as in the other layout.
                 AppStartup.ActiveWorkItem.DateStamp = Strings.Left(.Cells(31, 2).DisplayText, 4) & Strings.Right(.Cells(31, 2).DisplayText, 2)
                 AppStartup.ActiveWorkItem.Reason = .Cells(47, 2).DisplayText
                 AppStartup.ActiveWorkItem.Mode = .Cells(48, 2).DisplayText
