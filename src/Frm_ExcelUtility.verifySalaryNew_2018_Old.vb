@@ -177,7 +177,7 @@ Partial Public Class Frm_ExcelUtility
                                 valTotalG = 0
                                 valTotalH = 0
                                 valTotalG = CalculateTotal(cntRow, cntCol, "U + V")
-                                valTotalH = CalculateTotal(cntRow, cntCol, "U + V ")
+                                valTotalH = CalculateTotal(cntRow, cntCol, "W + X ")
                                 AppStartup.ArchiveSheet.Cells(cntRow, cntCol).SetValue(Val(valTotalG - valTotalH))
                             Case 22
                                 CheckAmountSalary(cntRow, cntCol)

@@ -337,4 +337,18 @@ Public Class VerifyJobsTests
             Assert.Equal(0.0, Activation.AppStartup.BatchItems(0).Quantity)
         End Sub)
     End Sub
+
+    ' Form type S18055 with the salary details, 2019-20: Main's column X (index 23) is written with
+    ' U + V less W + X, so 500, 300 and 100 with X blank give 700, not 0.
+    <Fact>
+    Public Sub Verify_SalaryMain_Column23TakesTheDifference()
+        VerifyEdited(TypeExcel3, Sub(x)
+                                     x.Worksheet(T(31610)).Cell(31, 2).SetValue("2019-20")
+                                     x.Worksheet(T(31610)).Cell(32, 2).SetValue(T(15050))
+                                     Dim m = x.AddWorksheet("Main")
+                                     m.Cell(3, 1).SetValue("1") : m.Cell(3, 4).SetValue("N1")
+                                     m.Cell(3, 21).SetValue(500) : m.Cell(3, 22).SetValue(300) : m.Cell(3, 23).SetValue(100)
+                                 End Sub,
+                     Sub(f, d) Assert.Equal(700.0, Val(Cell(f, "Main", 2, 23))))
+    End Sub
 End Class
