@@ -884,11 +884,11 @@ Partial Public Class Frm_ExcelUtility
                                         End If
 
                                     Else
-                                        If (MonthFormulaValue = "Monthly") Then
+                                        If (MonthFormulaValue = "MONTHLY") Then
                                             AppStartup.ArchiveSheet.Cells(row, col).SetValue("")
                                         End If
 
-                                        If ((MonthFormulaValue <> "") And (MonthFormulaValue <> "Monthly")) Then
+                                        If ((MonthFormulaValue <> "") And (MonthFormulaValue <> "MONTHLY")) Then
                                             AppStartup.ArchiveSheet.Cells(row, col).FillColor = Color.Red
 
                                             AddErrorListItem("Details", row + 1, AppStartup.ArchiveSheet.Cells(row, col).DisplayText.ToString, "Month", AppStartup.ArchiveSheet.Cells(row, col).GetReferenceA1.ToString, "Monthly")
@@ -930,11 +930,11 @@ Partial Public Class Frm_ExcelUtility
                                             End If
                                         End If
                                     Else
-                                        If (MonthFormulaValue = "Monthly") Then
+                                        If (MonthFormulaValue = "MONTHLY") Then
                                             AppStartup.ArchiveSheet.Cells(row, col).SetValue("")
                                         End If
 
-                                        If ((MonthFormulaValue <> "") And (MonthFormulaValue <> "Monthly")) Then
+                                        If ((MonthFormulaValue <> "") And (MonthFormulaValue <> "MONTHLY")) Then
                                             AppStartup.ArchiveSheet.Cells(row, col).FillColor = Color.Red
 
                                             AddErrorListItem("Details", row + 1, AppStartup.ArchiveSheet.Cells(row, col).DisplayText.ToString, "Month", AppStartup.ArchiveSheet.Cells(row, col).GetReferenceA1.ToString, "Monthly")
@@ -970,11 +970,11 @@ Partial Public Class Frm_ExcelUtility
                                             End If
                                         End If
                                     Else
-                                        If (MonthFormulaValue = "Monthly") Then
+                                        If (MonthFormulaValue = "MONTHLY") Then
                                             AppStartup.ArchiveSheet.Cells(row, col).SetValue("")
                                         End If
 
-                                        If ((MonthFormulaValue <> "") And (MonthFormulaValue <> "Monthly")) Then
+                                        If ((MonthFormulaValue <> "") And (MonthFormulaValue <> "MONTHLY")) Then
 
                                             AppStartup.ArchiveSheet.Cells(row, col).FillColor = Color.Red
 
@@ -1013,11 +1013,11 @@ Partial Public Class Frm_ExcelUtility
                                         End If
                                     Else
 
-                                        If (MonthFormulaValue = "Monthly") Then
+                                        If (MonthFormulaValue = "MONTHLY") Then
                                             AppStartup.ArchiveSheet.Cells(row, col).SetValue("")
                                         End If
 
-                                        If ((MonthFormulaValue <> "") And (MonthFormulaValue <> "Monthly")) Then
+                                        If ((MonthFormulaValue <> "") And (MonthFormulaValue <> "MONTHLY")) Then
                                             AppStartup.ArchiveSheet.Cells(row, col).FillColor = Color.Red
 
                                             AddErrorListItem("Details", row + 1, AppStartup.ArchiveSheet.Cells(row, col).DisplayText, "Month", AppStartup.ArchiveSheet.Cells(row, col).GetReferenceA1.ToString, "Monthly")
@@ -1053,11 +1053,11 @@ Partial Public Class Frm_ExcelUtility
                                         End If
                                     Else
 
-                                        If (MonthFormulaValue = "Monthly") Then
+                                        If (MonthFormulaValue = "MONTHLY") Then
                                             AppStartup.ArchiveSheet.Cells(row, col).SetValue("")
                                         End If
 
-                                        If ((MonthFormulaValue <> "") And (MonthFormulaValue <> "Monthly")) Then
+                                        If ((MonthFormulaValue <> "") And (MonthFormulaValue <> "MONTHLY")) Then
                                             AppStartup.ArchiveSheet.Cells(row, col).FillColor = Color.Red
 
                                             AddErrorListItem("Details", row + 1, AppStartup.ArchiveSheet.Cells(row, col).DisplayText.ToString, "Month", AppStartup.ArchiveSheet.Cells(row, col).GetReferenceA1.ToString, "Monthly")
@@ -1090,11 +1090,11 @@ Partial Public Class Frm_ExcelUtility
                                             End If
                                         End If
                                     Else
-                                        If (MonthFormulaValue = "Monthly") Then
+                                        If (MonthFormulaValue = "MONTHLY") Then
                                             AppStartup.ArchiveSheet.Cells(row, col).SetValue("")
                                         End If
 
-                                        If (MonthFormulaValue <> "") And (MonthFormulaValue <> "Monthly") Then
+                                        If (MonthFormulaValue <> "") And (MonthFormulaValue <> "MONTHLY") Then
 
                                             AppStartup.ArchiveSheet.Cells(row, col).FillColor = Color.Red
 
@@ -1147,11 +1147,11 @@ Partial Public Class Frm_ExcelUtility
                                         End If
                                     Else
 
-                                        If (MonthFormulaValue = "Monthly") Then
+                                        If (MonthFormulaValue = "MONTHLY") Then
                                             AppStartup.ArchiveSheet.Cells(row, col).SetValue("")
                                         End If
 
-                                        If ((MonthFormulaValue <> "") And (MonthFormulaValue <> "Monthly")) Then
+                                        If ((MonthFormulaValue <> "") And (MonthFormulaValue <> "MONTHLY")) Then
                                             AppStartup.ArchiveSheet.Cells(row, col).FillColor = Color.Red
 
                                             AddErrorListItem("Details", row + 1, AppStartup.ArchiveSheet.Cells(row, col).DisplayText.ToString, "Month", AppStartup.ArchiveSheet.Cells(row, col).GetReferenceA1.ToString, "Monthly")

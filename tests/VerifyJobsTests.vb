@@ -351,4 +351,30 @@ Public Class VerifyJobsTests
                                  End Sub,
                      Sub(f, d) Assert.Equal(700.0, Val(Cell(f, "Main", 2, 23))))
     End Sub
+
+    ''' <summary>Workbook() as an S18055 return of 2016-17 with the salary details: one checked
+    ''' DEDUCTION row (BH3, AZ3) on the Details sheet, plus the given cells of row 3 as 1-based column,
+    ''' text.</summary>
+    Private Shared Function DetailsRow(ParamArray cells As Object()) As Action(Of ClosedXML.Excel.XLWorkbook)
+        Return Sub(x)
+                   x.Worksheet(T(31610)).Cell(31, 2).SetValue("2016-17")
+                   x.Worksheet(T(31610)).Cell(32, 2).SetValue(T(15050))
+                   Dim m = x.AddWorksheet("Details")
+                   m.Cell(3, 1).SetValue("1") : m.Cell(3, 4).SetValue("N1")
+                   m.Cell(3, 60).SetValue("Verify Salary Calculate") : m.Cell(3, 52).SetValue("DEDUCTION")
+                   For i = 0 To cells.Length - 2 Step 2
+                       m.Cell(3, CInt(cells(i))).SetValue(CStr(cells(i + 1)))
+                   Next
+               End Sub
+    End Function
+
+    ' A month column of a DEDUCTION row holding "Monthly" (BA3) is cleared and not listed as an error.
+    <Fact>
+    Public Sub Verify_SalaryDetails_ClearsMonthlyMonth()
+        VerifyEdited(TypeExcel3, DetailsRow(53, "Monthly"), Sub(f, d)
+                                                                Assert.Equal("", Cell(f, "Details", 2, 52))
+                                                                Assert.False(Red(f, "Details", 2, 52))
+                                                                Assert.DoesNotContain(Errors(f), Function(e) e.Contains("|BA3|"))
+                                                            End Sub)
+    End Sub
 End Class
