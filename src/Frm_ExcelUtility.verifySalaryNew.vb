@@ -40,7 +40,7 @@ Partial Public Class Frm_ExcelUtility
             AppStartup.WriteLog("", "", "")
             AppStartup.ShowWaitMessage("")
             ' This batches the many fill and value changes into one update that ends at EndUpdate
-            ' below.
+            ' below, or at the one in the Catch.
             workbook.BeginUpdate()
             For row = 2 To endRow + 2
 
@@ -1180,6 +1180,7 @@ Partial Public Class Frm_ExcelUtility
             AppStartup.CloseWaitMessage()
             AppStartup.WriteLog("", "", "Details")
         Catch ex As Exception
+            workbook.EndUpdate()
             AppStartup.CloseWaitMessage()
             ' Any exception ends the whole run at the failing cell. Its message is shown and the
             ' rows after it are left unchecked.

@@ -377,4 +377,21 @@ Public Class VerifyJobsTests
                                                                 Assert.DoesNotContain(Errors(f), Function(e) e.Contains("|BA3|"))
                                                             End Sub)
     End Sub
+
+    ' The Details check (verifySalaryNew) on a row whose number of days (AG3) is too large for an
+    ' Integer: it stops with its message and still ends its batch update.
+    <Fact>
+    Public Sub Verify_SalaryDetails_ErrorEndsBatchUpdate()
+        Dim wb = Workbook(badDate:=False)
+        Using x As New ClosedXML.Excel.XLWorkbook(wb)
+            DetailsRow(33, "99999999999")(x)
+            x.Save()
+        End Using
+        MainWindow.Use(wb, "", TypeExcel3, Sub(f, d)
+            Activation.AppStartup.DataSheet = f.SpreadsheetControl1.Document.Worksheets(T(31610))
+            f.verifySalaryNew()
+            Assert.True(d.Saw("overflow"))
+            Assert.False(CType(f.SpreadsheetControl1.Document, DevExpress.Utils.IBatchUpdateable).IsUpdateLocked)
+        End Sub)
+    End Sub
 End Class
