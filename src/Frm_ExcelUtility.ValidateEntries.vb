@@ -10,7 +10,7 @@ Partial Public Class Frm_ExcelUtility
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Checks column B of the first 51 rows of the sheet, plus a few cells in column C. Faulty
+    ''' Checks column B of the first 53 rows of the sheet, plus a few cells in column C. Faulty
     ''' cells are filled red and an entry goes into the error list. Rows 32 to 36 are overwritten
     ''' with computed totals. Any exception stops the remaining rows and skips the closing log
     ''' entry.
@@ -29,7 +29,7 @@ Partial Public Class Frm_ExcelUtility
             ' its own pass. The checks at rows 26 and 27 colour rows 11 to 13, which have already
             ' been reset earlier in the loop. If a check that colours another row were moved above
             ' that row, the reset would wipe its red.
-            For rr = 0 To 50
+            For rr = 0 To 52
                 ' Clears red left by an earlier run. Rows with no Case below get only this reset.
                 AppStartup.DataSheet.Cells(rr, Col_Int1).FillColor = Color.White
 
@@ -222,7 +222,7 @@ Partial Public Class Frm_ExcelUtility
                         AppStartup.DataSheet.Cells(11, Col_Int1).FillColor = Color.White
 
                         ' CDbl throws on a year that is not numeric. That ends the whole pass, so
-                        ' rows 26 to 50 go unchecked. The checks for rows 26 and 27 apply only to
+                        ' rows 26 to 52 go unchecked. The checks for rows 26 and 27 apply only to
                         ' years after 2009.
                         If CDbl(year) > 2009 Then
                             ' At least one of row 26 or row 12 must be filled. Only row 26 is
@@ -302,7 +302,7 @@ Partial Public Class Frm_ExcelUtility
                             If CheckBookEntryForAIN(13) = True Then
                                 If Trim(AppStartup.DataSheet.Cells(rr, Col_Int1).DisplayText.ToString) = "" Then
                                     AppStartup.DataSheet.Cells(rr, Col_Int1).FillColor = Color.Red
-                                    AddErrorListItem(StringDecoder.ReadString(32446), rr + 1, AppStartup.SummarySheet.Cells(rr, Col_Int1).DisplayText.ToString, StringDecoder.ReadString(66651), AppStartup.SummarySheet.Cells(12, Col_Int1).GetReferenceA1.ToString, StringDecoder.ReadString(21330))
+                                    AddErrorListItem(StringDecoder.ReadString(32446), rr + 1, AppStartup.SummarySheet.Cells(rr, Col_Int1).DisplayText.ToString, StringDecoder.ReadString(66651), AppStartup.SummarySheet.Cells(rr, Col_Int1).GetReferenceA1.ToString, StringDecoder.ReadString(21330))
                                 End If
                             End If
                         End If

@@ -394,4 +394,18 @@ Public Class VerifyJobsTests
             Assert.False(CType(f.SpreadsheetControl1.Document, DevExpress.Utils.IBatchUpdateable).IsUpdateLocked)
         End Sub)
     End Sub
+
+    ' Verify behind the gate for a deductor of type S96928 (S32446 B17) with no total on Book Entry:
+    ' the blank B53 is marked red and listed with its own cell.
+    <Fact>
+    Public Sub Verify_ListsBlankRow53()
+        VerifyEdited(TypeExcel, Sub(x)
+                                    x.Worksheet(T(32446)).Cell(17, 2).SetValue(T(96928))
+                                    x.AddWorksheet("Book Entry")
+                                End Sub,
+                     Sub(f, d)
+                         Assert.Equal({T(32446) & "|53||" & T(66651) & "|B53|" & T(21330)}, Errors(f))
+                         Assert.True(Red(f, T(32446), 52, 1))
+                     End Sub)
+    End Sub
 End Class
