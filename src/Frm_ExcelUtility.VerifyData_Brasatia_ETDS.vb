@@ -204,10 +204,11 @@ Partial Class Frm_ExcelUtility
 
         Catch ex As Exception
             ' Ends the control's batch and closes the wait window so neither stays open after a
-            ' failure. The exception is then logged against this form and not rethrown.
+            ' failure. The exception is then logged against this form, shown, and not rethrown.
             Call SpreadsheetControl1.EndUpdate()
             Call AppStartup.CloseWaitMessage()
             Call AppStartup.WriteLog(ex, Me.Name, StringDecoder.ReadString(89023))
+            MsgBox(ex.Message)
         Finally
             ' The workbook's batch ends on every exit once it has begun.
             If batchOpen Then AppStartup.SourceWorkbook.EndUpdate()

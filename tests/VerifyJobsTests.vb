@@ -408,4 +408,13 @@ Public Class VerifyJobsTests
                          Assert.True(Red(f, T(32446), 52, 1))
                      End Sub)
     End Sub
+
+    ' Verify behind the gate, form type S29157, with the year typed as FY19-20 (S31610 B30): the
+    ' checks stop at the year with nothing listed, and the error is shown, not only logged, so the
+    ' run does not pass as clean.
+    <Fact>
+    Public Sub Verify_ShowsErrorThatStopsIt()
+        VerifyEdited(T(29157), Sub(x) x.Worksheet(T(31610)).Cell(30, 2).SetValue("FY19-20"),
+                     Sub(f, d) Assert.Contains(d.Seen, Function(s) s.StartsWith("ExcelTestVB: ") AndAlso s.Contains("""FY19""")))
+    End Sub
 End Class
