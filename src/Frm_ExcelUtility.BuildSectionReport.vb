@@ -67,7 +67,7 @@ Partial Public Class Frm_ExcelUtility
                 field15 = Activation.TextHelper.Suffix() & ""
                 field16 = Activation.TextHelper.Suffix() & ""
                 ' CDate throws if the display text is not a date. Any exception skips the rest of
-                ' the loop, and the function then returns Nothing.
+                ' the loop, the error is shown, and the function then returns Nothing.
                 field17 = Activation.AppStartup.ReplaceText(Activation.AppStartup.ReplaceText(Activation.AppStartup.ReplaceText(CDate(Activation.AppStartup.DataSheet.Cells(30, 1).DisplayText).ToString(Activation.StringDecoder.ReadString(83842)), Activation.StringDecoder.ReadString(356), ""), Activation.StringDecoder.ReadString(17030), ""), Activation.StringDecoder.ReadString(21327), "") & Activation.TextHelper.Suffix()
 
                 ' When DownloadUrl matches this value, field18 comes from the export file's code
@@ -185,7 +185,7 @@ Partial Public Class Frm_ExcelUtility
             BuildSectionReport = reportBuilder.ToString()
 
         Catch ex As Exception
-
+            MsgBox(ex.Message)
         End Try
 
     End Function

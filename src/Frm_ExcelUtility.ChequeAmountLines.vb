@@ -121,13 +121,13 @@ Partial Public Class Frm_ExcelUtility
             End If
 
             ' This hands the last record number used back to the caller. On an exception it is not
-            ' updated and the function returns Nothing.
+            ' updated, the error is shown, and the function returns Nothing.
             LastSerial = recordCount
 
             BuildReportText2 = sb.ToString
 
         Catch ex As Exception
-
+            MsgBox(ex.Message)
         End Try
     End Function
 

@@ -8,9 +8,9 @@ Partial Public Class Frm_ExcelUtility
     ''' <summary>
     ''' Builds one delimited line for each kept row of _sourceTable and writes the lines through
     ''' LicenseValidator.LogWriter in batches. financialYear is a String but is compared with
-    ''' numbers below, so it must hold a numeric year. A non-numeric year throws, and the empty
-    ''' Catch then makes the function return Nothing. startSequence seeds the running sequence, so
-    ''' numbering can continue from an earlier run.
+    ''' numbers below, so it must hold a numeric year. A non-numeric year throws, and the Catch
+    ''' then shows the error and the function returns Nothing. startSequence seeds the running
+    ''' sequence, so numbering can continue from an earlier run.
     ''' </summary>
     Private Function BuildReportText3(ByVal taxAmount As Double, ByVal challanSerial As Double, ByVal financialYear As String, ByVal startSequence As Double) As String
         Dim contents As String
@@ -32,8 +32,8 @@ Partial Public Class Frm_ExcelUtility
         ' Deleted rows are left out here because reading a field of a deleted DataRow throws.
         Dim reportRows = From reportRow In _sourceTable Where reportRow.RowState <> DataRowState.Deleted Select reportRow
 
-        ' An exception from any row ends the whole build. The empty Catch then returns Nothing,
-        ' and batches already written stay written.
+        ' An exception from any row ends the whole build. The Catch then shows the error and
+        ' returns Nothing, and batches already written stay written.
         Try
             For Each r As DataRow In reportRows
 
@@ -442,6 +442,7 @@ Partial Public Class Frm_ExcelUtility
             ' no write has taken.
             BuildReportText3 = output.ToString
         Catch ex As Exception
+            MsgBox(ex.Message)
         End Try
     End Function
 End Class
