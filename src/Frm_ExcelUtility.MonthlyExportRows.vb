@@ -62,10 +62,9 @@ Partial Public Class Frm_ExcelUtility
                 Else
                     StatusValue = "" & TextHelper.Delim()
                 End If
-                ' This field skips Val, so non-numeric or empty text throws here. Fields that go
-                ' through Val become 0.00 instead. GroupDigits is off, so 1234.5 becomes "1234.50"
-                ' and -3 becomes "-3.00".
-                AmountValue = FormatNumber("" & mydataRowlocal(StringDecoder.ReadString(67193)), 2, TriState.True, TriState.False, TriState.False) & TextHelper.Delim()
+                ' As in the other amount fields, Val makes an empty or non-numeric cell 0.00.
+                ' GroupDigits is off, so 1234.5 becomes "1234.50" and -3 becomes "-3.00".
+                AmountValue = FormatNumber(Val("" & mydataRowlocal(StringDecoder.ReadString(67193))), 2, TriState.True, TriState.False, TriState.False) & TextHelper.Delim()
                 Dim intCount As Integer = 0
                 ' Val reads leading digits only, so "12abc" counts as positive. The result ranges
                 ' from 0 to 2.

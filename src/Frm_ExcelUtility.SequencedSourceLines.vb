@@ -192,16 +192,15 @@ Partial Public Class Frm_ExcelUtility
                         .Tax = FormatNumber(Val("" & r(StringDecoder.ReadString(23811))), 2, TriState.True, TriState.False, TriState.False)
                         contents += .Tax & TextHelper.Delimiter
                     Else
-                        ' Unlike the branch above, this formats the raw text without Val. An empty
-                        ' or non-numeric cell therefore throws and ends the build.
-                        .Tax = FormatNumber("" & r(StringDecoder.ReadString(23811)), 2, TriState.True, TriState.False, TriState.False)
+                        ' As in the branch above, an empty or non-numeric cell becomes 0.00.
+                        .Tax = FormatNumber(Val("" & r(StringDecoder.ReadString(23811))), 2, TriState.True, TriState.False, TriState.False)
                         contents += .Tax & TextHelper.Delimiter
                     End If
                     If r(StringDecoder.ReadString(53621)) = StringDecoder.ReadString(50190) Then
                         .Subtotal = ""
                         contents += .Subtotal & TextHelper.Delimiter
                     Else
-                        .Subtotal = FormatNumber("" & r(StringDecoder.ReadString(53457)), 2, TriState.True, TriState.False, TriState.False)
+                        .Subtotal = FormatNumber(Val("" & r(StringDecoder.ReadString(53457))), 2, TriState.True, TriState.False, TriState.False)
                         contents += .Subtotal & TextHelper.Delimiter
                     End If
 

@@ -417,4 +417,54 @@ Public Class VerifyJobsTests
         VerifyEdited(T(29157), Sub(x) x.Worksheet(T(31610)).Cell(30, 2).SetValue("FY19-20"),
                      Sub(f, d) Assert.Contains(d.Seen, Function(s) s.StartsWith("ExcelTestVB: ") AndAlso s.Contains("""FY19""")))
     End Sub
+
+    ' Generate the text file behind the gate: three line builders meet a blank cell. The section
+    ' header (BuildSectionReport) a blank date in S31610 B31, the deductee lines (BuildReportText3)
+    ' a blank date in column S57935, the cheque lines (BuildReportText2) a blank year. Each shows
+    ' the error instead of leaving its lines out unseen. A deductee line whose tax (S23811) is blank
+    ' is written with 0.00, as its other amounts are.
+    <Fact>
+    Public Sub Generate_BuilderErrorsAreShown()
+        MainWindow.Use(Workbook(badDate:=False), "", TypeExcel, Sub(f, d)
+            Dim flags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+            Dim run = Function(name As String, args As Object()) f.GetType().GetMethods(flags).Single(Function(m) m.Name = name AndAlso m.GetParameters().Length = args.Length).Invoke(f, args)
+            Dim txt = Path.Combine(TestFiles.NewDir(), "return.txt")
+            Dim oldSheet = Activation.AppStartup.DataSheet, oldYear = Activation.AppStartup.VersionText, oldWriter = Activation.LicenseValidator.LogWriter
+            Dim rows As New DataTable()
+            For Each n In {15639, 58298, 53621, 24119, 57694, 57719, 58553, 57781, 57764, 57820, 23733, 52717, 58095, 85893, 23811,
+                           53457, 57892, 57849, 57935, 58144, 58011, 57978, 58329, 59163, 59204, 52677, 58709, 59052, 59089, 59126, 59263}
+                rows.Columns.Add(T(n)).DefaultValue = ""
+            Next
+            Dim r = rows.Rows.Add()
+            r(T(15639)) = "0" : r(T(58298)) = "0" : r(T(53621)) = T(52093)
+            Try
+                f.GetType().GetField("_sourceTable", flags).SetValue(f, New DataTable())
+                Activation.AppStartup.DataSheet = f.SpreadsheetControl1.Document.Worksheets(T(31610))
+                Activation.AppStartup.DataSheet.Cells(30, 1).SetValue("")
+                Assert.Null(run("BuildSectionReport", {1.0, New String() {"A"}}))
+                Assert.Contains("'Date'", d.Seen.Single())
+                f.GetType().GetField("_sourceTable", flags).SetValue(f, rows)
+                f.GetType().GetField("_c5Rows", flags).SetValue(f, rows.Select("1 = 0"))
+                Activation.LicenseValidator.LogWriter = New StreamWriter(txt)
+                Assert.Null(run("BuildReportText3", {1.0, 1.0, "2019", 0.0}))
+                Assert.Contains("'Date'", d.Seen.Last())
+                r(T(57935)) = "05/04/2019"
+                Assert.Equal("", run("BuildReportText3", {1.0, 1.0, "2019", 0.0}))
+                Activation.LicenseValidator.LogWriter.Close()
+                Assert.Equal("0.00", File.ReadAllLines(txt).Single().Split({Activation.TextHelper.Delimiter()}, StringSplitOptions.None)(18))
+                Dim cheque As New DataTable()
+                For Each c As String In {"chrDirtyChq", "chrDirectorChq", "cbFilingFor"}
+                    cheque.Columns.Add(c)
+                Next
+                Activation.AppStartup.VersionText = ""
+                Assert.Null(run("BuildReportText2", {5.0, "M", "T", "S", cheque.Rows.Add("100", "", "Q4")}))
+                Assert.Contains("'Double'", d.Seen.Last())
+                Assert.Equal(3, d.Seen.Count)
+            Finally
+                Activation.AppStartup.DataSheet = oldSheet
+                Activation.AppStartup.VersionText = oldYear
+                Activation.LicenseValidator.LogWriter = oldWriter
+            End Try
+        End Sub)
+    End Sub
 End Class
