@@ -428,9 +428,8 @@ Partial Public Class Frm_ExcelUtility
             BuildReport2 = sb.ToString()
         Catch ex As Exception
             AppStartup.CloseWaitMessage()
-            ' writeCount is the number of lines in the current batch, and it is used here as the
-            ' index into HistorySections.
-            MsgBox("Error on mProcessAllowed " & RowCounter.RecordNumber & "Challan No " & AppStartup.HistorySections(CInt(writeCount)).ChallanNo & "Challan Date " & AppStartup.HistorySections(CInt(writeCount)).ChallanDate & " Pls reprocess this month after closing revision form. Error : " & ex.Message)
+            ' The challan shown is the one this call builds lines for, as the caller passed it.
+            MsgBox("Error on mProcessAllowed " & RowCounter.RecordNumber & "Challan No " & targetCode & "Challan Date " & defaultDate & " Pls reprocess this month after closing revision form. Error : " & ex.Message)
         End Try
     End Function
 End Class

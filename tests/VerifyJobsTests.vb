@@ -467,4 +467,37 @@ Public Class VerifyJobsTests
             End Try
         End Sub)
     End Sub
+
+    ' Generate the text file behind the gate: a detail line that cannot be built (BuildReport2, a
+    ' blank reference number) names the challan the lines are built for, not a stored section picked
+    ' by the batch's line count.
+    <Fact>
+    Public Sub Generate_LineErrorNamesItsChallan()
+        Dim wb = TestWorkbook.Create(Path.Combine(TestFiles.NewDir(), "return.xlsm"))
+        Using x As New ClosedXML.Excel.XLWorkbook(wb)
+            x.AddWorksheet("TDS").Cell(1, 1).SetValue("1")
+            x.Save()
+        End Using
+        Dim oldSections = Activation.AppStartup.HistorySections
+        MainWindow.Use(wb, "", TypeExcel, Sub(f, d)
+            Dim flags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+            Dim t As New Data.DataTable()
+            For Each c As String In {"DeducteeCode", "UnitId", "Salary", "Utype", "DeducteeRefNum"}
+                t.Columns.Add(c)
+            Next
+            t.Rows.Add("7", "1", "0", "R", "")
+            f.GetType().GetField("_sourceTable", flags).SetValue(f, t)
+            Dim other(0) As Activation.RowCounter.SheetRow
+            other(0).ChallanNo = "99" : other(0).ChallanDate = "01/01/2000"
+            Activation.AppStartup.HistorySections = other
+            Try
+                f.GetType().GetMethod("BuildReport2", flags, Nothing, {GetType(Double), GetType(Double), GetType(String), GetType(Double), GetType(String)}, Nothing).
+                    Invoke(f, {7.0, 1.0, "2019", 1.0, "05/04/2019"})
+                Ui.Pump(200)
+                Assert.Contains("Challan No 7Challan Date 05/04/2019", d.Seen.Single())
+            Finally
+                Activation.AppStartup.HistorySections = oldSections
+            End Try
+        End Sub)
+    End Sub
 End Class
