@@ -12,7 +12,7 @@ Partial Public Class Frm_ExcelUtility
     ''' </summary>
     Private Sub SumMatchingRows()
 
-        ' This runs before the single-row check, so it happens even when the method exits early.
+        ' This runs before the empty check, so it happens even when the method exits early.
         AppStartup.TempWorkItem = AppStartup.ActiveWorkItem
 
 
@@ -20,7 +20,7 @@ Partial Public Class Frm_ExcelUtility
         Dim i As Double
         Dim k As Double
 
-        If IsSingleRowSet() = True Then
+        If IsBatchEmpty() = True Then
             Exit Sub
         End If
 

@@ -500,4 +500,28 @@ Public Class VerifyJobsTests
             End Try
         End Sub)
     End Sub
+
+    ' The batch rows matched by transaction code (SumMatchingRows), a batch of one matching row: the
+    ' row is copied and its tax counted, as each matching row of a longer batch is.
+    <Fact>
+    Public Sub SingleMatchingBatchRow_IsCopied()
+        Dim old = {Activation.AppStartup.BatchItems, Activation.AppStartup.SummaryItems}
+        Dim oldTax = Activation.AppStartup.TaxSections
+        Ui.Run(Sub()
+                   Using f As New Global.ExcelTestVB.Frm_ExcelUtility()
+                       Dim one(0) As Activation.RowCounter.Record
+                       one(0).TransactionCode = T(50190) : one(0).TaxAmount = "250"
+                       Activation.AppStartup.BatchItems = one
+                       Activation.AppStartup.SummaryItems = Nothing
+                       Activation.AppStartup.TaxSections = New Activation.RowCounter.SheetRow() {}
+                       Try
+                           f.GetType().GetMethod("SumMatchingRows", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f, Nothing)
+                           Assert.Equal("250", Activation.AppStartup.SummaryItems?(0).TaxAmount)
+                       Finally
+                           Activation.AppStartup.BatchItems = old(0) : Activation.AppStartup.SummaryItems = old(1)
+                           Activation.AppStartup.TaxSections = oldTax
+                       End Try
+                   End Using
+               End Sub)
+    End Sub
 End Class
