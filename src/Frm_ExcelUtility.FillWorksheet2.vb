@@ -92,7 +92,7 @@ Partial Public Class Frm_ExcelUtility
                 .Cells(i, 49).SetValue(_records(k).c3rdLandVB)
                 .Cells(i, 50).SetValue(_records(k).c0C1Xseqnummer)
                 .Cells(i, 51).SetValue(_records(k).c1VoorgangsNummer)
-                .Cells(i, 28).SetValue("")
+                .Cells(i, 27).SetValue("")
                 ' The cell is cleared otherwise, so a flag from an earlier fill does not remain.
                 If Val(_records(k).c0C1Xseqnummer) > 1 Then
                     .Cells(i, 41).Value = StringDecoder.ReadString(21832)

@@ -259,4 +259,21 @@ Public Class StartJobsTests
         Dim info = CType(imp.GetType().GetField("Companyinfo", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(imp), Activation.RowCounter.EntryRecord)
         Assert.Equal({"ABCPE1000F", Tan, "Q4"}, {info.Deductorpan, info.DeductorTAN, info.Quarter})
     End Sub
+
+    ' The imported records written to S30733 (FillWorksheet2): the section in column 28 stays, the
+    ' row's blank cell being column 27.
+    <Fact>
+    Public Sub FilledRow_KeepsSection()
+        Dim wb = TestWorkbook.Create(Path.Combine(TestFiles.NewDir(), "return.xlsm"))
+        MainWindow.Use(wb, "", TypeExcel, Sub(f, d)
+            Dim flags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+            Dim rec(0) As Activation.RowCounter.ReportRow
+            rec(0).c2Sectie1Srl = "SEC1" : rec(0).c12VervoerMiddel = "05/04/2019"
+            f.GetType().GetField("_records", flags).SetValue(f, rec)
+            f.GetType().GetField("_rowCount", flags).SetValue(f, 1.0)
+            f.GetType().GetField("_deducteeCount", flags).SetValue(f, 2019)
+            f.GetType().GetMethod("FillWorksheet2", flags).Invoke(f, Nothing)
+            Assert.Equal("SEC1", Cell(f, T(30733), 2, 28))
+        End Sub)
+    End Sub
 End Class
