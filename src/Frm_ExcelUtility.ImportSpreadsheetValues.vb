@@ -64,9 +64,9 @@ Partial Public Class Frm_ExcelUtility
                 ' becomes "abcdij". Text of 6 characters or fewer is repeated in part, not
                 ' shortened.
                 AppStartup.ActiveWorkItem.Stamp = Strings.Left(.Cells(29, 2).DisplayText, 4) & Strings.Right(.Cells(29, 2).DisplayText, 2)
-                ' Date and DateStamp are both shortened from the same row 32 cell, while DateText
-                ' keeps that cell's full text.
-                AppStartup.ActiveWorkItem.Date = Strings.Left(.Cells(31, 2).DisplayText, 4) & Strings.Right(.Cells(31, 2).DisplayText, 2)
+                ' DateStamp is shortened from the row 32 cell, while DateText keeps that cell's
+                ' full text.
+                AppStartup.ActiveWorkItem.Date = .Cells(30, 2).DisplayText
                 AppStartup.ActiveWorkItem.DateText = .Cells(31, 2).DisplayText
                 AppStartup.ActiveWorkItem.Quantity = .Cells(32, 2).DisplayText
                 ' CDbl raises an error on blank or non-numeric text, so these four amount cells

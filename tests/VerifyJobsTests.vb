@@ -305,7 +305,7 @@ Public Class VerifyJobsTests
     End Sub
 
     ' Generate the text file behind the gate, the header read from the deductor sheet: the second layout
-    ' keeps a currency code written as text (B37), and both marker layouts take the date from its own
+    ' keeps a currency code written as text (B37), and the marker layouts take the date from its own
     ' cell (C31), not cut down from the text below it (C32).
     <Fact>
     Public Sub Generate_HeaderKeepsCurrencyCodeAndDate()
@@ -315,7 +315,7 @@ Public Class VerifyJobsTests
             doc.Worksheets(T(32446)).Cells(36, 1).SetValue("INR")
             load("ImportSheet")
             Assert.Equal("INR", Activation.AppStartup.ActiveWorkItem.Currency)
-            For Each sm In {T(32446) & "=(89)=ImportSheet", T(31610) & "=" & T(82461) & "=LoadSpreadsheetData"}
+            For Each sm In {T(32446) & "=(89)=ImportSheet", T(31610) & "=" & T(82461) & "=LoadSpreadsheetData", T(31610) & "=" & T(82461) & "=ImportSpreadsheetValues"}
                 Dim s = doc.Worksheets(sm.Split("="c)(0))
                 s.Cells(1, 2).SetValue(sm.Split("="c)(1)) : s.Cells(30, 2).SetValue("2019-20") : s.Cells(31, 2).SetValue("2020-21")
                 For r = 33 To 36
