@@ -315,13 +315,13 @@ Public Class VerifyJobsTests
             doc.Worksheets(T(32446)).Cells(36, 1).SetValue("INR")
             load("ImportSheet")
             Assert.Equal("INR", Activation.AppStartup.ActiveWorkItem.Currency)
-            For Each sm In {T(32446) & "=(89)=ImportSheet", T(31610) & "=" & T(82461) & "=LoadSpreadsheetData", T(31610) & "=" & T(82461) & "=ImportSpreadsheetValues"}
-                Dim s = doc.Worksheets(sm.Split("="c)(0))
-                s.Cells(1, 2).SetValue(sm.Split("="c)(1)) : s.Cells(30, 2).SetValue("2019-20") : s.Cells(31, 2).SetValue("2020-21")
+            For Each reader In {(T(32446), "(89)", "ImportSheet"), (T(31610), T(82461), "LoadSpreadsheetData"), (T(31610), T(82461), "ImportSpreadsheetValues")}
+                Dim s = doc.Worksheets(reader.Item1)
+                s.Cells(1, 2).SetValue(reader.Item2) : s.Cells(30, 2).SetValue("2019-20") : s.Cells(31, 2).SetValue("2020-21")
                 For r = 33 To 36
                     s.Cells(r, 2).SetValue("0")
                 Next
-                load(sm.Split("="c)(2))
+                load(reader.Item3)
                 Assert.Equal("2019-20", Activation.AppStartup.ActiveWorkItem.Date)
             Next
         End Sub)
@@ -342,30 +342,27 @@ Public Class VerifyJobsTests
     ' U + V less W + X, so 500, 300 and 100 with X blank give 700, not 0.
     <Fact>
     Public Sub Verify_SalaryMain_Column23TakesTheDifference()
-        VerifyEdited(TypeExcel3, Sub(x)
-                                     x.Worksheet(T(31610)).Cell(31, 2).SetValue("2019-20")
-                                     x.Worksheet(T(31610)).Cell(32, 2).SetValue(T(15050))
-                                     Dim m = x.AddWorksheet("Main")
-                                     m.Cell(3, 1).SetValue("1") : m.Cell(3, 4).SetValue("N1")
-                                     m.Cell(3, 21).SetValue(500) : m.Cell(3, 22).SetValue(300) : m.Cell(3, 23).SetValue(100)
-                                 End Sub,
+        VerifyEdited(TypeExcel3, SalaryRow("Main", "2019-20", 21, "500", 22, "300", 23, "100"),
                      Sub(f, d) Assert.Equal(700.0, Val(Cell(f, "Main", 2, 23))))
     End Sub
 
-    ''' <summary>Workbook() as an S18055 return of 2016-17 with the salary details: one checked
-    ''' DEDUCTION row (BH3, AZ3) on the Details sheet, plus the given cells of row 3 as 1-based column,
-    ''' text.</summary>
-    Private Shared Function DetailsRow(ParamArray cells As Object()) As Action(Of ClosedXML.Excel.XLWorkbook)
+    ''' <summary>Workbook() as an S18055 return of the given year with the salary details: row 3 of
+    ''' the given sheet holds one deductee, plus the given cells as 1-based column, text.</summary>
+    Private Shared Function SalaryRow(sheet As String, year As String, ParamArray cells As Object()) As Action(Of ClosedXML.Excel.XLWorkbook)
         Return Sub(x)
-                   x.Worksheet(T(31610)).Cell(31, 2).SetValue("2016-17")
+                   x.Worksheet(T(31610)).Cell(31, 2).SetValue(year)
                    x.Worksheet(T(31610)).Cell(32, 2).SetValue(T(15050))
-                   Dim m = x.AddWorksheet("Details")
+                   Dim m = x.AddWorksheet(sheet)
                    m.Cell(3, 1).SetValue("1") : m.Cell(3, 4).SetValue("N1")
-                   m.Cell(3, 60).SetValue("Verify Salary Calculate") : m.Cell(3, 52).SetValue("DEDUCTION")
                    For i = 0 To cells.Length - 2 Step 2
                        m.Cell(3, CInt(cells(i))).SetValue(CStr(cells(i + 1)))
                    Next
                End Sub
+    End Function
+
+    ''' <summary>SalaryRow on the Details sheet of 2016-17: one checked DEDUCTION row (BH3, AZ3).</summary>
+    Private Shared Function DetailsRow(ParamArray cells As Object()) As Action(Of ClosedXML.Excel.XLWorkbook)
+        Return SalaryRow("Details", "2016-17", {60, "Verify Salary Calculate", 52, "DEDUCTION"}.Concat(cells).ToArray())
     End Function
 
     ' A month column of a DEDUCTION row holding "Monthly" (BA3) is cleared and not listed as an error.
