@@ -138,13 +138,11 @@ Partial Public Class Frm_ExcelUtility
                     End If
 
                     If oRow("codeOf").ToString.ToUpper = "E" Then
-                        ' Unlike the other amounts, this passes the cell text straight to
-                        ' FormatNumber without Val. An empty or non-numeric cell throws here
-                        ' instead of becoming 0.00. The arguments give two decimals, a leading
-                        ' zero, a minus sign rather than parentheses, and no digit grouping:
-                        ' 1234.5 becomes "1234.50" and -12 becomes "-12.00". The decimal mark
-                        ' follows the current culture.
-                        PriceValue = FormatNumber("" & oRow(StringDecoder.ReadString(54293)), 2, TriState.True, TriState.False, TriState.False) & TextHelper.FieldSeparator()
+                        ' As in the other amounts, Val makes an empty or non-numeric cell 0.00.
+                        ' The arguments give two decimals, a leading zero, a minus sign rather
+                        ' than parentheses, and no digit grouping: 1234.5 becomes "1234.50" and
+                        ' -12 becomes "-12.00". The decimal mark follows the current culture.
+                        PriceValue = FormatNumber(Val("" & oRow(StringDecoder.ReadString(54293))), 2, TriState.True, TriState.False, TriState.False) & TextHelper.FieldSeparator()
                     ElseIf oRow("codeOf").ToString.ToUpper = "C" Then
                         PriceValue = TextHelper.FieldSeparator() & ""
                     End If

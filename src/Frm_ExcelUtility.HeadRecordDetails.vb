@@ -119,11 +119,9 @@ Partial Public Class Frm_ExcelUtility
                     End If
 
                     If _rows(i).strTDSHead = StringDecoder.ReadString(34644) Then
-                        ' Unlike the other amounts, this one is not passed through Val. A blank or
-                        ' non-numeric strPriceAmount makes FormatNumber throw and aborts the
-                        ' build. The other amounts turn blank into 0.00, and Val("12abc") into
-                        ' 12.00.
-                        PriceValue = FormatNumber(_rows(i).strPriceAmount & "", 2, TriState.True, TriState.False, TriState.False) & TextHelper.Separator()
+                        ' As in the other amounts, Val turns a blank strPriceAmount into 0.00,
+                        ' and "12abc" into 12.00.
+                        PriceValue = FormatNumber(Val(_rows(i).strPriceAmount) & "", 2, TriState.True, TriState.False, TriState.False) & TextHelper.Separator()
                     ElseIf _rows(i).strTDSHead = StringDecoder.ReadString(34671) Then
                         PriceValue = "" & TextHelper.Separator()
                     End If

@@ -123,10 +123,8 @@ Partial Public Class Frm_ExcelUtility
                         QuantityValue = "" & TextHelper.Delimiter()
                     End If
                     If _rows(i).Type1 = StringDecoder.ReadString(34644) Then
-                        ' Price is passed as text without Val, so FormatNumber must be able to
-                        ' convert it. Non-numeric text throws here, while the Val-based amounts
-                        ' below turn it into 0.00.
-                        PriceValue = FormatNumber(_rows(i).Price & "", 2, TriState.True, TriState.False, TriState.False) & TextHelper.Delimiter()
+                        ' As in the amounts below, Val turns blank or non-numeric text into 0.00.
+                        PriceValue = FormatNumber(Val(_rows(i).Price) & "", 2, TriState.True, TriState.False, TriState.False) & TextHelper.Delimiter()
                     ElseIf _rows(i).Type1 = StringDecoder.ReadString(34671) Then
                         PriceValue = "" & TextHelper.Delimiter()
                     End If

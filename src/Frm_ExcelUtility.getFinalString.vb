@@ -167,11 +167,9 @@ Partial Public Class Frm_ExcelUtility
                     _currentChallan.Tax = FormatNumber(Val("" & row.Item(StringDecoder.ReadString(23811))), 2, TriState.True, TriState.False, TriState.False)
                     lineStr += _currentChallan.Tax & TextHelper.Separator()
                 Else
-                    ' This branch formats the cell text directly instead of going through Val. An
-                    ' empty cell raises InvalidCastException rather than giving "0.00". Text with
-                    ' the current culture's grouping, such as "1,234.5", is still read in full.
-                    ' The Subtotal and Rate fields below behave the same way.
-                    _currentChallan.Tax = FormatNumber("" & row.Item(StringDecoder.ReadString(23811)), 2, TriState.True, TriState.False, TriState.False)
+                    ' As in the branch above, an empty or non-numeric cell becomes "0.00". The
+                    ' Subtotal and Rate fields below do the same.
+                    _currentChallan.Tax = FormatNumber(Val("" & row.Item(StringDecoder.ReadString(23811))), 2, TriState.True, TriState.False, TriState.False)
                     lineStr += _currentChallan.Tax & TextHelper.Separator()
                 End If
 
@@ -179,7 +177,7 @@ Partial Public Class Frm_ExcelUtility
                     _currentChallan.Subtotal = ""
                     lineStr += _currentChallan.Subtotal & TextHelper.Separator()
                 Else
-                    _currentChallan.Subtotal = FormatNumber("" & row.Item(StringDecoder.ReadString(53457)), 2, TriState.True, TriState.False, TriState.False)
+                    _currentChallan.Subtotal = FormatNumber(Val("" & row.Item(StringDecoder.ReadString(53457))), 2, TriState.True, TriState.False, TriState.False)
                     lineStr += _currentChallan.Subtotal & TextHelper.Separator()
                 End If
 
@@ -190,7 +188,7 @@ Partial Public Class Frm_ExcelUtility
                     _currentChallan.Rate = ""
                     lineStr += _currentChallan.Rate & TextHelper.Separator()
                 Else
-                    _currentChallan.Rate = FormatNumber("" & row.Item(StringDecoder.ReadString(57849)), 2, TriState.True, TriState.False, TriState.False)
+                    _currentChallan.Rate = FormatNumber(Val("" & row.Item(StringDecoder.ReadString(57849))), 2, TriState.True, TriState.False, TriState.False)
                     lineStr += _currentChallan.Rate & TextHelper.Separator()
                 End If
 

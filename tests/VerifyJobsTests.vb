@@ -521,4 +521,48 @@ Public Class VerifyJobsTests
                    End Using
                End Sub)
     End Sub
+
+    ' Generate the text file behind the gate: a blank amount is written as 0.00, as the line's other
+    ' amounts are, instead of stopping the whole build. The tax, subtotal and rate of a deductee line
+    ' of type S52093 (getFinalString), and the price of an E row (BuildReport) and of a head S34644
+    ' row (BuildReportText2, BuildExcelReport). The three price builders are read at their price
+    ' field: the rest of their lines needs cells these rows leave out, and stops with its message.
+    <Fact>
+    Public Sub Generate_BlankAmountsBecomeZero()
+        MainWindow.Use(Workbook(badDate:=False), "", TypeExcel, Sub(f, d)
+            Dim flags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+            Dim zero = "0.00" & Activation.TextHelper.Separator()
+            Dim price = Function(name As String) As Object
+                            f.GetType().GetField("PriceValue", flags).SetValue(f, Nothing)
+                            f.GetType().GetMethod(name, flags, Nothing, {GetType(Double).MakeByRefType(), GetType(String)}, Nothing).Invoke(f, {0.0, "H"})
+                            Return f.GetType().GetField("PriceValue", flags).GetValue(f)
+                        End Function
+            Dim rows As New DataTable()
+            For Each c As String In New String() {"Section1", "codeOf", "panOfDeductee", "dedDOB", "dedBranch", "BTDateOfReceipt", "ordrefdate"}.Concat(
+                          {15639, 53621, 57694, 57719, 58553, 57781, 57764, 57820, 23733, 52717, 58095, 58588, 23811, 53457, 57849,
+                           57935, 58144, 58011, 57978, 58329, 52677, 53820, 54293}.Select(Function(n) T(n)))
+                rows.Columns.Add(c).DefaultValue = ""
+            Next
+            Dim r = rows.Rows.Add()
+            r("codeOf") = "E" : r("BTDateOfReceipt") = "05/04/2019" : r("ordrefdate") = "05/04/2019"
+            r(T(53621)) = T(52093) : r(T(57935)) = "05/04/2019"
+            Dim one(0) As Activation.RowCounter.SalaryRow
+            one(0).strTDSHead = T(34644) : one(0).Type1 = T(34644) : one(0).strName = "" : one(0).Status = ""
+            one(0).strFromDate = "05/04/2019" : one(0).strToDate = "05/04/2019" : one(0).FromDate = "05/04/2019" : one(0).ToDate = "05/04/2019"
+            Dim oldWriter = Activation.LicenseValidator.LogWriter
+            Try
+                f.GetType().GetField("_sourceTable", flags).SetValue(f, rows)
+                f.GetType().GetField("_resultTable", flags).SetValue(f, rows)
+                f.GetType().GetField("_c5Rows", flags).SetValue(f, rows.Select("1 = 0"))
+                f.GetType().GetField("_rows", flags).SetValue(f, one)
+                Activation.LicenseValidator.LogWriter = New StreamWriter(Stream.Null)
+                f.GetType().GetMethod("getFinalString", flags).Invoke(f, {0.0, 0.0, "2012", 0.0})
+                Dim line = DirectCast(f.GetType().GetField("_currentChallan", flags).GetValue(f), Activation.RowCounter.ChallanRecord)
+                Assert.Equal({"0.00", "0.00", "0.00"}, {line.Tax, line.Subtotal, line.Rate})
+                Assert.Equal({zero, zero, zero}, {price("BuildReport"), price("BuildReportText2"), price("BuildExcelReport")})
+            Finally
+                Activation.LicenseValidator.LogWriter = oldWriter
+            End Try
+        End Sub)
+    End Sub
 End Class
