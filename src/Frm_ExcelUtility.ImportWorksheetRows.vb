@@ -64,9 +64,11 @@ Partial Public Class Frm_ExcelUtility
                     _rows(RecordIndex).inb_call_chrg_amt = (AppStartup.ArchiveSheet.Cells(i, 8).DisplayText.ToString())
                     _rows(RecordIndex).ppn = (AppStartup.ArchiveSheet.Cells(i, 9).DisplayText.ToString())
                     _rows(RecordIndex).total_PFFnonPFF = (AppStartup.ArchiveSheet.Cells(i, 10).DisplayText.ToString())
-                    ' Val reads only the leading numeric part of the text and gives 0 for text
-                    ' that does not start with a number. For example, "12.5" and "7abc" give 19.5.
-                    _rows(RecordIndex).total_PFF = Val(_rows(RecordIndex).ppn) + (Val(_rows(RecordIndex).total_PFFnonPFF))
+                    ' The sum is taken from the cells' values, not their shown text, so digit
+                    ' grouping does not cut an amount short. Val reads only the leading numeric
+                    ' part and gives 0 for text that does not start with a number: "12.5" and
+                    ' "7abc" give 19.5.
+                    _rows(RecordIndex).total_PFF = Val(AppStartup.ArchiveSheet.Cells(i, 9).Value.ToString()) + (Val(AppStartup.ArchiveSheet.Cells(i, 10).Value.ToString()))
                     _rows(RecordIndex).grade = (AppStartup.ArchiveSheet.Cells(i, 12).DisplayText.ToString())
                     _rows(RecordIndex).room_rent = (AppStartup.ArchiveSheet.Cells(i, 13).DisplayText.ToString())
                     _rows(RecordIndex).landline_nonPFF = (AppStartup.ArchiveSheet.Cells(i, 14).DisplayText.ToString())

@@ -565,4 +565,19 @@ Public Class VerifyJobsTests
             End Try
         End Sub)
     End Sub
+
+    ' The 2013-2017 archive sheet (S29663) read into the salary records (ImportWorksheetRows): the
+    ' total of columns 9 and 10 comes from the amounts, not from their display with digit grouping.
+    <Fact>
+    Public Sub ArchiveRows_GroupedAmountsSumWhole()
+        MainWindow.Use(TestWorkbook.Create(Path.Combine(TestFiles.NewDir(), "return.xlsm")), "", TypeExcel3, Sub(f, d)
+            Dim s = f.SpreadsheetControl1.Document.Worksheets(T(29663))
+            s.Cells(2, 3).SetValue("X") : s.Cells(2, 59).SetValue(T(28199))
+            s.Cells(2, 9).SetValue(125000.0) : s.Cells(2, 10).SetValue(5000.0)
+            s.Range("J3:K3").NumberFormat = "#,##0"
+            f.GetType().GetMethod("ImportWorksheetRows", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f, Nothing)
+            Dim rows = CType(f.GetType().GetField("_rows", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(f), Activation.RowCounter.SalaryRow())
+            Assert.Equal(130000.0, rows(0).total_PFF)
+        End Sub)
+    End Sub
 End Class
