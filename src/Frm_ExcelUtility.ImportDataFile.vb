@@ -192,11 +192,11 @@ Partial Public Class Frm_ExcelUtility
                         Dim paymentdate1 As String
 
                         ' HeaderDate is cut into characters 0-1, 2-3 and 4-7 and joined with a
-                        ' separator before CDate. It needs at least eight characters; for
-                        ' example "31032024" becomes three parts "31", "03" and "2024". CDate
-                        ' reads the day/month order from the current culture. A header line
+                        ' separator before it is parsed. It needs at least eight characters;
+                        ' for example "31032024" becomes three parts "31", "03" and "2024",
+                        ' always read day first whatever the current culture. A header line
                         ' must come before this line, or HeaderDate is not set.
-                        paymentdate1 = Format(CDate(_validationResult.HeaderDate.Substring(0, 2) & StringDecoder.ReadString(356) & _validationResult.HeaderDate.Substring(2, 2) & StringDecoder.ReadString(356) & _validationResult.HeaderDate.Substring(4, 4)), StringDecoder.ReadString(992))
+                        paymentdate1 = Format(DateTime.ParseExact(_validationResult.HeaderDate.Substring(0, 2) & StringDecoder.ReadString(356) & _validationResult.HeaderDate.Substring(2, 2) & StringDecoder.ReadString(356) & _validationResult.HeaderDate.Substring(4, 4), "dd" & StringDecoder.ReadString(356) & "MM" & StringDecoder.ReadString(356) & "yyyy", Globalization.CultureInfo.InvariantCulture), StringDecoder.ReadString(992))
 
                         _reportSettings.DetailStartText = columns1(7)
                         _reportSettings.DetailEndText = columns1(8)
@@ -272,10 +272,10 @@ Partial Public Class Frm_ExcelUtility
                             End If
                             If Len(columns1(17)) > 0 Then
 
-                                ' Field 17 is split into 2+2+4 characters and parsed with the
-                                ' current culture. A non-empty field shorter than eight
-                                ' characters makes Substring throw.
-                                .Cells(CInt(recdrow), 11).SetValue(Format(CDate(columns1(17).ToString().Substring(0, 2) & StringDecoder.ReadString(356) & columns1(17).ToString().Substring(2, 2) & StringDecoder.ReadString(356) & columns1(17).ToString().Substring(4, 4)), StringDecoder.ReadString(30839)))
+                                ' Field 17 is split into 2+2+4 characters and parsed day first,
+                                ' whatever the current culture. A non-empty field shorter than
+                                ' eight characters makes Substring throw.
+                                .Cells(CInt(recdrow), 11).SetValue(Format(DateTime.ParseExact(columns1(17).ToString().Substring(0, 2) & StringDecoder.ReadString(356) & columns1(17).ToString().Substring(2, 2) & StringDecoder.ReadString(356) & columns1(17).ToString().Substring(4, 4), "dd" & StringDecoder.ReadString(356) & "MM" & StringDecoder.ReadString(356) & "yyyy", Globalization.CultureInfo.InvariantCulture), StringDecoder.ReadString(30839)))
                             Else
 
                                 .Cells(CInt(recdrow), 11).SetValue("")
@@ -330,7 +330,7 @@ Partial Public Class Frm_ExcelUtility
                                 .Cells(CInt(recdrow), 27).SetValue(columns1(15).ToString())
 
                                 If Len(columns1(17)) > 0 Then
-                                    .Cells(CInt(recdrow), 28).SetValue(Format(CDate(columns1(17).ToString().Substring(0, 2) & StringDecoder.ReadString(356) & columns1(17).ToString().Substring(2, 2) & StringDecoder.ReadString(356) & columns1(17).ToString().Substring(4, 4)), StringDecoder.ReadString(30839)))
+                                    .Cells(CInt(recdrow), 28).SetValue(Format(DateTime.ParseExact(columns1(17).ToString().Substring(0, 2) & StringDecoder.ReadString(356) & columns1(17).ToString().Substring(2, 2) & StringDecoder.ReadString(356) & columns1(17).ToString().Substring(4, 4), "dd" & StringDecoder.ReadString(356) & "MM" & StringDecoder.ReadString(356) & "yyyy", Globalization.CultureInfo.InvariantCulture), StringDecoder.ReadString(30839)))
                                 Else
                                     .Cells(CInt(recdrow), 28).SetValue("")
                                 End If
@@ -372,7 +372,7 @@ Partial Public Class Frm_ExcelUtility
                                 .Cells(CInt(recdrow), 26).SetValue(columns1(15).ToString())
                                 If Len(columns1(17)) > 0 Then
 
-                                    .Cells(CInt(recdrow), 27).SetValue(Format(CDate(columns1(17).ToString().Substring(0, 2) & StringDecoder.ReadString(356) & columns1(17).ToString().Substring(2, 2) & StringDecoder.ReadString(356) & columns1(17).ToString().Substring(4, 4)), StringDecoder.ReadString(30839)))
+                                    .Cells(CInt(recdrow), 27).SetValue(Format(DateTime.ParseExact(columns1(17).ToString().Substring(0, 2) & StringDecoder.ReadString(356) & columns1(17).ToString().Substring(2, 2) & StringDecoder.ReadString(356) & columns1(17).ToString().Substring(4, 4), "dd" & StringDecoder.ReadString(356) & "MM" & StringDecoder.ReadString(356) & "yyyy", Globalization.CultureInfo.InvariantCulture), StringDecoder.ReadString(30839)))
                                 Else
                                     .Cells(CInt(recdrow), 27).SetValue("")
                                 End If
@@ -515,7 +515,7 @@ Partial Public Class Frm_ExcelUtility
                             .Cells(CInt(row), 4).SetValue(Trim(columns1(12)).ToUpper())
                             .Cells(CInt(row), 5).SetValue(Val(columns1(21).ToString()))
                             If Len(columns1(22)) > 0 And Trim(columns1(22)) <> "" Then
-                                startDate = CStr(CDate(Format(CDate(columns1(22).ToString().Substring(0, 2) & StringDecoder.ReadString(356) & columns1(22).ToString().Substring(2, 2) & StringDecoder.ReadString(356) & columns1(22).ToString().Substring(4, 4)), StringDecoder.ReadString(992))))
+                                startDate = CStr(CDate(Format(DateTime.ParseExact(columns1(22).ToString().Substring(0, 2) & StringDecoder.ReadString(356) & columns1(22).ToString().Substring(2, 2) & StringDecoder.ReadString(356) & columns1(22).ToString().Substring(4, 4), "dd" & StringDecoder.ReadString(356) & "MM" & StringDecoder.ReadString(356) & "yyyy", Globalization.CultureInfo.InvariantCulture), StringDecoder.ReadString(992))))
                             End If
                             ' When field 22 is blank, startDate stays empty and the column is
                             ' cleared.
@@ -523,7 +523,7 @@ Partial Public Class Frm_ExcelUtility
                             .Cells(CInt(row), 7).SetValue(Trim(columns1(27)).ToUpper())
                             .Cells(CInt(row), 8).SetValue(Val(columns1(25).ToString()))
                             If Len(columns1(23)) > 0 And Trim(columns1(23)) <> "" Then
-                                endDate = CStr(CDate(Format(CDate(columns1(23).ToString().Substring(0, 2) & StringDecoder.ReadString(356) & columns1(23).ToString().Substring(2, 2) & StringDecoder.ReadString(356) & columns1(23).ToString().Substring(4, 4)), StringDecoder.ReadString(992))))
+                                endDate = CStr(CDate(Format(DateTime.ParseExact(columns1(23).ToString().Substring(0, 2) & StringDecoder.ReadString(356) & columns1(23).ToString().Substring(2, 2) & StringDecoder.ReadString(356) & columns1(23).ToString().Substring(4, 4), "dd" & StringDecoder.ReadString(356) & "MM" & StringDecoder.ReadString(356) & "yyyy", Globalization.CultureInfo.InvariantCulture), StringDecoder.ReadString(992))))
                             End If
                             ' The end date falls back to the start date when field 23 is
                             ' blank.
@@ -612,10 +612,10 @@ Partial Public Class Frm_ExcelUtility
                         _salaryRecordsBackup(CInt(_roundedAmount)).Col08 = columns1(8)
                         _salaryRecordsBackup(CInt(_roundedAmount)).Col09 = columns1(9)
                         If Len(columns1(10)) > 0 Then
-                            _salaryRecordsBackup(CInt(_roundedAmount)).Col10 = Format(CDate(columns1(10).ToString().Substring(0, 2) & StringDecoder.ReadString(356) & columns1(10).ToString().Substring(2, 2) & StringDecoder.ReadString(356) & columns1(10).ToString().Substring(4, 4)), StringDecoder.ReadString(30839))
+                            _salaryRecordsBackup(CInt(_roundedAmount)).Col10 = Format(DateTime.ParseExact(columns1(10).ToString().Substring(0, 2) & StringDecoder.ReadString(356) & columns1(10).ToString().Substring(2, 2) & StringDecoder.ReadString(356) & columns1(10).ToString().Substring(4, 4), "dd" & StringDecoder.ReadString(356) & "MM" & StringDecoder.ReadString(356) & "yyyy", Globalization.CultureInfo.InvariantCulture), StringDecoder.ReadString(30839))
                         End If
                         If Len(columns1(11)) > 0 Then
-                            _salaryRecordsBackup(CInt(_roundedAmount)).Col11 = Format(CDate(columns1(11).ToString().Substring(0, 2) & StringDecoder.ReadString(356) & columns1(11).ToString().Substring(2, 2) & StringDecoder.ReadString(356) & columns1(11).ToString().Substring(4, 4)), StringDecoder.ReadString(30839))
+                            _salaryRecordsBackup(CInt(_roundedAmount)).Col11 = Format(DateTime.ParseExact(columns1(11).ToString().Substring(0, 2) & StringDecoder.ReadString(356) & columns1(11).ToString().Substring(2, 2) & StringDecoder.ReadString(356) & columns1(11).ToString().Substring(4, 4), "dd" & StringDecoder.ReadString(356) & "MM" & StringDecoder.ReadString(356) & "yyyy", Globalization.CultureInfo.InvariantCulture), StringDecoder.ReadString(30839))
                         End If
                         _salaryRecordsBackup(CInt(_roundedAmount)).Col12 = columns1(12)
                         _salaryRecordsBackup(CInt(_roundedAmount)).Col16 = columns1(16)
@@ -708,10 +708,10 @@ Partial Public Class Frm_ExcelUtility
                             _salaryRecordsBackup(CInt(_roundedAmount)).Col65 = columns1(65)
                             _salaryRecordsBackup(CInt(_roundedAmount)).Col66 = columns1(66)
                             If Len(columns1(61)) > 0 Then
-                                _salaryRecordsBackup(CInt(_roundedAmount)).Col61 = Format(CDate(columns1(61).ToString().Substring(0, 2) & StringDecoder.ReadString(356) & columns1(61).ToString().Substring(2, 2) & StringDecoder.ReadString(356) & columns1(61).ToString().Substring(4, 4)), StringDecoder.ReadString(30839))
+                                _salaryRecordsBackup(CInt(_roundedAmount)).Col61 = Format(DateTime.ParseExact(columns1(61).ToString().Substring(0, 2) & StringDecoder.ReadString(356) & columns1(61).ToString().Substring(2, 2) & StringDecoder.ReadString(356) & columns1(61).ToString().Substring(4, 4), "dd" & StringDecoder.ReadString(356) & "MM" & StringDecoder.ReadString(356) & "yyyy", Globalization.CultureInfo.InvariantCulture), StringDecoder.ReadString(30839))
                             End If
                             If Len(columns1(62)) > 0 Then
-                                _salaryRecordsBackup(CInt(_roundedAmount)).Col62 = Format(CDate(columns1(62).ToString().Substring(0, 2) & StringDecoder.ReadString(356) & columns1(62).ToString().Substring(2, 2) & StringDecoder.ReadString(356) & columns1(62).ToString().Substring(4, 4)), StringDecoder.ReadString(30839))
+                                _salaryRecordsBackup(CInt(_roundedAmount)).Col62 = Format(DateTime.ParseExact(columns1(62).ToString().Substring(0, 2) & StringDecoder.ReadString(356) & columns1(62).ToString().Substring(2, 2) & StringDecoder.ReadString(356) & columns1(62).ToString().Substring(4, 4), "dd" & StringDecoder.ReadString(356) & "MM" & StringDecoder.ReadString(356) & "yyyy", Globalization.CultureInfo.InvariantCulture), StringDecoder.ReadString(30839))
                             End If
                         End If
                         If RowCounter.ReportYear > 2017 Then

@@ -157,11 +157,10 @@ Partial Public Class Frm_ExcelUtility
                     _errorRecords(CInt(_recordIndex)).Unique_Sr_No = strArray(13)
                     _errorRecords(CInt(_recordIndex)).Deductee_Ref_No = strArray(15)
                     If Len(strArray(17)) > 0 Then
-                        ' The date field is read as ddMMyyyy: "05042023" becomes "05/04/2023".
-                        ' CDate parses that string with the current culture, so day and month
-                        ' order follows the machine's regional settings. A field shorter than
-                        ' 8 characters throws and ends the import.
-                        _errorRecords(CInt(_recordIndex)).Challan_Date = Format(CDate(strArray(17).ToString().Substring(0, 2) & "/" & strArray(17).ToString().Substring(2, 2) & "/" & strArray(17).ToString().Substring(4, 4)), "dd/MM/yyyy")
+                        ' The date field is read as ddMMyyyy: "05042023" becomes "05/04/2023",
+                        ' always read day first whatever the machine's regional settings. A
+                        ' field shorter than 8 characters throws and ends the import.
+                        _errorRecords(CInt(_recordIndex)).Challan_Date = Format(DateTime.ParseExact(strArray(17).ToString().Substring(0, 2) & "/" & strArray(17).ToString().Substring(2, 2) & "/" & strArray(17).ToString().Substring(4, 4), "dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture), "dd/MM/yyyy")
                     End If
                     _errorRecords(CInt(_recordIndex)).Penlty = strArray(20)
                     _errorRecords(CInt(_recordIndex)).Interest_Section_Codestro = strArray(21)
@@ -257,13 +256,13 @@ Partial Public Class Frm_ExcelUtility
                     _records(CInt(_rowCount)).Amount_Paid = strArray(21)
 
                     If Len(strArray(22)) > 0 And Trim(strArray(22)) <> "" Then
-                        _records(CInt(_rowCount)).Payment_Date = CStr(CDate(Format(CDate(strArray(22).ToString().Substring(0, 2) & "/" & strArray(22).ToString().Substring(2, 2) & "/" & strArray(22).ToString().Substring(4, 4)), "dd/MM/yyyy")))
+                        _records(CInt(_rowCount)).Payment_Date = Format(DateTime.ParseExact(strArray(22).ToString().Substring(0, 2) & "/" & strArray(22).ToString().Substring(2, 2) & "/" & strArray(22).ToString().Substring(4, 4), "dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture), "dd/MM/yyyy")
                     End If
                     If Len(strArray(23)) > 0 And Trim(strArray(23)) <> "" Then
-                        _records(CInt(_rowCount)).Deduction_Date = CStr(CDate(Format(CDate(strArray(23).ToString().Substring(0, 2) & "/" & strArray(23).ToString().Substring(2, 2) & "/" & strArray(23).ToString().Substring(4, 4)), "dd/MM/yyyy")))
+                        _records(CInt(_rowCount)).Deduction_Date = Format(DateTime.ParseExact(strArray(23).ToString().Substring(0, 2) & "/" & strArray(23).ToString().Substring(2, 2) & "/" & strArray(23).ToString().Substring(4, 4), "dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture), "dd/MM/yyyy")
                     End If
                     If Len(strArray(24)) > 0 And Trim(strArray(24)) <> "" Then
-                        _records(CInt(_rowCount)).Deposit_Date = CStr(CDate(Format(CDate(strArray(24).ToString().Substring(0, 2) & "/" & strArray(24).ToString().Substring(2, 2) & "/" & strArray(24).ToString().Substring(4, 4)), "dd/MM/yyyy")))
+                        _records(CInt(_rowCount)).Deposit_Date = Format(DateTime.ParseExact(strArray(24).ToString().Substring(0, 2) & "/" & strArray(24).ToString().Substring(2, 2) & "/" & strArray(24).ToString().Substring(4, 4), "dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture), "dd/MM/yyyy")
                     End If
 
                     _records(CInt(_rowCount)).Rate = strArray(25)

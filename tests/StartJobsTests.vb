@@ -276,4 +276,57 @@ Public Class StartJobsTests
             Assert.Equal("SEC1", Cell(f, T(30733), 2, 28))
         End Sub)
     End Sub
+
+    ' ImportExcelData (comma-separated return): the challan's and the deductee's ddMMyyyy dates are read day first and
+    ' stored day first in the culture's separator, on the Indian host as on a month-first (en-US) one.
+    <Fact>
+    Public Sub ImportExcelData_ReadsDatesDayFirst()
+        Dim dir = TestFiles.NewDir()
+        Dim wb = TestWorkbook.Create(Path.Combine(dir, "return.xlsm"))
+        Dim e = Enumerable.Repeat("", 40).ToArray(), c = Enumerable.Repeat("", 36).ToArray()
+        e(1) = "E" : e(3) = "1" : e(17) = "05042019"
+        c(1) = "C" : c(4) = "1" : c(22) = "05042019" : c(23) = "14112021"
+        Dim txt = Path.Combine(dir, "return.txt")
+        File.WriteAllLines(txt, {String.Join(",", e), String.Join(",", c)})
+        MainWindow.Use(wb, "", TypeExcel, Sub(f, d)
+            Dim flags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+            Dim saved = Threading.Thread.CurrentThread.CurrentCulture
+            For Each name In {"en-IN", "en-US"}
+                Try
+                    Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo(name)
+                    Activation.AppStartup.ErrorText = txt
+                    f.GetType().GetMethod("ImportExcelData", flags).Invoke(f, Nothing)
+                    Dim ch = CType(f.GetType().GetField("_errorRecords", flags).GetValue(f), Activation.RowCounter.ItemRow())
+                    Dim rs = CType(f.GetType().GetField("_records", flags).GetValue(f), Activation.RowCounter.ReportRow())
+                    Dim sep = Globalization.CultureInfo.CurrentCulture.DateTimeFormat.DateSeparator
+                    Assert.Equal({"05" & sep & "04" & sep & "2019", "05" & sep & "04" & sep & "2019", "14" & sep & "11" & sep & "2021"},
+                                 {ch(ch.Length - 1).Challan_Date, rs(rs.Length - 1).Payment_Date, rs(rs.Length - 1).Deduction_Date})
+                Finally
+                    Threading.Thread.CurrentThread.CurrentCulture = saved
+                End Try
+            Next
+        End Sub)
+    End Sub
+
+    ' Import a text return with ImportDataFile on a month-first (en-US) machine: a header dated 14112021 is read day
+    ' first and the challan after it is imported.
+    <Fact>
+    Public Sub DataFileImport_ReadsDatesDayFirst()
+        Dim dir = TestFiles.NewDir()
+        Dim wb = TestWorkbook.Create(Path.Combine(dir, "return.xlsm"))
+        Dim txt = New ReturnFile(T(29157)).Add(T(209), 18, 2, Tan, 4, "14112021", 6, "1", 9, "R").Batch().Challan(1, 5000).Save(Path.Combine(dir, "return.txt"))
+        Dim saved As Globalization.CultureInfo = Nothing
+        Ui.Run(Sub()
+                   saved = Threading.Thread.CurrentThread.CurrentCulture
+                   Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+               End Sub)
+        Try
+            MainWindow.Use(wb, txt, T(29157), Sub(f, d)
+                Assert.Equal({"1", "5000"}, {Cell(f, TestWorkbook.ChallanSheet, 3, 0), Cell(f, TestWorkbook.ChallanSheet, 3, 2)})
+            End Sub)
+        Finally
+            Ui.Run(Sub() Threading.Thread.CurrentThread.CurrentCulture = saved)
+        End Try
+    End Sub
+
 End Class
