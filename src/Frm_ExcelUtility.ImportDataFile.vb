@@ -27,7 +27,8 @@ Partial Public Class Frm_ExcelUtility
             AppStartup.WriteLog(StringDecoder.ReadString(31044), StringDecoder.ReadString(29230), StringDecoder.ReadString(30708))
             ' The dialog appears only when AppStartup.ErrorText is empty; otherwise the path
             ' already held there is used as the input file. If the dialog is cancelled, the
-            ' path stays empty, the StreamReader below throws, and the outer Catch logs it.
+            ' path stays empty, the StreamReader below throws, and the outer Catch logs and
+            ' shows it.
             If AppStartup.ErrorText = "" Then
                 fd.Filter = StringDecoder.ReadString(1)
                 If fd.ShowDialog() = DialogResult.OK Then
@@ -843,9 +844,10 @@ Partial Public Class Frm_ExcelUtility
             AppStartup.WriteLog(StringDecoder.ReadString(30946), StringDecoder.ReadString(31263), StringDecoder.ReadString(29230))
 
         Catch ex As Exception
-            ' Any exception in the import is only logged, together with the next summary row.
-            ' No message is shown, and values already written to the sheets stay there.
+            ' Any exception in the import is logged, together with the next summary row, and
+            ' shown. Values already written to the sheets stay there.
             AppStartup.WriteLog(ex.Message, Me.Name, StringDecoder.ReadString(29230) & row)
+            MsgBox(ex.Message)
         Finally
             If fileReader IsNot Nothing Then
                 fileReader.Dispose()

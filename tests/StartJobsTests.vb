@@ -329,4 +329,15 @@ Public Class StartJobsTests
         End Try
     End Sub
 
+    ' Import a text return with ImportDataFile, a challan line whose number is not numeric: the import stops and says
+    ' why, instead of only logging it.
+    <Fact>
+    Public Sub DataFileImport_ShowsError()
+        Dim dir = TestFiles.NewDir()
+        Dim wb = TestWorkbook.Create(Path.Combine(dir, "return.xlsm"))
+        Dim txt = New ReturnFile(T(29157)).Header().Batch().Add(T(927), 42, 3, "X").Save(Path.Combine(dir, "return.txt"))
+        MainWindow.Use(wb, txt, T(29157), Sub(f, d)
+            Assert.True(d.Saw("""X"""), String.Join("; ", d.Seen))
+        End Sub)
+    End Sub
 End Class
