@@ -497,7 +497,7 @@ Partial Public Class Frm_ExcelUtility
                                                 End If
 
                                             End If
-                                        ElseIf (Val(ValueChk) < 2 And salaryCell <> "") Then
+                                        ElseIf (Val(ValueChk) < 3 And salaryCell <> "") Then
                                             AppStartup.ArchiveSheet.Cells(row, col).FillColor = Color.Red
 
                                             AddErrorListItem("Details", row + 1, AppStartup.ArchiveSheet.Cells(row, col).DisplayText.ToString, "Additions", AppStartup.ArchiveSheet.Cells(row, col).GetReferenceA1.ToString, "Monthly")
@@ -549,7 +549,7 @@ Partial Public Class Frm_ExcelUtility
 
                                             End If
 
-                                        ElseIf (Val(ValueChk) < 3 And salaryCell <> "") Then
+                                        ElseIf (Val(ValueChk) < 4 And salaryCell <> "") Then
                                             AppStartup.ArchiveSheet.Cells(row, col).FillColor = Color.Red
 
                                             AddErrorListItem("Details", row + 1, AppStartup.ArchiveSheet.Cells(row, col).DisplayText.ToString, "Additions", AppStartup.ArchiveSheet.Cells(row, col).GetReferenceA1.ToString, "Monthly")
@@ -729,7 +729,7 @@ Partial Public Class Frm_ExcelUtility
                                 salaryCell = TextHelper.ToText(CellDatas.DisplayText)
                                 If (CDbl(AppStartup.VersionText) > 2015) Then
                                     If (UCase(cellsValues) = "ADDITION") Then
-                                        If (Val(ValueChk) > 1) Then
+                                        If (Val(ValueChk) > 2) Then
                                             If (salaryCell <> "") Then
                                                 If (salaryCell <> "Provident Fund" And salaryCell <> "Superannuation" And salaryCell <> "Gratuity") Then
                                                     If Not IsPlaceholderOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(row, col).DisplayText))) Then
@@ -743,7 +743,7 @@ Partial Public Class Frm_ExcelUtility
 
                                                 AddErrorListItem("Details", row + 1, AppStartup.ArchiveSheet.Cells(row, col).DisplayText.ToString, "Additions", AppStartup.ArchiveSheet.Cells(row, col).GetReferenceA1.ToString, "Monthly")
                                             End If
-                                        ElseIf (Val(ValueChk) < 2 And salaryCell <> "") Then
+                                        ElseIf (Val(ValueChk) < 3 And salaryCell <> "") Then
                                             AppStartup.ArchiveSheet.Cells(row, col).FillColor = Color.Red
 
                                             AddErrorListItem("Details", row + 1, AppStartup.ArchiveSheet.Cells(row, col).DisplayText.ToString, "Additions", AppStartup.ArchiveSheet.Cells(row, col).GetReferenceA1.ToString, "Monthly")
@@ -777,7 +777,7 @@ Partial Public Class Frm_ExcelUtility
                                 salaryCell = TextHelper.ToText(CellDatas)
                                 If (CDbl(AppStartup.VersionText) > 2015) Then
                                     If (UCase(cellsValues) = "ADDITION") Then
-                                        If (Val(ValueChk) > 1) Then
+                                        If (Val(ValueChk) > 3) Then
                                             If (salaryCell <> "") Then
                                                 If (salaryCell <> "Provident Fund" And salaryCell <> "Superannuation" And salaryCell <> "Gratuity") Then
                                                     If Not IsPlaceholderOrSevenDigits(UCase(TextHelper.ToText(AppStartup.ArchiveSheet.Cells(row, col).DisplayText))) Then
@@ -791,7 +791,7 @@ Partial Public Class Frm_ExcelUtility
 
                                                 AddErrorListItem("Details", row + 1, AppStartup.ArchiveSheet.Cells(row, col).DisplayText.ToString, "Additions", AppStartup.ArchiveSheet.Cells(row, col).GetReferenceA1.ToString, "Monthly")
                                             End If
-                                        ElseIf (Val(ValueChk) < 2 And salaryCell <> "") Then
+                                        ElseIf (Val(ValueChk) < 4 And salaryCell <> "") Then
                                             AppStartup.ArchiveSheet.Cells(row, col).FillColor = Color.Red
 
                                             AddErrorListItem("Details", row + 1, AppStartup.ArchiveSheet.Cells(row, col).DisplayText.ToString, "Additions", AppStartup.ArchiveSheet.Cells(row, col).GetReferenceA1.ToString, "Monthly")

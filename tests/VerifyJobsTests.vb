@@ -579,5 +579,25 @@ Public Class VerifyJobsTests
             Dim rows = CType(f.GetType().GetField("_rows", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(f), Activation.RowCounter.SalaryRow())
             Assert.Equal(130000.0, rows(0).total_PFF)
         End Sub)
+        End Sub)
+    End Sub
+
+    ' Details, ADDITION rows with 2 entries declared (AG3, AQ3): a third entry typed anyway (AL3,
+    ' AV3) is listed and the empty fourth (AX3) is not required. With 3 declared, the third entries
+    ' pass and a fourth entry typed anyway (AN3, AX3) is listed.
+    <Fact>
+    Public Sub Verify_SalaryDetails_EntriesFollowTheirCount()
+        VerifyEdited(TypeExcel3, DetailsRow(32, "ADDITION", 33, "2", 34, "1234567", 35, "100", 36, "1234567", 37, "100", 38, "1234567", 39, "100",
+                                            42, "ADDITION", 43, "2", 44, "1234567", 45, "100", 46, "1234567", 47, "100", 48, "1234567", 49, "100"),
+                     Sub(f, d)
+                         Dim listed = Function(a As String) Errors(f).Any(Function(e) e.Contains("|" & a & "|"))
+                         Assert.True(listed("AL3")) : Assert.True(listed("AV3")) : Assert.False(listed("AX3"))
+                         Dim s = f.SpreadsheetControl1.Document.Worksheets("Details")
+                         For Each cv In {"32=3", "39=1234567", "40=100", "42=3", "49=1234567", "50=100"}
+                             s.Cells(2, CInt(cv.Split("="c)(0))).SetValue(cv.Split("="c)(1))
+                         Next
+                         VerifyBehindGate(f)
+                         Assert.True(listed("AN3")) : Assert.True(listed("AX3")) : Assert.False(listed("AL3")) : Assert.False(listed("AV3"))
+                     End Sub)
     End Sub
 End Class
