@@ -23,8 +23,8 @@ Partial Public Class Frm_ExcelUtility
     ' the conversion to an index is exact.
     Dim destIndex, i As Double
     Dim hasKey As Boolean = False
-    ' Any exception ends the method in the empty Catch with no message. HistorySections, the
-    ' totals and HistoryRows stay in whatever state they had reached.
+    ' Any exception ends the method with its message shown. HistorySections, the totals and
+    ' HistoryRows stay in whatever state they had reached.
     Try
       ' Only element 0 of HistoryRows and its values are kept. Everything after it is dropped
       ' before the sort below.
@@ -457,6 +457,7 @@ Partial Public Class Frm_ExcelUtility
       Next
 
     Catch ex As Exception
+      MsgBox(ex.Message)
     Finally
       waitEvent.Close()
     End Try
