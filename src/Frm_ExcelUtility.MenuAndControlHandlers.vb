@@ -47,6 +47,7 @@ Partial Public Class Frm_ExcelUtility
                     ' Batch all the edits below so the workbook redraws once. Every BeginUpdate
                     ' needs a matching EndUpdate.
                     CType(AppStartup.SourceWorkbook, DevExpress.Utils.IBatchUpdateable).BeginUpdate()
+                    updateStarted = True
 
                     Dim FilterLastRow As Integer
                     ' Leave 100 rows of margin past the data, so a bottom row index of 200 gives
@@ -99,6 +100,7 @@ Partial Public Class Frm_ExcelUtility
                             End If
                         Next foundCell
                         CType(AppStartup.SourceWorkbook, DevExpress.Utils.IBatchUpdateable).EndUpdate()
+                        updateStarted = False
                         MsgBox("Data deleted Sucessfully !", MsgBoxStyle.OkOnly)
                     End If
                 ElseIf AppStartup.DownloadUrl = "SERVICE" Then
