@@ -486,7 +486,7 @@ Partial Public Class Frm_ExcelUtility
                                                     End If
                                                 End If
                                             End If
-                                        ElseIf Val(touchPINstr) < 2 And PINstr <> "" Then
+                                        ElseIf Val(touchPINstr) < 3 And PINstr <> "" Then
                                             AppStartup.ArchiveSheet.Cells(cntRow, cntCol).FillColor = Color.Red
                                             AddErrorListItem("Main", cntRow + 1, AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText.ToString(), StringDecoder.ReadString(71276), AppStartup.ArchiveSheet.Cells(cntRow, cntCol).GetReferenceA1().ToString(), "No data")
                                         End If
@@ -530,7 +530,7 @@ Partial Public Class Frm_ExcelUtility
                                                     End If
                                                 End If
                                             End If
-                                        ElseIf Val(touchPINstr) < 2 And PINstr <> "" Then
+                                        ElseIf Val(touchPINstr) < 4 And PINstr <> "" Then
                                             AppStartup.ArchiveSheet.Cells(cntRow, cntCol).FillColor = Color.Red
                                             AddErrorListItem("Main", cntRow + 1, AppStartup.ArchiveSheet.Cells(cntRow, cntCol).DisplayText.ToString(), StringDecoder.ReadString(71384), AppStartup.ArchiveSheet.Cells(cntRow, cntCol).GetReferenceA1().ToString(), "No data")
                                         End If
@@ -685,7 +685,7 @@ Partial Public Class Frm_ExcelUtility
                                                 AppStartup.ArchiveSheet.Cells(cntRow, cntCol).FillColor = Color.Red
                                                 AddErrorListItem("Main", cntRow + 1, AppStartup.ArchiveSheet.Cells(cntRow, 79).DisplayText.ToString(), StringDecoder.ReadString(71890), AppStartup.ArchiveSheet.Cells(cntRow, cntCol).GetReferenceA1().ToString(), "No data")
                                             End If
-                                        ElseIf Val(touchPINstr) < 2 And PINstr <> "" Then
+                                        ElseIf Val(touchPINstr) < 3 And PINstr <> "" Then
                                             AppStartup.ArchiveSheet.Cells(cntRow, cntCol).FillColor = Color.Red
                                             AddErrorListItem("Main", cntRow + 1, AppStartup.ArchiveSheet.Cells(cntRow, 79).DisplayText.ToString(), StringDecoder.ReadString(71890), AppStartup.ArchiveSheet.Cells(cntRow, cntCol).GetReferenceA1().ToString(), "No data")
                                         End If

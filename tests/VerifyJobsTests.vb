@@ -579,7 +579,6 @@ Public Class VerifyJobsTests
             Dim rows = CType(f.GetType().GetField("_rows", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(f), Activation.RowCounter.SalaryRow())
             Assert.Equal(130000.0, rows(0).total_PFF)
         End Sub)
-        End Sub)
     End Sub
 
     ' Details, ADDITION rows with 2 entries declared (AG3, AQ3): a third entry typed anyway (AL3,
@@ -593,11 +592,24 @@ Public Class VerifyJobsTests
                          Dim listed = Function(a As String) Errors(f).Any(Function(e) e.Contains("|" & a & "|"))
                          Assert.True(listed("AL3")) : Assert.True(listed("AV3")) : Assert.False(listed("AX3"))
                          Dim s = f.SpreadsheetControl1.Document.Worksheets("Details")
-                         For Each cv In {"32=3", "39=1234567", "40=100", "42=3", "49=1234567", "50=100"}
-                             s.Cells(2, CInt(cv.Split("="c)(0))).SetValue(cv.Split("="c)(1))
+                         For Each cv In {(32, "3"), (39, "1234567"), (40, "100"), (42, "3"), (49, "1234567"), (50, "100")}
+                             s.Cells(2, cv.Item1).SetValue(cv.Item2)
                          Next
                          VerifyBehindGate(f)
                          Assert.True(listed("AN3")) : Assert.True(listed("AX3")) : Assert.False(listed("AL3")) : Assert.False(listed("AV3"))
+                     End Sub)
+    End Sub
+
+    ' The Main check of 2018 on (verifySalaryNew_2018_Old): with counts of 2 in BM3 and BW3, the filled
+    ' third and fourth entries BR3, BT3 and CB3 are listed as surplus.
+    <Fact>
+    Public Sub Verify_SalaryMain_ListsEntriesBeyondTheCount()
+        VerifyEdited(TypeExcel3, SalaryRow("Main", "2019-20", 64, "Resident Individual", 65, "2", 70, "1234567", 72, "1234567",
+                                           74, "Resident Individual", 75, "2", 80, "1234567"),
+                     Sub(f, d)
+                         For Each a In {"BR3", "BT3", "CB3"}
+                             Assert.Contains(Errors(f), Function(e) e.Contains("|" & a & "|"))
+                         Next
                      End Sub)
     End Sub
 End Class
